@@ -1,0 +1,16 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class AccountsReceivable
+
+    '''<summary>
+    '''form1 control.
+    '''</summary>
+    Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+
+    '''<summary>
+    '''AR_Chart control.
+    '''</summary>
+    Protected WithEvents AR_Chart As Global.System.Web.UI.DataVisualization.Charting.Chart
+End Class

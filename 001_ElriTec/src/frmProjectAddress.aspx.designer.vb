@@ -1,0 +1,4 @@
+Partial Public Class ProjectAddress
+    Inherits System.Web.UI.Page
+
+End Class
