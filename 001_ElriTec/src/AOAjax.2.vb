@@ -30,7 +30,7 @@ Partial Public Class AOAjax : Implements System.Web.IHttpHandler, System.Web.Ses
     Private Function ff_FormatContactName(ByVal pFirstName As String, ByVal pLastName As String, ByVal pFirstInitial As String, ByVal pLastInitial As String, ByVal pMiddleInitial As String) As String
         Try
 
-            Dim sContactNameFormat As String = gf_GetPreferenceLocaleValue("contact_name_display_format")
+            Dim sContactNameFormat As String = pref_User_functions.gf_GetPreferenceLocaleValue("contact_name_display_format")
 
             Dim sContactNameOutput As String = sContactNameFormat
 

@@ -102,6 +102,15 @@ Public Class AOCulture
         AODateTime = 1
         AODateLong = 2
         AOCurrency = 3
+        ''' <summary>Numbers: ApplyFormat and RemoveFormat leave them as they are.</summary>
+        AONumber = 4
+        ' Names the pages use for the same formats.
+        [Date] = AODate : ShortDate = AODate : DateShort = AODate : DateFormat = AODate : DatFmt = AODate : FormatDate = AODate
+        SortableDate = AODate : DateSystem = AODate : GridDate = AODate : date_numeric = AODate : Time = AODate
+        [DateTime] = AODateTime
+        Currency = AOCurrency : CurrencyFormat = AOCurrency : CurrencyDecimals = AOCurrency : Currency_NoDecimals = AOCurrency
+        money = AOCurrency : DateCurrency = AOCurrency : Number2Digits = AOCurrency : Controls = AOCurrency
+        Number = AONumber : [Decimal] = AONumber : Numeric_NoDecimals = AONumber
     End Enum
 
     Enum CurrPosition

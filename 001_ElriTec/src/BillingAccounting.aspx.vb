@@ -232,7 +232,7 @@ Public Class BillingAccounting
     End Sub
 
     Private Sub gridExpense_DeleteCommand(source As Object, e As DataGridCommandEventArgs) Handles gridExpense.DeleteCommand
-        Dim lo_code As New BQTimeLock2013.account_code()
+        Dim lo_code As New account_code()
         ' Cell 0 holds account_code_id. Guid.Parse throws if the cell text is not a GUID.
         Dim userid As Guid = Guid.Parse(e.Item.Cells(0).Text)
 
@@ -248,7 +248,7 @@ Public Class BillingAccounting
         ' Save any changes
         lnkSave_Click(lnkSave, New System.EventArgs, True)
 
-        Dim vrecord As New BQTimeLock2013.account_code()
+        Dim vrecord As New account_code()
 
         ' Save new item with default values
         vrecord.account_code_id = Guid.NewGuid()
@@ -290,7 +290,7 @@ Public Class BillingAccounting
         ' DDList keeps exactly one grid visible, so visibility decides which list is saved.
         If gridExpense.Visible = True Then
             ' LOOP TO GET VALUES FROM GRIDEXPENCE
-            Dim lo As New BQTimeLock2013.account_code()
+            Dim lo As New account_code()
 
             For index = 0 To gridExpense.Items.Count - 1
                 ' <changechk>
@@ -327,7 +327,7 @@ Public Class BillingAccounting
                 fp_fillExpenseGrid()
             End If
         Else
-            Dim lo2 As New BQTimeLock2013.account_code
+            Dim lo2 As New account_code
             ' LOOP GRIDOTHER
             For index = 0 To gridOther.Items.Count - 1
                 ' <changechk>

@@ -43,7 +43,7 @@ Public Partial Class Billing_Outstanding
             ' its argument is passed on unchanged.
             eventSource = Page.Request.Params.Get(postEventSourceID)
             If eventSource = "generateInvoice" Then ''this is needed for the preview invoice functionality
-                gf_PreviewInvoice(Page.Request.Params.Get(postEventArgumentID))
+                Invoice.gf_PreviewInvoice(Page.Request.Params.Get(postEventArgumentID))
                 ' The abort flag is reset here, so it suppresses only this one report window.
                 If Session("AbortTemplateLoad") = True Then
                     Session("AbortTemplateLoad") = False
@@ -59,7 +59,7 @@ Public Partial Class Billing_Outstanding
         gf_AddDateFormatAndCurrencyInfo(Me)
         ' The date boxes lose their display format here and get it back in Page_PreRender, so
         ' fillGrid calls from event handlers read stripped text.
-        gf_RemoveFormat(Format.DateSystem, startTxt, toTxt)
+        gf_RemoveFormat(AOCulture.Format.DateSystem, startTxt, toTxt)
         If Not IsPostBack Then gf_SaveUserPageView(Me, SecModules.BillingPayments, "Outstanding", "")
 
     End Sub
@@ -134,7 +134,7 @@ Public Partial Class Billing_Outstanding
             If ddlaging.SelectedValue <> "0" Then
                 aging = ddlaging.SelectedValue
             End If
-            Dim temptable As DataTable = gf_GetBillingOutstandings(projectID, fromDate, toDate, clientID, principalID, invmethod, aging)
+            Dim temptable As DataTable = Invoice.gf_GetBillingOutstandings(projectID, fromDate, toDate, clientID, principalID, invmethod, aging)
             If Not temptable Is Nothing Then
                 Dim dv As New DataView(temptable)
                 ' sortBy holds a DataView sort string such as "invoice_date DESC". Its column must
@@ -438,8 +438,8 @@ Public Partial Class Billing_Outstanding
     Private Sub Page_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
         ' Formatting runs at PreRender, after every handler has called fillGrid, so the values are
         ' parsed unformatted and displayed formatted.
-        gf_ApplyFormat(Format.DateSystem, startTxt, toTxt)
-        gf_ApplyFormat(Format.Number2Digits, lblBalanceDue, lblInvTotals, lblTotalPaid)
+        gf_ApplyFormat(AOCulture.Format.DateSystem, startTxt, toTxt)
+        gf_ApplyFormat(AOCulture.Format.Number2Digits, lblBalanceDue, lblInvTotals, lblTotalPaid)
     End Sub
 
     ''' <summary>

@@ -284,6 +284,56 @@ Partial Public Class Billing_Projects
 
     End Sub
     ''' <summary>
+    ''' Binds the billable projects (kept in Session("Billing_Projects") until invoices are generated)
+    ''' that pass the filters: project status, a slip count column named by the slip status (hold,
+    ''' Unbilled, UnApproved, incomplete), client, party chief, principal, invoice method, and slips
+    ''' dated within the from/to dates. Keeps the listed project ids for the filter lists and "List".
+    ''' </summary>
+    Private Sub fillGrid()
+        Try
+            projectsGrd.PageSize = CInt(ddlrowsno.SelectedValue)
+            Dim dt As DataTable = TryCast(Session("Billing_Projects"), DataTable)
+            If dt Is Nothing Then
+                dt = Invoice.gf_GetBillingProjects(ddlProjectStatus.SelectedValue, 0, Nothing, Nothing, Nothing, Nothing, ddlinvmethod.SelectedValue)
+                Session("Billing_Projects") = dt
+            End If
+            Dim filter As New List(Of String)
+            If ddlProjectStatus.SelectedValue <> "" AndAlso ddlProjectStatus.SelectedValue.ToUpper <> "ALL" Then filter.Add("status = '" & ddlProjectStatus.SelectedValue.Replace("'", "''") & "'")
+            If ddlslipStatus.SelectedValue <> "" AndAlso dt.Columns.Contains(ddlslipStatus.SelectedValue) Then filter.Add("[" & ddlslipStatus.SelectedValue & "] > 0")
+            If ddlinvmethod.SelectedValue <> "" Then filter.Add("invoice_method = '" & ddlinvmethod.SelectedValue.Replace("'", "''") & "'")
+            For Each ddl As KeyValuePair(Of String, DropDownList) In {New KeyValuePair(Of String, DropDownList)("contact_id", ddlclients),
+                                                                     New KeyValuePair(Of String, DropDownList)("project_leader_id", ddlleader),
+                                                                     New KeyValuePair(Of String, DropDownList)("principle_id", ddlprincipal)}
+                Dim id As Guid
+                If Guid.TryParse(ddl.Value.SelectedValue, id) AndAlso id <> Guid.Empty Then filter.Add(ddl.Key & " = '" & id.ToString & "'")
+            Next
+            Dim dDate As Date
+            If startTxt.Text <> "" AndAlso Date.TryParse(AOCulture.gf_ConvertToSystemDate(startTxt.Text), dDate) Then filter.Add("max_slip_date >= #" & dDate.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "#")
+            If toTxt.Text <> "" AndAlso Date.TryParse(AOCulture.gf_ConvertToSystemDate(toTxt.Text), dDate) Then filter.Add("min_slip_date <= #" & dDate.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "#")
+            Dim dv As New DataView(dt, String.Join(" AND ", filter), Convert.ToString(ViewState("sortBy")), DataViewRowState.CurrentRows)
+            Dim listed As DataTable = dv.ToTable
+            lst_PID = (From r In listed.AsEnumerable() Select New Guid(r("PROJID").ToString)).ToList()
+            Session("lst_PID") = lst_PID
+            ViewState("lst_PID") = lst_PID
+
+            iINvTot = 0 : iPbal = 0 : iInvd = 0 : iPaid = 0
+            projectsGrd.DataSource = listed
+            projectsGrd.DataBind()
+            lblPInvTotals.Text = iINvTot
+            lblPBalanceDue.Text = iPbal
+            lblPinvoicedTodate.Text = iInvd
+            lblPTotalPaid.Text = iPaid
+            lblNoPro.Text = listed.Rows.Count
+            lblInvTotals.Text = Val(listed.Compute("Sum(LASTINVAMNT)", "").ToString)
+            lblinvoicedTodate.Text = Val(listed.Compute("Sum(TINV)", "").ToString)
+            lblTotalPaid.Text = Val(listed.Compute("Sum(TPAID)", "").ToString)
+            lblBalanceDue.Text = Val(listed.Compute("Sum(BAL)", "").ToString)
+        Catch ex As Exception
+            Trace.Warn(ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Fills the client, principal and leader dropdowns, each with a blank first entry.
     ''' </summary>
     Private Sub fpFillFilters()

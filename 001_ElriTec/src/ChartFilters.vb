@@ -309,9 +309,11 @@ Public Class ChartFilters
                         If chart_id.ToString().ToUpper() = "00000000-0000-0000-0000-000000000000" Or chart_id.ToString().ToUpper() = "DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D" Or chart_id.ToString().ToUpper() = "969EA518-5D3C-4FC1-AAF7-629D435A1206" Or chart_id.ToString().ToUpper() = "3B3B98B5-875A-40C0-8699-CFB5E29BA0A7" Then
                             ' For "a,b,c" the caption is "3 Principal(s) Selected".
                             chartFilters.principal = userfilter.Split(",").Length.ToString() & " Principal(s) Selected"
+                            If chartFilters.listPrincipal Is Nothing Then chartFilters.listPrincipal = New List(Of String)
                             chartFilters.listPrincipal.Add(userfilter.Split(",")(i))
                         Else
                             chartFilters.principal = userfilter.Split(",").Length.ToString() & " User(s) Selected"
+                            If chartFilters.listUsers Is Nothing Then chartFilters.listUsers = New List(Of String)
                             chartFilters.listUsers.Add(userfilter.Split(",")(i))
                         End If
                     Catch ex As Exception
@@ -328,6 +330,7 @@ Public Class ChartFilters
             If departmentfilter <> "" Then
                 ' For "x,y" the caption is "2 Department(s) Selected".
                 chartFilters.department = departmentfilter.Split(",").Length.ToString() & " Department(s) Selected"
+                chartFilters.listDepartment = New List(Of String)
                 For i As Integer = 0 To departmentfilter.Split(",").Length - 1
                     chartFilters.listDepartment.Add(departmentfilter.Split(",")(i))
                     chartFilters.hasFilters = True

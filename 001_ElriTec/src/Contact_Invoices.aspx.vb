@@ -319,7 +319,6 @@ Public Class Contact_Invoice
         Dim ls_report_name As String
         Dim ls_print_method As String
         Dim ls_finance_note_xml As String
-        Dim report As Reports
 
         Try
             ls_print_method = "Invoice Statement by Client"

@@ -707,7 +707,7 @@ Partial Class Contact_Log
                 If e.CommandArgument <> "" Then
                     nID = Guid.Parse(e.CommandArgument)
                 End If
-                Dim drawing_t As New drawing
+                Dim drawing_t As New Records.drawing
                 Dim drawingC As New drawing_contact
                 Dim drawingP As New drawing_project
                 drawing_t.Delete_drawing(nID)

@@ -40,7 +40,7 @@ Partial Public Class Contact_Transaction
         Dim contactid As Guid
         If Session("ContactId") IsNot Nothing Then
             contactid = New Guid(Session("ContactId").ToString())
-            fd_Acct_Balance = gf_ContactTotalPaid(contactid, 1)
+            fd_Acct_Balance = Contact.gf_ContactTotalPaid(contactid, 1)
 
             Dim ls_sql_ As String = "SELECT  SUM(ROUND(isnull( I.invoice_amount,0),2))  " & _
                                 " FROM 	invoice I  " & _
@@ -88,7 +88,7 @@ Partial Public Class Contact_Transaction
         hdnrefundamount.Value = fd_Acct_Balance
         If Session("ContactId") IsNot Nothing Then
             contactid = New Guid(Session("ContactId").ToString())
-            If gf_CheckForUnpaidInvoicesForContact(contactid) = True Then
+            If Invoice.gf_CheckForUnpaidInvoicesForContact(contactid) = True Then
                 hdnrefunmsg.Value = 1
             Else
                 hdnrefunmsg.Value = 0

@@ -62,16 +62,16 @@ Public Class DocumentList
 
     Private Sub fp_DeleteDocumentFromGrid(ByVal DocType As String)
         Dim obj_document As Document
-        Dim obj_document_project As BQTimeLock2014Net.document_project
-        Dim obj_document_contact As BQTimeLock2014Net.document_contact
+        Dim obj_document_project As document_project
+        Dim obj_document_contact As document_contact
         Dim _docId As String
         Dim _file_Unc_Path As String
         Try
 
 
             obj_document = New ElriTec.Document
-            obj_document_project = New BQTimeLock2014Net.document_project
-            obj_document_contact = New BQTimeLock2014Net.document_contact
+            obj_document_project = New document_project
+            obj_document_contact = New document_contact
             _docId = hdnDocumentId.Value.Split("^")(0)
             _file_Unc_Path = Document.getdocFileUNCPath(_docId, False, "")
             obj_document.Delete_document(Guid.Parse(_docId))
@@ -219,7 +219,7 @@ Public Class DocumentList
                 Dim _result As String = ""
                 _result = gf_ExecuteQueryScalar(_selectQuery, System.Web.HttpContext.Current.Session("cnGlobal"))
                 If CInt(_result) = 0 Then
-                    Dim obj_event_document = New BQTimeLock2014Net.event_document()
+                    Dim obj_event_document = New event_document()
                     obj_event_document.event_document_id = Guid.NewGuid()
                     obj_event_document.document_id = Guid.Parse(DocId)
                     obj_event_document.ol_client_id = 1
@@ -239,7 +239,7 @@ Public Class DocumentList
                 Dim _result As String = ""
                 _result = gf_ExecuteQueryScalar(_selectQuery, System.Web.HttpContext.Current.Session("cnGlobal"))
                 If CInt(_result) = 0 Then
-                    Dim obj_drawing_document = New BQTimeLock2014Net.drawing_document()
+                    Dim obj_drawing_document = New drawing_document()
                     obj_drawing_document.drawing_document_id = Guid.NewGuid()
                     obj_drawing_document.drawing_id = Guid.Parse(LogID)
                     obj_drawing_document.ol_client_id = 1
@@ -260,7 +260,7 @@ Public Class DocumentList
                 Dim _result As String = ""
                 _result = gf_ExecuteQueryScalar(_selectQuery, System.Web.HttpContext.Current.Session("cnGlobal"))
                 If CInt(_result) = 0 Then
-                    Dim obj_event_document = New BQTimeLock2014Net.event_document()
+                    Dim obj_event_document = New event_document()
                     obj_event_document.event_document_id = Guid.NewGuid()
                     obj_event_document.document_id = Guid.Parse(DocId)
                     obj_event_document.ol_client_id = 1
@@ -279,7 +279,7 @@ Public Class DocumentList
                 Dim _result As String = ""
                 _result = gf_ExecuteQueryScalar(_selectQuery, System.Web.HttpContext.Current.Session("cnGlobal"))
                 If CInt(_result) = 0 Then
-                    Dim obj_event_document = New BQTimeLock2014Net.event_document()
+                    Dim obj_event_document = New event_document()
                     obj_event_document.event_document_id = Guid.NewGuid()
                     obj_event_document.document_id = Guid.Parse(DocId)
                     obj_event_document.ol_client_id = 1

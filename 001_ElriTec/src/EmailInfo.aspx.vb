@@ -283,7 +283,10 @@ Public Class EmailInfo
 
                     If File.Exists(filepath) Then
 
-                        Dim fileName1 As String = (From t As String In arr Where t.Contains(ext) Select t).First()
+                        Dim fileName1 As String = Nothing
+                        For Each t As String In arr
+                            If t.Contains(ext) Then fileName1 = t : Exit For
+                        Next
                         If fileName1 IsNot Nothing Then
                             fileName1 = fileName1.Replace("\", "/")
                             Document.gf_DownloadFile(Me, fileName1, ext)

@@ -433,14 +433,14 @@ Partial Class Expense
             End If
         Catch ex As Exception
         Finally
-            If dt IsNot Nothing Then txttotalexpense.Text = AOCulture.gf_ApplyCurrencyFormat(dt.Compute("sum(Total)", String.Empty).ToString(), AOCurrency.CurrencyTypes.NONE)
+            If dt IsNot Nothing Then txttotalexpense.Text = AOCulture.gf_ApplyCurrencyFormat(dt.Compute("sum(Total)", String.Empty).ToString())
             If dt Is Nothing Then txttotalexpense.Text = "0.00"
             dt.Dispose()
         End Try
     End Sub
 
 
-    Private Function fp_GetWeekStartDate(ByVal pDate As Date, Optional ByVal pStartOfWeek As FirstDayOfWeek = FirstDayOfWeek.Sunday) As System.DateTime
+    Private Function fp_GetWeekStartDate(ByVal pDate As Date, Optional ByVal pStartOfWeek As Microsoft.VisualBasic.FirstDayOfWeek = Microsoft.VisualBasic.FirstDayOfWeek.Sunday) As System.DateTime
         Try
             fp_GetWeekStartDate = DateSerial(Year(pDate), Month(pDate), (Day(pDate) - DatePart("w", pDate, pStartOfWeek) + 1))
             Me.ViewState("ELWeek") = fp_GetWeekStartDate

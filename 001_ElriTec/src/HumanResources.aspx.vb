@@ -107,7 +107,7 @@ Partial Public Class HumanResources
 
                 If f.listUsers IsNot Nothing Then
                     Dim s_users As String = ""
-                    For Each user In f.listUsers
+                    For Each user As String In f.listUsers
                         If s_users = "" Then
                             ' Quotes are doubled, and the list is joined without a leading comma.
                             ' For example, users a and O'Neil give 'a','O''Neil'.

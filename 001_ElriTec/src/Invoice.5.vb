@@ -170,7 +170,7 @@ Partial Public Class Invoice
                     currentInvoiceDate = CurrentBalanceDueDate
                 End If
 
-                dDiff = DateDiff(DateInterval.Day, currentInvoiceDate, objinv.invoice_date) 'get the difference of days between the two dates
+                dDiff = DateDiff(DateInterval.Day, currentInvoiceDate, CDate(objinv.invoice_date)) 'get the difference of days between the two dates
 
                 dayCount += dtPrevInvBalance
 

@@ -182,7 +182,7 @@ Partial Public Class NotesSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drscreate_date As Global.DateTimeRangeSelector
+    Protected WithEvents drscreate_date As Global.ElriTec.DateTimeRangeSelector
 
     '''<summary>
     '''lblModifdate control.
@@ -200,7 +200,7 @@ Partial Public Class NotesSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsmodify_date As Global.DateTimeRangeSelector
+    Protected WithEvents drsmodify_date As Global.ElriTec.DateTimeRangeSelector
 
     '''<summary>
     '''lblCreatedBy control.

@@ -2476,11 +2476,11 @@ Public Class Project
                     Dim _slastnumberlength As Integer
                     Dim _strprojectnumber As String
 
-                    _spasenumber = System.Nothing
+                    _spasenumber = Nothing
                     _sintToindex = 0
                     _sintFromindex = 0
-                    _strprojectnumber = System.Nothing
-                    _sIntervalvalue = System.Nothing
+                    _strprojectnumber = Nothing
+                    _sIntervalvalue = Nothing
                     If _newprojectnumber.Contains(" ") Then
                         _spasenumber = " "
                     ElseIf _newprojectnumber.Contains("-") Then

@@ -28,7 +28,7 @@ Public Class ProjectAddNewProject
                 Response.End()
             End If
 
-            JS.RegisterHiddenField("hdnFlavor", BQTimeLock2014Net.TimeLockRegLic.gs_ProdFlavorFullName)
+            JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
             JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
             If Not (Me.Page.IsPostBack) Then

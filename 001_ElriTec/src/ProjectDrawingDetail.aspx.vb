@@ -157,7 +157,7 @@ Partial Public Class ProjectDrawingDetail
     Private Sub downLoadFile()
         Try
             Dim filepath As String = hdnStoreDocPath.Value
-            Call gf_DownloadFile(Me, filepath, "")
+            Call Document.gf_DownloadFile(Me, filepath, "")
         Catch
         End Try
     End Sub
@@ -220,7 +220,7 @@ Partial Public Class ProjectDrawingDetail
 
             Dim ls_ProjectID As String = ""
             Dim ls_Desc As String = ""
-            Dim moObj_Drawing As New drawing
+            Dim moObj_Drawing As New Records.drawing
             Dim moObj_DrawingProject As New drawing_project
             Dim moObj_DrawiContac As New drawing_contact
 
@@ -447,7 +447,7 @@ Partial Public Class ProjectDrawingDetail
             'Drawing ID
             Dim ls_DrawingNR As String
             Dim ls_ProjectID As String
-            Dim moObj_Drawing As New drawing
+            Dim moObj_Drawing As New Records.drawing
             With moObj_Drawing
                 .ol_client_id = 1
 

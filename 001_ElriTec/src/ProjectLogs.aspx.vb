@@ -750,7 +750,7 @@ Public Class ProjectLogs
         Dim pid As Guid
         Dim drawingid As Guid
 
-        Dim blDrawing As drawing
+        Dim blDrawing As Records.drawing
         Dim blDrawingproj As drawing_project
         Dim DrawingProjID As String
         Dim strsql As String
@@ -759,7 +759,7 @@ Public Class ProjectLogs
             pid = Guid.Parse(CStr(Session("pid")))
             drawingid = Guid.Parse(e.Item.Cells(0).Text)
 
-            blDrawing = New drawing
+            blDrawing = New Records.drawing
             blDrawingproj = New drawing_project
             blDrawing.Delete_drawing(drawingid)
             strsql = "SELECT drawing_project_id FROM drawing_project WHERE drawing_id='" & blDrawing.drawing_id.ToString & "' "
@@ -885,10 +885,10 @@ Public Class ProjectLogs
     End Sub
     Protected Sub btnAddDrawing_Click(sender As Object, e As EventArgs) Handles btnAddDrawing.Click
         Try
-            Dim blDrawing As drawing
+            Dim blDrawing As Records.drawing
             Dim blDrawingproj As drawing_project
 
-            blDrawing = New drawing
+            blDrawing = New Records.drawing
             blDrawingproj = New drawing_project
 
             With blDrawing

@@ -485,8 +485,8 @@ Public Class ProjectNotesDetailview_aspx
     End Sub
     Private Sub fp_SaveData(Optional ByVal procName As String = "")
         Dim note As Note
-        Dim note_contact As AO.Business.note_contact
-        Dim note_project As AO.Business.note_project
+        Dim note_contact As note_contact
+        Dim note_project As note_project
         Dim strProjectId As String
         Dim create_date
         Dim dtName As DataTable
@@ -541,7 +541,7 @@ Public Class ProjectNotesDetailview_aspx
             End If
 
             note.clc_note_type = ddlNoteType.SelectedItem.Text
-            note_contact = New AO.Business.note_contact
+            note_contact = New note_contact
             note_contact.note_contact_id = Guid.NewGuid
 
             If Not Me.ViewState("noteID") Is Nothing Then
@@ -549,7 +549,7 @@ Public Class ProjectNotesDetailview_aspx
             End If
 
             note_contact.ol_client_id = CType(Session("gs_ol_client"), Int16)
-            note_project = New AO.Business.note_project
+            note_project = New note_project
             note_project.note_project_id = Guid.NewGuid
             note_project.note_id = note.note_id
 
@@ -587,9 +587,9 @@ Public Class ProjectNotesDetailview_aspx
     End Sub
 
     Private Sub fp_create_New_Record()
-        Dim note As AO.Business.note
-        Dim note_contact As AO.Business.note_contact
-        Dim note_project As AO.Business.note_project
+        Dim note As note
+        Dim note_contact As note_contact
+        Dim note_project As note_project
         Dim strProjectId As String
         Dim strSQL As String
         Dim strProjectNumber As String
@@ -618,7 +618,7 @@ Public Class ProjectNotesDetailview_aspx
                 End If
             End If
 
-            note = New AO.Business.Note
+            note = New Note
 
             If Me.ViewState("Parent_Page") <> "contact" Then
 
@@ -640,7 +640,7 @@ Public Class ProjectNotesDetailview_aspx
             note.modify_date = AOCulture.gf_ConvertToSystemDate(DateTime.Now)
             note.modified_by_id = Guid.Parse(Session("gs_user_id"))
 
-            note_contact = New AO.Business.note_contact
+            note_contact = New note_contact
             With note_contact
                 .note_contact_id = Guid.NewGuid
                 .note_id = note.note_id
@@ -663,7 +663,7 @@ Public Class ProjectNotesDetailview_aspx
 
             End With
 
-            note_project = New AO.Business.note_project
+            note_project = New note_project
             note_project.note_project_id = Guid.NewGuid
             note_project.note_id = note.note_id
 
@@ -699,11 +699,11 @@ Public Class ProjectNotesDetailview_aspx
     Protected Sub btnAddContact_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddContact.Click
         Dim strCount As String
         Dim strSQL As String
-        Dim note_contact As AO.Business.note_contact
-        Dim note As AO.Business.note
+        Dim note_contact As note_contact
+        Dim note As note
         Try
-            note_contact = New AO.Business.note_contact
-            note = New AO.Business.note
+            note_contact = New note_contact
+            note = New note
             strSQL = ""
             strSQL = "SELECT " & vbTab & "COUNT(n.note_id) FROM  note_contact n WHERE n.ol_client_id = 1 AND n.note_id = '" & Replace(Me.ViewState("noteID").ToString, "'", "''") & "' AND n.contact_id = '" & Replace(Me.hdn_contact.Value, "'", "''") & "'"
             strCount = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
@@ -737,8 +737,8 @@ Public Class ProjectNotesDetailview_aspx
 
     Protected Sub btnAddAllContact_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddAllContact.Click
         Dim dt As DataTable
-        Dim note As AO.Business.note
-        Dim note_contact As AO.Business.note_contact
+        Dim note As note
+        Dim note_contact As note_contact
         Dim strProjectId As String
         Dim strCount As String
         Dim strSQL As String
@@ -750,7 +750,7 @@ Public Class ProjectNotesDetailview_aspx
                 strProjectId = Session("pid").ToString
             End If
 
-            note_contact = New AO.Business.note_contact
+            note_contact = New note_contact
             strSQL = ""
             strSQL = Me.ViewState("_SQLContacts")
             dt = New DataTable
@@ -780,7 +780,7 @@ Public Class ProjectNotesDetailview_aspx
                 fp_fillAssignedContacts()
                 fp_Fill_Project_Contact_Dropdownlist()
             End If
-            note = New AO.Business.note
+            note = New note
             strSQL = "SELECT " & vbTab & "COUNT(n.note_id) FROM  note_contact n WHERE n.ol_client_id = 1 AND n.note_id = '" & Replace(Me.ViewState("noteID").ToString, "'", "''") & "'"
             strSQL = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
             If CType(strSQL, Integer) > 1 Then
@@ -840,12 +840,12 @@ Public Class ProjectNotesDetailview_aspx
     Private Sub gridContact_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridContact.DeleteCommand
 
         Dim ID As Guid
-        Dim note_contact As AO.Business.note_contact
+        Dim note_contact As note_contact
         Dim strSQL As String
 
         Try
             ID = Guid.Parse(e.Item.Cells(0).Text)
-            note_contact = New AO.Business.note_contact
+            note_contact = New note_contact
             note_contact.Delete_note_contact(ID)
             strSQL = "SELECT " & vbTab & "COUNT(n.note_id) FROM  note_contact n WHERE n.ol_client_id = 1 AND n.note_id = '" & Replace(Me.ViewState("noteID").ToString, "'", "''") & "'"
             strSQL = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
@@ -872,8 +872,8 @@ Public Class ProjectNotesDetailview_aspx
         Try
             Dim Note_ID As Guid
             Dim note As New Note
-            Dim note_project As New AO.Business.note_project
-            Dim note_contact As New AO.Business.note_contact
+            Dim note_project As New note_project
+            Dim note_contact As New note_contact
             Dim e1 As New EventArgs()
             Note_ID = Guid.Parse(Me.ViewState("noteID"))
             'Delete the note once the user has confirmed
@@ -941,11 +941,11 @@ Public Class ProjectNotesDetailview_aspx
     End Sub
     Private Sub gridDocs_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridDocs.DeleteCommand
         Dim ID As Guid
-        Dim note_document As AO.Business.note_document
+        Dim note_document As note_document
 
         Try
             ID = Guid.Parse(e.Item.Cells(1).Text)
-            note_document = New AO.Business.note_document
+            note_document = New note_document
             note_document.Delete_note_document(ID)
             fp_fillAssignedDocuments()
 

@@ -201,7 +201,7 @@ Partial Public Class ProjectOptions
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         Try
 
-            gf_ApplyFormat(Format.Controls, pocfeeTxb, hourlyAmountTxb, txtTotActFee, txtTotPastAmt, txtTotCurrAmt _
+            gf_ApplyFormat(AOCulture.Format.Controls, pocfeeTxb, hourlyAmountTxb, txtTotActFee, txtTotPastAmt, txtTotCurrAmt _
                            , txtTotRem, txtRetAvail, txtRetApply, txtInvAmt, txtInvBal)
 
             Dim dummyvalue As String = txtannualrate.Text
@@ -241,7 +241,7 @@ Partial Public Class ProjectOptions
 
         ' PreRender added display formatting, so it is stripped here before IsNumeric, TryParse
         ' and Val read these boxes.
-        gf_RemoveFormat(Format.Controls, txtRetApply, txtRetAvail, txtInvAmt)
+        gf_RemoveFormat(AOCulture.Format.Controls, txtRetApply, txtRetAvail, txtInvAmt)
         '******Finalize Retainer Draft******
         If IsNumeric(txtRetApply.Text) Then
 

@@ -142,7 +142,7 @@ Public Class ProjectRFIDetail
         Try
             Dim sFilePath As String
             sFilePath = hdnStoreDocPath.Value
-            gf_DownloadFile(Me, sFilePath, "")
+            Document.gf_DownloadFile(Me, sFilePath, "")
 
         Catch ex As Exception
         End Try
@@ -428,7 +428,7 @@ Public Class ProjectRFIDetail
                 If Me.txtCreateTime.Text <> "" Then
                     AOCulture.gf_ApplyFormat(AOCulture.Format.DATE, Me.txtCreatedDate)
                     If Me.txtCreatedDate.Text <> "" Then
-                        .create_date = gf_getCompleteDate("create_date", "rfi", "rfi_id", Me.ViewState("RFI_ID").ToString, txtCreatedDate.Text.Trim)
+                        .create_date = Project.gf_getCompleteDate("create_date", "rfi", "rfi_id", Me.ViewState("RFI_ID").ToString, txtCreatedDate.Text.Trim)
                     End If
 
                     '------save time to rfi

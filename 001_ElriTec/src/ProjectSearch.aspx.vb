@@ -20,7 +20,7 @@ Public Class ProjectSearch
             Response.Write(mdlGlobalDeclarations.gs_SessionExpireMessageRoot)
             Response.End()
         End If
-        JS.RegisterHiddenField("hdnFlavor", BelsaDex.BQTimeLock2014Net.TimeLockRegLic.gs_ProdFlavorFullName)
+        JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", mdlGlobalDeclarations.gs_ProductMode)
         Try
             If Not IsPostBack Then

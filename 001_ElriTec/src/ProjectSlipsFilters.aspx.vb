@@ -71,7 +71,7 @@ Partial Public Class ProjectSlipsFilters
         ' Handlers run after Load, so they see the text after gf_RemoveFormat. Page_PreRender
         ' applies the format again for display.
         gf_AddDateFormatInfo(Me)
-        gf_RemoveFormat(Format.Date, txtFrom, txtTo)
+        gf_RemoveFormat(AOCulture.Format.Date, txtFrom, txtTo)
 
         ' Only ever set to "false"; users with the view_values right keep the field's existing
         ' value.
@@ -538,7 +538,7 @@ Partial Public Class ProjectSlipsFilters
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
 
         ' Apply the date format to the textbox contents
-        gf_ApplyFormat(Format.Date, txtFrom, txtTo)
+        gf_ApplyFormat(AOCulture.Format.Date, txtFrom, txtTo)
 
     End Sub
 

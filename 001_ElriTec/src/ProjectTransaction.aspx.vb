@@ -148,8 +148,8 @@ Partial Public Class ProjectTransaction
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         Try
 
-            gf_ApplyFormat(Format.Currency, totalinvoicedTxt, totalpaidTxt, projectbalanceTxt)
-            gf_ApplyFormat(Format.Date, transactionfromdateTxt, transactiontodateTxt)
+            gf_ApplyFormat(AOCulture.Format.Currency, totalinvoicedTxt, totalpaidTxt, projectbalanceTxt)
+            gf_ApplyFormat(AOCulture.Format.Date, transactionfromdateTxt, transactiontodateTxt)
 
         Catch ex As Exception
             Trace.Warn(ex.Message)
@@ -163,7 +163,7 @@ Partial Public Class ProjectTransaction
             If (Not Session("transID") Is Nothing) Then
                 str = DirectCast(Session("transID"), String())
                 If Not str Is Nothing AndAlso str.Length > 0 Then
-                    strSearchCriteria = gs_SQL & " transaction_table " & gs_JoinClaus
+                    strSearchCriteria = TransactionListf.gs_SQL & " transaction_table " & TransactionListf.gs_JoinClaus
                     strSearchCriteria = strSearchCriteria & " where transaction_table.trans_id IN (" + String.Join(", ", str) + ") ORDER BY transaction_table.trans_no "
                     SearchedResultSet.FillSearchedResultSet(Me, "transaction_table", gf_GetDataTable(strSearchCriteria))
                 End If
@@ -266,6 +266,26 @@ Partial Public Class ProjectTransaction
             End If
         Catch ex As Exception
 
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Binds the project's transaction items dated within the filter dates (no date: no limit on that
+    ''' side), in the saved sort order, and keeps their transaction ids for "My list".
+    ''' </summary>
+    Private Sub lf_FillInvoiceGrid()
+        Try
+            Dim fromDate, toDate As Date?
+            If transactionfromdateTxt.Text.Trim <> "" Then fromDate = AOCulture.gf_ConvertToSystemDate(transactionfromdateTxt.Text)
+            If transactiontodateTxt.Text.Trim <> "" Then toDate = AOCulture.gf_ConvertToSystemDate(transactiontodateTxt.Text)
+            Dim dt As DataTable = Transaction.gf_GetProjectTransactions(New Guid(Session("pid").ToString), CInt(Session("gs_ol_client")), fromDate, toDate)
+            Session("transID") = (From r In dt.AsEnumerable() Select "'" & r("trans_id").ToString & "'").Distinct().ToArray()
+            Dim dv As New DataView(dt)
+            If Convert.ToString(ViewState("sortBy")) <> "" Then dv.Sort = ViewState("sortBy")
+            projecttransactionGrd.DataSource = dv.ToTable
+            projecttransactionGrd.DataBind()
+        Catch ex As Exception
+            Trace.Warn(ex.Message)
         End Try
     End Sub
 

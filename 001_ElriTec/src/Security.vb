@@ -210,6 +210,16 @@ Public Class Security
         view_hours_all
         view_values
     End Enum
+    ''' <summary>
+    ''' Slots of the gf_getSecurity(Projects) array that hold the Billing &amp; Payments transaction privileges
+    ''' (create, edit, print and view transaction).
+    ''' </summary>
+    Public Enum ModProjects
+        Billing = 72
+        Billing_Modify_Transactions = 76
+        Billing_Preview_then_Print_Transactions = 78
+        Billing_View_List_of_Transactions = 80
+    End Enum
 
     ''' <summary>
     ''' The ORDER BY is load-bearing: gf_getSecurity hands out values by position, so changing the
@@ -589,12 +599,14 @@ Public Class Security
                 " ORDER BY USR.report_id ASC"
         dt = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), sSQL)
 
+        Dim sRepSec() As String = Nothing
         If dt.Rows.Count > 0 Then
-            ReDim gf_GetReportsSecurity(dt.Rows.Count - 1)
+            ReDim sRepSec(dt.Rows.Count - 1)
             For r As Integer = 0 To dt.Rows.Count - 1
-                gf_GetReportsSecurity(r) = dt.Rows(r).Item("is_allowed")
+                sRepSec(r) = dt.Rows(r).Item("is_allowed")
             Next
         End If
+        Return sRepSec
     End Function
 
 End Class

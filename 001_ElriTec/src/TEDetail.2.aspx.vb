@@ -100,7 +100,7 @@ Partial Public Class TEDetail
         Finally
 
             AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
-            JS.RegisterHiddenField("hdnFlavour", BQTimeLock2014Net.TimeLockRegLic.gs_ProdFlavorFullName)
+            JS.RegisterHiddenField("hdnFlavour", TimeLockRegLic.gs_ProdFlavorFullName)
 
             JS.RegisterHiddenField("hdnMode", gs_ProductMode)
             If (IsNothing(Request.Form(postEventSourceID)) OrElse (Request.Form(postEventSourceID).Trim() <> "selctrowid")) Then
@@ -139,7 +139,7 @@ Partial Public Class TEDetail
             If Not isBtnSaveNewClicked Then
                 Call fp_FillEmployeeDD()
 
-                If (BQTimeLock2014Net.TimeLockRegLic.gs_ProdFlavorFullName.ToUpper() = "ENTERPRISE") Then
+                If (TimeLockRegLic.gs_ProdFlavorFullName.ToUpper() = "ENTERPRISE") Then
                     Call fp_SetGridDate()
                     Call fp_FillProjectDD()
                     Call fp_FillTEGrid("ALL")

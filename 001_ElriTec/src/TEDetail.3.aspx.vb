@@ -125,7 +125,7 @@ Partial Public Class TEDetail
             ' (for example "a,b,c"), for navigating between slips.
             If Request.Form(postEventSourceID).Trim = "selctrowid" Then
                 If dt IsNot Nothing = True AndAlso dt.Rows.Count > 0 Then
-                    Dim slipsArray() As String = (From DataRow In dt Select DataRow("TEID").ToString).ToArray
+                    Dim slipsArray() As String = (From DataRow In dt Select slipId = DataRow("TEID").ToString).ToArray
                     Dim slipsIDs As String = String.Join(",", slipsArray)
                     If String.IsNullOrEmpty(slipsIDs) = False Then
                         Session("slipsid") = slipsIDs

@@ -431,7 +431,7 @@ Partial Public Class TEDetail
 
                 'get all information from project info 
 
-                If Not gf_setProjectInfo(Me.HiddenProjectName.Value, objTimeExpense, _ParamList) Then
+                If Not TimeAndExpense.gf_setProjectInfo(Me.HiddenProjectName.Value, objTimeExpense, _ParamList) Then
                     blnCheckCompleted = True
                 End If
 
@@ -555,10 +555,10 @@ Partial Public Class TEDetail
 
             'Reload grid to set the state of the row that was saved.
             fp_FillTEGrid("ALL")
-            Dim UserTESetting As UserTESetting
+            Dim UserTESetting As TimeAndExpense.UserTESetting
             'set session variable 
             If Not Session("UserTEPref") Is Nothing Then
-                UserTESetting = CType(Session("UserTEPref"), UserTESetting)
+                UserTESetting = CType(Session("UserTEPref"), TimeAndExpense.UserTESetting)
 
                 UserTESetting.time_expense_slip_type = If(objTimeExpense.slip_type_id = 1, "Time", "EXPENSE")
                 Session("UserTEPref") = UserTESetting

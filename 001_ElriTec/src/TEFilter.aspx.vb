@@ -120,6 +120,76 @@ Public Class TEFilter
         End If
 
     End Sub
+    ''' <summary>
+    ''' Lists the slips that pass the filters (project, status, type, employee, dates), keeps their
+    ''' ids in Session("SLISPIDLIST") for the bulk updates and, on a postback, the filters in Session
+    ''' for the next visit, sums the hours and amounts, and shows page pPage (1-based; 0 keeps the grid's page).
+    ''' Users without view_all and view_hours_all see only their own slips.
+    ''' </summary>
+    Private Sub fp_FillGrid(ByVal pPage As Integer)
+        Try
+            Dim nativeSql As New SQLNative
+            Dim strSQL As String = "SELECT te.*, p.project_name, p.project_number, pp.phase_name, pjc.job_code_name, " &
+                "user_table.clc_user_name AS user_name, user_table.initials FROM time_expense te " &
+                "LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON te.phase_id = pp.project_phase_id " &
+                "LEFT JOIN project_job_code pjc ON te.job_code_id = pjc.project_job_code_id LEFT JOIN user_table ON te.user_id = user_table.user_id WHERE 1=1"
+            Dim id As Guid
+            If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") OrElse Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
+                strSQL &= " AND te.user_id = @user_id"
+                nativeSql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, Guid.Parse(Session("gs_user_id").ToString))
+            ElseIf Guid.TryParse(ddEmployee.SelectedValue, id) AndAlso id <> Guid.Empty Then
+                strSQL &= " AND te.user_id = @user_id"
+                nativeSql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, id)
+            End If
+            If Guid.TryParse(ddProject.SelectedValue, id) Then
+                strSQL &= " AND te.project_id = @project_id"
+                nativeSql.AddParameter("@project_id", SqlDbType.UniqueIdentifier, id)
+            End If
+            If IsNumeric(ddType.SelectedValue) Then
+                strSQL &= " AND te.slip_type_id = @slip_type_id"
+                nativeSql.AddParameter("@slip_type_id", SqlDbType.Int, CInt(ddType.SelectedValue))
+            End If
+            If ddStatus.SelectedValue <> "" Then
+                strSQL &= " AND UPPER(te.completion_image) LIKE @status"
+                nativeSql.AddParameter("@status", SqlDbType.NVarChar, "%" & ddStatus.SelectedValue.ToUpper & "%")
+            End If
+            If txtFromDate.Text.Trim <> "" Then
+                strSQL &= " AND te.slip_date >= @from_date"
+                nativeSql.AddParameter("@from_date", SqlDbType.DateTime, AOCulture.gf_ConvertToSystemDate(txtFromDate.Text).Date)
+            End If
+            If txtToDate.Text.Trim <> "" Then
+                strSQL &= " AND te.slip_date < @to_date"
+                nativeSql.AddParameter("@to_date", SqlDbType.DateTime, AOCulture.gf_ConvertToSystemDate(txtToDate.Text).Date.AddDays(1))
+            End If
+            Dim dt As DataTable = nativeSql.ExecuteSqlDatatable(strSQL)
+
+            If IsPostBack Then
+                Session("TEFilter_ddlStatus") = ddStatus.SelectedValue
+                Session("TEFilter_ddEmployee") = ddEmployee.SelectedValue
+                Session("TEFilter_ddlType") = ddType.SelectedValue
+                Session("TEFilter_ddlProjectNo") = ddProject.SelectedValue
+            End If
+            hdnProjectID.Value = ddProject.SelectedValue
+            Session("SLISPIDLIST") = String.Join(",", (From r In dt.AsEnumerable() Select "'" & r("time_expense_id").ToString & "'").ToArray())
+            totalSlips = dt.Rows.Count
+            hndslipCount.Value = totalSlips
+            time_agg_time_hours = Val(dt.Compute("Sum(hours)", "slip_type_id = 1").ToString)
+            time_agg_time_total = Val(dt.Compute("Sum(total)", "slip_type_id = 1").ToString)
+            time_agg_exp_total = Val(dt.Compute("Sum(total)", "slip_type_id = 2").ToString)
+
+            Dim dv As New DataView(dt)
+            Try
+                dv.Sort = Convert.ToString(Me.ViewState("OrderBy"))
+            Catch ex As Exception
+            End Try
+            gridTimeExpense.PageSize = CInt(ddlrowsno.SelectedValue)
+            If pPage > 0 Then gridTimeExpense.PageIndex = pPage - 1
+            BindGrid(gridTimeExpense, dv.ToTable)
+            PopulatePager(totalSlips, pPage)
+        Catch ex As Exception
+        End Try
+    End Sub
+
     Private Sub fp_FillEmployeeDD()
         Try
             Dim dt As New DataTable

@@ -7,6 +7,70 @@ Partial Public Class Time1
     Inherits System.Web.UI.Page
 
     ''' <summary>
+    ''' Fills the week summary for the selected employee's time slips of the week starting at
+    ''' ViewState("TEWeek"): hours per day and for the week split into charge, no charge (charge
+    ''' status 0, -1 or none) and internal projects, hours entered, and the required hours of user_hr
+    ''' (req_hours1 is Sunday) with the remaining hours and efficiency worked out by fp_FillLabelData.
+    ''' </summary>
+    Private Sub fp_FillWeekSummary()
+        Try
+            Dim weekStart As Date = CDate(Me.ViewState("TEWeek")).Date
+            Dim userId As Guid = Guid.Parse(ddEmployee.SelectedValue)
+            Dim nativeSql As New SQLNative
+            nativeSql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, userId)
+            nativeSql.AddParameter("@from_date", SqlDbType.DateTime, weekStart)
+            nativeSql.AddParameter("@to_date", SqlDbType.DateTime, weekStart.AddDays(7))
+            Dim dt As DataTable = nativeSql.ExecuteSqlDatatable("SELECT te.slip_date, ISNULL(te.hours, 0) AS hours, ISNULL(te.charge_status_id, 0) AS charge_status_id, " &
+                "p.project_type_display FROM time_expense te LEFT JOIN project p ON p.project_id = te.project_id " &
+                "WHERE te.slip_type_id = 1 AND te.user_id = @user_id AND te.slip_date >= @from_date AND te.slip_date < @to_date;")
+            nativeSql = New SQLNative
+            nativeSql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, userId)
+            Dim dtReq As DataTable = nativeSql.ExecuteSqlDatatable("SELECT req_hours1, req_hours2, req_hours3, req_hours4, req_hours5, req_hours6, req_hours7 FROM user_hr WHERE user_id = @user_id;")
+
+            Dim lblChg() As Label = {lbl_ChgTotal_SUN, lbl_ChgTotal_MON, lbl_ChgTotal_TUE, lbl_ChgTotal_WED, lbl_ChgTotal_THU, lbl_ChgTotal_FRI, lbl_ChgTotal_SAT}
+            Dim lblNonChg() As Label = {lbl_NonChgTotal_SUN, lbl_NonChgTotal_MON, lbl_NonChgTotal_TUE, lbl_NonChgTotal_WED, lbl_NonChgTotal_THU, lbl_NonChgTotal_FRI, lbl_NonChgTotal_SAT}
+            Dim lblInt() As Label = {lbl_IntTotal_SUN, lbl_IntTotal_MON, lbl_IntTotal_TUE, lbl_IntTotal_WED, lbl_IntTotal_THU, lbl_IntTotal_FRI, lbl_IntTotal_SAT}
+            Dim lblEntered() As Label = {Hrs_Entered_SUN, Hrs_Entered_MON, Hrs_Entered_TUE, Hrs_Entered_WED, Hrs_Entered_THU, Hrs_Entered_FRI, Hrs_Entered_SAT}
+            Dim lblDay() As Label = {lblSunday, lblMonday, lblTuesday, lblWednesday, lblThursday, lblFriday, lblSaturday}
+            Dim lsHours As Func(Of Double, String) = Function(v) If(v = 0, "-", "<a href'><Font Color='Black'>" & String.Format("{0:0.##}", v) & "</Font></a>")
+            Dim weekChg, weekNonChg, weekInt, weekReq As Double
+
+            For i As Integer = 0 To 6
+                Dim slipDay As Date = weekStart.AddDays(i)
+                Dim chg As Double = 0, nonChg As Double = 0, int As Double = 0
+                For Each r As DataRow In dt.Rows
+                    If CDate(r("slip_date")).Date <> slipDay Then Continue For
+                    If r("project_type_display").ToString.ToUpper = "INTERNAL" Then
+                        int += CDbl(r("hours"))
+                    ElseIf CInt(r("charge_status_id")) = 1 Then
+                        chg += CDbl(r("hours"))
+                    Else
+                        nonChg += CDbl(r("hours"))
+                    End If
+                Next
+                Dim req As Double = 0
+                If dtReq IsNot Nothing AndAlso dtReq.Rows.Count > 0 Then req = Val(dtReq.Rows(0)("req_hours" & (CInt(slipDay.DayOfWeek) + 1)).ToString)
+                lblChg(i).Text = lsHours(chg)
+                lblNonChg(i).Text = lsHours(nonChg)
+                lblInt(i).Text = lsHours(int)
+                lblEntered(i).Text = lsHours(chg + nonChg + int)
+                fp_FillLabelData(lblDay(i).Text.ToUpper, lsHours(req), "", "")
+                weekChg += chg : weekNonChg += nonChg : weekInt += int : weekReq += req
+            Next
+
+            Dim weekEntered As Double = weekChg + weekNonChg + weekInt
+            lbl_ChgTotal.Text = lsHours(weekChg)
+            lbl_NonChgTotal.Text = lsHours(weekNonChg)
+            lbl_IntTotal.Text = lsHours(weekInt)
+            Hrs_Entered_Total.Text = lsHours(weekEntered)
+            Hrs_Req_Total.Text = lsHours(weekReq)
+            Hrs_Rem_Total.Text = lsHours(weekReq - weekEntered)
+            Slip_Eff_Total.Text = If(weekReq = 0, "0.00%", String.Format("{0:0.##}", weekEntered / weekReq * 100) + "%")
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Recomputes the required, remaining and efficiency figures for the one weekday whose header
     ''' label reads pDay. The other weekdays' labels are left untouched.
     ''' </summary>

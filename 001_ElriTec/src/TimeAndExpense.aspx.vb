@@ -100,6 +100,42 @@ Public Class TimeAndExpense
         Public flagIsCurrentDate As Boolean
     End Structure
 
+    ''' <summary>Column names of time_expense, for the lists of changed fields (TEType.x.ToString).</summary>
+    Public Enum TEType
+        time_expense_id
+        ol_client_id
+        created_by_id
+        modified_by_id
+        create_date
+        modify_date
+        slip_date
+        user_id
+        slip_type_id
+        hours
+        rate_type_id
+        description
+        cost_rate
+        charge_status_id
+        completion_image
+        job_code_id
+        phase_id
+        task_id
+        tax_method
+        tax1
+        tax2
+        flag_tax1
+        flag_tax2
+        total
+        total_with_tax
+        clc_total
+        clc_time_hours
+        clc_time_total
+        clc_display_jobcodename
+        clc_display_phasename
+        clc_display_taskname
+        clc_display_user_name
+    End Enum
+
     ''' <summary>
     ''' Deleting is blocked for draft and billed slips, and for approved slips only when
     ''' flag_approved is 1. Status is matched by substring of the image name. A slip with no image
@@ -248,6 +284,58 @@ Public Class TimeAndExpense
         End Try
         Return result
     End Function
+    ''' <summary>
+    ''' Builds the user's time and expense defaults from user_hr and keeps them in Session("UserTEPref").
+    ''' The slip options are "Current Date", "Current User", "Blank" (no project) and "Time"/"Expense";
+    ''' any other choice takes the value from the user's newest slip. time_project_vl_format 1 to 4 picks
+    ''' how projects are listed (name, number, number : name, name : number).
+    ''' </summary>
+    Public Shared Sub SetsettingforTimeExpesne(ByRef rpage As Page)
+        Dim session As SessionState.HttpSessionState = HttpContext.Current.Session
+        Dim pref As New UserTESetting
+        Dim userId As String = session("gs_user_id").ToString
+        Dim nativeSql As New SQLNative
+        nativeSql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, Guid.Parse(userId))
+        Dim hr As DataTable = nativeSql.ExecuteSqlDatatable("SELECT time_expense_slip_date_option, time_expense_slip_proj_option, time_expense_slip_emp_option, " &
+            "time_expense_slip_type_option, time_project_vl_format, is_te_prefilled FROM user_hr LEFT JOIN user_table ON user_hr.user_id = user_table.user_id WHERE user_hr.user_id = @user_id;")
+        Dim lsOption As Func(Of String, String) = Function(col) If(hr IsNot Nothing AndAlso hr.Rows.Count > 0, hr.Rows(0)(col).ToString, "")
+        nativeSql = New SQLNative
+        nativeSql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, Guid.Parse(userId))
+        Dim last As DataTable = nativeSql.ExecuteSqlDatatable("SELECT TOP 1 te.user_id, te.slip_date, te.slip_type_id, te.project_id, p.project_name FROM time_expense te " &
+            "LEFT JOIN project p ON p.project_id = te.project_id WHERE te.created_by_id = @user_id ORDER BY te.create_date DESC;")
+        Dim lastSlip As DataRow = If(last IsNot Nothing AndAlso last.Rows.Count > 0, last.Rows(0), Nothing)
+
+        pref.time_expense_slip_emp = Guid.Parse(userId)
+        If lsOption("time_expense_slip_emp_option") <> "" AndAlso lsOption("time_expense_slip_emp_option") <> "Current User" AndAlso lastSlip IsNot Nothing Then
+            Guid.TryParse(lastSlip("user_id").ToString, pref.time_expense_slip_emp)
+        End If
+        pref.flagIsCurrentDate = (lsOption("time_expense_slip_date_option") = "" OrElse lsOption("time_expense_slip_date_option") = "Current Date" OrElse lastSlip Is Nothing)
+        If pref.flagIsCurrentDate Then
+            pref.time_expense_slip_date = If(session("ClientDate") IsNot Nothing, CDate(session("ClientDate")).Date, Date.Today)
+        Else
+            Date.TryParse(lastSlip("slip_date").ToString, pref.time_expense_slip_date)
+        End If
+        If lsOption("time_expense_slip_proj_option") <> "" AndAlso lsOption("time_expense_slip_proj_option") <> "Blank" AndAlso lastSlip IsNot Nothing Then
+            pref.defaultProject = "PREV"
+            Guid.TryParse(lastSlip("project_id").ToString, pref.time_expense_slip_proj_id)
+            pref.time_expense_slip_proj_name = lastSlip("project_name").ToString
+        End If
+        Select Case lsOption("time_expense_slip_type_option").ToUpper
+            Case "EXPENSE" : pref.time_expense_slip_type = "Expense"
+            Case "TIME", "" : pref.time_expense_slip_type = "Time"
+            Case Else : pref.time_expense_slip_type = If(lastSlip IsNot Nothing AndAlso lastSlip("slip_type_id").ToString = "2", "Expense", "Time")
+        End Select
+        pref.time_project_vl_format_Code = If(IsNumeric(lsOption("time_project_vl_format")), CByte(lsOption("time_project_vl_format")), CByte(1))
+        Select Case pref.time_project_vl_format_Code
+            Case 2 : pref.time_project_vl_format = "project_number" : pref.time_project_vl_orderBy = "project_number"
+            Case 3 : pref.time_project_vl_format = "project_number + ' : ' + project_name" : pref.time_project_vl_orderBy = "project_number"
+            Case 4 : pref.time_project_vl_format = "project_name + ' : ' + project_number" : pref.time_project_vl_orderBy = "project_name"
+            Case Else : pref.time_project_vl_format = "project_name" : pref.time_project_vl_orderBy = "project_name"
+        End Select
+        pref.flag_prefilledTE = (lsOption("is_te_prefilled") = "1")
+        session("UserTEPref") = pref
+    End Sub
+
     Private Shared Function lf_CheckUserProject(senderPage As Page, userid As String, Optional projectid As String = "") As String
         Dim result As String
         Dim SQLText As String

@@ -15,19 +15,19 @@ Imports System.Management
 ''' </summary>
 Public Module TimeLockRegLic
 
-    Private Declare Ansi Function CheckTimeLockInternal Lib "BQTimeLock2014.dll" (ByRef strCoName As String, ByRef strProdCode As String, ByRef strAppendChars As String, _
-          ByRef strAppName As String, ByRef lpszHelpFilePathName As String, ByVal lnHelpMapID As Integer, ByVal nFromUserManag As Integer) As Integer
+    Private Declare Ansi Function CheckTimeLockInternal Lib "BQTimeLock2014.dll" (ByVal strCoName As String, ByVal strProdCode As String, ByVal strAppendChars As String, _
+          ByVal strAppName As String, ByVal lpszHelpFilePathName As String, ByVal lnHelpMapID As Integer, ByVal nFromUserManag As Integer) As Integer
 
-    Public Declare Ansi Function IsRegKeyOK Lib "BQTimeLock2014.dll" (ByRef strRegKey As String, ByRef strCoName As String, ByRef strProdCode As String, ByRef strAppendChars As String) As Integer
+    Public Declare Ansi Function IsRegKeyOK Lib "BQTimeLock2014.dll" (ByVal strRegKey As String, ByVal strCoName As String, ByVal strProdCode As String, ByVal strAppendChars As String) As Integer
 
     'Returns -1 if data was entered incorrectly
     '0 if the reg key is valid, or blank if there is no key in the registry
     '1 if the app has expired and is not registered
-    Public Declare Ansi Function IsLicKeyOk Lib "BQTimeLock2014.dll" (ByRef strLicKey As String, ByRef strNUsers As String, ByRef strCoName As String, ByRef strProdCode As String, ByRef strAppendChars As String) As Integer
+    Public Declare Ansi Function IsLicKeyOk Lib "BQTimeLock2014.dll" (ByVal strLicKey As String, ByVal strNUsers As String, ByVal strCoName As String, ByVal strProdCode As String, ByVal strAppendChars As String) As Integer
 
     'Writes a registration key into the windows registry for this appcode
     'Returns -1 if successful, 0 if failure.
-    Public Declare Ansi Function gf_WriteRegKey Lib "BQTimeLock2014.dll" (ByRef strRegKey As String, ByRef strAppCode As String, ByRef strAppendChars As String) As Integer
+    Public Declare Ansi Function gf_WriteRegKey Lib "BQTimeLock2014.dll" (ByVal strRegKey As String, ByVal strAppCode As String, ByVal strAppendChars As String) As Integer
 
     'Should be called immediately after the user types in an evaluation key
     'and clicks the OK button. RegisterEval will set the enddate to be 30 days
@@ -39,10 +39,10 @@ Public Module TimeLockRegLic
     '/////////////////////////////////////////////////////
     'Returns -1 if successful, 0 if failure.
     '/////////////////////////////////////////////////////
-    Public Declare Ansi Function RegisterEval Lib "BQTimeLock2014.dll" (ByRef strEvalKey As String, ByRef strAppCode As String, ByRef strAppChars As String) As Integer
+    Public Declare Ansi Function RegisterEval Lib "BQTimeLock2014.dll" (ByVal strEvalKey As String, ByVal strAppCode As String, ByVal strAppChars As String) As Integer
 
-    Public Declare Ansi Function GetDBConnectString Lib "BQConnection2014.dll" (ByRef strAppTitle As String, ByRef strAppPath As String, ByRef strConnectionString As String, _
-    ByRef strDBFilePath As String, ByRef strErrMsg As String, ByRef strRegKeySearched As String) As Integer
+    Public Declare Ansi Function GetDBConnectString Lib "BQConnection2014.dll" (ByVal strAppTitle As String, ByVal strAppPath As String, ByVal strConnectionString As String, _
+    ByVal strDBFilePath As String, ByVal strErrMsg As String, ByVal strRegKeySearched As String) As Integer
 
 
     Public gs_ProdCode As String = ""

@@ -65,11 +65,6 @@ Partial Public Class TransactionDetail
     Dim _transaction As Transaction
     Dim _transactiontype As TransactionType
 
-    Public Sub New()
-        AddHandler donBtn.Click, AddressOf donBtn_Click
-        AddHandler btnallocatfund.Click, AddressOf btnallocatfund_Click
-    End Sub
-
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Session("ID") <> Session.SessionID Then
             '-- Show session expiration message.
@@ -594,19 +589,21 @@ Partial Public Class TransactionDetail
 
     Public Shared Sub gf_setProjectAmount(ByVal project_id As Guid, ByVal _tbl As DataTable, ByRef _projbalancefld As HiddenField, ByRef _projectretainerfld As HiddenField)
         'this one went before the invocie was create
-        On Error Resume Next
-        Dim _datarow As DataRow = (From pr In _tbl Where pr.Field(Of Guid)("project_id") = project_id Select pr).DefaultIfEmpty().First()
-        If Not _datarow Is Nothing Then
-            Dim v As Object = _datarow("clc_t_project_balance")
-            If v IsNot DBNull.Value AndAlso v IsNot Nothing Then
-                _projbalancefld.Value = CType(v, Decimal).ToString("c")
-            End If
-            v = _datarow("clc_project_retainer_balance")
-            If v IsNot DBNull.Value AndAlso v IsNot Nothing Then
-                _projectretainerfld.Value = CType(v, Decimal).ToString("c")
-            End If
+        Try
+            Dim _datarow As DataRow = (From pr In _tbl Where pr.Field(Of Guid)("project_id") = project_id Select pr).DefaultIfEmpty().First()
+            If Not _datarow Is Nothing Then
+                Dim v As Object = _datarow("clc_t_project_balance")
+                If v IsNot DBNull.Value AndAlso v IsNot Nothing Then
+                    _projbalancefld.Value = CType(v, Decimal).ToString("c")
+                End If
+                v = _datarow("clc_project_retainer_balance")
+                If v IsNot DBNull.Value AndAlso v IsNot Nothing Then
+                    _projectretainerfld.Value = CType(v, Decimal).ToString("c")
+                End If
 
-        End If
+            End If
+        Catch ex As Exception
+        End Try
     End Sub
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
@@ -635,6 +632,165 @@ Partial Public Class TransactionDetail
         End Try
     End Sub
 
+
+    ''' <summary>
+    ''' Takes the type, date, amount, notes and export flag shown on the page into the transaction.
+    ''' </summary>
+    Private Sub lf_SetTransactionFromPage()
+        _transaction.notes = notesTxt.Text
+        Dim transactionDate As Date
+        If Date.TryParse(transDate.Text, transactionDate) Then _transaction.transaction_date = transactionDate
+        If IsNumeric(amountTxt.Text) Then _transaction.amount = CDbl(amountTxt.Text)
+        _transaction.flag_exported_to_accounting = If(chkexported.Checked, 1, 0)
+        _transaction.flag_payment = 0 : _transaction.flag_retainer = 0 : _transaction.flag_credit = 0 : _transaction.flag_refund = 0
+        _transaction.clc_payment = 0 : _transaction.clc_retainer = 0 : _transaction.clc_credit = 0 : _transaction.clc_refund = 0
+        Select Case selectedtranstype.Value
+            Case "retainerRdo"
+                _transaction.clc_transaction_type = "Retainer"
+                _transaction.flag_retainer = 1
+                _transaction.clc_retainer = _transaction.amount
+                If _paymentToRetainer.Value = "1" Then _transaction.flag_payment_to_retainer = 1 : _transaction.flag_payment_from_retainer = 0
+            Case "creditRdo"
+                _transaction.clc_transaction_type = "Credit"
+                _transaction.flag_credit = 1
+                _transaction.clc_credit = _transaction.amount
+                If creditaccountlst.SelectedItem IsNot Nothing Then
+                    _transaction.account_code = creditaccountlst.SelectedValue
+                    _transaction.account_name = creditaccountlst.SelectedItem.Text
+                End If
+            Case "refundRdo"
+                _transaction.clc_transaction_type = "Refund"
+                _transaction.flag_refund = 1
+                _transaction.clc_refund = _transaction.amount * -1
+            Case Else
+                _transaction.clc_transaction_type = "Payment"
+                _transaction.flag_payment = 1
+                _transaction.clc_payment = _transaction.amount
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Done: saves the transaction held in session, with its items, as the page shows it, and closes
+    ''' the window.
+    ''' </summary>
+    Protected Sub donBtn_Click(ByVal sender As Object, ByVal e As EventArgs) Handles donBtn.Click
+        Try
+            If _transaction Is Nothing Then Exit Sub
+            lf_SetTransactionFromPage()
+            If _transaction.State = BoState.New Then _transaction.created_by_id = New Guid(Session("gs_user_id").ToString)
+            _transaction.modified_by_id = New Guid(Session("gs_user_id").ToString)
+            _transaction.Modify_date = Date.Now
+            _transaction.gf_save()
+            Session("transObj") = Nothing
+            ClientScript.RegisterStartupScript(Me.Page.GetType, "close", "<script>closeMe();</script>")
+        Catch ex As Exception
+            Alert.Show(ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Allocates the amount still to apply to the project picked in ddlproject (a credit to the
+    ''' account code picked in ddlaccountcode), as an item without invoice.
+    ''' </summary>
+    Protected Sub btnallocatfund_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnallocatfund.Click
+        Try
+            Dim projectId As Guid
+            If _transaction Is Nothing OrElse Not Guid.TryParse(ddlproject.SelectedValue, projectId) Then Exit Sub
+            lf_SetTransactionFromPage()
+            If _transaction.flag_credit = 1 AndAlso ddlaccountcode.SelectedItem IsNot Nothing Then
+                _transaction.account_code = ddlaccountcode.SelectedValue
+                _transaction.account_name = ddlaccountcode.SelectedItem.Text
+            End If
+            _transaction.amounttoapply = AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(amounttoapplyTxt.Text)
+            Dim amount As Decimal = _transaction.amounttoapply
+            If amount = 0 Then Exit Sub
+            lf_AddTransactionItem(_transaction, projectId, amount, Nothing)
+            updateTransactionProjectTbl(_transaction, _transaction.HelperTable, "project_id", projectId, -amount, Transaction.gf_GetTransactionType(_transaction.clc_transaction_type))
+            Session("transObj") = _transaction
+            amounttoapplyTxt.Text = _transaction.amounttoapply
+            amountremaingTxt.Text = _transaction.clc_amount_remaining
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Adds an item of pAmount for project pProjectId to the transaction, paid on pInvoice when one is
+    ''' given (its paid and remaining amounts change and it is saved with the transaction), and takes
+    ''' pAmount off the amount still to apply. The caller updates the project balances.
+    ''' </summary>
+    Public Shared Function lf_AddTransactionItem(ByVal pTransaction As Transaction, ByVal pProjectId As Guid, ByVal pAmount As Decimal, ByVal pInvoice As Invoice) As TransactionItem
+        Dim item As New TransactionItem
+        With item
+            .transaction_item_id = Guid.NewGuid
+            .State = BoState.New
+            .trans_id = pTransaction.trans_id
+            .ol_client_id = 1
+            .project_id = pProjectId
+            .contact_id = pTransaction.contact_id
+            .amount = pAmount
+            .trans_type = pTransaction.clc_transaction_type
+            .tran_item_date = pTransaction.transaction_date
+            .notes = pTransaction.notes
+            .flag_payment = pTransaction.flag_payment
+            .flag_credit = pTransaction.flag_credit
+            .flag_refund = pTransaction.flag_refund
+            .flag_retainer = pTransaction.flag_retainer
+            .flag_retainer_payment_to = pTransaction.flag_payment_to_retainer
+            .account_code = pTransaction.account_code
+            .account_text = pTransaction.account_name
+            .created_by_id = pTransaction.created_by_id
+            .modified_by_id = pTransaction.modified_by_id
+            .create_date = Date.Now
+            .modify_date = Date.Now
+            If pTransaction.HelperTable.Columns.Contains("project_id") Then
+                Dim rows() As DataRow = pTransaction.HelperTable.Select("project_id = '" & pProjectId.ToString & "'")
+                If rows.Length > 0 Then
+                    ._tProjectName = rows(0)("project_name").ToString
+                    ._tProjectnumber = rows(0)("project_number").ToString
+                End If
+            End If
+            If pInvoice IsNot Nothing Then
+                .invoice_id = pInvoice.invoice_id
+                .TInvoice_Number = pInvoice.invoice_number
+                pInvoice.invoice_paid = If(pInvoice.invoice_paid, 0) + pAmount
+                pInvoice.invoice_remaining = If(pInvoice.invoice_remaining, 0) - pAmount
+                pInvoice.flag_fully_paid = If(pInvoice.invoice_remaining <= 0, 1, 0)
+                pInvoice.State = BoState.Dirty
+                If Not pTransaction.AfecttedInvoices.Contains(pInvoice) Then pTransaction.AfecttedInvoices.Add(pInvoice)
+            End If
+        End With
+        pTransaction.TransactionItems.Add(item)
+        pTransaction.amounttoapply -= pAmount
+        pTransaction.clc_amount_remaining = pTransaction.amounttoapply
+        Return item
+    End Function
+
+    ''' <summary>
+    ''' Takes an item off the transaction (an unsaved one is dropped, a saved one marked Deleted) and
+    ''' undoes what it did: its amount goes back to the amount to apply, to its invoice's remaining
+    ''' amount and to its project's balance in pProjectTable.
+    ''' </summary>
+    Public Shared Sub deleteTransactionItem(ByVal pTransaction As Transaction, ByVal pItemId As Guid, ByVal pItems As List(Of TransactionItem), ByVal pInvoices As List(Of Invoice), ByVal pProjectTable As DataTable)
+        Dim item As TransactionItem = pItems.FirstOrDefault(Function(i) i.transaction_item_id = pItemId)
+        If item Is Nothing OrElse item.State = BoState.Deleted Then Exit Sub
+        Dim amount As Decimal = If(item.amount, 0)
+        If item.invoice_id.HasValue Then
+            Dim inv As Invoice = pInvoices.Concat(pTransaction.AfecttedInvoices).FirstOrDefault(Function(i) i.invoice_id = item.invoice_id.Value)
+            If inv IsNot Nothing Then
+                inv.invoice_paid = If(inv.invoice_paid, 0) - amount
+                inv.invoice_remaining = If(inv.invoice_remaining, 0) + amount
+                inv.flag_fully_paid = 0
+                inv.State = BoState.Dirty
+                If Not pTransaction.AfecttedInvoices.Contains(inv) Then pTransaction.AfecttedInvoices.Add(inv)
+            End If
+        End If
+        If item.State = BoState.New Then pItems.Remove(item) Else item.State = BoState.Deleted
+        pTransaction.amounttoapply += amount
+        pTransaction.clc_amount_remaining = pTransaction.amounttoapply
+        If item.project_id.HasValue AndAlso pProjectTable IsNot Nothing AndAlso pProjectTable.Columns.Contains("project_id") Then
+            updateTransactionProjectTbl(pTransaction, pProjectTable, "project_id", item.project_id.Value, amount, Transaction.gf_GetTransactionType(If(pTransaction.clc_transaction_type, "Payment")))
+        End If
+    End Sub
 
     Protected Sub lnklist_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnklist.Click
         Try

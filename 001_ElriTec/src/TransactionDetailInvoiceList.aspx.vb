@@ -252,6 +252,65 @@ Partial Public Class TransactionDetailInvoiceList
 
 
     ''' <summary>
+    ''' Applies what is left to apply of the transaction to the invoice, at most pRemaining. With
+    ''' pTransaction Nothing, the session's transaction is used with the main fields posted in
+    ''' transFieldspnl, and the project balances and posted amounts are brought up to date.
+    ''' </summary>
+    Public Sub applyToInvoice(ByVal pInvoiceId As Guid, ByVal pRemaining As Decimal, ByVal pTransaction As Transaction)
+        Dim trans As Transaction = If(pTransaction, _transaction)
+        If pTransaction Is Nothing Then TransactionDetail.setMainTransactionData(trans, transFieldspnl)
+        Dim inv As Invoice = trans.InvoiceCollection.FirstOrDefault(Function(i) i.invoice_id = pInvoiceId)
+        Dim amount As Decimal = Math.Min(trans.amounttoapply, pRemaining)
+        If inv Is Nothing OrElse amount <= 0 Then Exit Sub
+        Dim projectId As Guid = If(inv.project_id, trans.project_id).GetValueOrDefault
+        TransactionDetail.lf_AddTransactionItem(trans, projectId, amount, inv)
+        If pTransaction Is Nothing Then
+            TransactionDetail.updateTransactionProjectTbl(trans, trans.HelperTable, "project_id", projectId, -amount, Transaction.gf_GetTransactionType(If(trans.clc_transaction_type, "Payment")))
+            Session("transObj") = trans
+            lf_SetPbalance()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Applies all that is left to apply of the session's transaction to the project picked in
+    ''' projectsGrd, as an item without invoice.
+    ''' </summary>
+    Public Sub applyToProject(ByVal pProjectName As String, ByVal pProjectNumber As String)
+        TransactionDetail.setMainTransactionData(_transaction, transFieldspnl)
+        Dim amount As Decimal = _transaction.amounttoapply
+        If Not _projectId.HasValue OrElse amount = 0 Then Exit Sub
+        Dim item As TransactionItem = TransactionDetail.lf_AddTransactionItem(_transaction, _projectId.Value, amount, Nothing)
+        item._tProjectName = pProjectName
+        item._tProjectnumber = pProjectNumber
+        TransactionDetail.updateTransactionProjectTbl(_transaction, _transaction.HelperTable, "project_id", _projectId.Value, -amount, Transaction.gf_GetTransactionType(If(_transaction.clc_transaction_type, "Payment")))
+        Session("transObj") = _transaction
+        lf_SetPbalance()
+    End Sub
+
+    ''' <summary>Totals of the unpaid invoices and of the transaction's items, for the grid footers.</summary>
+    Public Sub setinvoiceFooter()
+        Dim unpaid = _transaction.InvoiceCollection.Where(Function(i) i.flag_fully_paid.GetValueOrDefault <> 1).ToList()
+        _invtotal = unpaid.Sum(Function(i) CDec(i.invoice_amount.GetValueOrDefault))
+        _paidtotal = unpaid.Sum(Function(i) CDec(i.invoice_paid.GetValueOrDefault))
+        _duetotal = unpaid.Sum(Function(i) CDec(i.invoice_remaining.GetValueOrDefault))
+        _transaitemtotla = _transaction.TransactionItems.Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) CDec(t.amount.GetValueOrDefault))
+    End Sub
+
+    ''' <summary>Balance and retainer balance of the client's projects, for the project grid footer.</summary>
+    Public Sub seProjectFooter()
+        Dim projects As DataTable = _transaction.HelperTable
+        If projects.Columns.Contains("clc_t_project_balance") Then _projectbalance = Val(projects.Compute("Sum(clc_t_project_balance)", "").ToString)
+        If projects.Columns.Contains("clc_project_retainer_balance") Then _retainderbalance = Val(projects.Compute("Sum(clc_project_retainer_balance)", "").ToString)
+    End Sub
+
+    ''' <summary>Posts the amount still to apply and the amount applied back to the parent page's fields.</summary>
+    Private Sub lf_SetPbalance()
+        _transAmountApply.Value = _transaction.amounttoapply
+        _transAmountRemaing.Value = _transaction.clc_amount_remaining
+        _transAppliedAmount.Value = _transaction.TransactionItems.Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) CDec(t.amount.GetValueOrDefault))
+    End Sub
+
+    ''' <summary>
     ''' Copies each non-null column into the Invoice property whose name matches the column name
     ''' exactly. Columns with no such property are ignored, DBNull leaves the default, and any
     ''' failure such as a type mismatch returns Nothing.

@@ -76,6 +76,32 @@ Partial Public Class TransactionDetailPojectList
 
     End Sub
 
+    ''' <summary>
+    ''' Applies all that is left to apply of the session's transaction to the project picked in
+    ''' projectsGrd, as an item without invoice, and updates that project's balances.
+    ''' </summary>
+    Public Sub applyToProject(ByVal pProjectName As String, ByVal pProjectNumber As String)
+        TransactionDetail.setMainTransactionData(_transaction, transFieldspnl)
+        Dim amount As Decimal = _transaction.amounttoapply
+        If Not _projectId.HasValue OrElse amount = 0 Then Exit Sub
+        Dim item As TransactionItem = TransactionDetail.lf_AddTransactionItem(_transaction, _projectId.Value, amount, Nothing)
+        item._tProjectName = pProjectName
+        item._tProjectnumber = pProjectNumber
+        updateProjectTable(amount)
+        Session("transObj") = _transaction
+        _transAmountApply.Value = _transaction.amounttoapply
+        _transAmountRemaing.Value = _transaction.clc_amount_remaining
+        ff_FillGrd()
+    End Sub
+
+    ''' <summary>Total of the transaction's items and the balances of the client's projects.</summary>
+    Public Sub setinvoiceFooter()
+        _transaitemtotla = _transaction.TransactionItems.Where(Function(t) t IsNot Nothing AndAlso t.State <> BoState.Deleted).Sum(Function(t) CDec(t.amount.GetValueOrDefault))
+        Dim projects As DataTable = _transaction.HelperTable
+        If projects.Columns.Contains("clc_t_project_balance") Then _projectbalance = Val(projects.Compute("Sum(clc_t_project_balance)", "").ToString)
+        If projects.Columns.Contains("clc_project_retainer_balance") Then _retainderbalance = Val(projects.Compute("Sum(clc_project_retainer_balance)", "").ToString)
+    End Sub
+
     Private Function updateProjectTable(ByVal _transamount As Decimal) As Boolean
         Dim projecttbl As DataTable = _transaction.HelperTable
         'update the helper table 

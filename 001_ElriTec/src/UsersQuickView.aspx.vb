@@ -180,8 +180,8 @@ Partial Class UsersQuickView
         End If
         drsslip_date.ddRange = CStr(hdnRange.Value).Split(",")(0)
         If Not Me.Page.IsPostBack Then
-            drsslip_date.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.StartDate, gf_ApplyDateFormat(hdnRange.Value.Split(",")(1)))
-            drsslip_date.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.EndDate, gf_ApplyDateFormat(hdnRange.Value.Split(",")(2)))
+            drsslip_date.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.FromDate, gf_ApplyDateFormat(hdnRange.Value.Split(",")(1)))
+            drsslip_date.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.ToDate, gf_ApplyDateFormat(hdnRange.Value.Split(",")(2)))
             hdnRange.Value = drsslip_date.ddRange & "," & gf_ApplyDateFormat(hdnRange.Value.Split(",")(1)) & "," & gf_ApplyDateFormat(hdnRange.Value.Split(",")(2))
         End If
 

@@ -679,7 +679,7 @@ Public Class clsEvents
                     Dim dif As Integer = CDate(EventStartTime).Hour - CDate(EventEndTime).Hour
 
                     dif = Fix(dif / 24)
-                    dr("end_Datetime") = DateAdd(DateInterval.Day, dif + 1, EventDate) & " " & EventEndTime
+                    dr("end_Datetime") = DateAdd(DateInterval.Day, dif + 1, CDate(EventDate)) & " " & EventEndTime
                 Else
                     dr("End_Datetime") = CDate(EventDate).ToShortDateString _
  & " " & If(Not IsDate(EventEndTime), "", CDate(EventEndTime).ToShortTimeString)
@@ -1043,7 +1043,7 @@ Public Class clsEvents
                         Dim dif As Integer = CDate(EventStartTime).Hour - CDate(EventEndTime).Hour
 
                         dif = Fix(dif / 24)
-                        dr("end_Datetime") = DateAdd(DateInterval.Day, dif + 1, EventDate) & " " & EventEndTime
+                        dr("end_Datetime") = DateAdd(DateInterval.Day, dif + 1, CDate(EventDate)) & " " & EventEndTime
                     Else
                         dr("end_Datetime") = EventDate & " " & EventEndTime
                     End If

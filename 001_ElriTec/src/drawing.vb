@@ -1,5 +1,7 @@
 Imports System.Web
 
+' In its own namespace, because a class "drawing" in the root namespace hides System.Drawing from "Drawing.X".
+Namespace Records
 ''' <summary>
 ''' One drawing record. Insert and Update copy only the properties that are set. Nothing here fills
 ''' dates or user ids, so the caller supplies create_date, modify_date, created_by_id and
@@ -378,3 +380,4 @@ Public Class drawing
         Return objNative.ExecuteSql(strSql, False) <> 0
     End Function
 End Class
+End Namespace

@@ -158,6 +158,11 @@ Public Module mdlData
 
     End Function
 
+    ''' <summary>All rows of SQL on the session's company file (TypeHelper.gf_GetDataTable).</summary>
+    Public Function gf_GetDataTable(ByVal SQL As String) As DataTable
+        Return TypeHelper.gf_GetDataTable(SQL)
+    End Function
+
     Public Function gf_GetDataTable2(ByRef pcnGlobal As SqlClient.SqlConnection, ByVal SQL As String) As DataTable
 
         Dim objDA As New SqlClient.SqlDataAdapter(SQL, pcnGlobal)

@@ -369,7 +369,7 @@ Partial Class TransactionListf
             ' exists under _sessionname. ReportView.aspx is given that name.
             If report.PrintReport(_reportTitle, 0, _rptPath, Nothing, Nothing, Nothing, False, _SelectionFormula, "") = String.Empty Then
                 If Not Session(_sessionname) Is Nothing Then
-                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ReportCenter.Reports), "MyWin", "<script language=Javascript>" & _
+                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Reports), "MyWin", "<script language=Javascript>" & _
                                 "window.open('../ReportCenter/ReportView.aspx?SessionName=" & Server.UrlEncode(_sessionname) & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');" & _
                                 "</script>")
                 End If

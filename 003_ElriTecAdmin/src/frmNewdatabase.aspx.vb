@@ -552,153 +552,6 @@ Public Class frmNewdatabase
     End Function
 #End Region
 
-#Region "DB Encryption function"
-    '**--Start of first encryption Code
-
-    Function gf_crypt(ByVal Action As String, ByVal Key As String, _
-       ByVal Src As String, Optional ByVal doReverseCheck As Boolean = True) As Object
-
-        ' -- ' First encryption Code ; MultiUser(5039) Win and SQL version.
-        ' --Fixed the problem of mismatch crypted passwords for .mdb and .ldb files
-        ' --for ranges 1-9 (nested range 0-11),100-999 (nested range 0-116) & 10000-
-        ' --For any .mdb, when stored directly to a new text file(frmOpen.vb; Setting.ini),
-        ' --In ASCII, [removing repeated NULL chars(NewLine chars)] even .ldb file(s) work fine...
-        Dim i As Short
-        Dim j As Short
-        Dim k As Short
-        Dim KeyLen As Short
-        Dim Offset As Short
-        Dim Tmp As String
-        Dim Result As String = String.Empty
-
-        Tmp = Src
-
-        KeyLen = Key.Length 'Len(Key)
-
-        If Action = "E" Then
-            Randomize()
-            Offset = Rnd() * 10000 Mod 255 + 1 ' Get the offset
-            Result = Hex(Offset) ' Convert it to a Hex
-
-            For i = 1 To Len(Src)
-                j = (Asc(Mid(Src, i, 1)) + Offset) Mod 255
-                If k < KeyLen Then
-                    k = k + 1
-                Else
-                    k = 1
-                End If
-                j = j Xor Asc(Mid(Key, k, 1))
-                Result = Result & Hex(j) ' Append encrypted char
-                Offset = j ' New offset for next round
-            Next
-        Else
-            ' This is the decrypt part
-
-            Offset = Val("&H" & Left(Src, 2))
-
-            For i = 3 To Len(Src) Step 2
-                j = Val("&H" & Trim(Mid(Src, i, 2)))
-                If k < KeyLen Then
-                    k = k + 1
-                Else
-                    k = 1
-                End If
-                Dim tempResult As Short = j Xor Asc(Mid(Key, k, 1))
-
-                If tempResult <= Offset Then
-                    tempResult = 255 + tempResult - Offset
-                Else
-                    tempResult = tempResult - Offset
-                End If
-
-                Result = Result & Chr(tempResult)
-                Offset = j
-            Next
-        End If
-        Return Result
-
-    End Function
-
-    'Pass the original mdb Password into this function to get a properly encrypted password stream for
-    'Storing as a fake password hidden in the set info file(we do not store clear text passwords!).
-    Public Function DoEncrypt(ByVal StringPassed As String) As String
-        'Checks the sub routine that encrypts the password to make sure that the
-        'mdb password sub encrypt can not have a null character in it which will truncate
-        'the encrypted value at the call from VB6 file open command when it encounters a null character
-
-        'Counter will limit the number of times we run to find a null free encrypted string
-        Dim counter As Integer
-
-        'StringPassed is the original password.
-        'EncryptedPassword will hold the encrypted password, which does not have any NULL
-        'characters in it.
-        'PlainTextPassword will hold the plain text value of the encrypted password for
-        'testing purposes only.
-        Dim EncryptedPassword As String = ""
-        Dim PlainTextPassword As String = ""
-
-        If StringPassed Is Nothing Then StringPassed = ""  'Go report a blank instead of crashing
-
-        'Loop until a NULL Free encryption is found or 100 tries has occurred.
-        For counter = 0 To 100
-            'We know the outcome of DoEncrypt if the original password has
-            'a NULL encrypted in it, so we will ignore this result and run
-            'DoEncrypt again looking for a result with no NULL characters in it.
-            EncryptedPassword = gf_crypt("E", "BRINOMEX", StringPassed)
-            EncryptedPassword = EncryptedPassword.Replace(Chr(0), "")
-
-            'PlainTextPassword is only used to verify that the pw has encrypted and decrypted back
-            'to what it should be and SHOULD NEVER be used any where else in the code!!!
-            PlainTextPassword = gf_crypt("D", "BRINOMEX", EncryptedPassword)
-            PlainTextPassword = PlainTextPassword.Replace(Chr(0), "")
-
-            If PlainTextPassword = StringPassed Then 'A clean loop has been found so get out of here with the results
-                Return EncryptedPassword
-            End If
-        Next
-
-        Return EncryptedPassword 'If we broke out of the loop finally then no good encrypted password free of NULL characters have been established
-    End Function
-#End Region
-    'Pass a fake password stored in the setInfo.mdb file in here and the real password of the original .mdb for that set
-    'info file will be returned by this function in clear text!
-    Public Function DoDecrypt(ByVal StringPassed As String) As String
-        'Checks the sub routine that encrypts the password to make sure that the
-        'mdb password sub encrypt can not have a null character in it which will truncate
-        'the encrypted value at the call from VB6 file open command when it encounters a null character
-
-        If StringPassed Is Nothing Then StringPassed = ""
-
-        'Counter will limit the number of times we run to find a null free encrypted string
-        Dim counter As Integer
-
-        'EncryptedPassword will hold the fake password from the set info file, which does not have any NULL
-        'characters in it and is actually the encrypted value of the original password.
-        'PlainTextPassword will hold the plain text value of the original password from the fake password.
-        Dim EncryptedPassword As String = ""
-        Dim PlainTextPassword As String = ""
-
-        'Loop until a NULL Free decryption is found or 100 tries has occurred.
-        For counter = 0 To 100
-            'We know the outcome of DoEncrypt if the original password has
-            'a NULL encrypted in it, so we will ignore this result and run
-            'DoEncrypt again looking for a result with no NULL characters in it.
-            PlainTextPassword = gf_crypt("D", "BRINOMEX", StringPassed)
-            PlainTextPassword = PlainTextPassword.Replace(Chr(0), "")
-
-            'PlainTextPassword is only used to verify that the pw has encrypted and decrypted back
-            'to what it should be and SHOULD NEVER be used any where else in the code!!!
-            EncryptedPassword = gf_crypt("E", "BRINOMEX", PlainTextPassword)
-            EncryptedPassword = EncryptedPassword.Replace(Chr(0), "")
-
-            If PlainTextPassword = gf_crypt("D", "BRINOMEX", EncryptedPassword) Then 'A clean loop has been found so get out of here with the results
-                Return PlainTextPassword
-            End If
-        Next
-
-        Return PlainTextPassword 'If we broke out of the loop finally then no good encrypted password free of NULL characters has been established
-    End Function
-
 #Region "Create Database Using Script"
 
 
@@ -750,6 +603,7 @@ Public Class frmNewdatabase
         Else
             lstrDestFullPathAndFileName = Server.MapPath(".").Substring(0, Server.MapPath(".").IndexOf(":") + 1) & "\ElriTecData\2014\" & strSampleDataFileName & ".mdf"
         End If
+        lstrDestFullPathAndFileName = ff_LocalPath(lstrDestFullPathAndFileName)
 
         lstrSampleFullPathAndFileName = Server.MapPath("Database_SQLScripts/AOEO2014_Sample_Datafile2014.mdf")
 
@@ -783,10 +637,10 @@ Public Class frmNewdatabase
                 Catch objEx As Exception
                 End Try
                 Try
-                    IO.File.Copy(fromFileName, ToDirName & "\" & strSampleDataFileName & ".mdf")
+                    IO.File.Copy(fromFileName, ff_LocalPath(ToDirName & "\" & strSampleDataFileName & ".mdf"))
                     Threading.Thread.Sleep(6000)
                     Dim strMesg As String = ""
-                    If FileIsBusy(ToDirName & "\" & strSampleDataFileName & ".mdf", strMesg) = True Then
+                    If FileIsBusy(ff_LocalPath(ToDirName & "\" & strSampleDataFileName & ".mdf"), strMesg) = True Then
                         txtMessage.ForeColor = Drawing.Color.Maroon
                         txtMessage.Text = strMesg
                     End If
@@ -794,10 +648,10 @@ Public Class frmNewdatabase
                 End Try
                 Try
                     Dim DataLogFromfile As String = fromFileName.Replace(".mdf", "_log.ldf")
-                    IO.File.Copy(DataLogFromfile, ToDirName & "\" & strSampleDataFileName & "_log.ldf")
+                    IO.File.Copy(DataLogFromfile, ff_LocalPath(ToDirName & "\" & strSampleDataFileName & "_log.ldf"))
                     Threading.Thread.Sleep(6000)
                     Dim strMesg As String = ""
-                    If FileIsBusy(ToDirName & "\" & strSampleDataFileName & "_log.ldf", strMesg) = True Then
+                    If FileIsBusy(ff_LocalPath(ToDirName & "\" & strSampleDataFileName & "_log.ldf"), strMesg) = True Then
                         txtMessage.ForeColor = Drawing.Color.Maroon
                         txtMessage.Text = strMesg
                     End If

@@ -182,11 +182,11 @@ Public Class frmOtherSettings
         If txtProjContactLocation.Text.EndsWith("\") Then txtProjContactLocation.Text = txtProjContactLocation.Text.Substring(0, txtProjContactLocation.Text.Length - 1)
         If txtProjContactLocation.Text.ToUpper.EndsWith("STORAGE") Then txtProjContactLocation.Text = txtProjContactLocation.Text.Substring(0, txtProjContactLocation.Text.Length - 7)
 
-        If Not System.IO.Directory.Exists(txtTemplateLocation.Text.Trim) Then
+        If Not System.IO.Directory.Exists(ff_LocalPath(txtTemplateLocation.Text.Trim)) Then
             ls_Paths = "Unable to locate the Templates folder\n"
         End If
 
-        If Not System.IO.Directory.Exists(txtProjContactLocation.Text.Trim) Then
+        If Not System.IO.Directory.Exists(ff_LocalPath(txtProjContactLocation.Text.Trim)) Then
             ls_Paths = ls_Paths & "Unable to locate the Project Contacts folder\n"
         End If
 

@@ -1,0 +1,1 @@
+<%@ Application Codebehind="Global.asax.vb" Inherits="ElriTec.Global_asax" Language="VB" %>
