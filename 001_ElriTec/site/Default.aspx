@@ -6,9 +6,6 @@
     <script type="text/javascript" src="Masterpage.js"></script>
 </head>
 <body>
-    <script type="text/javascript">
-        var gs_AdminPage = '<%= HttpUtility.JavaScriptStringEncode(Session("strAdminPage") & "") %>';
-    </script>
     <%-- The designer names this form "form"; Mono can't bind that ID (Page.Form differs only in case), so it is form1. --%>
     <form id="form1" runat="server">
         <h1><%= Session("gs_MyProductName") %></h1>
@@ -36,9 +33,8 @@
             <asp:LinkButton ID="lnkReadyToBuy" runat="server" Text="Ready to buy?" />
         </asp:Panel>
         <p>
-            <asp:LinkButton ID="lnkStartUpOptions" runat="server" Text="Start-up options (new / open company file)"
-                OnClientClick="location.href=gs_AdminPage;return false;" />
-            <asp:Label ID="lblCurrentVersion" runat="server"><%= Session("ls_Version") %></asp:Label>
+            <asp:LinkButton ID="lnkStartUpOptions" runat="server" Text="Start-up options (new / open company file)" />
+            <asp:Label ID="lblCurrentVersion" runat="server" />
         </p>
     </form>
 </body>

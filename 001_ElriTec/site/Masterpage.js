@@ -79,3 +79,9 @@ function fp_InitMenu() {
 }
 
 if (window.addEventListener) window.addEventListener('load', fp_InitMenu, false);
+
+// Opens a page in its own window (the login page's start-up options link).
+function OpenCustomizedPage(psURL, psName, psFeatures) {
+    var wnd = window.open(psURL, psName, psFeatures);
+    if (wnd) wnd.focus();
+}

@@ -489,6 +489,52 @@ Partial Public Class ProjectAddress
         clear_Phase_Parent()
     End Sub
 
+    ''' <summary>
+    ''' OK of the template-phase picker: copies the phase picked in ddlprojectPhase ("All", Guid.Empty:
+    ''' every unused root phase of the project type) with its sub-phases and their job codes.
+    ''' </summary>
+    Protected Sub btnPhaseOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPhaseOk.Click
+        Try
+            Dim lo_Cn As SqlConnection = CType(Session("cnGlobal"), SqlConnection)
+            Dim dt As New DataTable
+            Using lo_Cmd As New SqlCommand("SELECT description, pref_phase_id, parent_id, active_flag, hourly_flag, allocated FROM pref_phases WHERE pref_phase_id NOT IN " & _
+                                           "(SELECT pref_phase_id FROM project_phase WHERE project_id = @project_id AND pref_phase_id IS NOT NULL) AND pref_project_types_id = @type_id ORDER BY parent_id, sort_order ASC;", lo_Cn)
+                lo_Cmd.Parameters.AddWithValue("@project_id", Session("pid").ToString)
+                lo_Cmd.Parameters.AddWithValue("@type_id", hdnProjectTypeId.Value)
+                Using lo_DA As New SqlDataAdapter(lo_Cmd)
+                    lo_DA.Fill(dt)
+                End Using
+            End Using
+
+            Dim lsParents As String = ""
+            For Each dRow As DataRow In dt.Select()
+                Dim lbRoot As Boolean = dRow("parent_id").ToString = "" OrElse dRow("parent_id").ToString = Guid.Empty.ToString
+                If (ddlprojectPhase.SelectedValue = Guid.Empty.ToString AndAlso lbRoot) OrElse dRow("pref_phase_id").ToString = ddlprojectPhase.SelectedValue Then
+                    lsParents &= fp_InsertPhase(dRow)
+                    lsParents &= fp_FindPrefPhaseChildren(dt, dRow("pref_phase_id").ToString, "")
+                End If
+            Next
+
+            ' Each "new id;template parent id'" pair points the new sub-phase at the project phase made from its template parent.
+            For Each lsItem As String In lsParents.Split("'"c)
+                If lsItem = "" Then Continue For
+                Using lo_Cmd As New SqlCommand("UPDATE project_phase SET parent_id = (SELECT project_phase_id FROM project_phase WHERE pref_phase_id = @pref_parent AND project_id = @project_id) WHERE project_phase_id = @phase_id; " & _
+                                               "UPDATE project_phase SET node_has_children = 1 WHERE pref_phase_id = @pref_parent AND project_id = @project_id;", lo_Cn)
+                    lo_Cmd.Parameters.AddWithValue("@pref_parent", lsItem.Split(";"c)(1))
+                    lo_Cmd.Parameters.AddWithValue("@project_id", Session("pid").ToString)
+                    lo_Cmd.Parameters.AddWithValue("@phase_id", lsItem.Split(";"c)(0))
+                    lo_Cmd.ExecuteNonQuery()
+                End Using
+            Next
+
+            treeviewPhases.Nodes.Clear()
+            fp_PopulateRootLevel()
+            LoadTemplatePhases()
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
     Private Function fp_InsertPhase(ByVal dRow As DataRow) As String
         Try
             Dim projPhase As New project_phase

@@ -246,6 +246,11 @@ Public Class Engine
         Dim n = If(TypeOf e Is SqlError, CType(e, SqlError).Number, 50000)
         If Debug Then Console.Error.WriteLine(e)
         Dim msg = e.Message
+        If TypeOf e Is InvalidOperationException AndAlso msg.StartsWith("Must add values") AndAlso CurStmt IsNot Nothing Then
+            Dim v = Enumerable.Range(CurStmt.FirstTokenIndex, CurStmt.LastTokenIndex - CurStmt.FirstTokenIndex + 1).Select(Function(i) CurStmt.ScriptTokenStream(i)).
+                FirstOrDefault(Function(t) t.TokenType = TSqlTokenType.Variable AndAlso Not Vars.ContainsKey(t.Text.ToLowerInvariant()))
+            n = 137 : msg = "Must declare the scalar variable """ & v?.Text & """."
+        End If
         If TypeOf e Is SqliteException Then
             Dim m = e.Message.Substring(e.Message.IndexOf("'"c) + 1).TrimEnd("."c, "'"c), stmt = " (in: " & If(CurStmt Is Nothing, "", Translator.TokensOf(CurStmt)) & ")"
             If m.StartsWith("no such table: ") Then
@@ -306,6 +311,7 @@ Public Class Engine
                 For Each c In CType(s, SetCommandStatement).Commands
                     Dim g = TryCast(c, GeneralSetCommand)
                     If g IsNot Nothing AndAlso g.CommandType = GeneralSetCommandType.DateFirst Then DateFirst = CInt(Eval(g.Parameter))
+                    If g IsNot Nothing AndAlso g.CommandType = GeneralSetCommandType.DateFormat AndAlso Not Translator.TokensOf(g.Parameter).ToLowerInvariant().Contains("mdy") Then Throw Unsupported(s, "SET DATEFORMAT other than mdy")
                 Next
             Case TypeOf s Is SetIdentityInsertStatement, TypeOf s Is SetTransactionIsolationLevelStatement, TypeOf s Is SetOnOffStatement, TypeOf s Is AlterTableConstraintModificationStatement
             Case TypeOf s Is UseStatement : Use(CType(s, UseStatement).DatabaseName.Value, Out)
@@ -485,7 +491,8 @@ Public Class Engine
     ''' <summary>Result columns of a query: declared types for table columns, inferred ones for expressions.</summary>
     Function Describe(sql As String, t As Translator, spec As QuerySpecification) As List(Of Col)
         Dim st As SQLitePCL.sqlite3_stmt = Nothing, cols As New List(Of Col)
-        If SQLitePCL.raw.sqlite3_prepare_v2(Db.Conn.Handle, sql, st) <> 0 Then Throw New SqlError(50000, "SQL Server stand-in (SQLite): " & SQLitePCL.raw.sqlite3_errmsg(Db.Conn.Handle).utf8_to_string())
+        Dim rc = SQLitePCL.raw.sqlite3_prepare_v2(Db.Conn.Handle, sql, st)
+        If rc <> 0 Then Throw New SqliteException("SQLite Error " & rc & ": '" & SQLitePCL.raw.sqlite3_errmsg(Db.Conn.Handle).utf8_to_string() & "'.", rc)
         Try
             Dim n = SQLitePCL.raw.sqlite3_column_count(st)
             Dim els = If(spec Is Nothing OrElse spec.SelectElements.Any(Function(x) TypeOf x Is SelectStarExpression) OrElse spec.SelectElements.Count <> n, Nothing, spec.SelectElements)
@@ -624,16 +631,26 @@ Public Class Engine
             sql = TryCast(c.ExecuteScalar(), String)
         End Using
         If sql Is Nothing Then Throw New SqlError(4902, "Cannot find the object """ & table & """ because it does not exist or you do not have permissions.")
-        Dim lines = sql.Split(vbLf).ToList(), k = lines.FindIndex(Function(l) l.TrimStart().StartsWith(Q(col) & " ", StringComparison.OrdinalIgnoreCase))
-        If k < 0 Then Throw New SqlError(4924, "ALTER TABLE ALTER COLUMN failed because column '" & col & "' does not exist in table '" & table & "'.")
-        Dim comma = lines(k).EndsWith(",")
-        lines(k) = "  " & change(lines(k).Trim().TrimEnd(","c)) & If(comma, ",", "")
+        Dim m = Text.RegularExpressions.Regex.Match(sql, "[(,]\s*(" & Text.RegularExpressions.Regex.Escape(Q(col)) & " )", Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If Not m.Success Then Throw New SqlError(4924, "ALTER TABLE ALTER COLUMN failed because column '" & col & "' does not exist in table '" & table & "'.")
+        Dim a = m.Groups(1).Index, e = a, depth = 0, quoted = False
+        Do While e < sql.Length
+            Dim ch = sql(e)
+            If ch = "'"c Then quoted = Not quoted
+            If Not quoted Then
+                If ch = "("c Then depth += 1
+                If ch = ")"c Then depth -= 1
+                If depth < 0 OrElse (depth = 0 AndAlso ch = ","c) Then Exit Do
+            End If
+            e += 1
+        Loop
+        sql = sql.Substring(0, a) & change(sql.Substring(a, e - a).Trim()) & If(sql(e) = ")"c, vbLf, "") & sql.Substring(e)
         Dim v = CLng(New SqliteCommand("PRAGMA schema_version", Db.Conn).ExecuteScalar())
         Db.Raw("PRAGMA writable_schema=ON")
         Try
             Using c = Db.Conn.CreateCommand()
                 c.CommandText = "UPDATE sqlite_master SET sql = @s WHERE type = 'table' AND name = @t COLLATE NOCASE"
-                c.Parameters.AddWithValue("@s", String.Join(vbLf, lines)) : c.Parameters.AddWithValue("@t", table)
+                c.Parameters.AddWithValue("@s", sql) : c.Parameters.AddWithValue("@t", table)
                 c.ExecuteNonQuery()
             End Using
             Db.Raw("PRAGMA schema_version=" & (v + 1))

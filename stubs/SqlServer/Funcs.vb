@@ -45,7 +45,10 @@ Public Module Funcs
         c.CreateFunction(Of Object, Object)("upper", Function(s) If(s Is Nothing OrElse TypeOf s Is DBNull, Nothing, ToStr(s).ToUpperInvariant()), True)
         c.CreateFunction(Of Object, Object)("lower", Function(s) If(s Is Nothing OrElse TypeOf s Is DBNull, Nothing, ToStr(s).ToLowerInvariant()), True)
         c.CreateFunction(Of Object, Object, Object)("round", Function(x, n) TRound(x, n), True)
-        F(c, "round", Function(a) TRound(a(0), a(1)))
+        F(c, "round", Function(a) If(a.Length > 2 AndAlso a(2) IsNot Nothing AndAlso ToLng(a(2)) <> 0, TTrunc(a(0), a(1)), TRound(a(0), a(1))))
+        F(c, "format", Function(a)
+                           Throw New SqlError(40000, "The SQL Server stand-in does not implement FORMAT().")
+                       End Function)
         F(c, "floor", Function(a) If(a(0) Is Nothing, Nothing, If(TypeOf a(0) Is Long, a(0), CObj(Math.Floor(ToDbl(a(0)))))))
         F(c, "ceiling", Function(a) If(a(0) Is Nothing, Nothing, If(TypeOf a(0) Is Long, a(0), CObj(Math.Ceiling(ToDbl(a(0)))))))
         F(c, "power", Function(a) If(a(0) Is Nothing, Nothing, CObj(Math.Pow(ToDbl(a(0)), ToDbl(a(1))))))
@@ -104,6 +107,12 @@ Public Module Funcs
         If TypeOf x Is Long AndAlso d >= 0 Then Return x
         Dim p = Math.Pow(10, d)
         Return Math.Round(ToDbl(x) * p, MidpointRounding.AwayFromZero) / p
+    End Function
+
+    Function TTrunc(x As Object, n As Object) As Object
+        If x Is Nothing Then Return Nothing
+        Dim p = Math.Pow(10, ToLng(n))
+        Return Math.Truncate(ToDbl(x) * p) / p
     End Function
 
     Function ToStr(v As Object) As String

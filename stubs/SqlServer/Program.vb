@@ -1,5 +1,6 @@
 ' Stand-in for SQL Server: a small TDS 7.4 server on 127.0.0.1 that runs the T-SQL it is sent on SQLite
 ' (one SQLite file per database in a data folder). Usage: SqlServer [port=1433] [datafolder=./data]
+' Set SQLSTANDIN_DEBUG=1 to print each SQLite statement and each error's stack to stderr.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.IO

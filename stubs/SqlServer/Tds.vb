@@ -16,7 +16,7 @@ End Class
 Public Class TdsWriter
     Public Const DONE_MORE = 1, DONE_ERROR = 2, DONE_COUNT = &H10, DONE_ATTN = &H20
     Shared ReadOnly Collation As Byte() = {&H9, &H4, &HD0, &H0, &H34}
-    Shared ReadOnly Ansi As Encoding = GetAnsi()
+    Public Shared ReadOnly Ansi As Encoding = GetAnsi()
     Public ReadOnly Ms As New MemoryStream
     Public ReadOnly W As New BinaryWriter(Ms, Encoding.Unicode)
 
@@ -260,7 +260,7 @@ Public Class TdsReader
                 typeName = If(ty = &HE7 OrElse ty = &HEF, "nvarchar", If(ty = &HA5 OrElse ty = &HAD, "varbinary", "varchar"))
                 If raw Is Nothing Then Return Nothing
                 If typeName = "varbinary" Then Return raw
-                Return If(typeName = "nvarchar", Encoding.Unicode.GetString(raw), Encoding.Latin1.GetString(raw))
+                Return If(typeName = "nvarchar", Encoding.Unicode.GetString(raw), TdsWriter.Ansi.GetString(raw))
             Case &H22, &H23, &H63
                 I32()
                 If ty <> &H22 Then Take(5)
@@ -268,7 +268,7 @@ Public Class TdsReader
                 typeName = If(ty = &H22, "image", If(ty = &H23, "text", "ntext"))
                 If n = -1 Then Return Nothing
                 Dim raw = Take(n)
-                Return If(ty = &H22, raw, If(ty = &H63, Encoding.Unicode.GetString(raw), CObj(Encoding.Latin1.GetString(raw))))
+                Return If(ty = &H22, raw, If(ty = &H63, Encoding.Unicode.GetString(raw), CObj(TdsWriter.Ansi.GetString(raw))))
             Case &H6A, &H6C
                 U8() : Dim prec = U8(), scale = U8(), n = U8()
                 typeName = "decimal(" & prec & "," & scale & ")"
@@ -283,7 +283,7 @@ Public Class TdsReader
                 Dim bt = U8(), pl = U8(), props = Take(pl), data = Take(total - 2 - pl)
                 Select Case bt
                     Case &HE7, &HEF : Return Encoding.Unicode.GetString(data)
-                    Case &HA7, &HAF : Return Encoding.Latin1.GetString(data)
+                    Case &HA7, &HAF : Return TdsWriter.Ansi.GetString(data)
                     Case &HA5, &HAD : Return data
                     Case &H24 : Return New Guid(data).ToString().ToUpperInvariant()
                     Case &H6A, &H6C

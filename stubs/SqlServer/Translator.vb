@@ -10,6 +10,7 @@ Public Class Translator
     ReadOnly Aliases As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     ReadOnly Derived As New Dictionary(Of String, (Query As QueryExpression, Cols As IList(Of Identifier)))(StringComparer.OrdinalIgnoreCase)
     Public SetVarMode As Boolean
+    ReadOnly Rounded As New HashSet(Of TSqlFragment)
     Dim Depth As Integer
     Shared ReadOnly SqliteOnlyKeywords As String() = {"limit", "notnull", "autoincrement", "deferrable", "returning", "glob", "regexp", "offset", "nothing"}
     Shared ReadOnly GuidRx As New Regex("^\{?[0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12}\}?$")
@@ -81,13 +82,20 @@ Public Class Translator
                 If CType(n, SchemaObjectName).SchemaIdentifier IsNot Nothing OrElse CType(n, SchemaObjectName).DatabaseIdentifier IsNot Nothing Then Reg(n)
             Case TypeOf n Is NamedTableReference
                 If CType(n, NamedTableReference).TableHints.Count > 0 Then Reg(n)
+            Case TypeOf n Is LikePredicate
+                If TypeOf CType(n, LikePredicate).SecondExpression Is StringLiteral AndAlso CType(CType(n, LikePredicate).SecondExpression, StringLiteral).Value.Contains("["c) Then Throw Engine.Unsupported(n, "LIKE with [..] patterns")
             Case TypeOf n Is UnqualifiedJoin
                 If CType(n, UnqualifiedJoin).UnqualifiedJoinType <> UnqualifiedJoinType.CrossJoin Then Throw Engine.Unsupported(n, "CROSS/OUTER APPLY")
             Case TypeOf n Is ColumnReferenceExpression
                 If If(CType(n, ColumnReferenceExpression).MultiPartIdentifier?.Count, 0) > 2 Then Reg(n)
             Case TypeOf n Is BooleanComparisonExpression
-                Dim b = CType(n, BooleanComparisonExpression)
+                Dim b = CType(n, BooleanComparisonExpression), ta = Base(InferType(b.FirstExpression)), tb = Base(InferType(b.SecondExpression))
                 DateWith(b.FirstExpression, b.SecondExpression) : DateWith(b.SecondExpression, b.FirstExpression)
+                If (IsStr(ta) OrElse IsStr(tb)) AndAlso Not {ta, tb}.Any(Function(t) IsDate(t) OrElse t = "uniqueidentifier") AndAlso
+                    TypeOf b.FirstExpression IsNot ColumnReferenceExpression AndAlso TypeOf b.SecondExpression IsNot ColumnReferenceExpression Then Reg(n)
+                For Each x In {b.FirstExpression, b.SecondExpression}
+                    If TypeOf x Is ColumnReferenceExpression AndAlso {"money", "smallmoney", "decimal", "numeric"}.Contains(Base(InferType(x))) Then Rounded.Add(x) : Reg(x)
+                Next
             Case TypeOf n Is BooleanTernaryExpression
                 Dim b = CType(n, BooleanTernaryExpression)
                 DateWith(b.FirstExpression, b.SecondExpression, b.ThirdExpression)
@@ -215,7 +223,11 @@ Public Class Translator
                 Return Emit(t.SchemaObject) & If(t.Alias Is Nothing, "", " " & Raw(t.Alias))
             Case TypeOf n Is ColumnReferenceExpression
                 Dim ids = CType(n, ColumnReferenceExpression).MultiPartIdentifier.Identifiers
-                Return Engine.Q(ids(ids.Count - 2).Value) & "." & Engine.Q(ids.Last().Value)
+                Dim col = If(ids.Count > 2, Engine.Q(ids(ids.Count - 2).Value) & "." & Engine.Q(ids.Last().Value), Emit(n))
+                If Not Rounded.Contains(n) Then Return col
+                Dim t = InferType(CType(n, ColumnReferenceExpression)), a = Args(t)
+                ' money and decimal compare at their scale, as SQL Server stores them exactly
+                Return "round(" & col & ", " & If(Base(t).Contains("money"), "4", If(a.Length > 1, a(1), "0")) & ")"
             Case TypeOf n Is GlobalVariableExpression
                 Select Case CType(n, GlobalVariableExpression).Name.ToLowerInvariant()
                     Case "@@identity" : Return "last_insert_rowid()"
@@ -242,6 +254,9 @@ Public Class Translator
                 If ins.OutputClause IsNot Nothing OrElse ins.OutputIntoClause IsNot Nothing Then Throw Engine.Unsupported(n, "OUTPUT")
                 If ins.TopRowFilter IsNot Nothing Then Throw Engine.Unsupported(n, "INSERT TOP")
                 Return "INSERT INTO " & EmitRange(ins.Target.FirstTokenIndex, ins.LastTokenIndex)
+            Case TypeOf n Is BooleanComparisonExpression
+                Dim b = CType(n, BooleanComparisonExpression)
+                Return "(" & Emit(b.FirstExpression) & ") COLLATE TCI" & EmitRange(b.FirstExpression.LastTokenIndex + 1, b.SecondExpression.FirstTokenIndex - 1) & Emit(b.SecondExpression)
             Case TypeOf n Is UpdateSpecification : Return Update(n)
             Case TypeOf n Is DeleteSpecification : Return Delete(n)
         End Select

@@ -1,0 +1,16 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="AccountsReceivable.aspx.vb" Inherits="ElriTec.AccountsReceivable" %>
+<%@ Register Assembly="System.Web.DataVisualization" Namespace="System.Web.UI.DataVisualization.Charting" TagPrefix="asp" %>
+<%-- Dashboard chart widget, shown in an iframe of Dashboard.aspx; it draws from the user's saved chart filters. --%>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+    <title>Accounts Receivable</title>
+</head>
+<body style="margin:0">
+    <form id="form1" runat="server">
+        <asp:Chart ID="AR_Chart" runat="server" Width="420" Height="260">
+            <ChartAreas><asp:ChartArea Name="chartArea" /></ChartAreas>
+        </asp:Chart>
+    </form>
+</body>
+</html>
