@@ -21,6 +21,7 @@ wait_port() { for _ in $(seq 1 100); do port_open "$1" && return 0; sleep 0.2; d
 for p in sqlserver fastcgi nginx; do
   if alive $p; then echo "ElriTec is already running ($p, pid $(cat "$RUN/$p.pid")); ./stop.sh first."; exit 1; fi
 done
+for p in $PORT $FCGI; do port_open $p && { echo "port $p is taken (ELRITEC_PORT / ELRITEC_FCGI_PORT choose others)"; exit 1; }; done
 
 # Build (dotnet build is incremental: it compiles only what changed). A failed build keeps the last built dll;
 # only the main application (001) is required.
@@ -34,12 +35,18 @@ build() { # project-file output-dll [required]
     else echo "build of $proj failed: not served (log: $log)"; fi
   fi
 }
+# The licence stand-in, a native library that the 001 build copies next to ElriTec.dll (as build.sh makes it).
+if [ -f stubs/Licensing/bqlicensing.c ] && [ ! stubs/Licensing/bin/libbqlicensing.so -nt stubs/Licensing/bqlicensing.c ]; then
+  mkdir -p stubs/Licensing/bin
+  cc -shared -fPIC -o stubs/Licensing/bin/libbqlicensing.so stubs/Licensing/bqlicensing.c || { echo "cc failed: the licence stand-in is needed"; exit 1; }
+fi
 build 001_ElriTec/src/ElriTec.vbproj 001_ElriTec/site/bin/ElriTec.dll required
 build 003_ElriTecAdmin/src/ElriTecAdmin.vbproj 003_ElriTecAdmin/site/bin/ElriTecAdmin.dll
 build 004_AOEOWebService/src/AOEOWebService.vbproj 004_AOEOWebService/site/bin/AOEOWebService.dll
+sqldll() { ls stubs/SqlServer/bin/SqlServer.dll stubs/SqlServer/bin/*/*/SqlServer.dll 2>/dev/null | head -1; }
 SQLPROJ=$(ls stubs/SqlServer/*.vbproj 2>/dev/null | head -1)
-[ -n "$SQLPROJ" ] && build "$SQLPROJ" stubs/SqlServer/bin/SqlServer.dll
-SQLDLL=$(ls stubs/SqlServer/bin/SqlServer.dll stubs/SqlServer/bin/*/*/SqlServer.dll 2>/dev/null | head -1)
+[ -n "$SQLPROJ" ] && build "$SQLPROJ" "$(sqldll)"
+SQLDLL=$(sqldll)
 
 # The SQL Server stand-in, once it exists.
 if [ -n "$SQLDLL" ]; then
@@ -53,6 +60,8 @@ else
 fi
 
 # Mono's ASP.NET compiles VB markup with "vbnc" from PATH: stubs/vbnc hands it to the SDK's VB compiler.
+# ASP.NET runs the dlls from a shadow copy, where Mono looks for the licence stand-in only on the library path.
+LD_LIBRARY_PATH="$ROOT/stubs/Licensing/bin${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}" \
 PATH="$ROOT/stubs/vbnc:$PATH" nohup fastcgi-mono-server4 \
   --applications="/:$ROOT/001_ElriTec/site,/Admin:$ROOT/003_ElriTecAdmin/site,/AOEOWebService:$ROOT/004_AOEOWebService/site" \
   --socket=tcp:127.0.0.1:$FCGI > "$RUN/fastcgi.log" 2>&1 &

@@ -75,9 +75,9 @@ Public Class ContactAjax
             Dim sAddressId As String = context.Request.Form("adressid")
             Dim sTabName As String = context.Request.Form("tab_name")
             RetVal = "UPDATE address SET tab_name='" & SqlText(sTabName) & "' WHERE address_id='" & SqlText(sAddressId) & "'"
-            gf_ExecuteQuery(HttpContext.Current.Session("cnGlobl"), RetVal)
+            gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), RetVal)
             RetVal = "Select tab_name FROM address WHERE address_id='" & SqlText(sAddressId) & "'"
-            context.Response.Write(gf_ExecuteQueryScalar(RetVal, HttpContext.Current.Session("cnGlobl")))
+            context.Response.Write(gf_ExecuteQueryScalar(RetVal, HttpContext.Current.Session("cnGlobal")))
         Catch ex As Exception
             context.Response.Write("")
         End Try
@@ -217,16 +217,16 @@ Public Class ContactAjax
             Dim CLC_Display As String = context.Request.Form("Clc_Name")
             If IsSave Then
                 RetVal = "UPDATE Contact SET first_name = N'" & SqlText(CFN) & "',middle_initial = N'" & SqlText(CMI) & "',last_name = N'" & SqlText(CLN) & "', clc_contact_name_display = N'" & SqlText(CLC_Display) & "',contact_name = N'" & SqlText(CFN) & " " & SqlText(CMI) & " " & SqlText(CLN) & "' WHERE contact_id='" & SqlText(LsContactId) & "'"
-                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobl"), RetVal)
+                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), RetVal)
 
                 RetVal = "UPDATE user_table SET clc_user_name = N'" & SqlText(CFN) & "' + ' ' + N'" & SqlText(CLN) & "' WHERE contact_id='" & SqlText(LsContactId) & "'"
-                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobl"), RetVal)
+                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), RetVal)
             End If
             RetVal = "select ISNULL(first_name,'') + '|' + ISNULL(middle_initial,'') + '|' + ISNULL(last_name,'') as Name from Contact WHERE contact_id='" & SqlText(LsContactId) & "'"
             If Not IsSave Then
-                context.Response.Write("FillDialog|" & gf_ExecuteQueryScalar(RetVal, HttpContext.Current.Session("cnGlobl")))
+                context.Response.Write("FillDialog|" & gf_ExecuteQueryScalar(RetVal, HttpContext.Current.Session("cnGlobal")))
             Else
-                context.Response.Write(gf_ExecuteQueryScalar(RetVal, HttpContext.Current.Session("cnGlobl")))
+                context.Response.Write(gf_ExecuteQueryScalar(RetVal, HttpContext.Current.Session("cnGlobal")))
             End If
         Catch ex As Exception
             context.Response.Write("")

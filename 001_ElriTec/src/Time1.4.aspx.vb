@@ -104,7 +104,7 @@ Partial Public Class Time1
 
     End Sub
 
-    Protected Sub cmdMe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs, Optional ByVal hassession As Boolean = False)
+    Protected Sub cmdMe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs, Optional ByVal hassession As Boolean = False) Handles cmdMe.Click
 
         Try
             Dim lintEmpID As String

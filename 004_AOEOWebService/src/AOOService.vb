@@ -13,7 +13,7 @@ Public Class AOOService
 #Region "Tokens and settings"
 
     ''' <summary>What a token stands for: the user and the company database it was issued on.</summary>
-    Public Class AOOToken
+    Private Class AOOToken
         Public UserID As Guid
         Public UserName As String = ""
         Public Connection As AOEOOHostWebServices.AOEOConnection

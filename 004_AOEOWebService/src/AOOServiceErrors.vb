@@ -30,9 +30,11 @@ Public Class AOOServiceHostFactory
 End Class
 
 ''' <summary>
-''' Every error of an operation, or of reading its request, is answered as a JSON ReturnStatus
-''' (Status false, Message the error) with status 400, or the AOOServiceException's status,
-''' instead of a SOAP fault, and the host keeps running.
+''' Every error of an operation or of its query values (such as text for an Integer) is answered
+''' as a JSON ReturnStatus (Status false, Message the error) with status 400, or the
+''' AOOServiceException's status, instead of a SOAP fault that Mono fails to write (which ends
+''' the host). A body that is not JSON at all fails in Mono's channel, before any handler: an
+''' empty reply, the host keeps running.
 ''' </summary>
 Public Class AOOServiceErrors
     Implements IServiceBehavior, IErrorHandler

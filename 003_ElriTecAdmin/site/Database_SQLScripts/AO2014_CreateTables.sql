@@ -3579,10 +3579,10 @@ INSERT INTO [chart_categories] (chart_category_id, name, flag_system, ol_client_
 GO
 INSERT INTO [chart] (chart_id, chart_name, chart_category, user_id) VALUES
     ('3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', N'Accounts Receivable', N'Company', NULL),
-    ('8F517A2F-664D-493F-8126-39B14DEEB9BE', N'Human Resources', N'Company', NULL),
-    ('DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', N'Invoicing', N'Company', NULL),
+    ('8F517A2F-664D-493F-8126-39B14DEEB9BE', N'Hours', N'Company', NULL),
+    ('DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', N'Invoiced', N'Company', NULL),
     ('969EA518-5D3C-4FC1-AAF7-629D435A1206', N'Profitability', N'Company', NULL),
-    ('1987C174-A270-481B-851C-950A984BC779', N'Realisation', N'Company', NULL),
+    ('1987C174-A270-481B-851C-950A984BC779', N'Realization', N'Company', NULL),
     ('281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'Time & Expense', N'Company', NULL)
 GO
 INSERT INTO [chart_series] (series_id, chart_id, series_label, series_sql_query) VALUES

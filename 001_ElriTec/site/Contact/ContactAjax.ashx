@@ -1,0 +1,1 @@
+<%@ WebHandler Language="vb" CodeBehind="ContactAjax.ashx.vb" Class="ElriTec.ContactAjax" %>

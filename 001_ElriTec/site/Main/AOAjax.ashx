@@ -1,0 +1,1 @@
+<%@ WebHandler Language="vb" CodeBehind="AOAjax.ashx.vb" Class="ElriTec.AOAjax" %>

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="vb" CodeBehind="ProjectAjax.ashx.vb" Class="ElriTec.ProjectAjax" %>
