@@ -47,6 +47,7 @@ sqldll() { ls stubs/SqlServer/bin/SqlServer.dll stubs/SqlServer/bin/*/*/SqlServe
 SQLPROJ=$(ls stubs/SqlServer/*.vbproj 2>/dev/null | head -1)
 [ -n "$SQLPROJ" ] && build "$SQLPROJ" "$(sqldll)"
 SQLDLL=$(sqldll)
+[ -n "$SQLDLL" ] && { bash 003_ElriTecAdmin/make-sample.sh || echo "the sample company file was not made"; }
 
 # The SQL Server stand-in, once it exists.
 if [ -n "$SQLDLL" ]; then

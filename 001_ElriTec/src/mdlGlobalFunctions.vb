@@ -210,9 +210,11 @@ Public Module mdlGlobalFunctions
 
     ''' <summary>
     ''' Loads the company's locale (currency culture, date, time and phone formats) from
-    ''' preferences_locale into the session's AOCulture, once the company file is open.
+    ''' preferences_locale into the session's AOCulture, once the company file is open. The company
+    ''' file holds one company, ol_client 1, as Default.aspx sets it after the settings are loaded.
     ''' </summary>
     Public Sub gs_InitializeGlobilization()
+        If HttpContext.Current.Session("gs_ol_client") Is Nothing Then HttpContext.Current.Session("gs_ol_client") = 1
         AOCulture.gf_Reset()
     End Sub
 

@@ -12,7 +12,9 @@ Public Module mdlUncPath
     Public Function GetUNCPath(ByVal pPathString As String) As String
 
         'Attempt to retrieve remote path name real path name will be returned if
-        'already a UNC path or if the drive is not mapped.
+        'already a UNC path or if the drive is not mapped. Where there are no drive letters and no
+        'network shares (Linux, where Mono has no WMI) the path is already the real path.
+        If IO.Path.DirectorySeparatorChar <> "\"c Then Return pPathString
 
         If pPathString.StartsWith("\\") = False Then
             pPathString = GetRemoteName(pPathString)

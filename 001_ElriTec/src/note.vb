@@ -160,7 +160,7 @@ Public Property note_id() As Guid
 
         ' "WHERE 1=2" matches no row, so Fill brings back only the column layout that NewRow and
         ' the command builder need to build the INSERT.
-        _da_note = New SqlClient.SqlDataAdapter("SELECT * FROM note WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_note = New SqlClient.SqlDataAdapter("SELECT * FROM note WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_note = New DataSet
         _da_note.Fill(_ds_note)
         ' The builder must be attached before Update is called, or the adapter has no command to
@@ -226,7 +226,7 @@ Public Property note_id() As Guid
     Public Function Update_note(ByVal p_id As Guid) As Boolean
 
         ' p_id is a Guid, so ToString gives its 36-character hyphenated form inside the quotes.
-        _da_note = New SqlClient.SqlDataAdapter("SELECT * FROM note WHERE note_id = '" & p_id.ToString() & "';", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_note = New SqlClient.SqlDataAdapter("SELECT * FROM note WHERE note_id = '" & p_id.ToString() & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_note = New DataSet
         _da_note.Fill(_ds_note)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_note)

@@ -60,7 +60,7 @@ Public Class note_contact
     End Property
 Public Function Insert_note_contact() As Boolean
 
-        _da_note_contact = New SqlClient.SqlDataAdapter("SELECT * FROM note_contact WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_note_contact = New SqlClient.SqlDataAdapter("SELECT * FROM note_contact WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_note_contact = New DataSet
         _da_note_contact.Fill(_ds_note_contact)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_note_contact)
@@ -94,7 +94,7 @@ Public Function Insert_note_contact() As Boolean
     ''' </summary>
     Public Function Update_note_contact(ByVal p_id As Guid) As Boolean
 
-        _da_note_contact = New SqlClient.SqlDataAdapter("SELECT * FROM note_contact WHERE note_contact_id = '" & p_id.ToString() & "';", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_note_contact = New SqlClient.SqlDataAdapter("SELECT * FROM note_contact WHERE note_contact_id = '" & p_id.ToString() & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_note_contact = New DataSet
         _da_note_contact.Fill(_ds_note_contact)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_note_contact)

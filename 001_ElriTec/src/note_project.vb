@@ -59,7 +59,7 @@ Public Class note_project
 
   Public Function Insert_note_project() As Boolean
 
-        _da_note_project = New SqlClient.SqlDataAdapter("SELECT * FROM note_project WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_note_project = New SqlClient.SqlDataAdapter("SELECT * FROM note_project WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_note_project = New DataSet
         _da_note_project.Fill(_ds_note_project)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_note_project)
@@ -98,7 +98,7 @@ Public Class note_project
         Else
           strsql="SELECT * FROM note_project WHERE note_id = @noteid;"
         End If
-          _da_note_project = New SqlClient.SqlDataAdapter(strsql, CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+          _da_note_project = New SqlClient.SqlDataAdapter(strsql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         If noteid<>"" Then
           ' Passed as a parameter, not pasted into the SQL text.
           _da_note_project.SelectCommand.Parameters.AddWithValue("@noteid", noteid)

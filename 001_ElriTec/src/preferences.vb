@@ -256,7 +256,7 @@ Public Class preferences
 
         ' WHERE 1=2 returns only the column schema, which the command builder uses to produce the
         ' INSERT. This needs a request whose session holds cnGlobal.
-        _da_preferences = New SqlDataAdapter("SELECT * FROM preferences WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_preferences = New SqlDataAdapter("SELECT * FROM preferences WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_preferences = New DataSet()
         _da_preferences.Fill(_ds_preferences)
         _cmdBuilder = New SqlCommandBuilder(_da_preferences)
@@ -300,7 +300,7 @@ Public Class preferences
     Public Function Update_preferences(ByVal p_id As Guid) As Boolean
 
         ' The generated UPDATE needs this select to return the table's primary key column.
-        _da_preferences = New SqlDataAdapter("SELECT * FROM preferences WHERE pref_id = '" & p_id.ToString() & "';", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_preferences = New SqlDataAdapter("SELECT * FROM preferences WHERE pref_id = '" & p_id.ToString() & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_preferences = New DataSet()
         _da_preferences.Fill(_ds_preferences)
         _cmdBuilder = New SqlCommandBuilder(_da_preferences)

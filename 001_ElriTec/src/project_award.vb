@@ -165,7 +165,7 @@ Public Class project_award
 
         ' The WHERE 1=2 filter returns no rows, only the table schema. NewRow and the command
         ' builder need those columns.
-        _da_project_award = New SqlDataAdapter("SELECT * FROM project_award WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_project_award = New SqlDataAdapter("SELECT * FROM project_award WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_project_award = New DataSet
         _da_project_award.Fill(_ds_project_award)
         _cmdBuilder = New SqlCommandBuilder(_da_project_award)
@@ -252,7 +252,7 @@ Public Class project_award
     ''' </summary>
     Public Function Update_project_award(ByVal p_id As Guid) As Boolean
 
-        _da_project_award = New SqlDataAdapter("SELECT * FROM project_award WHERE project_award_id = '" + p_id.ToString() + "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_project_award = New SqlDataAdapter("SELECT * FROM project_award WHERE project_award_id = '" + p_id.ToString() + "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_project_award = New DataSet
         _da_project_award.Fill(_ds_project_award)
         _cmdBuilder = New SqlCommandBuilder(_da_project_award)

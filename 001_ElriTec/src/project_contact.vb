@@ -154,7 +154,7 @@ Public Class project_contact
         Try
             ' WHERE 1=2 returns only the schema. This gives an empty table with the right
             ' columns for NewRow and for the INSERT the builder derives.
-            _da_project_contact = New SqlDataAdapter("SELECT * FROM project_contact WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+            _da_project_contact = New SqlDataAdapter("SELECT * FROM project_contact WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             _ds_project_contact = New DataSet
             _da_project_contact.Fill(_ds_project_contact)
             _cmdBuilder = New SqlCommandBuilder(_da_project_contact)
@@ -236,7 +236,7 @@ Public Class project_contact
     ''' </summary>
     Public Function Update_project_contact(ByVal p_id As Guid) As Boolean
 
-        _da_project_contact = New SqlDataAdapter("SELECT * FROM project_contact WHERE project_contact_id = '" + p_id.ToString() + "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_project_contact = New SqlDataAdapter("SELECT * FROM project_contact WHERE project_contact_id = '" + p_id.ToString() + "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_project_contact = New DataSet
         _da_project_contact.Fill(_ds_project_contact)
         _cmdBuilder = New SqlCommandBuilder(_da_project_contact)
@@ -314,7 +314,7 @@ Public Class project_contact
     ''' </summary>
     Public Function Update_project_contact(ByVal p_id As Guid, ByVal contactId As Guid) As Boolean
 
-        _da_project_contact = New SqlDataAdapter("SELECT * FROM project_contact WHERE project_id = '" + p_id.ToString() + "' AND contact_id = '" + contactId.ToString() + "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_project_contact = New SqlDataAdapter("SELECT * FROM project_contact WHERE project_id = '" + p_id.ToString() + "' AND contact_id = '" + contactId.ToString() + "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_project_contact = New DataSet
         _da_project_contact.Fill(_ds_project_contact)
         _cmdBuilder = New SqlCommandBuilder(_da_project_contact)

@@ -65,7 +65,7 @@ Public Class project_function_codes
         Try
             ' WHERE 1=2 loads only the schema. This gives an empty table whose columns match
             ' project_function_codes.
-            _da_project_function_codes = New SqlDataAdapter("SELECT * FROM project_function_codes WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+            _da_project_function_codes = New SqlDataAdapter("SELECT * FROM project_function_codes WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             _ds_project_function_codes = New DataSet
             _da_project_function_codes.Fill(_ds_project_function_codes)
             _cmdBuilder = New SqlCommandBuilder(_da_project_function_codes)
@@ -113,7 +113,7 @@ Public Class project_function_codes
     ''' </summary>
     Public Function Update_project_function_codes(ByVal p_id As Guid) As Boolean
 
-        _da_project_function_codes = New SqlDataAdapter("SELECT * FROM project_function_codes WHERE project_function_code_id = '" + p_id.ToString() + "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_project_function_codes = New SqlDataAdapter("SELECT * FROM project_function_codes WHERE project_function_code_id = '" + p_id.ToString() + "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_project_function_codes = New DataSet
         _da_project_function_codes.Fill(_ds_project_function_codes)
         _cmdBuilder = New SqlCommandBuilder(_da_project_function_codes)

@@ -102,10 +102,10 @@ Public Class project_job_code
             ins_cmd = "SELECT count(*) " & _
                 " FROM time_expense WHERE  job_code_id in(Select distinct project_job_code_id from project_job_code where parent_id= @job_code_id) or job_code_id=@job_code_id;"
 
-            ' The connection string is read from the "cnGlobal" session value, so this method must
+            ' The connection string is that of the "cnGlobal" session connection, so this method must
             ' run inside a request that has session state. The class's other queries use SQLNative
             ' instead.
-            Using cnNW As New SqlConnection(CStr(HttpContext.Current.Session("cnGlobal")))
+            Using cnNW As New SqlConnection(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).ConnectionString)
                 cnNW.Open()
                 Using cmdNW As SqlCommand = cnNW.CreateCommand
                     cmdNW.CommandText = ins_cmd
@@ -544,7 +544,7 @@ Public Class project_job_code
         Try
             ' WHERE 1=2 returns no rows but still loads the table's column schema. That lets
             ' NewRow produce a row with every column and lets SqlCommandBuilder derive an INSERT.
-            _da_project_job_code = New SqlDataAdapter("SELECT * FROM project_job_code WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+            _da_project_job_code = New SqlDataAdapter("SELECT * FROM project_job_code WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             _ds_project_job_code = New DataSet()
             _da_project_job_code.Fill(_ds_project_job_code)
             ' The builder attaches itself to the adapter and generates the INSERT/UPDATE commands
@@ -613,7 +613,7 @@ Public Class project_job_code
         Try
             ' The SELECT must return the primary key column. Without it, SqlCommandBuilder cannot
             ' generate the UPDATE's WHERE clause.
-            _da_project_job_code = New SqlDataAdapter("SELECT * FROM project_job_code WHERE project_job_code_id = '" + p_id.ToString + "';", CStr(HttpContext.Current.Session("cnGlobal")))
+            _da_project_job_code = New SqlDataAdapter("SELECT * FROM project_job_code WHERE project_job_code_id = '" + p_id.ToString + "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             _ds_project_job_code = New DataSet()
             _da_project_job_code.Fill(_ds_project_job_code)
             _cmdBuilder = New SqlCommandBuilder(_da_project_job_code)

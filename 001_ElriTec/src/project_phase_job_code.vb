@@ -57,7 +57,7 @@ Public Class project_phase_job_code
     Public Function Insert_project_phase_job_code() As Boolean
         ' WHERE 1=2 returns no rows but still loads the table schema, so NewRow has every column
         ' and the command builder can generate the INSERT.
-        _da_project_phase_job_code = New SqlDataAdapter("SELECT * FROM project_phase_job_code WHERE 1=2;", CStr(Current.Session("cnGlobal")))
+        _da_project_phase_job_code = New SqlDataAdapter("SELECT * FROM project_phase_job_code WHERE 1=2;", CType(Current.Session("cnGlobal"), SqlConnection))
 
         _ds_project_phase_job_code = New DataSet
         _da_project_phase_job_code.Fill(_ds_project_phase_job_code)
@@ -90,7 +90,7 @@ Public Class project_phase_job_code
     ''' cannot clear a column back to NULL.
     ''' </summary>
     Public Function Update_pref_phases_job_codes(p_id As Guid) As Boolean
-        _da_project_phase_job_code = New SqlDataAdapter("SELECT * FROM project_phase_job_code WHERE project_phase_job_code_id = '" & p_id.ToString & "';", CStr(Current.Session("cnGlobal")))
+        _da_project_phase_job_code = New SqlDataAdapter("SELECT * FROM project_phase_job_code WHERE project_phase_job_code_id = '" & p_id.ToString & "';", CType(Current.Session("cnGlobal"), SqlConnection))
 
         _ds_project_phase_job_code = New DataSet
         _da_project_phase_job_code.Fill(_ds_project_phase_job_code)

@@ -66,7 +66,7 @@ Public Class project_profile_code
         Try
             ' WHERE 1=2 yields the column schema with no rows, which NewRow and the command
             ' builder need.
-            _da_project_profile_code = New SqlDataAdapter("SELECT * FROM project_profile_code WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+            _da_project_profile_code = New SqlDataAdapter("SELECT * FROM project_profile_code WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             _ds_project_profile_code = New DataSet
             _da_project_profile_code.Fill(_ds_project_profile_code)
             _cmdBuilder = New SqlCommandBuilder(_da_project_profile_code)
@@ -112,7 +112,7 @@ Public Class project_profile_code
     ''' </summary>
     Public Function Update_project_profile_code(ByVal p_id As Guid) As Boolean
         Try
-            _da_project_profile_code = New SqlDataAdapter("SELECT * FROM project_profile_code WHERE project_profile_code_id = '" + p_id.ToString() + "';", CStr(HttpContext.Current.Session("cnGlobal")))
+            _da_project_profile_code = New SqlDataAdapter("SELECT * FROM project_profile_code WHERE project_profile_code_id = '" + p_id.ToString() + "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             _ds_project_profile_code = New DataSet
             _da_project_profile_code.Fill(_ds_project_profile_code)
             _cmdBuilder = New SqlCommandBuilder(_da_project_profile_code)

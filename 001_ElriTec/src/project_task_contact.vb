@@ -71,7 +71,7 @@ Public Class project_task_contact
         ' Every exception is swallowed, so the caller gets False with no detail about the cause.
         Try
             ' WHERE 1=2 loads only the schema, giving an empty table to add the new row to.
-            _da_project_task_contact = New SqlDataAdapter("SELECT * FROM project_task_contact WHERE 1=2;", CStr(Current.Session("cnGlobal")))
+            _da_project_task_contact = New SqlDataAdapter("SELECT * FROM project_task_contact WHERE 1=2;", CType(Current.Session("cnGlobal"), SqlConnection))
 
             _ds_project_task_contact = New DataSet
             _da_project_task_contact.Fill(_ds_project_task_contact)
@@ -103,7 +103,7 @@ Public Class project_task_contact
     ''' that no link has id p_id.
     ''' </summary>
     Public Function Update_project_task_contact(p_id As Guid) As Boolean
-        _da_project_task_contact = New SqlDataAdapter("SELECT * FROM project_task_contact WHERE project_task_contact_id = '" & p_id.ToString & "';", CStr(Current.Session("cnGlobal")))
+        _da_project_task_contact = New SqlDataAdapter("SELECT * FROM project_task_contact WHERE project_task_contact_id = '" & p_id.ToString & "';", CType(Current.Session("cnGlobal"), SqlConnection))
 
         _ds_project_task_contact = New DataSet
         _da_project_task_contact.Fill(_ds_project_task_contact)

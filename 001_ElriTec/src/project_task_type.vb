@@ -67,7 +67,7 @@ Public Class project_task_type
     Public Function Insert_project_task_type() As Boolean
         ' The empty result still carries the column schema that NewRow and the command builder
         ' need.
-        _da_project_task_type = New SqlDataAdapter("SELECT * FROM project_task_type WHERE 1=2;", CStr(Current.Session("cnGlobal")))
+        _da_project_task_type = New SqlDataAdapter("SELECT * FROM project_task_type WHERE 1=2;", CType(Current.Session("cnGlobal"), SqlConnection))
 
         _ds_project_task_type = New DataSet
         _da_project_task_type.Fill(_ds_project_task_type)
@@ -94,7 +94,7 @@ Public Class project_task_type
     End Function
 
     Public Function Update_project_task_type(p_id As Guid) As Boolean
-        _da_project_task_type = New SqlDataAdapter("SELECT * FROM project_task_type WHERE project_task_type_id = '" & p_id.ToString & "';", CStr(Current.Session("cnGlobal")))
+        _da_project_task_type = New SqlDataAdapter("SELECT * FROM project_task_type WHERE project_task_type_id = '" & p_id.ToString & "';", CType(Current.Session("cnGlobal"), SqlConnection))
 
         _ds_project_task_type = New DataSet
         _da_project_task_type.Fill(_ds_project_task_type)

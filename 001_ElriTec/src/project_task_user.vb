@@ -76,7 +76,7 @@ Public Class project_task_user
         Try
             ' WHERE 1=2 returns no rows but the full column schema, which NewRow and the command
             ' builder rely on.
-            _da_project_task_user = New SqlDataAdapter("SELECT * FROM project_task_user WHERE 1=2;", CStr(Current.Session("cnGlobal")))
+            _da_project_task_user = New SqlDataAdapter("SELECT * FROM project_task_user WHERE 1=2;", CType(Current.Session("cnGlobal"), SqlConnection))
 
             _ds_project_task_user = New DataSet
             _da_project_task_user.Fill(_ds_project_task_user)
@@ -106,7 +106,7 @@ Public Class project_task_user
     ''' No Try here, so database errors propagate. False means only that no row has id p_id.
     ''' </summary>
     Public Function Update_project_task_user(p_id As Guid) As Boolean
-        _da_project_task_user = New SqlDataAdapter("SELECT * FROM project_task_user WHERE project_task_user_id = '" & p_id.ToString & "';", CStr(Current.Session("cnGlobal")))
+        _da_project_task_user = New SqlDataAdapter("SELECT * FROM project_task_user WHERE project_task_user_id = '" & p_id.ToString & "';", CType(Current.Session("cnGlobal"), SqlConnection))
 
         _ds_project_task_user = New DataSet
         _da_project_task_user.Fill(_ds_project_task_user)

@@ -133,6 +133,8 @@ Public Class Translator
             End If
             If best Is Nothing Then
                 Dim t = Toks(i)
+                ' T-SQL lexes "1LEFT" as 1 LEFT; SQLite needs the space.
+                If i > 0 AndAlso (Toks(i - 1).TokenType = TSqlTokenType.Integer OrElse Toks(i - 1).TokenType = TSqlTokenType.Numeric) AndAlso t.Text.Length > 0 AndAlso Char.IsLetter(t.Text(0)) Then sb.Append(" ")
                 sb.Append(If(t.TokenType = TSqlTokenType.Identifier AndAlso SqliteOnlyKeywords.Contains(t.Text.ToLowerInvariant()), Engine.Q(t.Text), t.Text)) : i += 1
             Else
                 Active.Add(best)

@@ -16,7 +16,7 @@
             | <asp:LinkButton ID="lnkAllActive" runat="server" Text="All active" />
             | <asp:LinkButton ID="lnkAll" runat="server" Text="All" />
             | <asp:LinkButton ID="lnkPrintProject" runat="server" Text="Print" />
-            | <a href="ProjectAddNewProject.aspx">New project</a>
+            | <a href="ProjectAddNewProject.aspx?p_name=Project" target="_blank">New project</a>
         </div>
         <asp:DataGrid ID="gridProject" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true" PageSize="15" DataKeyField="project_id">
             <Columns>

@@ -3421,7 +3421,7 @@ INSERT INTO [preferences] (pref_id, ol_client_id, preferences_locale_id, doc_sto
     ('00000001-0000-0000-0000-000000000000', 1, '00000001-0000-0000-0000-000000000000', N'', N'', 1, N'1000', N'R1000', N'', N'', N'', 0, 0, 0, 0)
 GO
 INSERT INTO [invoice_defaults] (invoice_defaults_id, ol_client_id, invoice_number, invoices_path_pc, invoice_output_method, payment_terms_days, interest_terms_days, invoice_balance_due, expense_markup, expense_markup_use_percent, slips_require_approval, start_of_week_day_number, timer_round_to_minutes, flag_inv_incmplt_slips_time, flag_inv_incmplt_slips_expense, flag_show_header_footer, billing_eff_target_prcnt) VALUES
-    ('00000001-0000-0000-0000-000000000000', 1, N'1000', N'', N'PDF', '00000602-0000-0000-0000-000000000000', 30, 0, 0, 1, 0, 1, 15, 0, 0, 1, 0)
+    ('00000001-0000-0000-0000-000000000000', 1, N'1000', N'', N'PDF', '00000602-0000-0000-0000-000000000000', NULL, 0, 0, 1, 0, 1, 15, 0, 0, 1, 0)
 GO
 INSERT INTO [tax] (tax_id, ol_client_id, tax_label1, tax_label2, rate1_percent, rate2_percent, flat_rate_percent, tax_method, time_slip_rate_is_default, expense_slip_rate_is_default, time_slip_rate_percent, expense_slip_rate_percent, modify_date) VALUES
     ('00000001-0000-0000-0000-000000000000', 1, N'Tax 1', N'Tax 2', 0, 0, 0, N'None', 0, 0, 0, 0, GETDATE())
@@ -3458,9 +3458,9 @@ INSERT INTO [pref_document_type] (pref_document_type_id, ext_type, ext_pc, ext_m
 GO
 INSERT INTO [pref_communication_types] (communication_type_id, description, system_type_id, is_system_type, addflag, sort_order, shuffle, item_image, ol_client_id) VALUES
     ('00000001-0000-0000-0000-000000000000', N'Phone', 1, 1, 1, 1, 0, 0, 1),
-    ('00000002-0000-0000-0000-000000000000', N'Mobile', 4, 1, 1, 2, 0, 0, 1),
+    ('00000002-0000-0000-0000-000000000000', N'Mobile', 6, 1, 1, 2, 0, 0, 1),
     ('00000003-0000-0000-0000-000000000000', N'Fax', 2, 1, 1, 3, 0, 0, 1),
-    ('00000004-0000-0000-0000-000000000000', N'E-mail', 5, 1, 1, 4, 0, 0, 1),
+    ('00000004-0000-0000-0000-000000000000', N'E-mail', 4, 1, 1, 4, 0, 0, 1),
     ('00000005-0000-0000-0000-000000000000', N'Web Site', 3, 1, 1, 5, 0, 0, 1)
 GO
 -- value lists (value_lists_values.vl_id is read by number); 0003D61B is the status ProjectSubmittalDetailview gives new submittal events

@@ -1,0 +1,1 @@
+ContactList.aspx

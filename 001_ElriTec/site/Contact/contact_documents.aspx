@@ -1,0 +1,1 @@
+Contact_Documents.aspx
