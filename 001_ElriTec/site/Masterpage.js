@@ -43,9 +43,9 @@ function fp_ShowItems(poInput, paRows) {
         var item = document.createElement('div');
         item.style.cssText = 'padding:1px 4px;cursor:pointer;';
         item.appendChild(document.createTextNode(name));
-        item.onmousedown = (function (n) {
-            return function () { poInput.value = n; fp_HideItems(poInput); if (poInput.onchange) poInput.onchange(); };
-        })(name);
+        item.onmousedown = (function (n, id) {
+            return function () { poInput.value = n; poInput.setAttribute('data-id', id); fp_HideItems(poInput); if (poInput.onchange) poInput.onchange(); };
+        })(name, String(paRows[i].ID).split(' |. ')[1] || '');
         list.appendChild(item);
     }
     document.body.appendChild(list);
@@ -340,6 +340,30 @@ function SelectOnlyOneCheckboxInGrid(psId) {
     return true;
 }
 
+// Project details: a changed number or name is checked for duplicates (Project/ProjectAjax.ashx); a
+// duplicate is refused with the handler's message and the old value comes back, else the project is saved.
+function fp_CheckProjectDuplicate(poInput) {
+    var isNum = poInput.id == 'txtPrjNo';
+    var old = document.getElementById(isNum ? 'hdnUpdateProjectNo' : 'hdnUpdateProjectName');
+    if (old && old.value == poInput.value) return;
+    var xhr = new XMLHttpRequest();
+    xhr.open('POST', 'ProjectAjax.ashx?LaungFunction=CheckProjectDuplicate', true);
+    xhr.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    xhr.onreadystatechange = function () {
+        if (xhr.readyState != 4 || xhr.status != 200) return;
+        if (xhr.responseText) { alert(xhr.responseText.replace(/\\n/g, '\n')); if (old) poInput.value = old.value; return; }
+        __doPostBack('ChangeProjectNo', '');
+    };
+    xhr.send((isNum ? 'pnum=' : 'pname=') + encodeURIComponent(poInput.value));
+}
+
+// Type-ahead pick in a grid row: the picked row's id goes into the row's hidden field psHiddenName.
+function fp_PickToHidden(poInput, psHiddenName) {
+    var inp = poInput.parentNode.getElementsByTagName('input');
+    for (var i = 0; i < inp.length; i++)
+        if (inp[i].type == 'hidden' && inp[i].id.slice(-psHiddenName.length) == psHiddenName) inp[i].value = poInput.getAttribute('data-id') || '';
+}
+
 // Detail popup of a row (award, publication): the page gets the row's id as pass_id.
 function _Open_Popup_Window(psPage, psId, pnWidth, pnHeight) {
     window.open(psPage + '?pass_id=' + encodeURIComponent(psId), '_blank', 'width=' + pnWidth + ',height=' + pnHeight + ',scrollbars=1,resizable=1');
@@ -519,7 +543,7 @@ function SaveContactBillingCheckbox(psObjId, psContactId) {
 
 function ShowInvoiceAndTransactionTabs(pbShow) {
     var ids = ['invoicesTab', 'transactiontab'];
-    for (var i = 0; i < ids.length; i++) { var el = document.getElementById(ids[i]); if (el && el.style.display != 'none' || el && pbShow) el.style.visibility = pbShow ? '' : 'hidden'; }
+    for (var i = 0; i < ids.length; i++) { var el = document.getElementById(ids[i]); if (el) el.style.visibility = pbShow ? '' : 'hidden'; }
 }
 
 // A communication shows its type as grey text until something is typed.
@@ -642,3 +666,561 @@ function fp_TETab(psPage) {
     return false;
 }
 function fp_TEInit() { fp_TETab(document.getElementById('pagename').value); }
+
+// T&E pickers: the rows of AOAjax typeAhead (tableName; ID = employee or project; Parent_ID = phase) whose name starts
+// with the text typed, under the box; a pick puts the name in the box and the id in the hidden field psHiddenId.
+function fp_TEPick(poInput, psHiddenId, psTable, psId, psParentId) {
+    document.getElementById(psHiddenId).value = '';
+    var text = poInput.value.toLowerCase(), xhr = new XMLHttpRequest();
+    xhr.open('GET', gs_AOAjaxURL + '?CustomCall=typeAhead&tableName=' + psTable + '&ID=' + encodeURIComponent(psId || '') +
+        (psParentId ? '&Parent_ID=' + encodeURIComponent(psParentId) : '') + '&nocache=' + new Date().getTime(), true);
+    xhr.onreadystatechange = function () {
+        if (xhr.readyState != 4 || xhr.status != 200 || poInput.value.toLowerCase() != text) return;
+        var rows = [];
+        try { rows = JSON.parse(xhr.responseText).Value || []; } catch (e) { return; }
+        fp_HideItems(poInput);
+        var list = document.createElement('div');
+        list.id = poInput.id + '_items';
+        list.style.cssText = 'position:absolute;background:#fff;border:1px solid #888;z-index:1000;max-height:15em;overflow:auto;';
+        list.style.left = poInput.getBoundingClientRect().left + window.pageXOffset + 'px';
+        list.style.top = poInput.getBoundingClientRect().bottom + window.pageYOffset + 'px';
+        rows.forEach(function (r) {
+            var name = String(r.text || ''), id = String(r.value || '').split(' |. ')[0];
+            if (name.toLowerCase().indexOf(text) != 0) return;
+            var item = document.createElement('div');
+            item.style.cssText = 'padding:1px 4px;cursor:pointer;';
+            item.appendChild(document.createTextNode(name));
+            item.onmousedown = function () { poInput.value = name; document.getElementById(psHiddenId).value = id; fp_HideItems(poInput); };
+            list.appendChild(item);
+        });
+        if (list.childNodes.length) document.body.appendChild(list);
+        poInput.onblur = function () { fp_HideItems(poInput); };
+    };
+    xhr.send(null);
+}
+
+// Opens a slip in the container's "Time & Charges" tab (TEDetail).
+function fp_TEOpenSlip(psId) {
+    var p = window.parent;
+    if (p && p != window && p.document.getElementById('TEID')) { p.document.getElementById('TEID').value = psId; p.fp_TETab('TEDetail'); }
+    else location.href = 'TEDetail.aspx?SlipID=' + encodeURIComponent(psId);
+    return false;
+}
+
+// Time card: a click on a day (or the week total) shows its slips: "date*div id", then the hidden cmdOneDay.
+function fp_TimeDay(psDivId) {
+    var day = psDivId.substring(0, 3), lbl = document.getElementById(day + '_Date');
+    document.getElementById('HiddenContextDayDate').value = (day == 'Tot' || !lbl ? '#12:00:00 AM#' : lbl.innerHTML) + '*' + psDivId;
+    document.getElementById('cmdOneDay').click();
+}
+
+// Time card: Edit puts the row's slip into the entry row; btnNew then updates it (HiddenTE_UpdateType other than NEW).
+function fp_TimeEditRow(poLink) {
+    var d = function (n) { return poLink.getAttribute('data-' + n) || ''; }, set = function (id, v) { document.getElementById(id).value = v; };
+    set('Hidden_TEID', d('id')); set('HiddenTE_UpdateType', 'EDIT');
+    set('txtSlipDateheader', d('date')); set('txtProjectHeader', d('project')); set('gridTE_HiddenProjectHeader', d('projectid'));
+    set('txtPhaseHeader', d('phase')); set('gridTE_HiddenPhaseHeader', d('phaseid')); set('hdnOldPhaseID', d('phaseid'));
+    set('txtJobCodeHeader', d('jobcode')); set('gridTE_HiddenJobCodeHeader', d('jobcodeid'));
+    set('txttask', d('task')); set('Hiddentask', d('taskid')); set('Hiddenusertaskfortask', d('taskid') ? '1' : '0');
+    set('txtDescriptionHeader', d('desc')); set('txtHoursHeader', d('hours'));
+    document.getElementById('chkChargeHeader').checked = d('charge') == '1';
+    return false;
+}
+
+// ---- Calendar (Cal/): container, calendar tab, event details, event list, recurrence, slips ----
+
+// Container (CalendarDetailView): shows the tab hdnSelectedTab in its frame.
+function selectTab() { fp_CalTab(fp_Val('hdnSelectedTab') || 'Calendar'); }
+
+function fp_CalTab(psTab) {
+    var id = psTab == 'EventDetails' ? fp_Val('hdnEventId') : '';
+    var url = psTab + '.aspx?Page=Calendar' + (id ? '&pEventID=' + id : '');
+    if (psTab == 'EventDetails' && fp_Val('hdnEventType')) url += '&pEventType=' + encodeURIComponent(fp_Val('hdnEventType'));
+    var ctr = /[?&](ContactAttendee|project_id|pSelectedDate)=[^&]*/g, m, q = location.search;
+    if (psTab == 'EventDetails') while ((m = ctr.exec(q))) url += '&' + m[0].substring(1);
+    document.getElementById('ifCalendar').src = url;
+    ['Calendar', 'EventDetails', 'CalendarFilter'].forEach(function (t) {
+        var el = document.getElementById(t);
+        if (el) el.style.fontWeight = t == psTab ? 'bold' : '';
+    });
+    document.getElementById('hdnSelectedTab').value = psTab;
+    var del = document.getElementById('lnkDelete');
+    if (del) del.style.display = psTab == 'EventDetails' && id ? '' : 'none';
+    fp_CalCounter();
+}
+
+function fp_CalNew() { location.href = 'CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails'; }
+
+function fp_CalIds() { return fp_Val('hdnIDcollection').split(/\|\.|,/).filter(function (s) { return s != '' && s != '#'; }); }
+
+function fp_CalCounter() {
+    var ids = fp_CalIds(), i = ids.indexOf(fp_Val('hdncurrentID')), el = document.getElementById('lblcurrent');
+    if (el) el.innerHTML = i < 0 ? '' : (i + 1) + ' of ' + ids.length;
+}
+
+// Previous/next event of the list the container was opened from (Session EventListIDs).
+function fp_CalNavigate(psDirection) {
+    var ids = fp_CalIds(), n = ids.length, i = ids.indexOf(fp_Val('hdncurrentID'));
+    if (n == 0) return;
+    i = psDirection == 'P' ? (i <= 0 ? n - 1 : i - 1) : (i + 1) % n;
+    location.href = 'CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=' + ids[i];
+}
+
+// Delete dialogs: the container's (current event or whole series), the event list's (row of the
+// clicked image: hdnEventId, hdnFlagRptId) and the event details' slip choice (pnlCS).
+function ShowConfirmationDialog(poEl) {
+    var cs = document.getElementById('pnlCS');
+    if (cs) { cs.style.display = 'block'; return false; }
+    var dlg = document.getElementById('panel_details'), rpt = '';
+    if (poEl && poEl.tagName) {
+        var tr = poEl; while (tr && tr.tagName != 'TR') tr = tr.parentNode;
+        var h = function (s) { var el = tr.querySelector('input[id$="' + s + '"]'); return el ? el.value : ''; };
+        document.getElementById('hiddenEventID').value = h('hdnEventId');
+        document.getElementById('hiddenEventRecurrenceID').value = rpt = h('hdnFlagRptId');
+    } else {
+        if (!fp_Val('hdnEventId')) return false;
+        if (fp_Val('hdndeleteEvent') == 'false' || fp_Val('hdndeleteEventothers') == 'false') { ShowSecurityMessage('Delete Calendar Event', 'Calendar'); return false; }
+        rpt = fp_Val('hdnRepeating');
+    }
+    document.getElementById('cmdPnlDeletewholeSeries').style.display = rpt ? '' : 'none';
+    dlg.style.display = 'block';
+    return false;
+}
+
+function ShowDuplicateMessage(pnEventId) {
+    if (confirm('Make a copy of this event?')) __doPostBack('fpDuplicateRecord', String(pnEventId));
+}
+
+// Event details: opens pages (search/assign) in the container's window.
+function fpRedirect(psURL) { window.parent.location = psURL; }
+
+function OnChangeProjectID(psSource) {
+    var a = document.getElementById('DDProjectID'), b = document.getElementById('ddProjectName');
+    if (a && b) { if (psSource == '1') b.value = a.value; else a.value = b.value; }
+}
+
+// Called once an event is loaded or saved: the form as saved, so that leaving it unsaved can be told.
+var gs_CalSaved = null, skipWarning = false;
+function Save() {
+    var f = document.forms[0];
+    gs_CalSaved = f ? Array.prototype.map.call(f.elements, function (e) { return e.type == 'checkbox' ? e.checked : e.value; }).join('|') : null;
+}
+
+function OpenRepeatEventPopUpWindow(psDate, psStart, psEnd, psEventId, psRecurrenceId, psEnabled, psHours, psDate2) {
+    if (psEnabled != 'True' || !psEventId) { alert('Please save the event first.'); return; }
+    var url = 'Recurrence.aspx?Event_id=' + psEventId + '&pDate=' + encodeURIComponent(psDate) + '&StartTime=' + encodeURIComponent(psStart) +
+        '&EndTime=' + encodeURIComponent(psEnd) + '&duration=' + encodeURIComponent(psHours) + '&isRecurring=' + encodeURIComponent(psRecurrenceId);
+    var w = window.open(url, 'Recurrence', 'status=0,top=60,left=100,toolbar=0,width=720,height=560,scrollbars=1,resizable=1');
+    if (w) w.focus();
+}
+
+// Slip choice of the event details: one team member, or every attendee.
+function fp_CalSlips(pbOne) {
+    var url = '../Cal/CalendarSlips.aspx?arguments=' + fp_Val('DDProjectID') + ',' + fp_Val('hdnEventId') + (pbOne ? ',True' : '');
+    document.getElementById('pnlCS').style.display = 'none';
+    var w = window.open(url, 'calenderslipDailogue', 'status=0,top=120,left=70,toolbar=0,width=630,height=350,scrollbars=0,resizable=0');
+    if (w) w.focus();
+    return false;
+}
+
+// Recurrence popup.
+function NumericOnly(poEvent) {
+    var k = poEvent.which || poEvent.keyCode;
+    return k < 32 || (k >= 48 && k <= 57);
+}
+
+function fpAsk() {
+    if (confirm('This event belongs to a series. Apply the new pattern to the whole series?')) {
+        document.getElementById('HiddenOverwriteRecurrence').value = 'Yes';
+        __doPostBack('lnkSave', '');
+    } else window.close();
+}
+
+// Calendar tab: a month, week or day grid of the events of JsonResponse.ashx. Changes go through the
+// page methods of Calendar.aspx (POST Calendar.aspx/<method>, JSON).
+var gd_CalDate = null, gs_CalView = 'month', ga_CalEvents = [];
+
+function fp_Pad(n) { return ('0' + n).slice(-2); }
+function fp_IsoDate(d) { return d.getFullYear() + '-' + fp_Pad(d.getMonth() + 1) + '-' + fp_Pad(d.getDate()); }
+function fp_ParseIso(s) { var p = s.split(/[-T:]/); return new Date(+p[0], p[1] - 1, +p[2], +(p[3] || 0), +(p[4] || 0), +(p[5] || 0)); }
+function fp_Time24(d) { return fp_Pad(d.getHours()) + ':' + fp_Pad(d.getMinutes()); }
+
+// "dd-MM-yyyy hh:mm:ss tt", the form the page methods parse.
+function fp_CalStamp(psDate, psTime) {
+    var d = fp_ParseIso(psDate + 'T' + (psTime || '00:00') + ':00'), h = d.getHours() % 12 || 12;
+    return fp_Pad(d.getDate()) + '-' + fp_Pad(d.getMonth() + 1) + '-' + d.getFullYear() + ' ' + fp_Pad(h) + ':' + fp_Pad(d.getMinutes()) + ':00 ' + (d.getHours() < 12 ? 'AM' : 'PM');
+}
+
+function fp_PageMethod(psMethod, poArgs, pfDone) {
+    var xhr = new XMLHttpRequest();
+    xhr.open('POST', 'Calendar.aspx/' + psMethod, true);
+    xhr.setRequestHeader('Content-Type', 'application/json; charset=utf-8');
+    xhr.onreadystatechange = function () {
+        if (xhr.readyState != 4) return;
+        var r = null;
+        try { r = JSON.parse(xhr.responseText).d; } catch (e) { }
+        document.getElementById('jsonDiv').innerHTML = '';
+        document.getElementById('jsonDiv').appendChild(document.createTextNode(xhr.status == 200 ? String(r) : 'Error ' + xhr.status));
+        if (pfDone) pfDone(xhr.status == 200 ? r : null);
+    };
+    xhr.send(JSON.stringify(poArgs));
+}
+
+function fp_CalInit() {
+    if (!document.getElementById('calendar') || !document.getElementById('HiddenLastView')) return;
+    gs_CalView = fp_Val('HiddenLastView') || 'month';
+    var g = fp_Val('txtGotoDate'), d = new Date(g);
+    gd_CalDate = isNaN(d.getTime()) ? new Date() : d;
+    fp_CalLoad();
+}
+if (window.addEventListener) window.addEventListener('load', fp_CalInit, false);
+
+function fp_CalGoto() {
+    var d = new Date(fp_Val('txtGotoDate'));
+    if (!isNaN(d.getTime())) { gd_CalDate = d; fp_CalLoad(); }
+}
+
+// First and last day shown.
+function fp_CalRange() {
+    var d = new Date(gd_CalDate.getFullYear(), gd_CalDate.getMonth(), gd_CalDate.getDate()), sow = parseInt(fp_Val('hdnStartofWeek') || '0', 10) || 0;
+    if (gs_CalView == 'agendaDay') return [d, d];
+    if (gs_CalView == 'month') d.setDate(1);
+    d.setDate(d.getDate() - ((d.getDay() - sow + 7) % 7));
+    var e = new Date(d); e.setDate(e.getDate() + (gs_CalView == 'month' ? 41 : 6));
+    return [d, e];
+}
+
+function fp_CalLoad() {
+    var r = fp_CalRange(), xhr = new XMLHttpRequest();
+    xhr.open('GET', 'JsonResponse.ashx?start=' + fp_IsoDate(r[0]) + '&end=' + fp_IsoDate(r[1]) + '&nocache=' + new Date().getTime(), true);
+    xhr.onreadystatechange = function () {
+        if (xhr.readyState != 4) return;
+        try { ga_CalEvents = JSON.parse(xhr.responseText); } catch (e) { ga_CalEvents = []; }
+        fp_CalRender();
+    };
+    xhr.send(null);
+    fp_AOAjax('CustomCall=UpdateSessions&pView=' + gs_CalView + '&pDate=' + encodeURIComponent(fp_IsoDate(gd_CalDate)));
+}
+
+function fp_CalStep(pnDir) {
+    if (pnDir == 0) gd_CalDate = new Date();
+    else if (gs_CalView == 'month') gd_CalDate = new Date(gd_CalDate.getFullYear(), gd_CalDate.getMonth() + pnDir, 1);
+    else gd_CalDate.setDate(gd_CalDate.getDate() + pnDir * (gs_CalView == 'agendaWeek' ? 7 : 1));
+    fp_CalLoad();
+}
+
+function fp_CalSetView(psView) { gs_CalView = psView; fp_CalLoad(); }
+
+function fp_CalRender() {
+    var box = document.getElementById('calendar'), r = fp_CalRange(), weekends = document.getElementById('chkShowWeekends');
+    var showWE = !weekends || weekends.checked, names = ['Sun', 'Mon', 'Tue', 'Wed', 'Thu', 'Fri', 'Sat'];
+    var h = '<div><a href="#" onclick="fp_CalStep(-1);return false;">&lt;</a> <a href="#" onclick="fp_CalStep(0);return false;">today</a> ' +
+        '<a href="#" onclick="fp_CalStep(1);return false;">&gt;</a> <b>' + (gs_CalView == 'month' ? (gd_CalDate.getMonth() + 1) + '/' + gd_CalDate.getFullYear() : fp_IsoDate(r[0]) + (gs_CalView == 'agendaDay' ? '' : ' - ' + fp_IsoDate(r[1]))) + '</b> ' +
+        '[<a href="#" onclick="fp_CalSetView(\'agendaDay\');return false;">day</a> | <a href="#" onclick="fp_CalSetView(\'agendaWeek\');return false;">week</a> | ' +
+        '<a href="#" onclick="fp_CalSetView(\'month\');return false;">month</a>]</div><table><tr>';
+    var days = [], d = new Date(r[0]);
+    while (d <= r[1]) { days.push(new Date(d)); d.setDate(d.getDate() + 1); }
+    var cols = gs_CalView == 'agendaDay' ? 1 : 7;
+    for (var c = 0; c < cols; c++) if (showWE || cols == 1 || (days[c].getDay() != 0 && days[c].getDay() != 6)) h += '<th>' + names[days[c].getDay()] + '</th>';
+    h += '</tr>';
+    for (var i = 0; i < days.length; i++) {
+        var day = days[i], iso = fp_IsoDate(day);
+        if (i % cols == 0) h += '<tr>';
+        if (showWE || cols == 1 || (day.getDay() != 0 && day.getDay() != 6)) {
+            h += '<td data-date="' + iso + '" ondragover="event.preventDefault();" ondrop="fp_CalDrop(event, this);"' + (gs_CalView == 'month' && day.getMonth() != gd_CalDate.getMonth() ? ' class="other"' : '') + '>' +
+                day.getDate() + ' <a href="#" title="New event" onclick="fp_CalShowAdd(\'' + iso + '\');return false;">+</a>';
+            ga_CalEvents.filter(function (ev) { return ev.start.substring(0, 10) == iso; })
+                .sort(function (a, b) { return a.start < b.start ? -1 : 1; })
+                .forEach(function (ev) {
+                    var t = ev.allDay ? '' : ev.start.substring(11, 16) + '-' + ev.end.substring(11, 16) + ' ';
+                    h += '<span class="ev" draggable="true" id="ev' + ev.id + '" ondragstart="event.dataTransfer.setData(\'text\', \'' + ev.id + '\');" onclick="fp_CalShowUpdate(' + ev.id + ');" title="' +
+                        fp_Html(ev.description + (ev.event_attendees ? ' (' + ev.event_attendees + ')' : '')) + '">' + fp_Html(t + ev.title) + '</span>';
+                });
+            h += '</td>';
+        }
+        if (i % cols == cols - 1) h += '</tr>';
+    }
+    box.innerHTML = h + '</table>';
+}
+
+function fp_Html(s) { return String(s == null ? '' : s).replace(/&/g, '&amp;').replace(/</g, '&lt;').replace(/"/g, '&quot;'); }
+function fp_CalFind(pnId) { return ga_CalEvents.filter(function (e) { return e.id == pnId; })[0]; }
+function fp_CalSec(pnBit) { return (fp_Val('HiddenSecuritybits') || '').split('|.')[pnBit] != '0'; }
+function fp_CalCloseDialogs() { document.getElementById('updatedialog').style.display = 'none'; document.getElementById('addDialog').style.display = 'none'; }
+function fp_CalHours(psD1, psT1, psD2, psT2) { return Math.round((fp_ParseIso(psD2 + 'T' + psT2) - fp_ParseIso(psD1 + 'T' + psT1)) / 36000) / 100; }
+
+function fp_CalShowAdd(psDate) {
+    fp_CalCloseDialogs();
+    document.getElementById('addEventName').value = '';
+    document.getElementById('addEventDesc').value = '';
+    document.getElementById('addEventStart').value = document.getElementById('addEventEnd').value = psDate;
+    document.getElementById('addEventStartTime').value = '09:00';
+    document.getElementById('addEventEndTime').value = '10:00';
+    document.getElementById('HiddenStartDate').value = psDate;
+    document.getElementById('addDialog').style.display = 'block';
+}
+
+function fp_CalAdd() {
+    var g = function (id) { return document.getElementById(id).value; }, prj = document.getElementById('DDProjectID'), typ = document.getElementById('DDType');
+    if (g('addEventName') == '') { alert('Please enter a title.'); return; }
+    var ev = {
+        title: g('addEventName'), description: g('addEventDesc'),
+        start: fp_CalStamp(g('addEventStart'), g('addEventStartTime')), end: fp_CalStamp(g('addEventEnd'), g('addEventEndTime')),
+        project_id: prj.value, project_Name: prj.selectedIndex >= 0 ? prj.options[prj.selectedIndex].text : '',
+        event_type: typ.selectedIndex >= 0 ? typ.options[typ.selectedIndex].text : '', event_type_id: typ.value,
+        alldayflag_chktype: document.getElementById('addEventAllDay').checked ? 'on' : '',
+        Duration: fp_CalHours(g('addEventStart'), g('addEventStartTime'), g('addEventEnd'), g('addEventEndTime'))
+    };
+    fp_PageMethod('addEvent', { improperEvent: ev }, function (id) { fp_CalCloseDialogs(); if (id == -1) alert('The event was not added.'); fp_CalLoad(); });
+}
+
+function fp_CalShowUpdate(pnId) {
+    var ev = fp_CalFind(pnId);
+    fp_CalCloseDialogs();
+    document.getElementById('eventId').value = ev.id;
+    document.getElementById('eventName').value = ev.title;
+    document.getElementById('eventDesc').value = ev.description;
+    document.getElementById('eventStart').value = ev.start.substring(0, 10);
+    document.getElementById('eventStartTime').value = ev.start.substring(11, 16);
+    document.getElementById('eventEnd').value = ev.end.substring(0, 10);
+    document.getElementById('eventEndTime').value = ev.end.substring(11, 16);
+    document.getElementById('eventAllDay').checked = ev.allDay;
+    document.getElementById('DDprojectupdate').value = ev.project_id;
+    document.getElementById('DDtypeupdate').value = ev.event_type_id;
+    document.getElementById('eventattendees').innerHTML = fp_Html(ev.event_attendees || '');
+    document.getElementById('btnDeleteSeries').style.display = ev.recurring == '1' ? '' : 'none';
+    document.getElementById('HiddenStartDateUpdate').value = ev.start;
+    document.getElementById('updatedialog').style.display = 'block';
+}
+
+// Security bits (HiddenSecuritybits): delete own, delete others, edit own, edit others, view own, view others.
+function fp_CalAllowed(poEv, pnOwnBit, psWhat) {
+    var own = poEv.created_by_id.toLowerCase() == fp_Val('userid').toLowerCase();
+    if (fp_CalSec(own ? pnOwnBit : pnOwnBit + 1)) return true;
+    ShowSecurityMessage(psWhat + (own ? ' (personal)' : ' (others)'), 'Calendar');
+    return false;
+}
+
+function fp_CalUpdate() {
+    var g = function (id) { return document.getElementById(id).value; }, ev = fp_CalFind(g('eventId'));
+    if (!fp_CalAllowed(ev, 2, 'Edit Event Details')) return;
+    var prj = document.getElementById('DDprojectupdate'), typ = document.getElementById('DDtypeupdate');
+    var allDay = document.getElementById('eventAllDay').checked ? 'on' : '';
+    var hrs = fp_CalHours(g('eventStart'), g('eventStartTime'), g('eventEnd'), g('eventEndTime'));
+    var upd = {
+        id: ev.id, title: g('eventName'), description: g('eventDesc'), Duration: hrs, project_id: prj.value,
+        project_Name: prj.selectedIndex >= 0 ? prj.options[prj.selectedIndex].text : '', event_type: typ.selectedIndex >= 0 ? typ.options[typ.selectedIndex].text : '',
+        event_type_id: typ.value, alldayflag_chktype: allDay
+    };
+    fp_PageMethod('UpdateEvent', { cevent: upd }, function () {
+        var start = g('eventStart') + 'T' + g('eventStartTime'), end = g('eventEnd') + 'T' + g('eventEndTime');
+        if (start == ev.start.substring(0, 16) && end == ev.end.substring(0, 16)) { fp_CalCloseDialogs(); fp_CalLoad(); return; }
+        fp_PageMethod('UpdateEventTime', { improperEvent: { id: ev.id, start: fp_CalStamp(g('eventStart'), g('eventStartTime')), end: fp_CalStamp(g('eventEnd'), g('eventEndTime')), Duration: hrs, alldayflag_chktype: allDay } },
+            function () { fp_CalCloseDialogs(); fp_CalLoad(); });
+    });
+}
+
+// An event dropped on another day keeps its times and length.
+function fp_CalDrop(poEvent, poCell) {
+    poEvent.preventDefault();
+    var ev = fp_CalFind(poEvent.dataTransfer.getData('text'));
+    if (!ev || !fp_CalAllowed(ev, 2, 'Edit Event Details')) return;
+    var s = fp_ParseIso(ev.start), e = fp_ParseIso(ev.end), days = Math.round((fp_ParseIso(poCell.getAttribute('data-date')) - fp_ParseIso(ev.start.substring(0, 10))) / 86400000);
+    if (days == 0) return;
+    s.setDate(s.getDate() + days); e.setDate(e.getDate() + days);
+    fp_PageMethod('UpdateEventTime', { improperEvent: { id: ev.id, start: fp_CalStamp(fp_IsoDate(s), fp_Time24(s)), end: fp_CalStamp(fp_IsoDate(e), fp_Time24(e)), Duration: ev.Duration, alldayflag_chktype: ev.allDay ? '1' : '0' } }, fp_CalLoad);
+}
+
+function fp_CalDelete(psOpt) {
+    var ev = fp_CalFind(document.getElementById('eventId').value);
+    if (!fp_CalAllowed(ev, 0, 'Delete Calendar Event')) return;
+    if (!confirm(psOpt == '2' ? 'Delete the whole series?' : 'Delete this event?')) return;
+    fp_PageMethod('deleteEvent', { id: ev.id, pOptDeleteSeriesOrEventOnly: psOpt }, function () { fp_CalCloseDialogs(); fp_CalLoad(); });
+}
+
+function fp_CalOpenDetails() {
+    var ev = fp_CalFind(document.getElementById('eventId').value);
+    if (!fp_CalAllowed(ev, 4, 'View Event Details')) return;
+    window.parent.location = 'CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=' + ev.id;
+}
+
+// ---- Preferences: users, workgroups, company and licence (Preference/Users*, WorkGroup*, Company; Company/) ----
+
+// Help page of a form, in its own window.
+function DisplayHelp(psUrl, pbModal) { window.open(gs_AppRoot.replace(/\/$/, '') + psUrl, 'help'); }
+
+function fp_ShowPanel(psId, pbShow) { var el = document.getElementById(psId); if (el) el.style.display = pbShow ? 'block' : 'none'; }
+
+// A click on a user's name or status selects the row: its ">" (Select) link posts back.
+function fp_SelRow(pnIndex) {
+    var grid = document.getElementById('gridUser'), row = grid ? grid.rows[pnIndex + 1] : null;
+    var link = row ? row.querySelector('td.selcol a') : null;
+    if (link) link.click();
+    return false;
+}
+
+// A grid row whose licence box, workgroup, name or default box changed: its hdnRowChanged is marked, and
+// hdngridUserUpdated tells the save to write the user list.
+function fpSetRowChangedState(poEl) {
+    var row = poEl; while (row && row.tagName != 'TR') row = row.parentNode;
+    var flag = row ? row.querySelector('input[id$="hdnRowChanged"]') : null;
+    if (flag) flag.value = 'RowChanged';
+    fp_SetVal('hdngridUserUpdated', 'True');
+}
+
+// One default workgroup: checking a row's default box clears the others (their rows are marked changed).
+function fnCheckUnCheck(psId) {
+    var me = document.getElementById(psId);
+    if (!me || !me.checked) return;
+    var boxes = document.querySelectorAll('input[id$="chkDefault"]');
+    for (var i = 0; i < boxes.length; i++) if (boxes[i] != me && boxes[i].checked) { boxes[i].checked = false; fpSetRowChangedState(boxes[i]); }
+}
+
+// New user panel: name^initials^login^password for the code's btnDone.
+function fp_AddUserDetails() {
+    fp_SetVal('hdnUserDetails', [fp_Val('txtUserName'), fp_Val('txtInital'), fp_Val('txtLoginName'), fp_Val('txtPassword')].join('^'));
+}
+
+// Phone and fax take the company's phone format (#: a digit) when the digits fit it.
+function fp_phoneformat(poTxt, psHidden) {
+    var f = fp_Val('phone_format'), d = poTxt.value.replace(/\D/g, ''), j = 0;
+    if (fp_Val('phone_format_flag') == '1' || !f || d.length != (f.match(/#/g) || []).length) return;
+    poTxt.value = f.replace(/#/g, function () { return d.charAt(j++); });
+}
+
+// After a partial post-back of the user details: the rows' handlers are inline, the type-ahead lists
+// are built on each key press, so there is nothing to bind again.
+function RebindOnHover() { }
+function ReassignAjaxList() { _hids(); }
+
+// ---- Billing (Billing/) ----
+
+// Billing container: shows the tab named in hdnSelTab (projectsTab, Outstanding, History, Drafts) in the frame.
+function fp_BillingTab(psTab) {
+    var pages = { projectsTab: 'Billing_Projects.aspx', Outstanding: 'Billing_Outstanding.aspx', History: 'Billing_Histoyr.aspx', Drafts: 'Billing_Drafts.aspx' };
+    if (!pages[psTab]) psTab = 'projectsTab';
+    document.getElementById('hdnSelTab').value = psTab;
+    document.getElementById('ifBilling').src = pages[psTab];
+    for (var t in pages) { var el = document.getElementById(t); if (el) el.className = t == psTab ? 'tabOn' : ''; }
+    return false;
+}
+// Grid row selection: a row's check box writes True/False into the hidden field beside it.
+function fp_SelectRow(poEl) {
+    var chk = poEl.tagName == 'INPUT' ? poEl : poEl.getElementsByTagName('input')[0];
+    var hdn = (poEl.closest('td') || poEl.parentNode).querySelector('input[type=hidden]');
+    if (hdn) hdn.value = chk.checked ? 'True' : 'False';
+}
+
+// ---- AJAX handler (Main/AOAjax.ashx): session keep-alive, sync launchers (Main/SyncOptions.aspx, Main/frmQBSync.aspx) ----
+
+// Pages with the main menu keep their session alive while open.
+if (window.addEventListener) window.addEventListener('load', function () {
+    if (document.getElementById('mainMenu')) setInterval(function () { fp_AOAjax('CustomCall=KeepSessionAlive'); }, 600000);
+}, false);
+
+function fp_AOAjaxGet(psQuery) {   // synchronous form of fp_AOAjax, for the steps of a sync
+    var xhr = new XMLHttpRequest();
+    xhr.open('GET', gs_AOAjaxURL + '?' + psQuery + '&nocache=' + new Date().getTime(), false);
+    xhr.send(null);
+    return xhr.status == 200 ? xhr.responseText : '';
+}
+
+// "Sync now": the server side of a sync for each checked kind, as the desktop sync utility runs it: the clock
+// difference, the items changed since the last sync and the deleted items (MER text, rows split by |^|).
+function fp_SyncNow() {
+    var out = [], v = function (id) { var e = document.getElementById(id); return e ? e.value : ''; };
+    var now = new Date(), p = function (n) { return (n < 10 ? '0' : '') + n; };
+    fp_AOAjaxGet('CustomCall=SetErrorSystem');
+    var diff = fp_AOAjaxGet('CustomCall=CalculateServerToClientTimeDiff&ClientCurrentTime=' + encodeURIComponent(
+        p(now.getMonth() + 1) + '/' + p(now.getDate()) + '/' + now.getFullYear() + ' ' + p(now.getHours()) + ':' + p(now.getMinutes()) + ':' + p(now.getSeconds()))) || '0';
+    [['chkcontacts', 'Contacts', 'contact', 'hdncontactSyncID'], ['chkemails', 'Emails', 'email', 'hdnmailSyncID'],
+     ['chkevents', 'Events', 'event', 'hdneventSyncID']].forEach(function (k) {
+        var chk = document.getElementById(k[0]);
+        if (!chk || !chk.checked) return;
+        var app = v('hdn' + k[1].replace(/s$/, '') + 'SyncApp') || 'Outlook', last = v('hdnLastSync' + k[1]);
+        var items = fp_AOAjaxGet('CustomCall=FindItemsToSync&Type=' + k[1] + '&SyncApp=' + encodeURIComponent(app) +
+            '&AttachmentsPath=' + encodeURIComponent(v('hdnattachments_' + k[2])) + '&LastSyncDate=' + encodeURIComponent(last) + '&TimeDiffInSeconds=' + diff);
+        var syncId = v(k[3]) || 'sync_id_apple';
+        var deleted = fp_AOAjaxGet('CustomCall=writeDeletedItems&Type=' + k[1] + '&ContactSyncID=' + syncId + '&EventSyncID=' + syncId +
+            '&EmailSyncID=' + syncId + '&ContextSyncApp=' + encodeURIComponent(app));
+        var n = function (s) { return s ? s.split('|^|').length - 1 : 0; };
+        out.push(k[1] + ': ' + n(items) + ' to sync, ' + n(deleted) + ' deleted');
+    });
+    if (fp_AOAjaxGet('CustomCall=HasErrors') == 'True') out.push('Errors were logged (Sync/ErrorLog.txt).');
+    document.getElementById('divSyncResult').innerHTML = out.join('<br />') || 'Nothing checked to sync.';
+}
+
+// QuickBooks links and help: the transfers themselves run in the desktop QuickBooks sync utility.
+function fp_QBSync(poLink) {
+    alert('"' + (poLink.textContent || poLink.innerText) + '": the QuickBooks transfers run in the QuickBooks sync utility on your computer.');
+    return false;
+}
+
+// Slip detail (TEDetail.aspx): the project box shows the slip's project, the employee list follows HiddenEmpName.
+function fp_TEDetailInit() {
+    var prj = document.getElementById('txtProjectName'), pname = document.getElementById('pname');
+    if (prj && !prj.value && pname) prj.value = pname.value;
+    var emp = document.getElementById('ddlteemployee'), id = document.getElementById('HiddenEmpName').value;
+    if (emp && id) for (var i = 0; i < emp.options.length; i++) if (emp.options[i].value == id) emp.selectedIndex = i;
+}
+function fp_TEDetailEmployee(poList) {
+    document.getElementById('HiddenEmpName').value = poList.value;
+    document.getElementById('txtEmpName').value = poList.value ? poList.options[poList.selectedIndex].text : '';
+}
+// A row of the day's slips opens that slip (the page selects row "rowid" on the postback "selctrowid").
+function fp_TEDetailSelectRow(pnIndex) {
+    document.getElementById('rowid').value = pnIndex;
+    __doPostBack('selctrowid', '');
+}
+// Invoice popup: the code's prompts (no slips / no transactions / missing T&E privilege).
+function fp_IntializePrompt(psKind, psReason) {
+    var msg = { notransaction: 'No transactions exist for this invoice.', noslips: 'No slips exist for this invoice.' }[psKind];
+    alert(msg || ('You do not have the privilege "' + psReason + '". Please contact your administrator.'));
+    return false;
+}
+// Closes a popup after its work is saved and refreshes the page that opened it.
+function closeMe() {
+    if (window.opener && !window.opener.closed) { try { window.opener.location.reload(); } catch (e) { } }
+    window.close();
+}
+
+// ---- Documents (DocumentManagement/, FolderList/, Project/ProjectDocuments.aspx) and the user controls ----
+// DateTimeRangeSelector.ascx: a range name fills both dates (the days mdlGlobalProcs.gp_selStaticDate gives), written
+// in the control's AODateFormat; "-None-" empties them; typing a date turns the range to "Custom".
+function fp_DateRange(poList) {
+    var p = poList.id.replace(/ddlrange$/, ''), r = poList.value.toUpperCase().replace(/[ -]/g, '');
+    var f = document.getElementById(p + 'txtfromdate'), t = document.getElementById(p + 'txttodate');
+    var fmt = ((document.getElementById(p + 'AODateFormat') || {}).value || 'MM/DD/YYYY').toUpperCase();
+    var out = function (d) { return fmt.replace('YYYY', d.getFullYear()).replace('MM', fp_Pad(d.getMonth() + 1)).replace('DD', fp_Pad(d.getDate())); };
+    var n = new Date(), y = n.getFullYear(), m = n.getMonth(), d = n.getDate(), q = m - m % 3, w = d - n.getDay();
+    var D = function (yy, mm, dd) { return new Date(yy, mm, dd); };
+    var R = { TODAY: [D(y, m, d), D(y, m, d)], YESTERDAY: [D(y, m, d - 1), D(y, m, d - 1)],
+        THISWEEK: [D(y, m, w), D(y, m, w + 6)], LASTWEEK: [D(y, m, w - 7), D(y, m, w - 1)], NEXTWEEK: [D(y, m, w + 7), D(y, m, w + 13)],
+        THISMONTH: [D(y, m, 1), D(y, m + 1, 0)], LASTMONTH: [D(y, m - 1, 1), D(y, m, 0)], NEXTMONTH: [D(y, m + 1, 1), D(y, m + 2, 0)],
+        MONTHTODATE: [D(y, m, 1), D(y, m, d)], THISQUARTER: [D(y, q, 1), D(y, q + 3, 0)], LASTQUARTER: [D(y, q - 3, 1), D(y, q, 0)],
+        QUARTERTODATE: [D(y, q, 1), D(y, m, d)], THISYEAR: [D(y, 0, 1), D(y, 11, 31)], LASTYEAR: [D(y - 1, 0, 1), D(y - 1, 11, 31)],
+        YEARTODATE: [D(y, 0, 1), D(y, m, d)], LAST7DAYS: [D(y, m, d - 6), D(y, m, d)], LAST30DAYS: [D(y, m, d - 29), D(y, m, d)],
+        LAST12MONTHS: [D(y, m - 11, 1), D(y, m + 1, 0)] }[r];
+    if (R) { f.value = out(R[0]); t.value = out(R[1]); }
+    else if (r == 'NONE') { f.value = ''; t.value = ''; }
+}
+function fp_DateRangeCustom(poBox) {
+    var l = document.getElementById(poBox.id.replace(/txt(from|to)date$/, 'ddlrange'));
+    if (l) l.value = 'Custom';
+}
+
+// Slip filter (TEFilter.aspx): the bulk-change dialogs.
+function lf_showDialog(psId) { document.getElementById(psId).style.display = 'block'; return false; }
+function lf_hideDialog(psId) { document.getElementById(psId).style.display = 'none'; return false; }
+// Phase and/or job code dialog: hdnoptionChose 0 both, 1 phase only, 2 job code only.
+function lf_showPhJb(psOption) {
+    document.getElementById('hdnoptionChose').value = psOption;
+    document.getElementById('txtPhase').style.display = psOption == '2' ? 'none' : '';
+    document.getElementById('txtjobCode').style.display = psOption == '1' ? 'none' : '';
+    return lf_showDialog('divPhJb');
+}
+// FolderList/folderlist.aspx: the chosen folder (psPath) into the opener's text box psTextBox.
+function updateWin(psPath, psTextBox, psName) {
+    var o = window.opener && !window.opener.closed ? window.opener.document.getElementById(psTextBox) : null;
+    if (o) { o.value = psPath; if (o.onchange) o.onchange(); }
+}

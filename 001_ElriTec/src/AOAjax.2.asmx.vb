@@ -112,9 +112,9 @@ Partial Public Class AOAjax
                     drCheckFound = dtCheckProject.AsEnumerable().ElementAtOrDefault(0)
                 End If
                 Dim strTaskFileName As String = String.Empty
-                ' From here the destination uses backslashes and always ends with one, so the
-                ' subfolder can be appended directly.
-                nDestinationStorageStructure = nDestinationStorageStructure.Replace("/", "\") + "\"
+                ' From here the destination uses backslashes (the platform's separator on disk) and always
+                ' ends with one, so the subfolder can be appended directly.
+                nDestinationStorageStructure = TimeLockRegLic.ff_LocalPath(nDestinationStorageStructure.Replace("/", "\") + "\")
 
                 If drCheckFound IsNot Nothing Then
                     ' The attachment row's filepath is a subfolder under the project or
@@ -127,6 +127,7 @@ Partial Public Class AOAjax
                         If Not strTaskFileName.Trim.EndsWith("\") Then
                             strTaskFileName += "\"
                         End If
+                        strTaskFileName = TimeLockRegLic.ff_LocalPath(strTaskFileName)
 
                         If isContact Then
                             For Each dr As Object In dtContact.Rows
@@ -170,7 +171,7 @@ Partial Public Class AOAjax
                     Return False
                 End If
                 ' FileMode.Create overwrites an existing file of the same name.
-                nTempFile = New FileStream(nTaskFolder & strTaskFileName & "\" & strAttachmentName, FileMode.Create)
+                nTempFile = New FileStream(TimeLockRegLic.ff_LocalPath(nTaskFolder & strTaskFileName & "\" & strAttachmentName), FileMode.Create)
                 nTempFile.Write(arrByteBuffer, 0, arrByteBuffer.Length)
                 nTempFile.Close()
 

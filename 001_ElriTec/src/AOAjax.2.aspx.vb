@@ -52,7 +52,7 @@ Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionStat
             If Directory.Exists(HttpContext.Current.Server.MapPath("../Sync/Landings")) = True Then
 
                 For Each lfile As String In System.IO.Directory.GetFiles(HttpContext.Current.Server.MapPath("../Sync/Landings"))
-                    fp_DownloadAttachmentsToClient = fp_DownloadAttachmentsToClient + lfile.Substring(lfile.LastIndexOf("\") + 1) + ","
+                    fp_DownloadAttachmentsToClient = fp_DownloadAttachmentsToClient + lfile.Substring(lfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1) + ","
                 Next
                 If fp_DownloadAttachmentsToClient <> "" Then
                     If fp_DownloadAttachmentsToClient.IndexOf(",") > -1 Then fp_DownloadAttachmentsToClient = fp_DownloadAttachmentsToClient.Remove(fp_DownloadAttachmentsToClient.LastIndexOf(","))
@@ -80,17 +80,17 @@ Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionStat
                     If i <> 0 Then
                         lPath += "\" + pFileNamePath.Split("\"c)(i)
                         Try
-                            If Directory.Exists(lPath) = True Then
+                            If Directory.Exists(TimeLockRegLic.ff_LocalPath(lPath)) = True Then
 
                             Else
-                                MkDir(lPath)
+                                MkDir(TimeLockRegLic.ff_LocalPath(lPath))
                             End If
                         Catch ex As Exception
 
                         End Try
                     End If
                 Next
-                lFileStream = New IO.FileStream(pFileNamePath, IO.FileMode.Create)
+                lFileStream = New IO.FileStream(TimeLockRegLic.ff_LocalPath(pFileNamePath), IO.FileMode.Create)
                 lFileStream.Write(lBytes, 0, lBytes.Length)
                 lFileStream.Close()
             End If

@@ -354,10 +354,10 @@ SetPath:
             End If
             ' Attachment folders in the database have \ either at the beginning or end
             ' When joined with ProjectID it always puts a \ in the middle of these two values.
-            path = path.Replace("/", "\")
+            path = TimeLockRegLic.ff_LocalPath(path.Replace("/", "\"))
             ' A source that resolves outside its base folder is skipped without copying or
             ' logging.
-            If Not fp_IsInsideFolder(If(ls_BaseFolder, "").Replace("/", "\"), path) Then
+            If Not fp_IsInsideFolder(TimeLockRegLic.ff_LocalPath(If(ls_BaseFolder, "").Replace("/", "\")), path) Then
                 Exit Function
             End If
 
@@ -368,7 +368,7 @@ SetPath:
                 IO.Directory.CreateDirectory(HttpContext.Current.Server.MapPath("../Sync/Landings"))
             End If
             Dim ls_Landings As String = HttpContext.Current.Server.MapPath("../Sync/Landings")
-            Dim ls_Target As String = ls_Landings & "\" & pFileName
+            Dim ls_Target As String = TimeLockRegLic.ff_LocalPath(ls_Landings & "\" & pFileName)
             ' pFileName may itself contain separators or "..", so the target gets its own
             ' containment check.
             If Not fp_IsInsideFolder(ls_Landings, ls_Target) Then
@@ -386,13 +386,13 @@ SetPath:
     End Function
 
     ''' <summary>
-    ''' GetFullPath resolves ".." segments, and the base always gets exactly one trailing backslash.
+    ''' GetFullPath resolves ".." segments, and the base always gets exactly one trailing separator.
     ''' For example, base "C:\Base" becomes "C:\Base\", so "C:\BaseX\f.txt" fails while
     ''' "C:\Base\sub\f.txt" passes. The test ignores case, and the base folder itself does not count
     ''' as inside.
     ''' </summary>
     Private Shared Function fp_IsInsideFolder(ByVal pBase As String, ByVal pPath As String) As Boolean
-        Dim ls_Base As String = IO.Path.GetFullPath(pBase & "\").TrimEnd("\"c) & "\"
+        Dim ls_Base As String = IO.Path.GetFullPath(pBase & IO.Path.DirectorySeparatorChar).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
         Return IO.Path.GetFullPath(pPath).StartsWith(ls_Base, StringComparison.OrdinalIgnoreCase)
     End Function
 

@@ -221,7 +221,8 @@ Partial Public Class AOAjax
                 End Try
 
             Case "HandleUploadedEamilAttachment"
-                Dim EmailID As String = context.Request.Headers.Item("Email_ID")
+                ' Behind FastCGI (Mono) the header Email_ID arrives as Email-Id.
+                Dim EmailID As String = If(context.Request.Headers.Item("Email_ID"), context.Request.Headers.Item("Email-ID"))
                 Dim myStream As Stream = context.Request.InputStream()
                 fp_SaveUploadedEmailAttachment(myStream, EmailID)
 

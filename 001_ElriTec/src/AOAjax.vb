@@ -36,7 +36,7 @@ Partial Public Class AOAjax
             Dim ContactID As Guid
             Dim AddressID As Guid
             Dim retFlag As Integer = 0
-            Dim strCommunicationSelectSQL As String = ""
+            Dim strCommunicationSelectSQL As String = "", strTabName As String = ""
 
             Dim intReccount As Integer
             Dim strIDs As String()
@@ -136,7 +136,7 @@ Partial Public Class AOAjax
             Select Case pType.ToString().ToUpper()
 
                 Case "CONTACTS"
-                    strCommunicationSelectSQL = gf_ExecuteQueryScalar("Select TOP 1 Description " & _
+                    strTabName = gf_ExecuteQueryScalar("Select TOP 1 Description " & _
                                                    " from value_lists_values " & _
                                                    " WHERE vl_id=19 " & _
                                                    " AND ol_client_ID=" & CInt(HttpContext.Current.Session("gs_ol_client")) & " AND addflag=1;",
@@ -205,7 +205,7 @@ Partial Public Class AOAjax
                             objNewAddress.state = Microsoft.VisualBasic.Left(strIDs(18), 50)
                             objNewAddress.zip = Microsoft.VisualBasic.Left(strIDs(19), 15)
                             objNewAddress.country = Microsoft.VisualBasic.Left(strIDs(20), 50)
-                            objNewAddress.tab_name = strCommunicationSelectSQL
+                            objNewAddress.tab_name = strTabName
                             objNewAddress.tab_number = 1
                             objNewAddress.sync_flag = 1
                             objNewAddress.directory_flag = 1

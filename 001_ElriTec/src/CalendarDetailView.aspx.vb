@@ -38,10 +38,10 @@ Public Class CalendarDetailView
                 hdnEventType.Value = ""
             End If
             hdnRepeating.Value = gf_ExecuteQueryScalar("SELECT event_recurrence_id FROM event WHERE event_id = " & fp_SqlId(hdnEventId.Value) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "key", "selectTab()", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "key", "selectTab();", True)
         Else
             hdnSelectedTab.Value = "Calendar"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "key", "selectTab()", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "key", "selectTab();", True)
         End If
         hdncurrentID.Value = hdnEventId.Value
         If Session("EventListIDs") IsNot Nothing Then
@@ -167,10 +167,10 @@ Public Class CalendarDetailView
             hdnIDcollection.Value = CType(Session("EventListIDs"), String)
         End If
         gf_ExecuteQuery(clsEvents.Connection(), "DELETE FROM user_sync_event where event_id in (select event_id from event where event_recurrence_id='" & Replace(hdnRepeating.Value, "'", "''") & "')")
-        gf_ExecuteQuery(clsEvents.Connection(), "delete from event where event_recurrence_id = '" & Replace(hdnRepeating.Value, "'", "''") & "'")
         gf_ExecuteQuery(clsEvents.Connection(), "delete from event_attendee where event_id IN (select event_id from event where event_recurrence_id='" & Replace(hdnRepeating.Value, "'", "''") & "')")
         gf_ExecuteQuery(clsEvents.Connection(), "delete from event_recurrence where event_recurrence_id = '" & Replace(hdnRepeating.Value, "'", "''") & "'")
         gf_ExecuteQuery(clsEvents.Connection(), "delete from [event_document] where event_id IN (select event_id from event where event_recurrence_id='" & Replace(hdnRepeating.Value, "'", "''") & "')")
+        gf_ExecuteQuery(clsEvents.Connection(), "delete from event where event_recurrence_id = '" & Replace(hdnRepeating.Value, "'", "''") & "'")
         Eid = (fp_GetNextEID())
         hdnEventId.Value = ""
         hdnRepeating.Value = ""

@@ -345,11 +345,11 @@ Public Class ChartFilters
 
             ' Charge status is read for both of these charts, reimbursement status only for the
             ' first.
-            If "281cd783-2a42-4f31-adab-7f29cc6c61ca 8f517a2f-664d-493f-8126-39b14deeb9be".Contains(chart_id) Then
+            If "281cd783-2a42-4f31-adab-7f29cc6c61ca 8f517a2f-664d-493f-8126-39b14deeb9be".Contains(chart_id.ToLower()) Then
                 If results.Rows(0).Item("ChargeStatus") IsNot Nothing Then
                     chartFilters.chargeStatus = results.Rows(0).Item("ChargeStatus")
                 End If
-                If "281cd783-2a42-4f31-adab-7f29cc6c61ca".Contains(chart_id) Then
+                If "281cd783-2a42-4f31-adab-7f29cc6c61ca".Contains(chart_id.ToLower()) Then
                     If results.Rows(0).Item("reimbStatus") IsNot Nothing Then
                         chartFilters.reimbStatus = results.Rows(0).Item("reimbStatus")
                     End If

@@ -1771,7 +1771,10 @@ Partial Public Class ContactEdit
 
     Private Sub btnNew_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnNew.Click
         Me.ViewState("flag_DeleteMessage") = False
+        ' Saving rebinds the grid, which resets the footer's type list: the chosen type is kept across it.
+        Dim ls_NewType As String = CType(gridContactCommunication.FooterRow.FindControl("ddCommunicationFooter"), DropDownList).SelectedValue
         lnk_save_Click(Nothing, Nothing)
+        CType(gridContactCommunication.FooterRow.FindControl("ddCommunicationFooter"), DropDownList).SelectedValue = ls_NewType
         fp_InsertComm()
     End Sub
 

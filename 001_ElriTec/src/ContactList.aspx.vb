@@ -237,7 +237,7 @@ Public Class ContactList
             gridContacts.CurrentPageIndex = gridContacts.CurrentPageIndex
 
         Else
-            ClientScript.RegisterClientScriptBlock(Me.GetType, "alert", "<script language='javascript'>" & "alert('" & lsMessage & "');" & "</script>")
+            ClientScript.RegisterClientScriptBlock(Me.GetType, "alert", "<script language='javascript'>" & "alert('" & HttpUtility.JavaScriptStringEncode(lsMessage) & "');" & "</script>")
 
         End If
 

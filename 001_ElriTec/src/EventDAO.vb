@@ -98,6 +98,7 @@ Public Class EventDAO
                 End If
                 e.event_type_id = Convert.ToString(reader("event_type_id") & "")
                 e.alldayflag_chktype = reader("flag_all_day_event") & ""
+                e.flag_repeating_event = reader("flag_repeating_event") & ""
                 e.event_attendees = mdlData.gf_ExecuteQueryScalar("DECLARE @AOVar NVARCHAR(MAX) SELECT @AOVar = COALESCE(COALESCE(@AOVar + ', ', '') + clc_user_name, @AOVar) FROM event_attendee WHERE event_id = " & e.id & " SELECT @AOVar", clsEvents.Connection)
                 eventList.Add(e)
             End While
@@ -230,10 +231,10 @@ Public Class EventDAO
 
             Dim recurrence_key As String = event_recurrence_id.Replace("'", "''")
             mdlData.gf_ExecuteQuery(clsEvents.Connection, "DELETE FROM user_sync_event where event_id in (select event_id from event where event_recurrence_id='" & recurrence_key & "')")
-            mdlData.gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_recurrence_id = '" & recurrence_key & "'")
             mdlData.gf_ExecuteQuery(clsEvents.Connection, "delete from event_attendee where event_id IN (select event_id from event where event_recurrence_id='" & recurrence_key & "')")
             mdlData.gf_ExecuteQuery(clsEvents.Connection, "delete from event_recurrence where event_recurrence_id = '" & recurrence_key & "'")
             mdlData.gf_ExecuteQuery(clsEvents.Connection, "delete from [event_document] where event_id IN (select event_id from event where event_recurrence_id='" & recurrence_key & "')")
+            mdlData.gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_recurrence_id = '" & recurrence_key & "'")
         Else
             Call gpAddIn_sync_deleted_items(id, False, "", False, False)
             mdlData.gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_id=" & id & "")

@@ -509,7 +509,7 @@ Partial Class EventDetails
         hdnEventId.Value = pEventID
 
         'Bug 1928
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "key", "Save()", True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "key", "Save();", True)
     End Sub
 
     Private Sub fp_FillDropDowns(ByVal pDropDown As DropDownList)
@@ -706,7 +706,7 @@ Partial Class EventDetails
                 Session("EventListIDs") = ViewState("sEventID").ToString()
             End If
 
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "refreshparent", "window.close; window.parent.location ='../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & ViewState("sEventID").ToString & "&Page=Calendar'", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "refreshparent", "window.close; window.parent.location ='../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & ViewState("sEventID").ToString & "&Page=Calendar';", True)
             'bug 4555
         Else
             If Not DDProjectID.SelectedValue Is Nothing Then

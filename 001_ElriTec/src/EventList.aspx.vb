@@ -165,7 +165,7 @@ Public Class EventList
             End If
 
             'set the total number of rowCount in query string.
-            ScriptManager.RegisterStartupScript(Me, Me.GetType, "Tot", "gf_SetGridTotalRecords('gridEventList', " & rowCount & ", 25)", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "Tot", "gf_SetGridTotalRecords('gridEventList', " & rowCount & ", 25);", True)
 
 
         Catch ex As Exception
@@ -213,13 +213,13 @@ Public Class EventList
         Dim recurrenceId As String = hiddenEventRecurrenceID.Value.Replace("'", "''")
         gf_ExecuteQuery(clsEvents.Connection, "DELETE FROM user_sync_event where event_id in (select event_id from event where event_recurrence_id='" & recurrenceId & "')")
 
-        gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_recurrence_id = '" & recurrenceId & "'")
 
         gf_ExecuteQuery(clsEvents.Connection, "delete from event_attendee where event_id in (select event_id from event where event_recurrence_id='" & recurrenceId & "')")
 
         gf_ExecuteQuery(clsEvents.Connection, "delete from event_recurrence where event_recurrence_id = '" & recurrenceId & "'")
 
         gf_ExecuteQuery(clsEvents.Connection, "delete from [event_document] where event_id in (select event_id from event where event_recurrence_id='" & recurrenceId & "')")
+        gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_recurrence_id = '" & recurrenceId & "'")
         fp_FillListGrid(Not Page.Request.QueryString("List") Is Nothing)
 
 

@@ -45,7 +45,7 @@ Partial Class Expense
 
 #Region "Functions"
 
-    Public Sub fp_SaveExpenseLog()
+    Public Sub fp_SaveExpenseLog() Handles btnNew.Click
         Try
             hdnBufferState.Value = "0"
             Dim l_TE As New Time_Expense, l_Array As New ArrayList, lblnHasError As Boolean, l_Action As BoState

@@ -48,7 +48,7 @@ Public Partial Class FolderList
             End Try
         End If
         If Session("pIsAbsolutePath") = True Then
-            Dim RootDir As String = Server.MapPath(".")
+            Dim RootDir As String = Server.MapPath(".").Replace(Path.DirectorySeparatorChar, "\"c)
             RootDir = RootDir.Substring(0, RootDir.IndexOf("\"))
             Session("pRootFolder") = RootDir + "\" & Session("pRootFolder")
         Else
@@ -104,8 +104,9 @@ Public Partial Class FolderList
         tv.Nodes.Item(0).Expanded = True
 
         Try
-            arrSubDirectories = Directory.GetDirectories(strReportDir)
+            arrSubDirectories = Directory.GetDirectories(TimeLockRegLic.ff_LocalPath(strReportDir))
             For Each strDirectory In arrSubDirectories
+                strDirectory = strDirectory.Replace(Path.DirectorySeparatorChar, "\"c)
                 objSubTn = New TreeNode
                 objSubTn.SelectAction = TreeNodeSelectAction.SelectExpand
                 objSubTn.Text = strDirectory.Substring(strDirectory.LastIndexOf("\") + 1, strDirectory.Length - (strDirectory.LastIndexOf("\") + 1))
@@ -188,9 +189,10 @@ Public Partial Class FolderList
                     CurrentPath = e.Node.ValuePath
                     CurrentPath = CurrentPath.Replace("/", "\")
                 End If
+                CurrentPath = TimeLockRegLic.ff_LocalPath(CurrentPath)
                 If Directory.Exists(CurrentPath) Then
                     'Get all files of the Clicked Folder
-                    Dim filesList As String() = Directory.GetFiles(CurrentPath + "\", "*." & Session("pFileType"))
+                    Dim filesList As String() = Directory.GetFiles(CurrentPath, "*." & Session("pFileType"))
 
                     Dim currentStr As String
                     Dim currentNode1 As TreeNode
@@ -214,7 +216,7 @@ Public Partial Class FolderList
             ElseIf Session("pSelMode") = "Folder" Then
                 Dim CurrentPath As String
                 CurrentPath = e.Node.ValuePath
-                CurrentPath = CurrentPath.Replace("/", "\")
+                CurrentPath = TimeLockRegLic.ff_LocalPath(CurrentPath.Replace("/", "\"))
                 If Directory.Exists(CurrentPath) Then
 
                     Dim currentStr As String

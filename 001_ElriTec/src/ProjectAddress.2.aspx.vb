@@ -386,9 +386,10 @@ Partial Public Class ProjectAddress
             strSelect = strSelect & "'" & Replace(projid, "'", "''") & "' ORDER BY  PM.sort_order desc;"
             datatable1 = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strSelect)
 
+            ' The width (400) is in the markup: Mono's DataGrid cannot reload a control style set
+            ' from code on post-back.
             grid.DataSource = datatable1
             grid.DataBind()
-            grid.Width = 400
 
             ' Runs the same query again, so grid_active is bound to its own table instance, not
             ' datatable1.

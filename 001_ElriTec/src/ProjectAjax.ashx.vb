@@ -45,7 +45,7 @@ Public Class ProjectAjax
             Next
 
             strSQL = "SELECT COUNT(project_id) FROM project WHERE project_number='" & strProjectNum.Trim().Replace("'", "''") & "'"
-            strResults = gf_ExecuteQueryScalar(strSQL, Web.HttpContext.Current.Session("cnGlobl"))
+            strResults = gf_ExecuteQueryScalar(strSQL, Web.HttpContext.Current.Session("cnGlobal"))
             If CInt(strResults) >= 1 Then
                 context.Response.Write("This Project Number already exists")
             End If
@@ -64,7 +64,7 @@ Public Class ProjectAjax
             Next
 
             strSQL = "SELECT COUNT(project_id) FROM project WHERE project_name='" & strProjectName.Trim().Replace("'", "''") & "'"
-            strResults = gf_ExecuteQueryScalar(strSQL, context.Session("cnGlobl"))
+            strResults = gf_ExecuteQueryScalar(strSQL, context.Session("cnGlobal"))
             If CInt(strResults) >= 1 Then
                 context.Response.Write("This Project Name already exists")
             End If
@@ -76,7 +76,7 @@ Public Class ProjectAjax
 
         Dim strPrefDocID As String = context.Request.Form("prefTypeId")
         Dim strSQL = "SELECT clc_image_scaled FROM pref_document_type WHERE pref_document_Type_id='" & strPrefDocID.Trim().Replace("'", "''") & "'"
-        Dim strResults As String = gf_ExecuteQueryScalar(strSQL, Web.HttpContext.Current.Session("cnGlobl"))
+        Dim strResults As String = gf_ExecuteQueryScalar(strSQL, Web.HttpContext.Current.Session("cnGlobal"))
         If strResults <> "" Then
             context.Response.Write(strResults)
         End If

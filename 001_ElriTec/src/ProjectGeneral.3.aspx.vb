@@ -310,8 +310,9 @@ Partial Public Class ProjectGeneral
             strSQL &= "'" & strProjectId & "' ;"
 
             gridFunctionCodes.DataSource = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSQL)
+            ' The width (400) is in the markup: Mono's DataGrid cannot reload a control style set
+            ' from code on post-back.
             gridFunctionCodes.DataBind()
-            gridFunctionCodes.Width = 400
         Catch ex As Exception
 
         End Try
@@ -329,9 +330,9 @@ Partial Public Class ProjectGeneral
             strSQL &= "'" & strProjectId & "';"
 
             gridProfileCodes.DataSource = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSQL)
+            ' The width (400) is in the markup: Mono's DataGrid cannot reload a control style set
+            ' from code on post-back.
             gridProfileCodes.DataBind()
-
-            gridProfileCodes.Width = 400
         Catch ex As Exception
 
         End Try

@@ -108,8 +108,9 @@ Partial Public Class ProjectGeneral
 			lsSql &= " where PC.project_id= " & "'" & lsProjectID & "' ORDER BY PC.sort_order;"
 
 			Me.gridInfoprjcontacts.DataSource = gf_GetDataTable2(DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection), lsSql)
+			' The width (400) is in the markup: Mono's DataGrid cannot reload a control style set
+			' from code on post-back.
 			gridInfoprjcontacts.DataBind()
-			gridInfoprjcontacts.Width = 400
 
 			' The same query is run again to bind grid_active, so both grids show the same rows in
 			' sort_order.
@@ -172,8 +173,9 @@ Partial Public Class ProjectGeneral
 				gridInfoprjMilestone.AllowPaging = True
 			End If
 			gridInfoprjMilestone.DataSource = dt
+			' The width (400) is in the markup: Mono's DataGrid cannot reload a control style set
+			' from code on post-back.
 			gridInfoprjMilestone.DataBind()
-			gridInfoprjMilestone.Width = 400
 		Catch ex As Exception
 			gridInfoprjMilestone.CurrentPageIndex -= 1
 			gridInfoprjMilestone.DataBind()
@@ -193,19 +195,24 @@ Partial Public Class ProjectGeneral
 		Dim lsproid As String
 		Try
 			lsproid = Session("pid").ToString
+			' The record (the project's one, or a new one) gets the notes before it is written.
 			If Me.ViewState("projectmiscid") = Nothing Then
+				lspropmid = New project_misc(Guid.NewGuid.ToString)
 				lspropmid.project_misc_id = Guid.NewGuid
+			Else
+				lspropmid = New project_misc(Me.ViewState("projectmiscid").ToString)
+				lspropmid.project_misc_id = Me.ViewState("projectmiscid")
+			End If
+			lspropmid.project_id = Guid.Parse(lsproid)
+			lspropmid.notes_secure = txtNotes.Text.Trim
+
+			If Me.ViewState("projectmiscid") = Nothing Then
 				''insert
 				lspropmid.Insert_project_misc()
 			Else
-				lspropmid.project_misc_id = Me.ViewState("projectmiscid")
 				lspropmid.Update_project_misc(Me.ViewState("projectmiscid")) 'update
 			End If
-
-			lspropmid = New project_misc(lspropmid.project_misc_id.ToString)
-			lspropmid.project_id = Guid.Parse(lsproid)
-			lspropmid.notes_secure = txtNotes.Text.Trim
-			Me.ViewState("projectmiscid") = ""
+			Me.ViewState("projectmiscid") = lspropmid.project_misc_id
 
 
 			Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Saved successfully.','MID'); </script>")

@@ -2516,9 +2516,8 @@ Public Class Time_Expense
                             objProp = ParamType.GetProperty(sParam.Trim)
                             If objProp IsNot Nothing Then
                                 TypeHelper.gf_SetPrmSQlTypeAndValue(Me, objProp, DBType, DBValue)
-                                ' Date.MinValue, whose en-US text is the string below, is sent as
-                                ' NULL.
-                                If (DBValue.ToString() = "1/1/0001 12:00:00 AM") Then DBValue = DBNull.Value
+                                ' Date.MinValue (an unset date) is sent as NULL.
+                                If DBValue.Equals(Date.MinValue) Then DBValue = DBNull.Value
                                 oSQLParam = New SqlParameter
                                 oSQLParam.SqlDbType = DBType
                                 oSQLParam.ParameterName = "@" & sParam.Trim

@@ -92,7 +92,7 @@ Public Class UsersDetails
             chkFilter_CheckedChanged(Nothing, Nothing)
         End If
 
-        If ScriptManager.IsInAsyncPostBack Then
+        If ScriptManager.GetCurrent(Me).IsInAsyncPostBack Then
             ScriptManager.RegisterStartupScript(Me.Page, Me.GetType(), "", "javascript: RebindOnHover();", True)
         End If
         bFirstLoad = False

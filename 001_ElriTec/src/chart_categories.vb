@@ -89,7 +89,7 @@ Public Class chart_categories
         ' The 1=2 filter returns no rows, only the columns, which gives NewRow its shape and lets
         ' the command builder derive the INSERT. This needs a web request, because the connection
         ' string comes from the session.
-        _da_chart_categories = New SqlClient.SqlDataAdapter("SELECT * FROM chart_categories WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_chart_categories = New SqlClient.SqlDataAdapter("SELECT * FROM chart_categories WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_chart_categories = New DataSet
         _da_chart_categories.Fill(_ds_chart_categories)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_chart_categories)
@@ -127,7 +127,7 @@ Public Class chart_categories
     ''' Returns False when no row has key p_id. Database errors are thrown, not returned.
     ''' </summary>
     Public Function Update_chart_categories(ByVal p_id As Guid) As Boolean
-        _da_chart_categories = New SqlClient.SqlDataAdapter("SELECT * FROM chart_categories WHERE chart_category_id = '" & p_id.ToString & "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_chart_categories = New SqlClient.SqlDataAdapter("SELECT * FROM chart_categories WHERE chart_category_id = '" & p_id.ToString & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_chart_categories = New DataSet
         _da_chart_categories.Fill(_ds_chart_categories)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_chart_categories)

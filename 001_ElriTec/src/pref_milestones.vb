@@ -102,7 +102,7 @@ Public Class pref_milestones
 
         ' WHERE 1=2 returns only the schema, which the command builder needs for the INSERT. This
         ' requires a session holding cnGlobal.
-        _da_pref_milestones = New SqlDataAdapter("SELECT * FROM pref_milestones WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_pref_milestones = New SqlDataAdapter("SELECT * FROM pref_milestones WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_pref_milestones = New DataSet()
         _da_pref_milestones.Fill(_ds_pref_milestones)
         _cmdBuilder = New SqlCommandBuilder(_da_pref_milestones)
@@ -130,7 +130,7 @@ Public Class pref_milestones
     Public Function Update_pref_milestones(ByVal p_id As Guid) As Boolean
 
         ' The generated UPDATE needs this select to return the table's primary key column.
-        _da_pref_milestones = New SqlDataAdapter("SELECT * FROM pref_milestones WHERE pref_milestone_id = '" & p_id.ToString() & "';", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_pref_milestones = New SqlDataAdapter("SELECT * FROM pref_milestones WHERE pref_milestone_id = '" & p_id.ToString() & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_pref_milestones = New DataSet()
         _da_pref_milestones.Fill(_ds_pref_milestones)
         _cmdBuilder = New SqlCommandBuilder(_da_pref_milestones)

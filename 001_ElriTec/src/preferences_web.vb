@@ -104,7 +104,7 @@ Public Class preferences_web
         ' WHERE 1=2 returns no rows but still brings back the column schema, which the command
         ' builder needs to generate the INSERT. This only works inside a request whose session
         ' holds the connection string under cnGlobal.
-        _da_preferences_web = New SqlDataAdapter("SELECT * FROM preferences_web WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_preferences_web = New SqlDataAdapter("SELECT * FROM preferences_web WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_preferences_web = New DataSet()
         _da_preferences_web.Fill(_ds_preferences_web)
         _cmdBuilder = New SqlCommandBuilder(_da_preferences_web)
@@ -134,7 +134,7 @@ Public Class preferences_web
 
         ' The command builder can only generate the UPDATE if this select returns the table's
         ' primary key column.
-        _da_preferences_web = New SqlDataAdapter("SELECT * FROM preferences_web WHERE preferences_web_id = '" & p_id.ToString() & "';", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_preferences_web = New SqlDataAdapter("SELECT * FROM preferences_web WHERE preferences_web_id = '" & p_id.ToString() & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         _ds_preferences_web = New DataSet()
         _da_preferences_web.Fill(_ds_preferences_web)
         _cmdBuilder = New SqlCommandBuilder(_da_preferences_web)

@@ -65,7 +65,7 @@ Public Class user_chart_categories
     Public Function Insert_user_chart_categories() As Boolean
         ' The 1=2 filter fetches no rows, only the columns, so NewRow has the table's shape and
         ' the builder can derive the INSERT.
-        _da_user_chart_categories = New SqlClient.SqlDataAdapter("SELECT * FROM user_chart_categories WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_user_chart_categories = New SqlClient.SqlDataAdapter("SELECT * FROM user_chart_categories WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_user_chart_categories = New DataSet
         _da_user_chart_categories.Fill(_ds_user_chart_categories)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_user_chart_categories)
@@ -97,7 +97,7 @@ Public Class user_chart_categories
     ''' link it finds to another user or category.
     ''' </summary>
     Public Function Update_user_chart_categories(ByVal p_id As Guid) As Boolean
-        _da_user_chart_categories = New SqlClient.SqlDataAdapter("SELECT * FROM user_chart_categories WHERE user_chart_categorie_id = '" & p_id.ToString & "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_user_chart_categories = New SqlClient.SqlDataAdapter("SELECT * FROM user_chart_categories WHERE user_chart_categorie_id = '" & p_id.ToString & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_user_chart_categories = New DataSet
         _da_user_chart_categories.Fill(_ds_user_chart_categories)
         ' The builder needs the primary key or a unique column in this SELECT to generate the

@@ -364,7 +364,7 @@ Public Class user_sync_options
     Public Function Insert_user_sync_options() As Boolean
         ' The 1=2 filter fetches no rows but does return the table's columns, so NewRow gets the
         ' right shape and the command builder can derive the INSERT from this SELECT.
-        _da_user_sync_options = New SqlClient.SqlDataAdapter("SELECT * FROM user_sync_options WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_user_sync_options = New SqlClient.SqlDataAdapter("SELECT * FROM user_sync_options WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_user_sync_options = New DataSet
         _da_user_sync_options.Fill(_ds_user_sync_options)
         ' The builder attaches itself to the adapter, and Update below uses the INSERT it
@@ -481,7 +481,7 @@ Public Class user_sync_options
     Public Function Update_user_sync_options(ByVal p_id As Guid) As Boolean
         ' p_id.ToString gives the hyphenated 36-character form, which SQL Server reads as a
         ' uniqueidentifier literal inside the quotes.
-        _da_user_sync_options = New SqlClient.SqlDataAdapter("SELECT * FROM user_sync_options WHERE user_sync_options_id = '" & p_id.ToString & "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_user_sync_options = New SqlClient.SqlDataAdapter("SELECT * FROM user_sync_options WHERE user_sync_options_id = '" & p_id.ToString & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_user_sync_options = New DataSet
         _da_user_sync_options.Fill(_ds_user_sync_options)
         ' The builder can generate the UPDATE only if this SELECT returns the table's primary key

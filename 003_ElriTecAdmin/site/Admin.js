@@ -26,3 +26,9 @@ function fp_Redirect(flag, msg) {
         window.location.href = url;
     }
 }
+
+// folderlist.aspx (the main application's folder picker): the chosen folder (psPath) into the opener's text box.
+function updateWin(psPath, psTextBox, psName) {
+    var o = window.opener && !window.opener.closed ? window.opener.document.getElementById(psTextBox) : null;
+    if (o) { o.value = psPath; if (o.onchange) o.onchange(); }
+}

@@ -503,7 +503,9 @@ Public Class Engine
                 If decl = "" Then decl = Nothing
                 If els IsNot Nothing Then
                     Dim e = TryCast(els(i), SelectScalarExpression)
-                    c.Name = If(e?.ColumnName?.Value, If(TypeOf e?.Expression Is ColumnReferenceExpression, c.Name, ""))
+                    Dim ex As ScalarExpression = e?.Expression
+                    While TypeOf ex Is ParenthesisExpression : ex = DirectCast(ex, ParenthesisExpression).Expression : End While
+                    c.Name = If(e?.ColumnName?.Value, If(TypeOf ex Is ColumnReferenceExpression, DirectCast(ex, ColumnReferenceExpression).MultiPartIdentifier.Identifiers.Last().Value, ""))
                     If decl Is Nothing AndAlso e IsNot Nothing Then decl = t.InferType(e.Expression)
                 End If
                 If tbl IsNot Nothing Then
@@ -513,7 +515,7 @@ Public Class Engine
                     c.BaseTable = tbl : c.BaseColumn = orig : c.Nullable = nn = 0 : c.IsKey = pk <> 0 : c.Identity = ai <> 0
                 Else
                     c.IsExpr = True
-                    If els Is Nothing AndAlso spec IsNot Nothing AndAlso Not spec.SelectElements.OfType(Of SelectScalarExpression)().Any(Function(x) String.Equals(x.ColumnName?.Value, c.Name, StringComparison.OrdinalIgnoreCase)) Then c.Name = ""
+                    If els Is Nothing AndAlso spec IsNot Nothing AndAlso Not spec.SelectElements.Any(Function(x) TypeOf x Is SelectStarExpression) AndAlso Not spec.SelectElements.OfType(Of SelectScalarExpression)().Any(Function(x) String.Equals(x.ColumnName?.Value, c.Name, StringComparison.OrdinalIgnoreCase)) Then c.Name = ""
                 End If
                 If decl IsNot Nothing Then Output.SetType(c, decl)
                 If c.Identity Then c.Nullable = False

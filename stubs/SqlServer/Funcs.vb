@@ -167,7 +167,7 @@ Public Module Funcs
     End Function
 
     Function Part(p As String) As String
-        Select Case p.ToLowerInvariant().Trim("'"c)
+        Select Case p.ToLowerInvariant().Trim("'"c, """"c, "["c, "]"c)
             Case "year", "yy", "yyyy" : Return "y"
             Case "quarter", "qq", "q" : Return "q"
             Case "month", "mm", "m" : Return "m"

@@ -2,6 +2,8 @@
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
     <style type="text/css">.hid { display: none; }</style>
     <form id="form1" runat="server">
+        <%-- Mono's static ScriptManager.Register* calls of the code-behind need a ScriptManager on the page. --%>
+        <asp:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:Panel ID="pnlBottom" runat="server">
             <asp:TextBox ID="txtFinder" runat="server" />
             <asp:ImageButton ID="cmdFind" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Find" />

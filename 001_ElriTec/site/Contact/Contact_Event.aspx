@@ -9,6 +9,8 @@
 <body>
     <%-- The designer names this form "form"; Mono can't bind that ID (Page.Form differs only in case), so it is form1. --%>
     <form id="form1" runat="server">
+        <%-- Mono's static ScriptManager.Register* calls of the code-behind need a ScriptManager on the page. --%>
+        <asp:ScriptManager ID="ScriptManager1" runat="server" />
         <div id="Div_Filter" runat="server">
             <asp:Label ID="Label1" runat="server" Text="From / to" />
             <asp:TextBox ID="EventFilter_FromDate" runat="server" AutoPostBack="true" Columns="10" />

@@ -8,6 +8,8 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <%-- Mono's static ScriptManager.Register* calls of the code-behind need a ScriptManager on the page. --%>
+        <asp:ScriptManager ID="ScriptManager1" runat="server" />
         <div>
             <asp:Label ID="lbl_category" runat="server" Text="Category" /> <asp:DropDownList ID="DDcategory" runat="server" AutoPostBack="true" />
             <asp:Label ID="lbl_projstatus" runat="server" Text="Status" /> <asp:DropDownList ID="DDproj_status" runat="server" AutoPostBack="true" />

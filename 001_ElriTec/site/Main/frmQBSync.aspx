@@ -36,7 +36,7 @@
             <li><asp:LinkButton ID="lnkPaymentGet" runat="server" OnClientClick="return fp_QBSync(this);">Payments</asp:LinkButton></li>
             <li><asp:LinkButton ID="lnkGetAll" runat="server" OnClientClick="return fp_QBSync(this);">Get all</asp:LinkButton></li>
         </ul>
-        <a id="lnkGethelp" runat="server" href="../Sync/">Sync utility and help</a>
+        <a id="lnkGethelp" runat="server" href="#" onclick="return fp_QBSync(this);">Help</a>
         <asp:HiddenField ID="hdnConnection" runat="server" />
     </form>
 </body>

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectAddNewProject.aspx.vb" Inherits="ElriTec.ProjectAddNewProject" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -7,6 +8,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:Panel ID="pnlmain" runat="server"></asp:Panel>
         <asp:Panel ID="pnlproject" runat="server"></asp:Panel>
         <asp:RadioButton ID="radBillable" runat="server" GroupName="grpKind" Text="Billable" />

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectAwardDetailView.aspx.vb" Inherits="ElriTec.ProjectAwardDetailView" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -7,6 +8,7 @@
 </head>
 <body>
     <form id="ProjectAward" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:DataGrid ID="gridAward" runat="server" AutoGenerateColumns="false">
             <Columns>
                 <asp:BoundColumn DataField="project_award_id" HeaderText="Id" />

@@ -1,4 +1,5 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectDetails.aspx.vb" Inherits="ElriTec.ProjectDetails" %>
+<%@ Page Language="vb" AutoEventWireup="false" EnableEventValidation="false" CodeBehind="ProjectDetails.aspx.vb" Inherits="ElriTec.ProjectDetails" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -7,6 +8,7 @@
 </head>
 <body>
     <form id="Project_Detail" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:Panel ID="pnlMain" runat="server"></asp:Panel>
         <asp:Panel ID="pnlBottom" runat="server"></asp:Panel>
         <asp:TextBox ID="txtprojectname" runat="server" />
@@ -28,7 +30,7 @@
         <asp:Panel ID="slipstab" runat="server" CssClass="tab"><a href="#" onclick="show_Page('ProjectSlips.aspx','slipstab'); return false;">Slips</a></asp:Panel>
         <asp:Panel ID="billingTab" runat="server" CssClass="tab"><a href="#" onclick="show_Page('../Billing/ProjectBilling.aspx','billingTab'); return false;">Billing</a></asp:Panel>
         </asp:Panel></asp:Panel>
-        <asp:Panel ID="panel_details" runat="server"><iframe id="ifProject" name="ifProject" style="width:100%;height:700px;border:0"></iframe></asp:Panel>
+        <asp:Panel ID="panel_details" runat="server"><iframe id="ifProject" name="ifProject" src="ProjectDetails.aspx" style="width:100%;height:700px;border:0"></iframe></asp:Panel>
         <asp:Label ID="lblcurrent" runat="server" />
         <asp:Label ID="lblresult" runat="server" />
         <asp:HiddenField ID="hdnTabName" runat="server" />
@@ -47,7 +49,7 @@
         <asp:HiddenField ID="hdnBillinTab" runat="server" />
         <asp:HiddenField ID="hdnAOMode" runat="server" />
         <asp:TextBox ID="txtNewProjectNumber" runat="server" />
-        <asp:LinkButton ID="lnkCreateDuplicateProject" runat="server" Text="Create Duplicate Project" />
+        <asp:LinkButton ID="lnkCreateDuplicateProject" runat="server" Text="Create duplicate project" OnClientClick="__doPostBack('lnkCreateDuplicateProject', document.getElementById('txtNewProjectNumber').value); return false;" />
         <asp:Label ID="lblWarning" runat="server" />
     </form>
 </body>

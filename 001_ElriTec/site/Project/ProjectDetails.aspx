@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectAddress.aspx.vb" Inherits="ElriTec.ProjectAddress" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -7,14 +8,15 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:Panel ID="pnlbox" runat="server"></asp:Panel>
         <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-        <asp:TextBox ID="txtPrjNo" runat="server" />
+        <asp:TextBox ID="txtPrjNo" runat="server" onchange="fp_CheckProjectDuplicate(this);" />
         <asp:Panel ID="divProjectDetail" runat="server"></asp:Panel>
         <asp:Panel ID="pnlProjectDetail" runat="server"></asp:Panel>
         <asp:Label ID="Label1" runat="server" />
         <asp:Label ID="Label14" runat="server" />
-        <asp:TextBox ID="txtPrjName" runat="server" />
+        <asp:TextBox ID="txtPrjName" runat="server" onchange="fp_CheckProjectDuplicate(this);" />
         <asp:Label ID="Label15" runat="server" />
         <asp:DropDownList ID="ddPrjType" runat="server" />
         <asp:Label ID="lblDepartment" runat="server" />
@@ -58,7 +60,7 @@
         <asp:LinkButton ID="lnkbtnAssignEmployee" runat="server" Text="Assign Employee" />
         <asp:LinkButton ID="btnAssignTeam" runat="server" Text="Assign Team" />
         <asp:LinkButton ID="btnupdaterates" runat="server" Text="updaterates" />
-        <asp:DataGrid ID="grid" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="20">
+        <asp:DataGrid ID="grid" runat="server" Width="400px" AutoGenerateColumns="false" AllowPaging="true" PageSize="20">
             <Columns>
                 <asp:BoundColumn DataField="project_member_id" />
                 <asp:BoundColumn DataField="clc_user_name" HeaderText="Member" />
@@ -119,7 +121,7 @@
                 <asp:BoundColumn DataField="job_code_name" HeaderText="Job code" />
             </Columns>
         </asp:DataGrid>
-        <asp:TreeView ID="treeviewPhases" runat="server" ShowCheckBoxes="None" />
+        <host:TreeView ID="treeviewPhases" runat="server" ShowCheckBoxes="None" />
         <asp:LinkButton ID="lnkbtnSaveJobcodes" runat="server" Text="Save Jobcodes" />
         <asp:LinkButton ID="linkAddMainJobcode" runat="server" Text="Add Main Jobcode" />
         <asp:LinkButton ID="linkAddChildJobcode" runat="server" Text="Add Child Jobcode" />
@@ -147,7 +149,7 @@
         <asp:CheckBox ID="chkJovcodeActive" runat="server" Text="Jovcode Active" />
         <asp:RadioButton ID="radAdditional" runat="server" GroupName="grpBill" Text="Additional" />
         <asp:DataGrid ID="DataGrid1" runat="server" />
-        <asp:TreeView ID="treeviewJobCodes" runat="server" ShowCheckBoxes="All" />
+        <host:TreeView ID="treeviewJobCodes" runat="server" ShowCheckBoxes="All" />
         <div id="divJobcodes" runat="server"></div>
         <asp:Panel ID="pnlJobCodesTop" runat="server"></asp:Panel>
         <asp:Label ID="lbljobtemp" runat="server" />
@@ -165,10 +167,10 @@
         <asp:Label ID="Label21" runat="server" />
         <asp:Label ID="Label22" runat="server" />
         <asp:DropDownList ID="ddlEmployees" runat="server" />
-        <asp:Button ID="btnOk" runat="server" Text="Ok" />
+        <asp:Button ID="btnOk" runat="server" Text="Add member" OnClientClick="document.getElementById('hdn_EmpId').value = document.getElementById('ddlEmployees').value;" />
         <asp:Button ID="btnCancel" runat="server" Text="Cancel" />
         <asp:DropDownList ID="ddlTeam" runat="server" />
-        <asp:Button ID="btnTeamOk" runat="server" Text="Team Ok" />
+        <asp:Button ID="btnTeamOk" runat="server" Text="Add team" OnClientClick="document.getElementById('hdn_TeamId').value = document.getElementById('ddlTeam').value;" />
         <asp:Button ID="btnTeamCancel" runat="server" Text="Team Cancel" />
         <asp:DataGrid ID="grid_active" runat="server" AutoGenerateColumns="false">
             <Columns>
@@ -181,10 +183,10 @@
         <asp:Button ID="btniInactive" runat="server" Text="i Inactive" />
         <asp:Button ID="btnActiveCancel" runat="server" Text="Active Cancel" />
         <asp:DropDownList ID="ddlprojectPhase" runat="server" />
-        <asp:Button ID="btnPhaseOk" runat="server" Text="Phase Ok" />
+        <asp:Button ID="btnPhaseOk" runat="server" Text="Add phases" />
         <asp:Button ID="btnPhaseCancel" runat="server" Text="Phase Cancel" />
         <asp:ListBox ID="listJobcodes" runat="server" />
-        <asp:Button ID="btnjobcodeOk" runat="server" Text="jobcode Ok" />
+        <asp:Button ID="btnjobcodeOk" runat="server" Text="Add job codes" OnClientClick="document.getElementById('hdn_jobcode').value = document.getElementById('listJobcodes').value;" />
         <asp:Button ID="btnjobcodeCancel" runat="server" Text="jobcode Cancel" />
         <asp:Image ID="Image2" runat="server" AlternateText="Image2" />
         <asp:Button ID="btnOkInfo" runat="server" Text="Ok Info" />

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectGeneral.aspx.vb" Inherits="ElriTec.ProjectGeneral" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -7,6 +8,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:Label ID="Label1" runat="server" />
         <asp:TextBox ID="txtNotes" runat="server" />
         <asp:Panel ID="Panel2" runat="server"></asp:Panel>
@@ -183,12 +185,12 @@
         <asp:Panel ID="pnlDiscTop" runat="server"></asp:Panel>
         <asp:LinkButton ID="linkbtnAddFunctioncodes" runat="server" Text="btn Add Functioncodes" />
         <asp:ImageButton ID="btnAddFunctionCodes" runat="server" AlternateText="Add Function Codes" />
-        <asp:DataGrid ID="gridFunctionCodes" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="10" ShowFooter="true">
+        <asp:DataGrid ID="gridFunctionCodes" runat="server" Width="400px" AutoGenerateColumns="false" AllowPaging="true" PageSize="10" ShowFooter="true">
             <Columns>
                 <asp:BoundColumn DataField="project_function_code_id" HeaderText="Id" />
                 <asp:TemplateColumn HeaderText="Code">
-                    <ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="HiddenDescription" runat="server" Value='<%# Eval("vl_values_id") %>' /></ItemTemplate>
-                    <FooterTemplate><asp:TextBox ID="txtFooterDescription" runat="server" /><asp:HiddenField ID="HiddenFooterDescription" runat="server" /></FooterTemplate>
+                    <ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' onchange="fp_PickToHidden(this, 'HiddenDescription');" /><asp:HiddenField ID="HiddenDescription" runat="server" Value='<%# Eval("vl_values_id") %>' /></ItemTemplate>
+                    <FooterTemplate><asp:TextBox ID="txtFooterDescription" runat="server" onchange="fp_PickToHidden(this, 'HiddenFooterDescription');" /><asp:HiddenField ID="HiddenFooterDescription" runat="server" /></FooterTemplate>
                 </asp:TemplateColumn>
                 <asp:TemplateColumn>
                     <ItemTemplate><asp:LinkButton ID="lnkUpdate" runat="server" Text="Save" CommandName="Update" /> <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" CommandName="Delete" /></ItemTemplate>
@@ -204,7 +206,7 @@
         <asp:Panel ID="pnlInfoprjcontacts" runat="server"></asp:Panel>
         <asp:Panel ID="pncontactsTop" runat="server"></asp:Panel>
         <asp:LinkButton ID="linkbtnAddContacts" runat="server" Text="btn Add Contacts" />
-        <asp:DataGrid ID="gridInfoprjcontacts" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="10">
+        <asp:DataGrid ID="gridInfoprjcontacts" runat="server" Width="400px" AutoGenerateColumns="false" AllowPaging="true" PageSize="10">
             <Columns>
                 <asp:BoundColumn DataField="project_contact_id" HeaderText="Id" />
                 <asp:TemplateColumn HeaderText="Default">
@@ -229,7 +231,7 @@
         <asp:Panel ID="pnlInfoprjmilestones" runat="server"></asp:Panel>
         <asp:Panel ID="pnlmilestoneTop" runat="server"></asp:Panel>
         <asp:LinkButton ID="lnkbtnAddMilestones" runat="server" Text="Add Milestones" />
-        <asp:DataGrid ID="gridInfoprjMilestone" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="10">
+        <asp:DataGrid ID="gridInfoprjMilestone" runat="server" Width="400px" AutoGenerateColumns="false" AllowPaging="true" PageSize="10">
             <Columns>
                 <asp:TemplateColumn HeaderText="Date">
                     <ItemTemplate><asp:TextBox ID="txtdate" runat="server" Text='<%# Eval("event_date", "{0:MM/dd/yyyy}") %>' /></ItemTemplate>
@@ -259,12 +261,12 @@
         <asp:HiddenField ID="HiddenContactMemberRole" runat="server" />
         <asp:HiddenField ID="HiddenEventStatus" runat="server" />
         <asp:HiddenField ID="hdnproject_id" runat="server" />
-        <asp:DataGrid ID="gridProfileCodes" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="10" ShowFooter="true">
+        <asp:DataGrid ID="gridProfileCodes" runat="server" Width="400px" AutoGenerateColumns="false" AllowPaging="true" PageSize="10" ShowFooter="true">
             <Columns>
                 <asp:BoundColumn DataField="project_profile_code_id" HeaderText="Id" />
                 <asp:TemplateColumn HeaderText="Code">
-                    <ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="HiddenDescription" runat="server" Value='<%# Eval("vl_values_id") %>' /></ItemTemplate>
-                    <FooterTemplate><asp:TextBox ID="txtFooterDescription" runat="server" /><asp:HiddenField ID="HiddenFooterDescription" runat="server" /></FooterTemplate>
+                    <ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' onchange="fp_PickToHidden(this, 'HiddenDescription');" /><asp:HiddenField ID="HiddenDescription" runat="server" Value='<%# Eval("vl_values_id") %>' /></ItemTemplate>
+                    <FooterTemplate><asp:TextBox ID="txtFooterDescription" runat="server" onchange="fp_PickToHidden(this, 'HiddenFooterDescription');" /><asp:HiddenField ID="HiddenFooterDescription" runat="server" /></FooterTemplate>
                 </asp:TemplateColumn>
                 <asp:TemplateColumn>
                     <ItemTemplate><asp:LinkButton ID="lnkUpdate" runat="server" Text="Save" CommandName="Update" /> <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" CommandName="Delete" /></ItemTemplate>
@@ -276,8 +278,8 @@
         <asp:DropDownList ID="ddlMilestones" runat="server" />
         <asp:Label ID="Label13" runat="server" />
         <asp:TextBox ID="txtMilestones" runat="server" />
-        <asp:Button ID="btnAddAllMilestone" runat="server" Text="Add All Milestone" />
-        <asp:Button ID="btnAddMilestones" runat="server" Text="Add Milestones" />
+        <asp:Button ID="btnAddAllMilestone" runat="server" Text="Add all milestones" />
+        <asp:Button ID="btnAddMilestones" runat="server" Text="Add milestone" OnClientClick="var d = document.getElementById('ddlMilestones'); document.getElementById('hdnMilestoneId').value = d.value; document.getElementById('hdnddlMilestoneName').value = d.selectedIndex == -1 ? '' : d.options[d.selectedIndex].text; document.getElementById('hdntxtMilestoneName').value = document.getElementById('txtMilestones').value;" />
         <asp:Button ID="btnCancelMilestone" runat="server" Text="Cancel Milestone" />
         <asp:TreeView ID="tvProjectStructure" runat="server" ShowCheckBoxes="None" />
         <asp:Button ID="btnOk" runat="server" Text="Ok" />

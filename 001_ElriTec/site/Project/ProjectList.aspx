@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectList.aspx.vb" Inherits="ElriTec.ProjectList" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -7,6 +8,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <div>
             <asp:TextBox ID="txtFinder" runat="server" />
             <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectPhotoDetailView.aspx.vb" Inherits="ElriTec.ProjectPhotoDetailView" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -7,6 +8,7 @@
 </head>
 <body>
     <form id="ProjectTeam" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:DataGrid ID="gridTeam" runat="server" AutoGenerateColumns="true" />
         <asp:Label ID="Label5" runat="server" />
         <asp:CheckBox ID="chkUse" runat="server" Text="Use" />

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectPublicationDetailView.aspx.vb" Inherits="ElriTec.ProjectPublicationDetailView" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -7,6 +8,7 @@
 </head>
 <body>
     <form id="ProjectTeam" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:DataGrid ID="gridPublications" runat="server" AutoGenerateColumns="false">
             <Columns>
                 <asp:BoundColumn DataField="project_publication_id" HeaderText="Id" />

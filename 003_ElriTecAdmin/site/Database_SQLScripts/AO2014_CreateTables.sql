@@ -274,6 +274,7 @@ CREATE TABLE [document] (
     sequence_nr int NULL,
     shuffle int NULL,
     sort_order int NULL,
+    source nvarchar(255) NULL,
     temp_internal int NULL,
     thumbnail nvarchar(255) NULL,
     title nvarchar(255) NULL,
@@ -404,7 +405,7 @@ CREATE TABLE [email_attachment] (
     document_id uniqueidentifier NULL,
     email_id uniqueidentifier NULL,
     filename_encoded nvarchar(255) NULL,
-    FILENAME_ORIGINAL nvarchar(255) NULL,
+    filename_original nvarchar(255) NULL,
     filename_used nvarchar(255) NULL,
     filepath nvarchar(255) NULL,
     modified_by_id uniqueidentifier NULL,
@@ -1809,7 +1810,6 @@ CREATE TABLE [project_task] (
     status nvarchar(255) NULL,
     task nvarchar(255) NULL,
     task_comment nvarchar(max) NULL,
-    task_id uniqueidentifier NULL,
     PRIMARY KEY (project_task_id)
 )
 GO
@@ -2266,6 +2266,10 @@ CREATE TABLE [time_expense] (
     user_id uniqueidentifier NULL,
     total_with_tax float NULL,
     tax_method nvarchar(255) NULL,
+    task_percent_complete float NULL,
+    clc_time_hours float NULL,
+    clc_time_total float NULL,
+    clc_exp_total float NULL,
     PRIMARY KEY (time_expense_id)
 )
 GO
@@ -2517,6 +2521,7 @@ CREATE TABLE [user_sync_contact] (
     ol_client_id smallint NULL,
     sync_id_apple nvarchar(255) NULL,
     sync_id_entourage nvarchar(255) NULL,
+    sync_id_outlook nvarchar(255) NULL,
     user_id uniqueidentifier NULL,
     PRIMARY KEY (user_sync_contact_id)
 )
@@ -2528,6 +2533,7 @@ CREATE TABLE [user_sync_email] (
     ol_client_id smallint NULL,
     sync_id_apple nvarchar(255) NULL,
     sync_id_entourage nvarchar(255) NULL,
+    sync_id_outlook nvarchar(255) NULL,
     user_id uniqueidentifier NULL,
     PRIMARY KEY (user_sync_email_id)
 )
@@ -3441,7 +3447,7 @@ GO
 -- fixed ids: 1 milestone, 2 to-do, 3 appointment, 4 submittal, 5 RFI (Calendar hides 4 and 5)
 INSERT INTO [event_type] (event_type_id, name, color, sort_order) VALUES
     ('00000001-0000-0000-0000-000000000000', N'Milestone', N'#E46E17', 1),
-    ('00000002-0000-0000-0000-000000000000', N'To-Do', N'#2F9143', 2),
+    ('00000002-0000-0000-0000-000000000000', N'To Do', N'#2F9143', 2),
     ('00000003-0000-0000-0000-000000000000', N'Appointment', N'#3D89C8', 3),
     ('00000004-0000-0000-0000-000000000000', N'Submittal', N'#96C440', 4),
     ('00000005-0000-0000-0000-000000000000', N'RFI', N'#28AAE6', 5)
@@ -3618,6 +3624,16 @@ INSERT INTO [report] (report_id, parent_id, name, title, code, base_table_name, 
     ('00000017-0000-0000-0000-000000000000', '000002A1-0000-0000-0000-000000000000', N'Expense Detail Report', N'Expense Detail Report', N'Expense Detail Report', N'time_expense', N'SELECT P.project_number, P.project_name, TE.slip_date, TE.description, TE.total FROM time_expense TE INNER JOIN project P ON TE.project_id = P.project_id WHERE TE.slip_type_id = 2', 1, 1, 1, 0, 1, 3),
     ('0000001D-0000-0000-0000-000000000000', '000002A1-0000-0000-0000-000000000000', N'Time Period Expense Report', N'Time Period Expense Report', N'Time Period Expense Report', N'time_expense', N'SELECT P.project_number, P.project_name, TE.slip_date, TE.hours, TE.total FROM time_expense TE INNER JOIN project P ON TE.project_id = P.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 4),
     ('00000092-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Project Schedule Summary Report', N'Project Schedule Summary Report', N'Project Schedule Summary Report', N'project', N'SELECT P.project_number, P.project_name, P.status, P.department FROM project P WHERE 1 = 1', 1, 1, 1, 0, 1, 5)
+GO
+-- report categories (the Reports pages of Users and WorkGroups list the reports of one category)
+INSERT INTO [report_category] (report_category_id, name) VALUES
+    ('000002b0-0000-0000-0000-000000000000', N'Billing'),
+    ('000002b1-0000-0000-0000-000000000000', N'Time & Expense'),
+    ('000002b2-0000-0000-0000-000000000000', N'Project');
+GO
+UPDATE [report] SET report_category_id = '000002b0-0000-0000-0000-000000000000' WHERE report_id = '000002A0-0000-0000-0000-000000000000' OR parent_id = '000002A0-0000-0000-0000-000000000000';
+UPDATE [report] SET report_category_id = '000002b1-0000-0000-0000-000000000000' WHERE report_id = '000002A1-0000-0000-0000-000000000000' OR parent_id = '000002A1-0000-0000-0000-000000000000';
+UPDATE [report] SET report_category_id = '000002b2-0000-0000-0000-000000000000' WHERE report_id = '000002A2-0000-0000-0000-000000000000' OR parent_id = '000002A2-0000-0000-0000-000000000000';
 GO
 INSERT INTO [security_group_report] (security_group_report_id, security_group_id, report_id, is_allowed, ol_client_id) VALUES
     ('00003001-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '000002A0-0000-0000-0000-000000000000', 1, 1),

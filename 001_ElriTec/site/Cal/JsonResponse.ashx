@@ -1,0 +1,1 @@
+<%@ WebHandler Language="vb" CodeBehind="JsonResponse.ashx.vb" Class="ElriTec.JsonResponse" %>

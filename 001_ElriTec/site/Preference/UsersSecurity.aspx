@@ -1,0 +1,99 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="UsersSecurity.aspx.vb" Inherits="ElriTec.UsersSecurity" EnableEventValidation="false" %>
+<%-- Preferences > Users > Security: the user list (select a row with ">"), the filter, "new user" (btnNew) and the selected user's settings. Event validation is off: Mono refuses a post-back whose hidden field the page script changed (hdnRowChanged, hdnUserDetails, ...). --%>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+    <title>ElriTec - Security</title>
+    <script type="text/javascript" src="../Masterpage.js"></script>
+    <style type="text/css">.hid { display: none; }</style>
+</head>
+<body>
+    <form id="form1" runat="server">
+        <%-- Mono's static ScriptManager.Register* calls of the code-behind need a ScriptManager on the page. --%>
+        <asp:ScriptManager ID="ScriptManager1" runat="server" />
+        <asp:Label ID="Label1" runat="server" />
+        <asp:ImageButton ID="btnGoToContact" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Go To Contact" />
+        <asp:Image ID="btnNew" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="New" onclick="fp_ShowPanel('pnlAddUser', true)" ToolTip="New user" />
+        <asp:DataGrid ID="gridUser" runat="server" AutoGenerateColumns="False" DataKeyField="user_id">
+            <SelectedItemStyle BackColor="#FFFFC0" />
+            <Columns>
+                <asp:BoundColumn DataField="user_id" Visible="False" />
+                <asp:BoundColumn DataField="security_group_id" Visible="False" />
+                <asp:ButtonColumn CommandName="Select" Text="&gt;"><ItemStyle CssClass="selcol" /></asp:ButtonColumn>
+                <asp:TemplateColumn HeaderText="L"><ItemTemplate><asp:CheckBox ID="chkLicensed" runat="server" Checked='<%# ff_IsNull(Eval("is_licensed")) %>' /></ItemTemplate></asp:TemplateColumn>
+                <asp:BoundColumn DataField="clc_user_name" HeaderText="Name" />
+                <asp:BoundColumn DataField="status" HeaderText="Status" />
+                <asp:TemplateColumn HeaderText="Workgroup"><ItemTemplate><asp:DropDownList ID="ddGroup" runat="server" /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+                <asp:ButtonColumn CommandName="Delete" Text="Delete" />
+                <asp:TemplateColumn />
+                <asp:BoundColumn DataField="contact_id" Visible="False" />
+                <asp:BoundColumn DataField="clc_user_name" Visible="False" />
+            </Columns>
+        </asp:DataGrid>
+        <div id="divSecurityFilterUsers" runat="server">
+            <asp:CheckBox ID="chkFilter" runat="server" Text="Filter" AutoPostBack="true" /><br />
+            <asp:Label ID="Label10" runat="server" Text="Name starts with / contains:" />
+            <asp:TextBox ID="txtStart" runat="server" /><br />
+            <asp:TextBox ID="txtContains" runat="server" /><br />
+            <asp:DropDownList ID="ddFGroup" runat="server" /><br />
+            <asp:Label ID="Label11" runat="server" Text="Workgroup:" />
+            <asp:CheckBox ID="chkActive" runat="server" Text="Active" /><br />
+            <asp:CheckBox ID="chkOnLeave" runat="server" Text="On Leave" /><br />
+            <asp:CheckBox ID="chkTerminated" runat="server" Text="Terminated" /><br />
+            <asp:DropDownList ID="ddOrAnd" runat="server"><asp:ListItem Text="Or" Value="OR" /><asp:ListItem Text="And" Value="AND" /></asp:DropDownList><br />
+            <asp:Label ID="Label12" runat="server" />
+            <asp:Label ID="Label13" runat="server" />
+            <asp:Label ID="Label14" runat="server" />
+        </div>
+        <asp:Label ID="lblPrivileges" runat="server" />
+        <asp:DropDownList ID="ddType" runat="server" AutoPostBack="true" /><br />
+        <asp:ImageButton ID="cmdSave" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Save" OnClientClick="__doPostBack('lnkSave','');return false;" />
+        <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+        <asp:DataGrid ID="gridPrivilege" runat="server" AutoGenerateColumns="False">
+            <Columns>
+                <asp:BoundColumn DataField="user_security_privilege_id" Visible="False" />
+                <asp:BoundColumn DataField="is_custom" Visible="False" />
+                <asp:BoundColumn DataField="name" HeaderText="Name" />
+                <asp:TemplateColumn HeaderText="Allowed"><ItemTemplate><asp:CheckBox ID="chkAllowed" runat="server" Checked='<%# ff_IsNull(Eval("is_allowed")) %>' /></ItemTemplate></asp:TemplateColumn>
+                <asp:BoundColumn DataField="is_allowed" Visible="False" />
+                <asp:BoundColumn DataField="group_is_allowed" Visible="False" />
+            </Columns>
+        </asp:DataGrid>
+        <asp:Label ID="lblMsg" runat="server" />
+        <asp:LinkButton ID="lnkResetPassword" runat="server" Text="Reset password" OnClientClick="fp_ShowPanel('pnlResetPassword', true);return false;" />
+        <asp:LinkButton ID="lnkChangeUserName" runat="server" Text="Change login name" OnClientClick="fp_ShowPanel('pnlChangeUserName', true);return false;" />
+        <asp:Panel ID="pnlAddUser" runat="server" style="display:none;border:1px solid #999;padding:4px">
+            <asp:Label ID="Label3" runat="server" Text="User name" />
+            <asp:TextBox ID="txtUserName" runat="server" /><br />
+            <asp:Label ID="Label4" runat="server" Text="Initials" />
+            <asp:TextBox ID="txtInital" runat="server" /><br />
+            <asp:Label ID="Label6" runat="server" Text="Login name" />
+            <asp:TextBox ID="txtLoginName" runat="server" /><br />
+            <asp:Label ID="Label5" runat="server" Text="Password" />
+            <asp:TextBox ID="txtPassword" runat="server" /><br />
+            <asp:Button ID="btnCancel" runat="server" Text="Cancel" OnClientClick="fp_ShowPanel('pnlAddUser', false);return false;" />
+            <asp:Button ID="btnDone" runat="server" Text="OK" OnClientClick="fp_AddUserDetails()" />
+        </asp:Panel>
+        <asp:Panel ID="pnlResetPassword" runat="server" style="display:none;border:1px solid #999;padding:4px">
+            <asp:Label ID="Label2" runat="server" Text="New password" />
+            <asp:TextBox ID="txtRPassword" runat="server" TextMode="Password" /><br />
+            <asp:Label ID="Label7" runat="server" Text="Repeat password" />
+            <asp:TextBox ID="txtRRPassword" runat="server" TextMode="Password" /><br />
+            <asp:Button ID="btnRPCancel" runat="server" Text="Cancel" OnClientClick="fp_ShowPanel('pnlResetPassword', false);return false;" />
+            <asp:Button ID="btnRPOk" runat="server" Text="OK" OnClientClick="if (fp_Val('txtRPassword') != fp_Val('txtRRPassword')) { alert('The passwords do not match.'); return false; }" />
+        </asp:Panel>
+        <asp:Panel ID="pnlChangeUserName" runat="server" style="display:none;border:1px solid #999;padding:4px">
+            <asp:Label ID="Label8" runat="server" Text="New login name" />
+            <asp:TextBox ID="txtNewUsername" runat="server" /><br />
+            <asp:Label ID="Label9" runat="server" Text="Repeat login name" />
+            <asp:TextBox ID="txtRNewUsername" runat="server" /><br />
+            <asp:Button ID="btnUNCancel" runat="server" Text="Cancel" OnClientClick="fp_ShowPanel('pnlChangeUserName', false);return false;" />
+            <asp:Button ID="btnUNOk" runat="server" Text="OK" OnClientClick="if (fp_Val('txtNewUsername') != fp_Val('txtRNewUsername')) { alert('The user names do not match.'); return false; }" />
+        </asp:Panel>
+        <asp:HiddenField ID="hdnSecChk" runat="server" />
+        <asp:HiddenField ID="hdnUserDetails" runat="server" />
+        <asp:HiddenField ID="hdnSelRowId" runat="server" />
+        <asp:HiddenField ID="hdngridUserUpdated" runat="server" Value="False" />
+    </form>
+</body>
+</html>

@@ -1,0 +1,1 @@
+ProjectList.aspx

@@ -1,0 +1,180 @@
+' The AJAX handler AOAjax.ashx (?CustomCall=) behind the licence gate: each test opens the Admin
+' user's session with the login's session routine (gp_OpenUserSession) on a new company file and
+' calls the handler in-process, as the pages' scripts and the desktop sync utility call it.
+Public Class AOAjaxTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private Const fc_Project As String = "0000c100-0000-0000-0000-000000000001"
+    Private Const fc_Phase As String = "0000c200-0000-0000-0000-000000000001"
+    Private ReadOnly f_Db As CompanyDatabase
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+        ' The handler answers through JavaScriptSerializer, which reads its settings from the web
+        ' configuration of the application the request runs in: the test's folder stands in for it.
+        If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
+            AppDomain.CurrentDomain.SetData(".appVPath", "/")
+            AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+        End If
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        If fp_Scalar("SELECT COUNT(*) FROM project WHERE project_id = '" & fc_Project & "';") = "0" Then
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, status, ol_client_id) VALUES ('" & fc_Project & "', 'T-100', 'Harbor Library', 'Active', 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, flag_active, node_has_children, sort_order, ol_client_id) VALUES " & _
+                            "('" & fc_Phase & "', '" & fc_Project & "', 'Schematic Design', 1, 0, 1, 1), ('0000c200-0000-0000-0000-000000000002', '" & fc_Project & "', 'Construction Docs', 1, 0, 2, 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, flag_active, bill_rate, ol_client_id) VALUES ('0000c300-0000-0000-0000-000000000001', '" & fc_Project & "', 'Design', 1, 140, 1);")
+        End If
+    End Sub
+
+    ' A request from a browser on a PC (the e-mail calls read the user agent).
+    Private Class lc_BrowserRequest
+        Inherits Web.Hosting.SimpleWorkerRequest
+        Public Sub New(ByVal pQuery As String, ByVal pOut As IO.TextWriter)
+            MyBase.New("Main/AOAjax.ashx", pQuery, pOut)
+        End Sub
+        Public Overrides Function GetKnownRequestHeader(ByVal pIndex As Integer) As String
+            Return If(pIndex = HeaderUserAgent, "Mozilla/5.0 (Windows NT 10.0)", MyBase.GetKnownRequestHeader(pIndex))
+        End Function
+    End Class
+
+    ' One AOAjax.ashx request in the current session; gives what the handler wrote.
+    Private Function fp_Ajax(ByVal pQuery As String, Optional ByVal pFromBrowser As Boolean = False) As String
+        Dim lo_Out As New IO.StringWriter()
+        Dim lo_Context As Web.HttpContext = If(pFromBrowser, New Web.HttpContext(New lc_BrowserRequest(pQuery, lo_Out)), _
+            New Web.HttpContext(New Web.HttpRequest("AOAjax.ashx", "http://127.0.0.1/Main/AOAjax.ashx", pQuery), New Web.HttpResponse(lo_Out)))
+        Dim lo_Previous = Web.HttpContext.Current
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(lo_Previous))
+        Web.HttpContext.Current = lo_Context
+        Try
+            Call New AOAjax().ProcessRequest(lo_Context)
+            If pFromBrowser Then lo_Context.Response.Flush()
+        Finally
+            Web.HttpContext.Current = lo_Previous
+        End Try
+        Return lo_Out.ToString()
+    End Function
+
+    Private Function fp_Scalar(ByVal pSQL As String) As String
+        Return gf_ExecuteQueryScalar(pSQL, f_Db.Connection)
+    End Function
+
+    ' A MER text as the Mac sync utility sends it back: a header row, then rows of "|<|"-separated fields.
+    Private Shared Function fp_Mer(ByVal pFieldCount As Integer, ParamArray pRows As Dictionary(Of Integer, String)()) As String
+        Dim lo_Rows As New List(Of String) From {String.Join("|<|", Enumerable.Repeat("h", pFieldCount))}
+        For Each lo_Row In pRows
+            lo_Rows.Add(String.Join("|<|", Enumerable.Range(0, pFieldCount).Select(Function(i) If(lo_Row.ContainsKey(i), lo_Row(i), ""))))
+        Next
+        Return Web.HttpUtility.UrlEncode(String.Join("|^|", lo_Rows))
+    End Function
+
+    Private Shared Function fp_Contact(ByVal pSyncID As String, ByVal pFirst As String, ByVal pLast As String, ByVal pCity As String, ByVal pEmail As String) As Dictionary(Of Integer, String)
+        Return New Dictionary(Of Integer, String) From {{0, "0"}, {1, pSyncID}, {9, pLast & " Ltd"}, {10, pLast & ", " & pFirst}, {12, pFirst}, {13, pLast}, {17, pCity}, {25, "555-0100"}, {28, pEmail}}
+    End Function
+
+    Private Shared Function fp_Items(ByVal pMer As String) As Integer
+        Return pMer.Split(New String() {"|^|"}, StringSplitOptions.None).Length - 1
+    End Function
+
+    <Fact>
+    Public Sub UpdateSessions_KeepsTheCalendarViewAndDate()
+        fp_Ajax("CustomCall=UpdateSessions&pView=agendaWeek&pDate=03/16/2026")
+        Assert.Equal("agendaWeek", Web.HttpContext.Current.Session("HiddenLastView"))
+        Assert.Equal("Session refreshed successfully", fp_Ajax("CustomCall=KeepSessionAlive"))
+    End Sub
+
+    <Fact>
+    Public Sub TypeAhead_ListsTheProjectsPhasesInOrder()
+        Dim ls_Json As String = fp_Ajax("CustomCall=typeAhead&tableName=Project_Phase_ajax&ID=" & fc_Project)
+        Assert.StartsWith("{""Key"":""project_Phase""", ls_Json)
+        Assert.True(ls_Json.IndexOf("Schematic Design") < ls_Json.IndexOf("Construction Docs"))
+    End Sub
+
+    <Fact>
+    Public Sub RateLookup_JobCodeGivesItsBillRate()
+        Assert.Contains("""billRate"":""140""", fp_Ajax("CustomCall=true&RateType=JOBCODE&userID=" & CompanyDatabase.AdminID & "&job_code_id=0000c300-0000-0000-0000-000000000001"))
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceNumber_IsHandedOutOnceAndOnlyTheLastOneGoesBack()
+        Dim ls_First As String = fp_Ajax("CustomCall=getInvNo").Trim(""""c)
+        Dim ls_Second As String = fp_Ajax("CustomCall=getInvNo").Trim(""""c)
+        Assert.Equal(CInt(ls_First) + 1, CInt(ls_Second))
+
+        ' Only the number just below the stored one can be given back.
+        fp_Ajax("CustomCall=DecrementInvNum&invNum=" & ls_First)
+        Assert.Equal(CStr(CInt(ls_Second) + 1), fp_Scalar("SELECT invoice_number FROM invoice_defaults;"))
+        fp_Ajax("CustomCall=DecrementInvNum&invNum=" & ls_Second)
+        Assert.Equal(ls_Second, fp_Scalar("SELECT invoice_number FROM invoice_defaults;"))
+    End Sub
+
+    <Fact>
+    Public Sub ValidateNewProjectNumber_TellsANumberInUse()
+        Assert.Equal("True", fp_Ajax("CustomCall=ValidateNewProjectNumber&ProjectNumber=T-100"))
+        Assert.Equal("False", fp_Ajax("CustomCall=ValidateNewProjectNumber&ProjectNumber=T-999"))
+    End Sub
+
+    <Fact>
+    Public Sub TaskTypes_AddRenameAndDeleteUnlessTimeIsBookedOnIt()
+        Dim ls_Free As String = fp_Ajax("CustomCall=addTaskType&phase_id=" & fc_Phase).Trim(""""c)
+        Dim ls_Used As String = fp_Ajax("CustomCall=addTaskType&phase_id=" & fc_Phase).Trim(""""c)
+        fp_Ajax("CustomCall=updateTaskType&task_type_id=" & ls_Used & "&desc=Site%20visits")
+        Assert.Equal("Site visits", fp_Scalar("SELECT description FROM project_task_type WHERE project_task_type_id = '" & ls_Used & "';"))
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, phase_id, project_task_type_id, task, ol_client_id) VALUES ('0000c400-0000-0000-0000-000000000001', '" & fc_Project & "', '" & fc_Phase & "', '" & ls_Used & "', 'Walk-through', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, task_id, hours, ol_client_id) VALUES ('0000c500-0000-0000-0000-000000000001', '" & fc_Project & "', '0000c400-0000-0000-0000-000000000001', 2, 1);")
+
+        Assert.Equal("true", fp_Ajax("CustomCall=delTaskType&task_type_id=" & ls_Free))
+        Assert.Equal("false", fp_Ajax("CustomCall=delTaskType&task_type_id=" & ls_Used))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project_task_type WHERE project_task_type_id IN ('" & ls_Free & "', '" & ls_Used & "');"))
+    End Sub
+
+    <Fact>
+    Public Sub ChangePassword_NeedsTheOldPassword()
+        Assert.Equal("false", fp_Ajax("CustomCall=changepassword&oldPwd=wrong&newPwd=Secret1&userName="))
+        Assert.Equal("true", fp_Ajax("CustomCall=changepassword&oldPwd=Admin&newPwd=Secret1&userName=Admin"))
+        Assert.Equal("Secret1", fp_Scalar("SELECT user_password FROM user_table WHERE user_id = '" & CompanyDatabase.AdminID & "';"))
+        fp_Ajax("CustomCall=changepassword&oldPwd=Secret1&newPwd=Admin&userName=Admin")
+    End Sub
+
+    <Fact>
+    Public Sub EmailCreation_SavesTheEmailForTheContact()
+        Dim ls_Id As String = fp_Ajax("CustomCall=EmailCreation&contactid=&Projectid=&MailType=NEW&oldMailID=&mailTo=ann@example.com", True).Trim(""""c)
+        Assert.Equal("ann@example.com", fp_Scalar("SELECT email_to FROM email WHERE email_id = '" & ls_Id & "';"))
+    End Sub
+
+    <Fact>
+    Public Sub ContactSync_MacContactsAreCreatedThenOnlyChangesAreFound()
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE user_sync_options SET use_sync_flag = 1, sync_contacts_flag = 1 WHERE user_id = '" & CompanyDatabase.AdminID & "';")
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Contacts&SyncApp=Apple&MERFileString=" & _
+                fp_Mer(35, fp_Contact("MAC-1", "Alan", "Stone", "Boston", "alan@example.com"), fp_Contact("MAC-2", "Beth", "Birch", "Albany", "beth@example.com")))
+
+        ' Each new contact gets address tab 1 under the first address label, and its e-mail.
+        Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM address A INNER JOIN user_sync_contact U ON U.contact_id = A.contact_id WHERE A.tab_name = 'Work';"))
+        Dim ls_Mer As String = fp_Ajax("CustomCall=FindItemsToSync&Type=Contacts&SyncApp=Apple&AttachmentsPath=&LastSyncDate=&TimeDiffInSeconds=0")
+        Assert.Equal(2, fp_Items(ls_Mer))
+        Assert.Contains("""beth@example.com""", ls_Mer)
+
+        Assert.Equal("True", fp_Ajax("CustomCall=UpdateLastSyncDate&Type=Contacts"))
+        Threading.Thread.Sleep(1100)
+        Assert.Equal(0, fp_Items(fp_Ajax("CustomCall=FindItemsToSync&Type=Contacts&SyncApp=Apple&AttachmentsPath=&LastSyncDate=" & Date.Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "&TimeDiffInSeconds=0")))
+    End Sub
+
+    <Fact>
+    Public Sub EventSync_MacEventsAreCreatedWithTheirHours()
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Events&SyncApp=Apple&MERFileString=" & fp_Mer(16, _
+                New Dictionary(Of Integer, String) From {{0, "0"}, {1, "MAC-E-1"}, {9, "Site visit"}, {10, "03/16/2026 9:00:00 AM"}, {11, "03/16/2026 11:00:00 AM"}, {13, "Walk the site"}, {14, "0"}}))
+
+        Assert.Equal("2", fp_Scalar("SELECT E.duration FROM event E INNER JOIN user_sync_event U ON U.event_id = E.event_id WHERE U.sync_id_apple = 'MAC-E-1';"))
+        Assert.Contains("""Site visit"",""03/16/2026 9:00:00 AM""", fp_Ajax("CustomCall=FindItemsToSync&Type=Events&SyncApp=Apple&AttachmentsPath=&LastSyncDate=&TimeDiffInSeconds=0"))
+    End Sub
+
+    <Fact>
+    Public Sub DeletedItems_ADeletedContactIsReportedOnceForTheMac()
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Contacts&SyncApp=Apple&MERFileString=" & fp_Mer(35, fp_Contact("MAC-9", "Cleo", "Gone", "Dover", "")))
+        Contact.Delete(New Guid(fp_Scalar("SELECT contact_id FROM user_sync_contact WHERE sync_id_apple = 'MAC-9';")))
+        Dim ls_Query As String = "CustomCall=writeDeletedItems&Type=Contacts&ContactSyncID=sync_id_apple&EventSyncID=sync_id_apple&EmailSyncID=sync_id_apple&ContextSyncApp=Apple"
+
+        Assert.Contains("""MAC-9"",""Contact""", fp_Ajax(ls_Query))
+        fp_Ajax("CustomCall=DeleteDeletedItems&Type=Contacts&ContextSyncApp=Apple")
+        Assert.Equal(0, fp_Items(fp_Ajax(ls_Query)))
+    End Sub
+
+End Class

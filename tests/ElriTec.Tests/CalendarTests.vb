@@ -1,0 +1,152 @@
+' The Calendar module's data work (Cal/): the calendar tab's page methods (Calendar.addEvent,
+' UpdateEventTime, UpdateEvent, deleteEvent) and their EventDAO, the event feed's
+' EventDAO.getEvents with the calendar filters, the event editor's clsEvents.SaveRecord and
+' clsEvent_Attendees, on a new company file (CompanyDatabase) with the administrator's session open.
+Public Class CalendarTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private Const fc_Project As String = "0000c501-0000-0000-0000-000000000000"
+    Private Const fc_Appointment As String = "00000003-0000-0000-0000-000000000000"
+    Private ReadOnly f_Db As CompanyDatabase
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM project WHERE project_id = '" & fc_Project & "';", f_Db.Connection) = "0" Then
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, status, ol_client_id) VALUES ('" & fc_Project & "', 'C-01', 'Harbour Hall', 'Active', 1);")
+        End If
+    End Sub
+
+    ' The session as the Calendar container leaves it: the calendar privileges and an empty feed.
+    Private Function fp_Session() As Web.SessionState.HttpSessionState
+        Dim lo_Session = f_Db.NewSession(CompanyDatabase.AdminID)
+        lo_Session("CalenderSec") = Security.gf_getSecurity(Security.SecModules.Calendar)
+        lo_Session("idList") = New List(Of Integer)
+        Return lo_Session
+    End Function
+
+    ' An event as the calendar's add dialog sends it (dd-MM-yyyy hh:mm:ss tt).
+    Private Function fp_Add(ByVal pTitle As String, ByVal pStart As String, ByVal pEnd As String) As Integer
+        Return Calendar.addEvent(New ImproperCalendarEvent With {.title = pTitle, .description = "notes", .start = pStart, .end = pEnd, _
+            .project_id = fc_Project, .project_Name = "C-01 | Harbour Hall", .event_type = "Appointment", .event_type_id = fc_Appointment, _
+            .alldayflag_chktype = "", .Duration = 1.5})
+    End Function
+
+    Private Function fp_Feed(ByVal pFrom As Date, ByVal pTo As Date) As List(Of CalendarEvent)
+        Dim lo_Events = New EventDAO().getEvents(pFrom, pTo)
+        Web.HttpContext.Current.Session("idList") = lo_Events.Select(Function(e) e.id).ToList()
+        Return lo_Events
+    End Function
+
+    <Fact>
+    Public Sub AddEvent_IsInTheFeedWithItsProjectAndTheUserAsAttendee()
+        fp_Session()
+
+        Dim li_Id = fp_Add("Kick-off", "03-02-2027 09:00:00 AM", "03-02-2027 10:30:00 AM")
+
+        Dim lo_Event = fp_Feed(#2/1/2027#, #2/7/2027#).Single(Function(e) e.id = li_Id)
+        Assert.Equal("Kick-off", lo_Event.title)
+        Assert.Equal(#2/3/2027 9:00:00 AM#, lo_Event.start)
+        Assert.Equal(#2/3/2027 10:30:00 AM#, lo_Event.end)
+        Assert.Equal("Admin", lo_Event.event_attendees)
+        Assert.Equal("Harbour Hall", gf_ExecuteQueryScalar("SELECT clc_project_name FROM event WHERE event_id = " & li_Id & ";", f_Db.Connection))
+        Assert.DoesNotContain(fp_Feed(#2/8/2027#, #2/14/2027#), Function(e) e.id = li_Id)
+    End Sub
+
+    <Fact>
+    Public Sub MoveEvent_ChangesItsTimesOnlyWhenTheFeedShowedIt()
+        fp_Session()
+        Dim li_Id = fp_Add("Site walk", "10-02-2027 02:00:00 PM", "10-02-2027 03:00:00 PM")
+        Dim lo_Move As New ImproperCalendarEvent With {.id = li_Id, .start = "11-02-2027 04:00:00 PM", .end = "11-02-2027 06:00:00 PM", .Duration = 2, .alldayflag_chktype = "0"}
+
+        ' The event was added in this session, so it may be moved.
+        Assert.StartsWith("updated event", Calendar.UpdateEventTime(lo_Move))
+        Dim lo_Event = fp_Feed(#2/8/2027#, #2/14/2027#).Single(Function(e) e.id = li_Id)
+        Assert.Equal(#2/11/2027 4:00:00 PM#, lo_Event.start)
+        Assert.Equal(2.0, lo_Event.Duration)
+
+        ' A new session whose feed has not shown it may not.
+        fp_Session()
+        lo_Move.start = "12-02-2027 04:00:00 PM"
+        Assert.StartsWith("unable to update", Calendar.UpdateEventTime(lo_Move))
+        Assert.Equal(CStr(#2/11/2027 4:00:00 PM#), CStr(CDate(gf_ExecuteQueryScalar("SELECT start_datetime FROM event WHERE event_id = " & li_Id & ";", f_Db.Connection))))
+    End Sub
+
+    <Fact>
+    Public Sub EditEvent_SplitsTheProjectNumberAndName()
+        fp_Session()
+        Dim li_Id = fp_Add("Review", "17-02-2027 09:00:00 AM", "17-02-2027 10:00:00 AM")
+
+        Calendar.UpdateEvent(New CalendarEvent With {.id = li_Id, .title = "Design review", .description = "with client", .Duration = 1, _
+            .project_id = fc_Project, .project_Name = "C-01 | Harbour Hall east", .event_type = "Milestone", _
+            .event_type_id = "00000001-0000-0000-0000-000000000000", .alldayflag_chktype = "on"})
+
+        Dim lo_Row = gf_GetDataTable2(f_Db.Connection, "SELECT name, clc_project_number, clc_project_name, event_type, flag_all_day_event FROM event WHERE event_id = " & li_Id & ";").Rows(0)
+        Assert.Equal("Design review", lo_Row("name"))
+        Assert.Equal("C-01 ", lo_Row("clc_project_number"))
+        Assert.Equal("Harbour Hall east", lo_Row("clc_project_name"))
+        Assert.Equal("Milestone", lo_Row("event_type"))
+        Assert.Equal("1", lo_Row("flag_all_day_event").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteSeries_RemovesEveryOccurrenceWithItsAttendees_DeleteOne_OnlyThatOne()
+        fp_Session()
+        Dim li_First = fp_Add("Weekly", "01-03-2027 09:00:00 AM", "01-03-2027 10:00:00 AM")
+        Dim li_Second = fp_Add("Weekly", "08-03-2027 09:00:00 AM", "08-03-2027 10:00:00 AM")
+        Dim li_Single = fp_Add("Once", "09-03-2027 09:00:00 AM", "09-03-2027 10:00:00 AM")
+        Dim ls_Series As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO event_recurrence (event_recurrence_id, pattern, frequency) VALUES ('" & ls_Series & "', 'Weekly', '1');")
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE event SET event_recurrence_id = '" & ls_Series & "', flag_repeating_event = 1 WHERE event_id IN (" & li_First & ", " & li_Second & ");")
+
+        Calendar.deleteEvent(li_First, "2")
+        Calendar.deleteEvent(li_Single, "1")
+
+        Dim ls_Ids As String = li_First & ", " & li_Second & ", " & li_Single
+        Assert.Equal("0", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event WHERE event_id IN (" & ls_Ids & ");", f_Db.Connection))
+        Assert.Equal("0", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event_attendee WHERE event_id IN (" & ls_Ids & ");", f_Db.Connection))
+        Assert.Equal("0", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = '" & ls_Series & "';", f_Db.Connection))
+    End Sub
+
+    <Fact>
+    Public Sub Filters_LimitTheFeedToTheChosenUsersAndTypes()
+        Dim lo_Session = fp_Session()
+        Dim li_Mine = fp_Add("Mine", "15-03-2027 09:00:00 AM", "15-03-2027 10:00:00 AM")
+
+        lo_Session("calUsers") = "('" & Guid.Empty.ToString & "')"
+        Assert.DoesNotContain(fp_Feed(#3/14/2027#, #3/20/2027#), Function(e) e.id = li_Mine)
+        lo_Session("calUsers") = "('" & CompanyDatabase.AdminID & "')"
+        Assert.Contains(fp_Feed(#3/14/2027#, #3/20/2027#), Function(e) e.id = li_Mine)
+        lo_Session("eventstype") = "('00000002-0000-0000-0000-000000000000')"
+        Assert.DoesNotContain(fp_Feed(#3/14/2027#, #3/20/2027#), Function(e) e.id = li_Mine)
+    End Sub
+
+    <Fact>
+    Public Sub SaveRecord_EndBeforeStart_EndsOnTheNextDay_AndTheTeamAttends()
+        fp_Session()
+        Dim lo_Event As New clsEvents
+        lo_Event.Event_Title = "Night pour"
+        lo_Event.EventType = "To Do"
+        lo_Event.Event_Type_ID = New Guid("00000002-0000-0000-0000-000000000000")
+        lo_Event.ProjectID = New Guid(fc_Project)
+        lo_Event.ol_client_id = 1
+        lo_Event.userid = New Guid(CompanyDatabase.AdminID)
+        lo_Event.created_by_id = New Guid(CompanyDatabase.AdminID)
+        lo_Event.EventDate = #3/22/2027#
+        lo_Event.EventStartTime = "10:00 PM"
+        lo_Event.EventEndTime = "02:00 AM"
+        lo_Event.EventHrs = 4
+        lo_Event.clc_eventstatus = "Pending"
+        lo_Event.GUIDevent_id = Guid.NewGuid
+
+        Assert.True(lo_Event.SaveRecord("", ""))
+
+        Dim ls_Id As String = gf_ExecuteQueryScalar("SELECT event_id FROM event WHERE GUIDevent_id = '" & lo_Event.GUIDevent_id.ToString & "';", f_Db.Connection)
+        Assert.Equal(#3/23/2027 2:00:00 AM#, CDate(gf_ExecuteQueryScalar("SELECT end_datetime FROM event WHERE event_id = " & ls_Id & ";", f_Db.Connection)))
+        Dim lo_Attendee As New clsEvent_Attendees With {.Event_id_Attendee = CInt(ls_Id), .user_id_Attendee = CompanyDatabase.AdminID, .clc_user_name_Attendee = "Admin"}
+        lo_Attendee.Insert_AssignProjectContactstoAsAttendee("Team")
+        lo_Attendee.Insert_AssignProjectContactstoAsAttendee("Team")
+        Assert.Equal("1", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = " & ls_Id & ";", f_Db.Connection))
+    End Sub
+
+End Class

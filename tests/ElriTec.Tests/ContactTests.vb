@@ -1,0 +1,151 @@
+' The Contacts module's data work (Contact.vb, ContactAddressdetails, ContactCommunicationDetails,
+' ContactMiscellaneousDetails and the sp_Contact* procedures) through SQLNative, on a new company
+' file (CompanyDatabase) with the administrator's session open.
+Public Class ContactTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private ReadOnly f_Db As CompanyDatabase
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+    End Sub
+
+    ' A contact as ContactEdit's save creates it: the contact, address tab 1 and one phone.
+    Private Function fp_AddContact(ByVal pFirst As String, ByVal pLast As String, ByVal pCity As String, ByVal pPhone As String) As ContactCommunicationDetails
+        Dim lo_Contact As New Contact
+        lo_Contact.contact_id = Guid.NewGuid()
+        lo_Contact.contact_name = pFirst & " " & pLast
+        lo_Contact.first_name = pFirst
+        lo_Contact.last_name = pLast
+        lo_Contact.clc_contact_name_display = pFirst & " " & pLast
+        lo_Contact.ol_client_id = 1
+        lo_Contact.clc_flag_active = 1
+        lo_Contact.clc_flag_billing = "white"
+        lo_Contact.create_date = Date.UtcNow
+        lo_Contact.modify_date = Date.UtcNow
+        lo_Contact.created_by_id = New Guid(CompanyDatabase.AdminID)
+        lo_Contact.Create()
+
+        Dim lo_Address As New ContactAddressdetails
+        lo_Address.address_id = Guid.NewGuid()
+        lo_Address.contact_id = lo_Contact.contact_id
+        lo_Address.ol_client_id = 1
+        lo_Address.tab_number = 1
+        lo_Address.tab_name = "Work"
+        lo_Address.first_name = pFirst
+        lo_Address.last_name = pLast
+        lo_Address.city = pCity
+        lo_Address.create_date = Now
+        lo_Address.modify_date = Now
+        lo_Address.InsertAddressDetails()
+
+        Dim lo_Phone As New ContactCommunicationDetails
+        lo_Phone.communication_id = Guid.NewGuid()
+        lo_Phone.communication_type_id = New Guid("00000001-0000-0000-0000-000000000000")
+        lo_Phone.contact_id = lo_Contact.contact_id
+        lo_Phone.address_id = lo_Address.address_id
+        lo_Phone.ol_client_id = 1
+        lo_Phone.sort_order = 1
+        lo_Phone.system_type_id = 1
+        lo_Phone.description = pPhone
+        lo_Phone.InsertCommunicatDetails()
+        Return lo_Phone
+    End Function
+
+    <Fact>
+    Public Sub AddContact_WithAddressAndPhone_IsReadBack()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+
+        Dim lo_Phone = fp_AddContact("Anna", "Berg", "Springfield", "(217) 555-0100")
+
+        Assert.Equal("Anna Berg", New Contact(lo_Phone.contact_id).contact_name)
+        Assert.Equal("Springfield", New ContactAddressdetails(lo_Phone.address_id).city)
+        Assert.Equal("(217) 555-0100", New ContactCommunicationDetails(lo_Phone.communication_id).description)
+    End Sub
+
+    <Fact>
+    Public Sub EditContact_TitleCityAndPhone_AreSaved()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Phone = fp_AddContact("Bob", "Stone", "Denver", "(303) 555-0142")
+
+        Dim lo_Contact As New Contact(lo_Phone.contact_id)
+        lo_Contact.job_title = "Principal"
+        lo_Contact.Update()
+        Dim lo_Address As New ContactAddressdetails(lo_Phone.address_id)
+        lo_Address.city = "Boulder"
+        lo_Address.UpdateAddressDetails()
+        lo_Phone.description = "(303) 555-0199"
+        lo_Phone.UpdateCommunicationDetails()
+
+        Assert.Equal("Principal", New Contact(lo_Phone.contact_id).job_title)
+        Assert.Equal("Bob Stone", New Contact(lo_Phone.contact_id).contact_name)
+        Assert.Equal("Boulder", New ContactAddressdetails(lo_Phone.address_id).city)
+        Assert.Equal("(303) 555-0199", New ContactCommunicationDetails(lo_Phone.communication_id).description)
+    End Sub
+
+    <Fact>
+    Public Sub AddressTabFlags_BillingFlagOfTheTab_IsSet()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Phone = fp_AddContact("Cleo", "Marsh", "Austin", "")
+
+        Dim lo_Address As New ContactAddressdetails
+        lo_Address.Update_AddressBillingFlag(lo_Phone.contact_id, 1, 1)
+
+        Assert.Equal(1, New ContactAddressdetails(lo_Phone.address_id).billing_flag)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteContact_WithALinkedDocument_IsRefusedWithTheMessage()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Phone = fp_AddContact("Dana", "Ruiz", "Reno", "")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), NEWID(), '" & lo_Phone.contact_id.ToString & "', 1);")
+
+        Assert.StartsWith("This Contact can not be deleted.", Contact.Delete(lo_Phone.contact_id))
+        Assert.Equal("1", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM contact WHERE contact_id = '" & lo_Phone.contact_id.ToString & "';", f_Db.Connection))
+
+        gf_ExecuteQuery(f_Db.Connection, "DELETE FROM document_contact WHERE contact_id = '" & lo_Phone.contact_id.ToString & "';")
+        Assert.Equal("", Contact.Delete(lo_Phone.contact_id))
+        Assert.Equal("0", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM contact WHERE contact_id = '" & lo_Phone.contact_id.ToString & "';", f_Db.Connection))
+    End Sub
+
+    <Fact>
+    Public Sub ContactCheckBox_InsertThenUpdate_KeepsTheSelection()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Phone = fp_AddContact("Eli", "Park", "Tulsa", "")
+        Dim lo_Contact As New Contact
+        lo_Contact.contact_check_box_id = Guid.NewGuid()
+        lo_Contact.contact_id = lo_Phone.contact_id
+        lo_Contact.vl_values_id = Guid.NewGuid()
+        lo_Contact.ol_client_id = 1
+        lo_Contact.is_visible = 1
+        lo_Contact.sort_order = 1
+        lo_Contact.InsertCheckBoxDtails()
+
+        lo_Contact.is_selected = 1
+        lo_Contact.UpdateCheckBoxDtails()
+
+        Assert.Equal("1", gf_ExecuteQueryScalar("SELECT is_selected FROM contact_checkbox WHERE contact_check_box_id = '" & lo_Contact.contact_check_box_id.ToString & "';", f_Db.Connection))
+    End Sub
+
+    <Fact>
+    Public Sub MiscellaneousField_AddChangeDelete()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Phone = fp_AddContact("Fay", "Lund", "Omaha", "")
+        Dim lo_Misc As New ContactMiscellaneousDetails
+        lo_Misc.contacts_misc_id = Guid.NewGuid()
+        lo_Misc.contact_id = lo_Phone.contact_id
+        lo_Misc.ol_client_id = 1
+        lo_Misc.field_name = "Parking"
+        lo_Misc.field_value = "Lot B"
+        lo_Misc.InsertMiscellaneousDetails()
+
+        Dim lo_Loaded As New ContactMiscellaneousDetails(lo_Misc.contacts_misc_id)
+        lo_Loaded.field_value = "Lot C"
+        lo_Loaded.UpdateMiscellaneousDetails()
+        Assert.Equal("Lot C", New ContactMiscellaneousDetails(lo_Misc.contacts_misc_id).field_value)
+
+        lo_Loaded.DeleteMiscellaneousDetails(lo_Misc.contacts_misc_id)
+        Assert.Equal("0", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM contact_misc WHERE contact_id = '" & lo_Phone.contact_id.ToString & "';", f_Db.Connection))
+    End Sub
+
+End Class

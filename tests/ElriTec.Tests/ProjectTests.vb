@@ -1,0 +1,162 @@
+' The Projects module's data work (Project.vb, project_address, project_contact, Project_member, the
+' new-project defaults of ProjectAddNewProject) on a new company file (CompanyDatabase) with the
+' administrator's session open: a project made from a client, its details edited, a team member with
+' rate and role, the lists, duplicate and delete.
+Public Class ProjectTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private ReadOnly f_Db As CompanyDatabase
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+    End Sub
+
+    Private Function fp_Scalar(ByVal pSQL As String) As String
+        Return gf_ExecuteQueryScalar(pSQL, f_Db.Connection)
+    End Function
+
+    ' A client, and a project made from it as the new-project page makes it (Add_New_Project,
+    ' Add_Project_Contacts, Add_Project_Address, Add_Project_InvoiceDefaults).
+    Private Function fp_NewProject(ByVal pNumber As String, ByVal pName As String) As Project
+        Dim lo_Client As New Contact
+        lo_Client.contact_id = Guid.NewGuid()
+        lo_Client.contact_name = pName & " Client"
+        lo_Client.clc_contact_name_display = lo_Client.contact_name
+        lo_Client.ol_client_id = 1
+        lo_Client.create_date = Date.UtcNow
+        lo_Client.modify_date = Date.UtcNow
+        lo_Client.created_by_id = New Guid(CompanyDatabase.AdminID)
+        lo_Client.Create()
+
+        Dim lo_Project As New Project
+        lo_Project.project_id = Guid.NewGuid
+        lo_Project.project_number = pNumber
+        lo_Project.project_name = pName
+        lo_Project.contact_id = lo_Client.contact_id
+        lo_Project.status = "Active"
+        lo_Project.created_by_id = New Guid(CompanyDatabase.AdminID)
+        lo_Project.ol_client_id = 1
+        lo_Project.project_type_display = "Billable"
+        lo_Project.project_type_id = New Guid("00000001-0000-0000-0000-000000000000")
+        lo_Project.flag_billable = 1
+        lo_Project.Insert_project()
+
+        Dim lo_Contact As New project_contact
+        lo_Contact.project_contact_id = Guid.NewGuid
+        lo_Contact.contact_id = lo_Client.contact_id
+        lo_Contact.project_id = lo_Project.project_id
+        lo_Contact.is_active = 1
+        lo_Contact.is_default = 1
+        lo_Contact.ol_client_id = 1
+        lo_Contact.sort_order = 1
+        lo_Contact.Insert_project_contact()
+
+        Dim lo_Address As New project_address
+        lo_Address.project_address_id = Guid.NewGuid
+        lo_Address.project_id = lo_Project.project_id
+        lo_Address.project_address1 = "1 Main Street"
+        lo_Address.project_city = "Springfield"
+        lo_Address.Insert_project_address()
+
+        ProjectAddNewProject.Add_Project_InvoiceDefaults(lo_Project.project_id, lo_Project.project_type_id.ToString, 1)
+        Return lo_Project
+    End Function
+
+    Private Sub fp_AddMember(ByVal pProjectId As Guid, ByVal pUserId As String, ByVal pRate As Double, ByVal pRole As String)
+        Dim lo_Member As New Project_member
+        lo_Member.project_member_id = Guid.NewGuid
+        lo_Member.project_id = pProjectId
+        lo_Member.user_id = New Guid(pUserId)
+        lo_Member.flag_active = 1
+        lo_Member.bill_rate = pRate
+        lo_Member.member_role = pRole
+        lo_Member.ol_client_id = 1
+        lo_Member.sort_order = 1
+        lo_Member.Insert_project_member()
+    End Sub
+
+    <Fact>
+    Public Sub NewProject_FromClient_HasClientAddressAndBillingDefaults()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+
+        Dim lo_Project = fp_NewProject("P-100", "Harbor Annex")
+
+        Dim ldt_Info As DataTable = Project.gf_getProjectInfo(lo_Project.project_id)
+        Assert.Equal("Harbor Annex", ldt_Info.Rows(0)("project_name").ToString)
+        Assert.Equal(lo_Project.contact_id.ToString, fp_Scalar("SELECT contact_id FROM project_contact WHERE project_id = '" & lo_Project.project_id.ToString & "' AND is_default = 1;"))
+        Assert.Equal("Springfield", fp_Scalar("SELECT project_city FROM project_address WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
+        ' The company's invoice defaults give the project its billing options (the interest terms are a
+        ' value list choice the company file leaves empty).
+        Assert.Equal("Hourly Rate", fp_Scalar("SELECT invoice_method FROM project_bill WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
+    End Sub
+
+    <Fact>
+    Public Sub EditDetails_NewNameNumberAndAddress_AreStored()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-200", "Library")
+
+        Dim lo_Edit As New Project
+        lo_Edit.project_id = lo_Project.project_id
+        lo_Edit.project_number = "P-201"
+        lo_Edit.project_name = "Library West"
+        lo_Edit.ol_client_id = 1
+        lo_Edit.Update_project(lo_Project.project_id, True)
+        Dim lo_Address As New project_address
+        lo_Address.project_city = "Shelbyville"
+        lo_Address.Update_project_address(New Guid(fp_Scalar("SELECT project_address_id FROM project_address WHERE project_id = '" & lo_Project.project_id.ToString & "';")))
+
+        Assert.Equal("P-201", fp_Scalar("SELECT project_number FROM project WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
+        Assert.Equal("Library West", fp_Scalar("SELECT project_name FROM project WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
+        ' Only the fields set are written: the street stays.
+        Assert.Equal("1 Main Street|Shelbyville", fp_Scalar("SELECT project_address1 + '|' + project_city FROM project_address WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
+    End Sub
+
+    <Fact>
+    Public Sub TeamMember_RateAndRole_AreWhatSlipsRead_AndListHisProjects()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Mine = fp_NewProject("P-300", "Museum")
+        Dim lo_Other = fp_NewProject("P-301", "School")
+        fp_AddMember(lo_Mine.project_id, CompanyDatabase.AdminID, 125, "Project Architect")
+
+        Dim ldt_Member As DataTable = Project_member.gf_GetMemberDetail(New Guid(CompanyDatabase.AdminID), lo_Mine.project_id)
+        Assert.Equal(125.0, CDbl(ldt_Member.Rows(0)("bill_rate")))
+        Assert.Equal("Project Architect", ldt_Member.Rows(0)("member_role").ToString)
+        Assert.Equal(0, Project_member.gf_GetMemberDetail(New Guid(CompanyDatabase.AdminID), lo_Other.project_id).Rows.Count)
+
+        ' "My projects": the active projects the user is a member of.
+        Dim la_Mine = Project.gf_getUserProjects(New Guid(CompanyDatabase.AdminID)).AsEnumerable.Select(Function(r) r("project_number").ToString).ToList
+        Assert.Contains("P-300", la_Mine)
+        Assert.DoesNotContain("P-301", la_Mine)
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateProject_CopiesTeamAndClient_UnderTheNewNumber()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-400", "Clinic")
+        fp_AddMember(lo_Project.project_id, CompanyDatabase.AdminID, 90, "Designer")
+
+        Project.gf_DuplicateProject(lo_Project.project_id.ToString, "P-401", False)
+
+        Dim ls_Copy As String = fp_Scalar("SELECT project_id FROM project WHERE project_number = 'P-401';")
+        Assert.NotEqual("", ls_Copy)
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project_member WHERE project_id = '" & ls_Copy & "';"))
+        Assert.Equal(lo_Project.contact_id.ToString, fp_Scalar("SELECT contact_id FROM project WHERE project_id = '" & ls_Copy & "';"))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteProject_WithSlips_IsRefused_WithoutIsRemoved()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Used = fp_NewProject("P-500", "Depot")
+        Dim lo_Unused = fp_NewProject("P-501", "Shed")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, user_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & lo_Used.project_id.ToString & "', '" & CompanyDatabase.AdminID & "', 1);")
+
+        Assert.False(Project.gf_DeleteAllProjectDetails(lo_Used.project_id))
+        Assert.True(Project.gf_DeleteAllProjectDetails(lo_Unused.project_id))
+        Project.gf_DeleteAllProject(lo_Unused.project_id)
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project WHERE project_id = '" & lo_Unused.project_id.ToString & "';"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_address WHERE project_id = '" & lo_Unused.project_id.ToString & "';"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project WHERE project_id = '" & lo_Used.project_id.ToString & "';"))
+    End Sub
+
+End Class

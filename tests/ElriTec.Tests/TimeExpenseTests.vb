@@ -1,0 +1,222 @@
+' The Time & Expense jobs through the slip data class (Time_Expense) and the rules the T&E pages
+' share: entering time and expense slips, editing, duplicating and deleting a slip, the
+' approval a project asks for, and the slip list (TEList). They run against the SQL Server
+' stand-in on 127.0.0.1,1433, in a company database the fixture makes from the schema script.
+Public Class TimeExpenseTests
+    Implements IClassFixture(Of TimeExpenseDatabase)
+
+    Private ReadOnly f_Db As TimeExpenseDatabase
+
+    Public Sub New(ByVal pDb As TimeExpenseDatabase)
+        f_Db = pDb
+        Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("TimeAndExpense.aspx", "http://127.0.0.1/TimeExpense/TimeAndExpense.aspx", ""), New Web.HttpResponse(New IO.StringWriter()))
+        Dim lo_Container As New Web.SessionState.HttpSessionStateContainer(Guid.NewGuid.ToString("N"), New Web.SessionState.SessionStateItemCollection(), _
+            New Web.HttpStaticObjectsCollection(), 20, True, Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False)
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, lo_Container)
+        Web.HttpContext.Current = lo_Context
+        lo_Context.Session("cnGlobal") = f_Db.Connection
+        lo_Context.Session("gs_ConnectString") = f_Db.ConnectionString
+        lo_Context.Session("gs_ol_client") = 1
+        lo_Context.Session("gs_user_id") = TimeExpenseDatabase.EmployeeA
+        lo_Context.Session("IMAGE_PATH") = "../AO_Images/"
+    End Sub
+
+    ' A time slip as the weekly card's save (Time1.btnNew) fills it: the fields it sets, listed in ParamList.
+    Private Shared Function fp_TimeSlip(ByVal pUser As String, ByVal pJobCode As String, ByVal pHours As Double) As Time_Expense
+        Dim lo_Slip As New Time_Expense
+        Dim lo_List As New Collections.ArrayList
+        lo_Slip.time_expense_id = Guid.NewGuid : lo_List.Add("time_expense_id")
+        lo_Slip.ol_client_id = 1 : lo_List.Add("ol_client_id")
+        lo_Slip.State = BoState.New
+        lo_Slip.created_by_id = New Guid(TimeExpenseDatabase.EmployeeA) : lo_List.Add("created_by_id")
+        lo_Slip.modified_by_id = lo_Slip.created_by_id : lo_List.Add("modified_by_id")
+        lo_Slip.user_id = New Guid(pUser) : lo_List.Add("user_id")
+        lo_Slip.slip_date = #12/14/2026# : lo_List.Add("slip_date")
+        lo_Slip.slip_type_id = SlipType.Time : lo_List.Add("slip_type_id")
+        lo_Slip.phase_id = New Guid(TimeExpenseDatabase.Phase) : lo_List.Add("phase_id")
+        lo_Slip.job_code_id = New Guid(pJobCode) : lo_List.Add("job_code_id")
+        lo_Slip.hours = pHours : lo_List.Add("hours")
+        lo_Slip.rate_type_id = RateTypes.Standard_Rate : lo_List.Add("rate_type_id")
+        lo_Slip.charge_status_id = 1 : lo_List.Add("charge_status_id")
+        lo_Slip.description = "Plans" : lo_List.Add("description")
+        lo_Slip.create_date = Date.Now : lo_List.Add("create_date")
+        lo_Slip.modify_date = Date.Now : lo_List.Add("modify_date")
+        Assert.True(TimeAndExpense.gf_setProjectInfo(TimeExpenseDatabase.Project, lo_Slip, lo_List))
+        Time1.gf_SetJobCodeRate(lo_Slip, lo_List, True, False, False)
+        TEDetail.SetTotals(lo_Slip)
+        lo_List.Add("total") : lo_List.Add("total_with_tax")
+        lo_Slip.completion_image = "../AO_Images/slip_complete.png" : lo_List.Add("completion_image")
+        lo_Slip.ParamList = lo_List
+        Return lo_Slip
+    End Function
+
+    Private Function fp_Row(ByVal pSlipID As Guid) As DataRow
+        Dim ldt As DataTable = Time_Expense.gf_GetTimeExpenseDetail(pSlipID)
+        Return If(ldt.Rows.Count = 0, Nothing, ldt.Rows(0))
+    End Function
+
+    <Fact>
+    Public Sub TimeCard_NewSlip_IsSavedWithTheJobCodeRate()
+        Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithRate, 3.5)
+
+        Assert.Equal(1S, lo_Slip.CreateUpdateTimeExpense(False))
+
+        Dim lo_Row = fp_Row(lo_Slip.time_expense_id)
+        Assert.Equal(3.5, CDbl(lo_Row("hours")))
+        Assert.Equal(120.0, CDbl(lo_Row("bill_rate")))
+        Assert.Equal(420.0, CDbl(lo_Row("total")))
+    End Sub
+
+    <Fact>
+    Public Sub TimeCard_JobCodeWithoutRate_TakesTheMembersRate()
+        Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeB, TimeExpenseDatabase.JobCodeWithoutRate, 2)
+
+        Assert.Equal(1S, lo_Slip.CreateUpdateTimeExpense(False))
+
+        Dim lo_Row = fp_Row(lo_Slip.time_expense_id)
+        Assert.Equal(90.0, CDbl(lo_Row("bill_rate")))
+        Assert.Equal(180.0, CDbl(lo_Row("total")))
+        Assert.Equal("Drafter", lo_Row("employee_role").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub ExpenseSlip_FlatRate_IsItsOwnTotal()
+        Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithRate, 1)
+        lo_Slip.slip_type_id = SlipType.Expense
+        lo_Slip.rate_type_id = RateTypes.Custom_Rate
+        lo_Slip.bill_rate = 45.5
+        lo_Slip.account_code_id = New Guid(TimeExpenseDatabase.Travel) : lo_Slip.ParamList.Add("account_code_id")
+        lo_Slip.flag_markup = 1 : lo_Slip.ParamList.Add("flag_markup")
+        TEDetail.SetTotals(lo_Slip)
+
+        Assert.Equal(1S, lo_Slip.CreateUpdateTimeExpense(False))
+
+        Dim lo_Row = fp_Row(lo_Slip.time_expense_id)
+        Assert.Equal(2, CInt(lo_Row("slip_type_id")))
+        Assert.Equal(45.5, CDbl(lo_Row("total")))
+        Assert.Equal(1, CInt(lo_Row("flag_markup")))
+    End Sub
+
+    <Fact>
+    Public Sub EditSlip_UpdatesOnlyTheListedFields()
+        Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithRate, 1)
+        lo_Slip.CreateUpdateTimeExpense(False)
+
+        lo_Slip.hours = 6 : lo_Slip.description = "Revised plans"
+        TEDetail.SetTotals(lo_Slip)
+        lo_Slip.ParamList = New Collections.ArrayList From {"time_expense_id", "hours", "total", "description"}
+        Assert.Equal(1S, lo_Slip.CreateUpdateTimeExpense(True))
+
+        Dim lo_Row = fp_Row(lo_Slip.time_expense_id)
+        Assert.Equal(6.0, CDbl(lo_Row("hours")))
+        Assert.Equal(720.0, CDbl(lo_Row("total")))
+        Assert.Equal("Revised plans", lo_Row("description").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateAndDelete_CopyThenRemoveTheSlip()
+        Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithRate, 2)
+        lo_Slip.CreateUpdateTimeExpense(False)
+        Dim lg_Original As Guid = lo_Slip.time_expense_id
+
+        lo_Slip.time_expense_id = Guid.NewGuid
+        Assert.Equal(1S, lo_Slip.CreateUpdateTimeExpense(False, True))
+        Assert.Equal(2.0, CDbl(fp_Row(lo_Slip.time_expense_id)("hours")))
+
+        Time_Expense.DeleteTE(lg_Original)
+        Assert.Null(fp_Row(lg_Original))
+        Assert.NotNull(fp_Row(lo_Slip.time_expense_id))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectInfo_ApprovalProject_MarksTheSlip_NoProjectFails()
+        Dim lo_Slip As New Time_Expense
+        Dim lo_List As New Collections.ArrayList
+
+        Assert.True(TimeAndExpense.gf_setProjectInfo(TimeExpenseDatabase.Project, lo_Slip, lo_List))
+        Assert.Equal(1, lo_Slip.clc_project_requires_approval)
+        Assert.Equal("P-001", lo_Slip.clc_project_number)
+
+        ' A slip with no project: the pages mark it incomplete.
+        Assert.False(TimeAndExpense.gf_setProjectInfo("", New Time_Expense, New Collections.ArrayList))
+    End Sub
+
+    <Fact>
+    Public Sub SlipList_ListsTheSlipsWithTheirProjectAndJobCode()
+        Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeB, TimeExpenseDatabase.JobCodeWithRate, 1.25)
+        lo_Slip.CreateUpdateTimeExpense(False)
+
+        Dim lo_Sql As New SQLNative
+        lo_Sql.AddParameter("@id", SqlDbType.UniqueIdentifier, lo_Slip.time_expense_id)
+        Dim ldt As DataTable = lo_Sql.ExecuteSqlDatatable(TEList.gs_SQL & " time_expense " & TEList.gs_JoinSQL & " WHERE time_expense.time_expense_id = @id")
+
+        Assert.Equal(1, ldt.Rows.Count)
+        Assert.Equal("Harbor View", ldt.Rows(0)("project_name").ToString)
+        Assert.Equal("Design", ldt.Rows(0)("phase_name").ToString)
+        Assert.Equal("Drafting", ldt.Rows(0)("job_code_name").ToString)
+        Assert.Equal("Bob Builder", ldt.Rows(0)("clc_user_name").ToString)
+    End Sub
+
+End Class
+
+' A new company database on the SQL Server stand-in, made from the schema script, with two
+' employees on one project that asks for slip approval, a phase, a job code with a rate and one
+' without (its slips take the member's rate), and an expense account code.
+Public Class TimeExpenseDatabase
+    Implements IDisposable
+
+    Public Const EmployeeA As String = "0000e001-0000-0000-0000-000000000000"
+    Public Const EmployeeB As String = "0000e002-0000-0000-0000-000000000000"
+    Public Const Project As String = "00000f01-0000-0000-0000-000000000000"
+    Public Const Phase As String = "0000b101-0000-0000-0000-000000000000"
+    Public Const JobCodeWithRate As String = "0000c101-0000-0000-0000-000000000000"
+    Public Const JobCodeWithoutRate As String = "0000c102-0000-0000-0000-000000000000"
+    Public Const Travel As String = "0000d001-0000-0000-0000-000000000000"
+    Public ReadOnly Connection As SqlClient.SqlConnection
+    Public ReadOnly ConnectionString As String
+    Private Const fc_Server As String = "Data Source=127.0.0.1,1433;User ID=sa;Password=sa;Encrypt=false;"
+
+    Public Sub New()
+        Dim ls_Name As String = "TimeExpenseTests_" & Guid.NewGuid.ToString("N")
+        Using lo_Master As New SqlClient.SqlConnection(fc_Server & "Initial Catalog=master;")
+            lo_Master.Open()
+            fp_Execute(lo_Master, "CREATE DATABASE [" & ls_Name & "];")
+        End Using
+        ConnectionString = fc_Server & "Initial Catalog=" & ls_Name & ";"
+        Connection = New SqlClient.SqlConnection(ConnectionString)
+        Connection.Open()
+
+        Dim ls_Dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until IO.Directory.Exists(IO.Path.Combine(ls_Dir, "003_ElriTecAdmin"))
+            ls_Dir = IO.Path.GetDirectoryName(ls_Dir.TrimEnd(IO.Path.DirectorySeparatorChar))
+        Loop
+        Dim ls_Script As String = IO.File.ReadAllText(IO.Path.Combine(ls_Dir, "003_ElriTecAdmin", "site", "Database_SQLScripts", "AO2014_CreateTables.sql"))
+        For Each ls_Batch As String In Text.RegularExpressions.Regex.Split(ls_Script, "^\s*GO\s*$", Text.RegularExpressions.RegexOptions.Multiline Or Text.RegularExpressions.RegexOptions.IgnoreCase)
+            If ls_Batch.Trim <> "" Then fp_Execute(Connection, ls_Batch)
+        Next
+
+        fp_Execute(Connection, "INSERT INTO user_table (user_id, user_logon, clc_user_name, initials, status, is_deleted, ol_client_id, user_hr_id) VALUES " & _
+                               "('" & EmployeeA & "', 'Ann', 'Ann Architect', 'AA', 'Active', 0, 1, '" & EmployeeA & "'), " & _
+                               "('" & EmployeeB & "', 'Bob', 'Bob Builder', 'BB', 'Active', 0, 1, '" & EmployeeB & "');")
+        fp_Execute(Connection, "INSERT INTO user_hr (user_hr_id, user_id, cost_rate, ol_client_id) VALUES ('" & EmployeeA & "', '" & EmployeeA & "', 40, 1), ('" & EmployeeB & "', '" & EmployeeB & "', 30, 1);")
+        fp_Execute(Connection, "INSERT INTO project (project_id, project_name, project_number, flag_slip_approval, ol_client_id) VALUES ('" & Project & "', 'Harbor View', 'P-001', 1, 1);")
+        fp_Execute(Connection, "INSERT INTO project_member (project_member_id, project_id, user_id, bill_rate, member_role, ol_client_id) VALUES " & _
+                               "('0000a001-0000-0000-0000-000000000000', '" & Project & "', '" & EmployeeA & "', 100, 'Architect', 1), " & _
+                               "('0000a002-0000-0000-0000-000000000000', '" & Project & "', '" & EmployeeB & "', 90, 'Drafter', 1);")
+        fp_Execute(Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id) VALUES ('" & Phase & "', '" & Project & "', 'Design', 1);")
+        fp_Execute(Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, bill_rate, flag_cap, ol_client_id) VALUES " & _
+                               "('" & JobCodeWithRate & "', '" & Project & "', 'Drafting', 120, 1, 1), ('" & JobCodeWithoutRate & "', '" & Project & "', 'Site visit', NULL, 0, 1);")
+        fp_Execute(Connection, "INSERT INTO account_code (account_code_id, account_type, code, name, mark_up, ol_client_id) VALUES ('" & Travel & "', 'Expense', 'Travel', 'Travel', 10, 1);")
+    End Sub
+
+    Private Shared Sub fp_Execute(ByVal pCn As SqlClient.SqlConnection, ByVal pSQL As String)
+        Using lo_Cmd As New SqlClient.SqlCommand(pSQL, pCn)
+            lo_Cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Connection.Close()
+    End Sub
+
+End Class
