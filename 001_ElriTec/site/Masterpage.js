@@ -1224,3 +1224,152 @@ function updateWin(psPath, psTextBox, psName) {
     var o = window.opener && !window.opener.closed ? window.opener.document.getElementById(psTextBox) : null;
     if (o) { o.value = psPath; if (o.onchange) o.onchange(); }
 }
+
+// Project logs (ProjectLogs.aspx) and their popups: notes, submittals, drawings, RFIs.
+// A popup's "done" calls refreshPage(what) on its opener: the opener posts back with what as the event target.
+function refreshPage(psWhat) {
+    if (typeof __doPostBack == 'function') __doPostBack(psWhat || '', ''); else window.location.reload();
+}
+function fp_ShowLogPanel(psPanel) {
+    var p = document.getElementsByClassName('logpanel');
+    if (!psPanel || !document.getElementById(psPanel)) psPanel = 'pnlNotes';
+    for (var i = 0; i < p.length; i++) p[i].style.display = p[i].id == psPanel ? '' : 'none';
+    var h = document.getElementById('hdnPanelToShow');
+    if (h) h.value = psPanel;
+}
+// New log item: hdnNew holds the insert rights "notes&drawings&RFIs&submittals" (1 = allowed).
+function fp_NewLogItem(psUrl, piRight) {
+    var h = document.getElementById('hdnNew');
+    if (h && h.value.split('&')[piRight] == '0') { ShowSecurityMessage('Insert', 'Logs'); return; }
+    window.open(psUrl, 'newwin', 'toolbar=no,menubar=no,scrollbars=yes,resizable=yes,height=660,width=1108,left=80,top=10');
+}
+// Clears the text boxes named and refreshes the grid through the last box's change.
+function clearFilters() {
+    var o = null;
+    for (var i = 0; i < arguments.length; i++) { var e = document.getElementById(arguments[i]); if (e) { e.value = ''; o = e; } }
+    if (o && o.onchange) o.onchange();
+}
+// Assign mode of a log popup: the page sets gs_LogID (its record), gs_LogPName (its page) and gs_LogCaller;
+// the code-behind saves the record first, then calls one of these.
+function fp_OpenAssign(psUrl) {
+    var w = typeof gs_LogParent != 'undefined' && gs_LogParent ? parent : window;
+    w.location = psUrl + '&LogPage=Project&LogID=' + encodeURIComponent(gs_LogID) + '&PName=' + encodeURIComponent(gs_LogPName) + '&_id=' + encodeURIComponent(gs_LogID);
+}
+function fp_AssignProject() { fp_OpenAssign('../Search/ProjectSearch.aspx?AssignProject=y&caller=' + (typeof gs_LogCaller != 'undefined' ? gs_LogCaller : '')); }
+function fp_AssignContacts() { fp_OpenAssign('../Search/ContactSearch.aspx?AssignContact=y'); }
+function fp_AssignDocuments() { fp_OpenAssign('../Search/DocumentsSearch.aspx?AssignDocument=y'); }
+// A list page with a detail frame (iframe ifBottom, data-page = its page, data-key = the id's query name,
+// data-fields = "name:hiddenFieldId,..." added to the query): loads the frame for project psPid and record psId.
+function RefreshbottomGrid(psPid, psId) {
+    var f = document.getElementById('ifBottom');
+    if (!f) return;
+    var q = window.location.search ? window.location.search.substring(1) : '';
+    if (psPid) q += '&Project_ID=' + encodeURIComponent(psPid);
+    if (psId) q += '&' + f.getAttribute('data-key') + '=' + encodeURIComponent(psId);
+    var fl = (f.getAttribute('data-fields') || '').split(',');
+    for (var i = 0; i < fl.length; i++) {
+        var kv = fl[i].split(':'), e = kv.length == 2 ? document.getElementById(kv[1]) : null;
+        if (e) q += '&' + kv[0] + '=' + encodeURIComponent(e.value);
+    }
+    f.src = f.getAttribute('data-page') + '?' + q;
+}
+// Project billing tab: sub-tabs by privilege (hdnbillingtab "1&1&0&1&1" in the order below); BillingTab or InnerLink picks one.
+var ga_ProjectBillingTabs = [['btnsummary', 'ProjectSummary.aspx', 'Summary'], ['budgetBtn', 'ProjectBugdets.aspx', 'Budget'], ['InvoiceBtn', 'ProjectInvoices.aspx', 'Invoices'],
+    ['TransactionBtn', 'ProjectTransaction.aspx', 'Transactions'], ['OptionsBtn', 'projectoptions.aspx', 'Options']];
+function fp_ProjectBillingTab(psTab) {
+    var flags = (document.getElementById('hdnbillingtab').value || '1&1&1&1&1').split('&');
+    ga_ProjectBillingTabs.forEach(function (t, i) {
+        var el = document.getElementById(t[0]);
+        if (el) { el.style.display = flags[i] == '0' ? 'none' : ''; el.className = t[0] == psTab ? 'tabOn' : ''; }
+        if (t[0] == psTab) document.getElementById('ifBilling').src = t[1];
+    });
+    return false;
+}
+function fp_ProjectBillingInit() {
+    var q = new URLSearchParams(location.search), want = q.get('BillingTab') || q.get('InnerLink') || '';
+    var flags = (document.getElementById('hdnbillingtab').value || '1&1&1&1&1').split('&'), tab = null;
+    ga_ProjectBillingTabs.forEach(function (t, i) { if (flags[i] != '0' && (t[0] == want || t[2] == want)) tab = t[0]; });
+    if (!tab) ga_ProjectBillingTabs.forEach(function (t, i) { if (!tab && flags[i] != '0') tab = t[0]; });
+    if (tab) fp_ProjectBillingTab(tab);
+}
+// Project/ProjectDocuments.aspx: dialogs and the post-backs Project_Documents reads.
+function fp_DocShow(psId, pbShow) { document.getElementById(psId).style.display = pbShow ? 'block' : 'none'; }
+var gs_DocFolderTarget = '';
+function fp_DocFolderDialog(psTarget) { gs_DocFolderTarget = psTarget; fp_SetVal('txtFolder', ''); fp_DocShow('dlgFolder', true); return false; }
+function fp_DocFolderOk() {
+    var n = fp_Val('txtFolder').replace(/^\s+|\s+$/g, '');
+    if (n == '' || /[\\\/:*?"<>|]/.test(n)) { alert('Please enter a folder name without \\ / : * ? " < > |.'); return false; }
+    fp_SetVal('hdnNewFolder', n);
+    __doPostBack(gs_DocFolderTarget, '');
+    return false;
+}
+function fp_DocTemplateOk() {
+    var l = document.getElementById('ddlDocTemplate');
+    if (!l || l.selectedIndex < 0) return false;
+    fp_SetVal('hdn_PrefDocId', l.value);
+    __doPostBack(l.selectedIndex == 0 ? 'All' : 'One', '');
+    return false;
+}
+// a row's check box: "file path*document id^" in taSelecedRowsinfo (the grid's first two cells)
+function fp_DocRowCheck(poChk) {
+    var tr = poChk.parentNode; while (tr.tagName != 'TR') tr = tr.parentNode;
+    var item = tr.cells[1].innerText + '*' + tr.cells[0].innerText + '^', ta = document.getElementById('taSelecedRowsinfo');
+    ta.value = poChk.checked ? ta.value + item : ta.value.replace(item, '');
+    fp_SetVal('hdnIsrowSelected', ta.value != '' ? 'true' : '');
+}
+function fp_DocClearRows() {
+    document.getElementById('taSelecedRowsinfo').value = '';
+    var c = document.querySelectorAll('#grid input[type=checkbox]'); for (var i = 0; i < c.length; i++) c[i].checked = false;
+}
+// moves the checked documents into the folder chosen in the tree (hdnSelectedMoveFolder "folder^^path^...")
+function fp_DocMove() {
+    var f = fp_Val('hdnSelectedMoveFolder').split('^')[2];
+    if (!f || document.getElementById('taSelecedRowsinfo').value == '') { alert('Check the documents, then choose the folder to move them to.'); return false; }
+    fp_SetVal('hdnNodePath', encodeURIComponent(f).replace(/%5C/gi, '*|*'));
+    __doPostBack('MoveDoc', '');
+    return false;
+}
+function deleteReddocsAlert(psPath) { fp_SetVal('hdnStoreDocPath', psPath); fp_DocShow('dlgRedDocs', true); }
+function ShowMessage(psMessage) { alert(psMessage); }
+// Opens each report window the code lists: "url*name*features" entries joined by "|".
+function CallMultipileReports(psUrls, psParameters, pnCount) {
+    String(psUrls).split('|').forEach(function (u) { if (u) { var p = u.split('*'); window.open(p[0], p[1] || '_blank', p.slice(2).join(',')); } });
+}
+// Project billing options: the answer of creating a draft (sDialog, set by the code) and the new-invoice box.
+var sDialog = 0;
+function fp_OptionsInit() {
+    var msg = { 4: 'The project has incomplete slips in this period. Complete them before invoicing.',
+        5: 'The project requires slip approval and has unapproved slips in this period.',
+        6: 'The project has slips on hold in this period.',
+        7: 'There are no invoiceable slips for this selection: choose an invoice template and check the slips and dates.' }[sDialog];
+    if (msg) alert(msg);
+}
+function fp_OptionsNewInvoice() {
+    if (fp_Val('hdnoptNew') == '0') { ShowSecurityMessage('project_options', 'Projects'); return false; }
+    if (fp_Val('hdnDraftExists') > 0) { alert('Draft Invoice already there'); return false; }
+    document.getElementById('divNewInvoice').style.display = '';
+    fp_AOAjax('CustomCall=getInvNo', function (text) {
+        var n = text ? JSON.parse(text) : '';
+        fp_SetVal('txtInvNum', n); fp_SetVal('hdnInvNo', n); fp_SetVal('hdnCustInvNo', n);
+    });
+    ['cutofstartdate', 'cutofenddate', 'invoicedate'].forEach(function (k) { fp_SetVal('hdn' + k, fp_Val(k + 'Txt')); });
+    return false;
+}
+function fp_OptionsCancelNewInvoice() {
+    if (fp_Val('hdnInvNo')) fp_AOAjax('CustomCall=DecrementInvNum&invNum=' + encodeURIComponent(fp_Val('hdnInvNo')));
+    document.getElementById('divNewInvoice').style.display = 'none';
+    return false;
+}
+// Phase grid: the current percent gives the current amount of the phase's budget (and the other way round).
+function fp_PhaseRowInputs(poEl) {
+    var tr = poEl.closest('tr'), q = function (id) { return tr.querySelector('input[id$="' + id + '"]'); };
+    return { pct: q('txtcurrpct'), amt: q('txtcurramt'), hpct: q('hdncurrinvpct'), hamt: q('hdncurramt') };
+}
+function fp_PhaseCurrPct(poEl) {
+    var r = fp_PhaseRowInputs(poEl), budget = parseFloat(poEl.getAttribute('data-budget')) || 0, pct = parseFloat(poEl.value) || 0;
+    r.hpct.value = pct / 100; r.amt.value = r.hamt.value = (budget * pct / 100).toFixed(2);
+}
+function fp_PhaseCurrAmt(poEl) {
+    var r = fp_PhaseRowInputs(poEl), budget = parseFloat(r.pct.getAttribute('data-budget')) || 0, amt = parseFloat(poEl.value) || 0;
+    r.hamt.value = amt; r.hpct.value = budget ? amt / budget : 0; r.pct.value = budget ? (amt * 100 / budget).toFixed(2) : '';
+}

@@ -95,6 +95,8 @@ Public Partial Class FolderList
         Dim strDirectory As String
         Dim arrSubDirectories() As String
         objTn.Text = strReportDir
+        ' the value path joins node values with "/": the root "/" of a Unix disk adds none of its own
+        If Path.DirectorySeparatorChar = "/"c Then objTn.Value = strReportDir.TrimEnd("/"c)
         If strReportDir = Session("pRootFolder") Then
         Else
             objTn.Collapse()

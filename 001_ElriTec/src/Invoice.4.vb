@@ -50,7 +50,7 @@ Partial Public Class Invoice
     ''' </summary>
     Public Shared Function gf_GetProjBudDetails() As DataTable
         Dim dt As New DataTable
-        Dim strSel As String = "SELECT SUM(ISNULL(budget_percent,0)) As BudPer, SUM(ISNULL(invoice_bill_percent, 0)) As InvBillPer, SUM(ISNULL(clc_invoiced_percent,0)) "
+        Dim strSel As String = "SELECT SUM(ISNULL(budget_percent,0)) As BudPer, SUM(ISNULL(project_phase.invoice_bill_percent, 0)) As InvBillPer, SUM(ISNULL(clc_invoiced_percent,0)) "
         strSel &= "As PrevInvdAmt, SUM(ISNULL(budget_fees_fixed, 0)) As ssTotalBudFee, MAX(ISNULL(user_total_budget_fees, 0)) As TotalBudFee, MAX(flag_set_budget_by_percent) "
         strSel &= "As BudByPerc FROM project_phase INNER JOIN project ON "
         strSel += "project_phase.project_id = project.project_id WHERE project_phase.ol_client_id = " & HttpContext.Current.Session.Item("gs_ol_client")

@@ -1346,7 +1346,7 @@ Partial Public Class Project_Documents
 
 
             lsParentID = Document.gf_GetIdFromPath(tvDocuments.SelectedNode.Value.Split("^")(2), "")
-            lsNewFolderPath = lsNewFolderPath.Replace("/", "\")
+            lsNewFolderPath = TimeLockRegLic.ff_LocalPath(lsNewFolderPath.Replace("/", "\"))
 
             Dim lsDocTitle As String = lsNewFolderPath.Substring(lsNewFolderPath.LastIndexOf("/") + 1, lsNewFolderPath.Length - lsNewFolderPath.LastIndexOf("/") - 1)
             Dim lsFiletype As String = lsDocTitle.Substring(lsDocTitle.LastIndexOf(".") + 1, lsDocTitle.Length - lsDocTitle.LastIndexOf(".") - 1)

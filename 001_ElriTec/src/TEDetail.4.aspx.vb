@@ -635,7 +635,7 @@ Partial Public Class TEDetail
                     Dim FileName_TEDoc As String = uploadName
                     Dim strExtention As String = FileName_TEDoc.Substring(FileName_TEDoc.LastIndexOf(".") + 1)
 
-                    DocMainPath = DocMainPath.Replace("/", "\")
+                    DocMainPath = TimeLockRegLic.ff_LocalPath(DocMainPath.Replace("/", "\"))
                     Dim _count As Integer = 1
                     While File.Exists(DocMainPath & "/Expense_Receipts/" & FileName_TEDoc)
                         FileName_TEDoc = Left(uploadName, uploadName.Length - 5) & _count.ToString() & "." & strExtention

@@ -16,7 +16,7 @@
             <asp:ImageButton ID="btnGo" runat="server" AlternateText="Go" ToolTip="Go" />
             <asp:LinkButton ID="LinkButton1" runat="server" Text="Close" OnClientClick="window.close(); return false;" />
         </div>
-        <asp:TreeView ID="tv" runat="server" ShowLines="true" ExpandDepth="1" />
+        <asp:TreeView ID="tv" runat="server" ShowLines="true" ExpandDepth="1" PopulateNodesFromClient="false" />
     </form>
 </body>
 </html>

@@ -25,21 +25,37 @@ Public Class AOAjaxTests
         End If
     End Sub
 
-    ' A request from a browser on a PC (the e-mail calls read the user agent).
+    ' A request from a browser on a PC (the e-mail calls read the user agent), or an upload from the
+    ' sync utility: a POST with a file body and the header naming it.
     Private Class lc_BrowserRequest
         Inherits Web.Hosting.SimpleWorkerRequest
+        Public Header() As String, Body() As Byte
         Public Sub New(ByVal pQuery As String, ByVal pOut As IO.TextWriter)
             MyBase.New("Main/AOAjax.ashx", pQuery, pOut)
         End Sub
         Public Overrides Function GetKnownRequestHeader(ByVal pIndex As Integer) As String
-            Return If(pIndex = HeaderUserAgent, "Mozilla/5.0 (Windows NT 10.0)", MyBase.GetKnownRequestHeader(pIndex))
+            If pIndex = HeaderUserAgent Then Return "Mozilla/5.0 (Windows NT 10.0)"
+            If pIndex = HeaderContentLength AndAlso Body IsNot Nothing Then Return CStr(Body.Length)
+            Return MyBase.GetKnownRequestHeader(pIndex)
+        End Function
+        Public Overrides Function GetUnknownRequestHeaders() As String()()
+            Return If(Header Is Nothing, MyBase.GetUnknownRequestHeaders(), New String()() {Header})
+        End Function
+        Public Overrides Function GetHttpVerbName() As String
+            Return If(Body Is Nothing, "GET", "POST")
+        End Function
+        Public Overrides Function GetPreloadedEntityBody() As Byte()
+            Return Body
+        End Function
+        Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
+            Return Body IsNot Nothing
         End Function
     End Class
 
     ' One AOAjax.ashx request in the current session; gives what the handler wrote.
-    Private Function fp_Ajax(ByVal pQuery As String, Optional ByVal pFromBrowser As Boolean = False) As String
+    Private Function fp_Ajax(ByVal pQuery As String, Optional ByVal pFromBrowser As Boolean = False, Optional ByVal pHeader() As String = Nothing, Optional ByVal pBody() As Byte = Nothing) As String
         Dim lo_Out As New IO.StringWriter()
-        Dim lo_Context As Web.HttpContext = If(pFromBrowser, New Web.HttpContext(New lc_BrowserRequest(pQuery, lo_Out)), _
+        Dim lo_Context As Web.HttpContext = If(pFromBrowser, New Web.HttpContext(New lc_BrowserRequest(pQuery, lo_Out) With {.Header = pHeader, .Body = pBody}), _
             New Web.HttpContext(New Web.HttpRequest("AOAjax.ashx", "http://127.0.0.1/Main/AOAjax.ashx", pQuery), New Web.HttpResponse(lo_Out)))
         Dim lo_Previous = Web.HttpContext.Current
         Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(lo_Previous))
@@ -138,6 +154,24 @@ Public Class AOAjaxTests
     Public Sub EmailCreation_SavesTheEmailForTheContact()
         Dim ls_Id As String = fp_Ajax("CustomCall=EmailCreation&contactid=&Projectid=&MailType=NEW&oldMailID=&mailTo=ann@example.com", True).Trim(""""c)
         Assert.Equal("ann@example.com", fp_Scalar("SELECT email_to FROM email WHERE email_id = '" & ls_Id & "';"))
+    End Sub
+
+    <Fact>
+    Public Sub EmailAttachment_UploadIsStoredWithTheContactsDocuments()
+        Dim ls_Root As String = IO.Path.Combine(IO.Path.GetTempPath(), f_Db.Name)
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE preferences SET doc_link_path_win = '" & ls_Root & "';")
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Contacts&SyncApp=Apple&MERFileString=" & fp_Mer(35, fp_Contact("MAC-20", "Dora", "Dune", "Salem", "dora@example.com")))
+        ' An e-mail from the contact, with one attachment, comes from the Mac; its file follows.
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Emails&SyncApp=Apple&MERFileString=" & fp_Mer(19, New Dictionary(Of Integer, String) From _
+                {{0, "0"}, {1, "MAC-M-20"}, {2, "03/19/2026"}, {3, "09:00:00 AM"}, {6, "plan.pdf"}, {7, "enc-1"}, {11, "Plan attached"}, {14, "dora@example.com"}, {15, "03/19/2026 9:00:00 AM"}, {16, "Site plan"}, {17, "office@example.com"}}), True)
+        Dim ls_Email As String = fp_Scalar("SELECT email_id FROM user_sync_email WHERE sync_id_apple = 'MAC-M-20';")
+        Dim ls_Contact As String = fp_Scalar("SELECT contact_id FROM user_sync_contact WHERE sync_id_apple = 'MAC-20';")
+
+        fp_Ajax("CustomCall=HandleUploadedEamilAttachment", True, New String() {"Email_ID", "EmailID_" & ls_Email & "^plan.pdf"}, Text.Encoding.ASCII.GetBytes("PDF-1"))
+
+        Dim ls_File As String = IO.Path.Combine(ls_Root, "Storage", "Contact Docs", "C" & ls_Contact, "EmailAttachments", "EmailID_" & ls_Email, "plan.pdf")
+        Assert.Equal("PDF-1", IO.File.ReadAllText(ls_File))
+        IO.Directory.Delete(ls_Root, True)
     End Sub
 
     <Fact>

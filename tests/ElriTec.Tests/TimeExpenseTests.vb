@@ -1,7 +1,7 @@
 ' The Time & Expense jobs through the slip data class (Time_Expense) and the rules the T&E pages
 ' share: entering time and expense slips, editing, duplicating and deleting a slip, the
 ' approval a project asks for, and the slip list (TEList). They run against the SQL Server
-' stand-in on 127.0.0.1,1433, in a company database the fixture makes from the schema script.
+' stand-in, in a company file made as the admin pages make it (CompanyDatabase).
 Public Class TimeExpenseTests
     Implements IClassFixture(Of TimeExpenseDatabase)
 
@@ -9,16 +9,7 @@ Public Class TimeExpenseTests
 
     Public Sub New(ByVal pDb As TimeExpenseDatabase)
         f_Db = pDb
-        Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("TimeAndExpense.aspx", "http://127.0.0.1/TimeExpense/TimeAndExpense.aspx", ""), New Web.HttpResponse(New IO.StringWriter()))
-        Dim lo_Container As New Web.SessionState.HttpSessionStateContainer(Guid.NewGuid.ToString("N"), New Web.SessionState.SessionStateItemCollection(), _
-            New Web.HttpStaticObjectsCollection(), 20, True, Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False)
-        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, lo_Container)
-        Web.HttpContext.Current = lo_Context
-        lo_Context.Session("cnGlobal") = f_Db.Connection
-        lo_Context.Session("gs_ConnectString") = f_Db.ConnectionString
-        lo_Context.Session("gs_ol_client") = 1
-        lo_Context.Session("gs_user_id") = TimeExpenseDatabase.EmployeeA
-        lo_Context.Session("IMAGE_PATH") = "../AO_Images/"
+        f_Db.NewSession(TimeExpenseDatabase.EmployeeA)("IMAGE_PATH") = "../AO_Images/"
     End Sub
 
     ' A time slip as the weekly card's save (Time1.btnNew) fills it: the fields it sets, listed in ParamList.
@@ -159,11 +150,11 @@ Public Class TimeExpenseTests
 
 End Class
 
-' A new company database on the SQL Server stand-in, made from the schema script, with two
-' employees on one project that asks for slip approval, a phase, a job code with a rate and one
-' without (its slips take the member's rate), and an expense account code.
+' The company file of CompanyDatabase with two employees on one project that asks for slip
+' approval, a phase, a job code with a rate and one without (its slips take the member's rate),
+' and an expense account code.
 Public Class TimeExpenseDatabase
-    Implements IDisposable
+    Inherits CompanyDatabase
 
     Public Const EmployeeA As String = "0000e001-0000-0000-0000-000000000000"
     Public Const EmployeeB As String = "0000e002-0000-0000-0000-000000000000"
@@ -172,51 +163,26 @@ Public Class TimeExpenseDatabase
     Public Const JobCodeWithRate As String = "0000c101-0000-0000-0000-000000000000"
     Public Const JobCodeWithoutRate As String = "0000c102-0000-0000-0000-000000000000"
     Public Const Travel As String = "0000d001-0000-0000-0000-000000000000"
-    Public ReadOnly Connection As SqlClient.SqlConnection
-    Public ReadOnly ConnectionString As String
-    Private Const fc_Server As String = "Data Source=127.0.0.1,1433;User ID=sa;Password=sa;Encrypt=false;"
 
     Public Sub New()
-        Dim ls_Name As String = "TimeExpenseTests_" & Guid.NewGuid.ToString("N")
-        Using lo_Master As New SqlClient.SqlConnection(fc_Server & "Initial Catalog=master;")
-            lo_Master.Open()
-            fp_Execute(lo_Master, "CREATE DATABASE [" & ls_Name & "];")
-        End Using
-        ConnectionString = fc_Server & "Initial Catalog=" & ls_Name & ";"
-        Connection = New SqlClient.SqlConnection(ConnectionString)
-        Connection.Open()
-
-        Dim ls_Dir As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until IO.Directory.Exists(IO.Path.Combine(ls_Dir, "003_ElriTecAdmin"))
-            ls_Dir = IO.Path.GetDirectoryName(ls_Dir.TrimEnd(IO.Path.DirectorySeparatorChar))
-        Loop
-        Dim ls_Script As String = IO.File.ReadAllText(IO.Path.Combine(ls_Dir, "003_ElriTecAdmin", "site", "Database_SQLScripts", "AO2014_CreateTables.sql"))
-        For Each ls_Batch As String In Text.RegularExpressions.Regex.Split(ls_Script, "^\s*GO\s*$", Text.RegularExpressions.RegexOptions.Multiline Or Text.RegularExpressions.RegexOptions.IgnoreCase)
-            If ls_Batch.Trim <> "" Then fp_Execute(Connection, ls_Batch)
-        Next
-
-        fp_Execute(Connection, "INSERT INTO user_table (user_id, user_logon, clc_user_name, initials, status, is_deleted, ol_client_id, user_hr_id) VALUES " & _
-                               "('" & EmployeeA & "', 'Ann', 'Ann Architect', 'AA', 'Active', 0, 1, '" & EmployeeA & "'), " & _
-                               "('" & EmployeeB & "', 'Bob', 'Bob Builder', 'BB', 'Active', 0, 1, '" & EmployeeB & "');")
-        fp_Execute(Connection, "INSERT INTO user_hr (user_hr_id, user_id, cost_rate, ol_client_id) VALUES ('" & EmployeeA & "', '" & EmployeeA & "', 40, 1), ('" & EmployeeB & "', '" & EmployeeB & "', 30, 1);")
-        fp_Execute(Connection, "INSERT INTO project (project_id, project_name, project_number, flag_slip_approval, ol_client_id) VALUES ('" & Project & "', 'Harbor View', 'P-001', 1, 1);")
-        fp_Execute(Connection, "INSERT INTO project_member (project_member_id, project_id, user_id, bill_rate, member_role, ol_client_id) VALUES " & _
-                               "('0000a001-0000-0000-0000-000000000000', '" & Project & "', '" & EmployeeA & "', 100, 'Architect', 1), " & _
-                               "('0000a002-0000-0000-0000-000000000000', '" & Project & "', '" & EmployeeB & "', 90, 'Drafter', 1);")
-        fp_Execute(Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id) VALUES ('" & Phase & "', '" & Project & "', 'Design', 1);")
-        fp_Execute(Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, bill_rate, flag_cap, ol_client_id) VALUES " & _
-                               "('" & JobCodeWithRate & "', '" & Project & "', 'Drafting', 120, 1, 1), ('" & JobCodeWithoutRate & "', '" & Project & "', 'Site visit', NULL, 0, 1);")
-        fp_Execute(Connection, "INSERT INTO account_code (account_code_id, account_type, code, name, mark_up, ol_client_id) VALUES ('" & Travel & "', 'Expense', 'Travel', 'Travel', 10, 1);")
+        fp_Execute("INSERT INTO user_table (user_id, user_logon, clc_user_name, initials, status, is_deleted, ol_client_id, user_hr_id) VALUES " & _
+                   "('" & EmployeeA & "', 'Ann', 'Ann Architect', 'AA', 'Active', 0, 1, '" & EmployeeA & "'), " & _
+                   "('" & EmployeeB & "', 'Bob', 'Bob Builder', 'BB', 'Active', 0, 1, '" & EmployeeB & "');")
+        fp_Execute("INSERT INTO user_hr (user_hr_id, user_id, cost_rate, ol_client_id) VALUES ('" & EmployeeA & "', '" & EmployeeA & "', 40, 1), ('" & EmployeeB & "', '" & EmployeeB & "', 30, 1);")
+        fp_Execute("INSERT INTO project (project_id, project_name, project_number, flag_slip_approval, ol_client_id) VALUES ('" & Project & "', 'Harbor View', 'P-001', 1, 1);")
+        fp_Execute("INSERT INTO project_member (project_member_id, project_id, user_id, bill_rate, member_role, ol_client_id) VALUES " & _
+                   "('0000a001-0000-0000-0000-000000000000', '" & Project & "', '" & EmployeeA & "', 100, 'Architect', 1), " & _
+                   "('0000a002-0000-0000-0000-000000000000', '" & Project & "', '" & EmployeeB & "', 90, 'Drafter', 1);")
+        fp_Execute("INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id) VALUES ('" & Phase & "', '" & Project & "', 'Design', 1);")
+        fp_Execute("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, bill_rate, flag_cap, ol_client_id) VALUES " & _
+                   "('" & JobCodeWithRate & "', '" & Project & "', 'Drafting', 120, 1, 1), ('" & JobCodeWithoutRate & "', '" & Project & "', 'Site visit', NULL, 0, 1);")
+        fp_Execute("INSERT INTO account_code (account_code_id, account_type, code, name, mark_up, ol_client_id) VALUES ('" & Travel & "', 'Expense', 'Travel', 'Travel', 10, 1);")
     End Sub
 
-    Private Shared Sub fp_Execute(ByVal pCn As SqlClient.SqlConnection, ByVal pSQL As String)
-        Using lo_Cmd As New SqlClient.SqlCommand(pSQL, pCn)
+    Private Sub fp_Execute(ByVal pSQL As String)
+        Using lo_Cmd As New SqlClient.SqlCommand(pSQL, Connection)
             lo_Cmd.ExecuteNonQuery()
         End Using
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Connection.Close()
     End Sub
 
 End Class

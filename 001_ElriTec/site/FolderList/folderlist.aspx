@@ -15,7 +15,7 @@
             <asp:ImageButton ID="btnGo" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Go" ToolTip="Go" Width="16" />
             <asp:LinkButton ID="LinkButton1" runat="server" Text="Close" OnClientClick="window.close(); return false;" />
         </div>
-        <asp:TreeView ID="tv" runat="server" ShowLines="true" ExpandDepth="1" />
+        <asp:TreeView ID="tv" runat="server" ShowLines="true" ExpandDepth="1" PopulateNodesFromClient="false" />
     </form>
 </body>
 </html>

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectAddNewProject.aspx.vb" Inherits="ElriTec.ProjectAddNewProject" %>
+<%@ Page Language="vb" AutoEventWireup="false" EnableEventValidation="false" CodeBehind="ProjectAddNewProject.aspx.vb" Inherits="ElriTec.ProjectAddNewProject" %>
 <%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>

@@ -314,7 +314,7 @@
         <asp:HiddenField ID="hdnContactSortOrderFirst" runat="server" />
         <asp:HiddenField ID="hdnContactSortOrderSecond" runat="server" />
         <asp:HiddenField ID="hdnAOMode" runat="server" />
-        <asp:FileUpload ID="uploadPhoto" runat="server" />
+        <asp:FileUpload ID="uploadPhoto" runat="server" /> <input type="button" value="Upload photo" onclick="__doPostBack('ProjectPhoto', '');" />
     </form>
 </body>
 </html>

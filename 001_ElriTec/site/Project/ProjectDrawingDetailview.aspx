@@ -1,0 +1,1 @@
+ProjectDrawingDetailView.aspx

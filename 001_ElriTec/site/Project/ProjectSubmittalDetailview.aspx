@@ -1,0 +1,1 @@
+ProjectSubmittalDetailView.aspx
