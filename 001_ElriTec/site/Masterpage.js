@@ -1373,3 +1373,50 @@ function fp_PhaseCurrAmt(poEl) {
     var r = fp_PhaseRowInputs(poEl), budget = parseFloat(r.pct.getAttribute('data-budget')) || 0, amt = parseFloat(poEl.value) || 0;
     r.hamt.value = amt; r.hpct.value = budget ? amt / budget : 0; r.pct.value = budget ? (amt * 100 / budget).toFixed(2) : '';
 }
+
+// Opens a document the server keeps on its (the self-hosted office's) disk or network share: the slip's receipt.
+function fp_LaunchDoc(psPath) {
+    var p = String(psPath || '').replace(/\\/g, '/');
+    if (p) window.open(p.indexOf('//') == 0 ? 'file:' + p : 'file:///' + p.replace(/^\/+/, ''), '_blank');
+}
+// Project slips (ProjectSlips.aspx): time or expense grids; the slip list below shows the choice.
+function fp_SlipType(psType) {
+    var t = document.getElementById('divTime'), x = document.getElementById('divExpense'), h = document.getElementById('hdnSliptype');
+    if (!t || !x) return;
+    t.style.display = psType == 'E' ? 'none' : ''; x.style.display = psType == 'E' ? '' : 'none';
+    if (h && h.value != psType) { h.value = psType; RefreshbottomGrid(); }
+}
+// Project checklists (ProjectCheckLists.aspx): a phase's tasks in the lower frame.
+function fp_SelectPhase(psPhaseId, psName) {
+    document.getElementById('hdnSelectedPhaseId').value = psPhaseId;
+    var f = document.getElementById('ifBottom');
+    if (f) f.src = 'ProjectCheckListsFilters.aspx?pid=' + encodeURIComponent(psPhaseId) + '&phase_name=' + encodeURIComponent(psName || '');
+}
+function fp_GridFirstLoad() { var h = document.getElementById('hdnSelectedPhaseId'); if (h && h.value) fp_SelectPhase(h.value, ''); }
+// Checklist tasks: clicking a status toggles Pending/Completed into the row's hdnStatus (saved by Save/Done).
+function fp_ToggleTaskStatus(poLabel) {
+    var s = (poLabel.innerText || poLabel.textContent) == 'Completed' ? 'Pending' : 'Completed';
+    poLabel.innerHTML = s;
+    var h = poLabel.id.indexOf('txtStatus') >= 0 ? document.getElementById(poLabel.id.replace('txtStatus', 'hdnStatus')) : document.getElementById('hdnStatus');
+    if (h) h.value = s;
+    var c = document.getElementById('hdnlabelChgd');
+    if (c) c.value = 'true';
+}
+// New main task ('0') needs a task type; a sub task ('1') needs the selected task.
+function fp_ValidateNewTask(psSub) {
+    var t = document.getElementById('cmbType');
+    if (t && !t.value) { alert('Please choose a task type first.'); return false; }
+    if (psSub == '1' && !document.getElementById('hdnSelectedTaskId').value) { alert('Please select the main task first.'); return false; }
+    return true;
+}
+function fp_CheckTaskLimits() {
+    if ((document.getElementById('hdnSubLimit') || {}).value == '1') alert('A task can have no more than three levels of sub tasks.');
+    if ((document.getElementById('hdnUsedinTE') || {}).value == '1') alert('This task has time slips: it cannot get sub tasks.');
+}
+// Submittal popup: a system status in the history is not deleted; the history keeps its first status.
+function check_issystemStatus() { return true; }
+function SecurityStatus() { ShowSecurityMessage('Change Submittal Status', 'Submittal'); }
+function fp_restorelinks() { }
+function fp_RestoreNewState() { }
+// A popup whose record is deleted: close it and refresh its opener.
+function _RefreshParent() { try { window.opener.refreshPage(''); } catch (e) { } window.close(); }

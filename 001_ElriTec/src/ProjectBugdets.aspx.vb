@@ -255,9 +255,9 @@ Public Class ProjectBugdets
             oPhase = New project_phase
             oPhase.project_phase_id = New System.Guid(CType(oGridRow.FindControl("pid"), HiddenField).Value.ToString)
 
-            oPhase.flag_hourly_fee = IIf(CType(oGridRow.FindControl("chkhourlyfeeflag"), CheckBox).Checked = False, 0, 1)
-            oPhase.flag_hourly_cap = IIf(CType(oGridRow.FindControl("chkflaghourlycap"), CheckBox).Checked = False, 0, 1)
-            oPhase.flag_active = IIf(CType(oGridRow.FindControl("chkflag_active"), CheckBox).Checked = False, 0, 1)
+            oPhase.flag_hourly_fee = CShort(IIf(CType(oGridRow.FindControl("chkhourlyfeeflag"), CheckBox).Checked = False, 0, 1))
+            oPhase.flag_hourly_cap = CShort(IIf(CType(oGridRow.FindControl("chkflaghourlycap"), CheckBox).Checked = False, 0, 1))
+            oPhase.flag_active = CShort(IIf(CType(oGridRow.FindControl("chkflag_active"), CheckBox).Checked = False, 0, 1))
 
             If CType(oGridRow.FindControl("hiddenbugdetpercent"), HiddenField).Value = Nothing OrElse CType(oGridRow.FindControl("hiddenbugdetpercent"), HiddenField).Value = String.Empty Then
                 oPhase.budget_percent = 0
@@ -435,8 +435,8 @@ Public Class ProjectBugdets
             oBillingJobCode = New project_job_code
             oBillingJobCode.project_job_code_id = New System.Guid(CType(oGrid.FindControl("pjcid"), HiddenField).Value.ToString)
 
-            oBillingJobCode.flag_cap = IIf(CType(oGrid.FindControl("chkflagcap"), CheckBox).Checked = False, 0, 1)
-            oBillingJobCode.flag_active = IIf(CType(oGrid.FindControl("chkflag_active"), CheckBox).Checked = False, 0, 1)
+            oBillingJobCode.flag_cap = CShort(IIf(CType(oGrid.FindControl("chkflagcap"), CheckBox).Checked = False, 0, 1))
+            oBillingJobCode.flag_active = CShort(IIf(CType(oGrid.FindControl("chkflag_active"), CheckBox).Checked = False, 0, 1))
 
             If IsNumeric(CType(oGrid.FindControl("hiddenbudgethours"), HiddenField).Value) Then
                 oBillingJobCode.budget_hours = CType(oGrid.FindControl("hiddenbudgethours"), HiddenField).Value

@@ -159,7 +159,7 @@ Public Class ProjectCheckListsFilters
         End Try
     End Sub
 
-    Protected Sub gridCheckListBottom_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridCheckListBottom.PageIndexChanged
+    Protected Sub gridCheckListBottom_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles gridCheckListBottom.PageIndexChanging
         gridCheckListBottom.PageIndex = e.NewPageIndex
         fp_bindGridCheckListsBottom()
     End Sub

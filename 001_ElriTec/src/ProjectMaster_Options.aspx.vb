@@ -191,13 +191,13 @@ Partial Public Class ProjectOptions
                 lp_projbill.adjustment_type = CShort(hourlySlpAdjLst.SelectedValue)
                 lp_projbill.adjustment_by = CShort(hourlyAdjbyLst.SelectedValue)
                 lp_projbill.adjustment_apply_to = CShort(hourlyApplytoLst.SelectedValue)
-                lp_projbill.adjustment_amount = IIf(IsNumeric(hourlyAdjTxb.Text.Trim), hourlyAdjTxb.Text.Trim, 0)
+                lp_projbill.adjustment_amount = CDbl(IIf(IsNumeric(hourlyAdjTxb.Text.Trim), hourlyAdjTxb.Text.Trim, 0))
                 lp_projbill.adjustment_description = hourlyAdjDescTxb.Text
             Case "Stipulated Sum"
                 lp_projbill.adjustment_by = CShort(ssAdjbyLst.SelectedValue)
                 lp_projbill.adjustment_apply_to = CShort(ssApplytoLst.SelectedValue)
                 If IsNumeric(ssAdjTxb.Text.Trim) Then
-                    lp_projbill.adjustment_amount = IIf(IsNumeric(ssAdjTxb.Text.Trim), ssAdjTxb.Text.Trim, 0)
+                    lp_projbill.adjustment_amount = CDbl(IIf(IsNumeric(ssAdjTxb.Text.Trim), ssAdjTxb.Text.Trim, 0))
                 Else
                     lp_projbill.adjustment_amount = 0
                 End If
@@ -208,11 +208,11 @@ Partial Public Class ProjectOptions
                 lp_projbill.adjustment_by = CShort(modAdjbyLst.SelectedValue)
                 lp_projbill.adjustment_type = CShort(modAdjLst.SelectedValue)
                 lp_projbill.adjustment_apply_to = CShort(modApplytoLst.SelectedValue)
-                lp_projbill.hourly_cap_amount = IIf(IsNumeric(modAmountTxb.Text.Trim), modAmountTxb.Text.Trim, 0)
+                lp_projbill.hourly_cap_amount = CDbl(IIf(IsNumeric(modAmountTxb.Text.Trim), modAmountTxb.Text.Trim, 0))
                 lp_projbill.adjustment_description = modAdjDescTxb.Text
                 lp_projbill.flag_cap = modcapChk.Checked * -1
                 lp_projbill.dsedpe_type = modLst.SelectedValue
-                lp_projbill.dsedpe_rate = IIf(IsNumeric(modrateTxb.Text.Trim), modrateTxb.Text.Trim, 0)
+                lp_projbill.dsedpe_rate = CDbl(IIf(IsNumeric(modrateTxb.Text.Trim), modrateTxb.Text.Trim, 0))
 
                 If IsNumeric(modAdjVal.Text.Trim) Then
                     lp_projbill.adjustment_amount = modAdjVal.Text.Trim
@@ -223,7 +223,7 @@ Partial Public Class ProjectOptions
                 lp_projbill.adjustment_by = CShort(pocAdjbyLst.SelectedValue)
                 lp_projbill.adjustment_type = CShort(pocAdjLst.SelectedValue)
                 lp_projbill.adjustment_apply_to = CShort(pocApplyLst.SelectedValue)
-                lp_projbill.adjustment_amount = IIf(IsNumeric(pocAdjTxb.Text.Trim), pocAdjTxb.Text.Trim, 0)
+                lp_projbill.adjustment_amount = CDbl(IIf(IsNumeric(pocAdjTxb.Text.Trim), pocAdjTxb.Text.Trim, 0))
                 lp_projbill.adjustment_description = pocDescTxb.Text
                 strpmarkup = pocPercentTxb.Text.Replace("%", "").Trim
                 ' The percent is stored as a fraction, so "12.5%" becomes 0.125.
@@ -241,11 +241,11 @@ Partial Public Class ProjectOptions
                 lp_projbill.adjustment_by = CShort(unitcostAdjbyLst.SelectedValue)
                 lp_projbill.adjustment_type = CShort(ucAdjLst.SelectedValue)
                 lp_projbill.adjustment_apply_to = CShort(unitcostApplyLst.SelectedValue)
-                lp_projbill.adjustment_amount = IIf(IsNumeric(unitcostAdjTxt.Text.Trim), unitcostAdjTxt.Text.Trim, 0)
+                lp_projbill.adjustment_amount = CDbl(IIf(IsNumeric(unitcostAdjTxt.Text.Trim), unitcostAdjTxt.Text.Trim, 0))
                 lp_projbill.adjustment_description = unitcostDescTxt.Text
                 lp_projbill.unit_cost_units = unitcostsizeLst.SelectedItem.ToString
-                lp_projbill.unit_cost_rate = IIf(IsNumeric(unitcostrateTxb.Text.Trim), unitcostrateTxb.Text.Trim, 0)
-                lp_projbill.unit_cost_size = IIf(IsNumeric(unitcostsizeTxb.Text.Trim), unitcostsizeTxb.Text.Trim, 0)
+                lp_projbill.unit_cost_rate = CDbl(IIf(IsNumeric(unitcostrateTxb.Text.Trim), unitcostrateTxb.Text.Trim, 0))
+                lp_projbill.unit_cost_size = CDbl(IIf(IsNumeric(unitcostsizeTxb.Text.Trim), unitcostsizeTxb.Text.Trim, 0))
                 If IsNumeric(AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(hdnUCAmt.Value)) Then
                     lvBudgetFees = AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(hdnUCAmt.Value)
                 End If

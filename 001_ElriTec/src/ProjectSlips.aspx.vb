@@ -247,7 +247,7 @@ Public Class ProjectSlips
         End If
     End Sub
 
-    Private Sub gridEmployee_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridEmployee.PageIndexChanged
+    Private Sub gridEmployee_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles gridEmployee.PageIndexChanging
         gridEmployee.PageIndex = e.NewPageIndex
         bindGridEmployee()
 
@@ -255,7 +255,7 @@ Public Class ProjectSlips
         ' the new selection.
         ScriptManager.RegisterStartupScript(Me, Me.GetType(), "go", "RefreshbottomGrid()", True)
     End Sub
-    Private Sub gridHours_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridHours.PageIndexChanged
+    Private Sub gridHours_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles gridHours.PageIndexChanging
         gridHours.PageIndex = e.NewPageIndex
         bindGridHours()
         ScriptManager.RegisterStartupScript(Me, Me.GetType(), "go", "RefreshbottomGrid()", True)
@@ -292,7 +292,7 @@ Public Class ProjectSlips
             CType(e.Row.FindControl("lblTETotal"), Label).Style.Add("display", "none")
         End If
     End Sub
-    Private Sub gridphaseexpense_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridphaseexpense.PageIndexChanged
+    Private Sub gridphaseexpense_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles gridphaseexpense.PageIndexChanging
         gridphaseexpense.PageIndex = e.NewPageIndex
         bindGridHours()
     End Sub
@@ -303,7 +303,7 @@ Public Class ProjectSlips
         ScriptManager.RegisterStartupScript(Me, Me.GetType(), "go", "RefreshbottomGrid()", True)
     End Sub
 
-    Protected Sub gridexpense_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridexpense.PageIndexChanged
+    Protected Sub gridexpense_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles gridexpense.PageIndexChanging
         gridexpense.PageIndex = e.NewPageIndex
         bindGridExpense()
     End Sub

@@ -351,7 +351,7 @@ Partial Public Class TEDetail
         Document.gf_DownloadFile(Response, _filePath)
       Else
         ClientScript.RegisterStartupScript(Page.[GetType](), "OpenDoc", _
-     "<script>fp_LaunchDoc(" & _filePath & ");</script>")
+     "<script>fp_LaunchDoc('" & HttpUtility.JavaScriptStringEncode(_filePath) & "');</script>")
       End If
     Catch ex As Exception
 

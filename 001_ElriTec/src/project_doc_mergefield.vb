@@ -244,7 +244,7 @@ Public Class project_doc_mergefield
 
             ' The file is rewritten only after every replacement has succeeded in memory, so an
             ' exception before this point leaves the template as it was.
-            WriteStream = New FileStream(strFilePath, FileMode.Open, FileAccess.ReadWrite)
+            WriteStream = New FileStream(strFilePath, FileMode.Create, FileAccess.ReadWrite)
             outfile = New StreamWriter(WriteStream)
             outfile.WriteLine(strOutput)
             outfile.Flush()

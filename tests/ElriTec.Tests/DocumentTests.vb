@@ -1,0 +1,107 @@
+' The Documents module's data and file work (Document.vb, Linker's document_contact, project_doc_mergefield)
+' on a new company file (CompanyDatabase) with the administrator's session open; the document folders
+' (preferences.doc_link_path_win, doc_storage_path_win) in a temporary folder on this machine's disk.
+Public Class DocumentTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private ReadOnly f_Db As CompanyDatabase
+    Private ReadOnly f_Root As String = IO.Path.Combine(IO.Path.GetTempPath(), "ElriTecDocs_" & Guid.NewGuid.ToString("N"))
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+    End Sub
+
+    Private Function fp_Scalar(ByVal pSQL As String) As String
+        Return gf_ExecuteQueryScalar(pSQL, f_Db.Connection) & ""
+    End Function
+
+    ' A session on the company file whose document folders are under f_Root, and a project (Session("pid")).
+    Private Function fp_Project(ByVal pNumber As String, ByVal pName As String) As Guid
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE preferences SET doc_link_path_win = '" & f_Root & "', doc_storage_path_win = '" & f_Root & "\Templates', project_document_prefix = '<3> <2>';")
+        Dim lo_Id As Guid = Guid.NewGuid()
+        Dim lo_Client As Guid = Guid.NewGuid()
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES ('" & lo_Client.ToString & "', '" & pName & " Client', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO address (address_id, contact_id, tab_number, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & lo_Client.ToString & "', 1, 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, folder, contact_id, ol_client_id) VALUES ('" & lo_Id.ToString & "', '" & pNumber & "', '" & pName & "', '" & pNumber & "', '" & lo_Client.ToString & "', 1);")
+        Web.HttpContext.Current.Session("pid") = lo_Id.ToString
+        Web.HttpContext.Current.Session("pnum") = pNumber
+        Web.HttpContext.Current.Session("pname") = pName
+        Return lo_Id
+    End Function
+
+    ' The page gf_SaveDocument reads the session from (Mono's Page constructor needs a hosted runtime).
+    Private Function fp_Page() As Web.UI.Page
+        Return CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Web.UI.Page)), Web.UI.Page)
+    End Function
+
+    ' Upload into a folder made in the project: the project's folder is on disk under the link path, the
+    ' folder's row holds the file's row as its child, and both are linked to the project.
+    <Fact>
+    Public Sub UploadIntoNewProjectFolder()
+        Dim lo_Project As Guid = fp_Project("D-1", "Depot")
+        Dim ls_ProjectPath As String = Document.DocumentPath(lo_Project, 0)
+        Assert.Equal(IO.Path.Combine(f_Root, "Storage", "Project Docs", "D-1") & IO.Path.DirectorySeparatorChar, ls_ProjectPath)
+
+        Dim ls_Folder As String = ls_ProjectPath & "Drawings"
+        Document.gf_Create_Directory(ls_Folder)
+        Dim lo_Page As Web.UI.Page = fp_Page()
+        Dim lo_FolderId As Guid = Document.gf_SaveDocument(lo_Page, "Drawings", ls_Folder, ls_ProjectPath, "Folder")
+        Dim ls_File As String = IO.Path.Combine(ls_Folder, "plan.txt")
+        IO.File.WriteAllText(ls_File, "ground floor")
+        Dim lo_FileId As Guid = Document.gf_SaveDocument(lo_Page, "plan.txt", ls_File, ls_Folder, "File")
+
+        Assert.True(IO.Directory.Exists(ls_Folder))
+        Assert.Equal(lo_FolderId.ToString, fp_Scalar("SELECT parent_id FROM document WHERE document_id = '" & lo_FileId.ToString & "'").ToLower)
+        Assert.Equal("1", fp_Scalar("SELECT is_folder FROM document WHERE document_id = '" & lo_FolderId.ToString & "'"))
+        Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM document_project WHERE project_id = '" & lo_Project.ToString & "'"))
+        Assert.Equal(lo_FileId.ToString, Document.gf_GetIdFromPath(ls_File, lo_Project.ToString).ToLower)
+        Assert.Equal(ls_File, Document.getdocFileUNCPath(lo_FileId.ToString, False, ""))
+    End Sub
+
+    ' Unlinking a document from one contact keeps its other contact and its project.
+    <Fact>
+    Public Sub UnlinkFromOneContactKeepsTheOthers()
+        Dim lo_Project As Guid = fp_Project("D-2", "Dock")
+        Dim ls_File As String = Document.DocumentPath(lo_Project, 0) & "letter.txt"
+        Document.gf_Create_Directory(IO.Path.GetDirectoryName(ls_File))
+        IO.File.WriteAllText(ls_File, "dear client")
+        Dim lo_Doc As Guid = Document.gf_SaveDocument(fp_Page(), "letter.txt", ls_File, Document.DocumentPath(lo_Project, 0), "File")
+        Dim lo_Contacts As Guid() = {Guid.NewGuid(), Guid.NewGuid()}
+        For Each lo_Contact As Guid In lo_Contacts
+            Dim lo_Link As New document_contact
+            lo_Link.document_contact_id = Guid.NewGuid()
+            lo_Link.document_id = lo_Doc
+            lo_Link.contact_id = lo_Contact
+            lo_Link.ol_client_id = 1
+            lo_Link.Insert_document_contact()
+        Next
+
+        Assert.True(Document.Delete_document_Link(lo_Doc, lo_Contacts(0), "CONTACT"))
+        Assert.False(Document.Delete_document_Link(lo_Doc, lo_Contacts(0), "CONTACT"))
+        Assert.Equal(lo_Contacts(1).ToString, fp_Scalar("SELECT contact_id FROM document_contact WHERE document_id = '" & lo_Doc.ToString & "'").ToLower)
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document_project WHERE document_id = '" & lo_Doc.ToString & "'"))
+        Assert.True(IO.File.Exists(ls_File))
+    End Sub
+
+    ' A new document from a template: its name takes the project prefix, and its merge fields the project's values.
+    <Fact>
+    Public Sub NewDocumentFromTemplateFillsMergeFields()
+        Dim lo_Project As Guid = fp_Project("D-3", "Dam")
+        Dim ls_Name As String = Document.getDocumentPrefix("Letter.rtf", "", "D-3^Dam", "")
+        Assert.Equal("D-3 Dam Letter.rtf", ls_Name)
+
+        Dim ls_File As String = Document.DocumentPath(lo_Project, 0) & ls_Name
+        Document.gf_Create_Directory(IO.Path.GetDirectoryName(ls_File))
+        IO.File.WriteAllText(ls_File, "{\rtf1 Project <<ProjectName>> (<<ProjectNumber>>)\par}")
+        Dim lo_Merge As New project_doc_mergefield
+        lo_Merge.pProjID = lo_Project.ToString
+        lo_Merge.pUserID = CompanyDatabase.AdminID
+
+        Assert.Equal(0S, lo_Merge.gf_ReplaceMergeFields(ls_File))
+        Dim ls_Text As String = IO.File.ReadAllText(ls_File)
+        Assert.Contains("Project Dam (D-3)", ls_Text)
+        Assert.DoesNotContain("<<", ls_Text)
+    End Sub
+
+End Class

@@ -1,0 +1,38 @@
+' The WCF service for remote time and expense (004). Its ValidateUser is the web login with its
+' licence gate (LoginTests); behind the gate the operations run on the token that
+' gf_OpenServiceSession hands out for a company database.
+Public Class RemoteEntryTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private ReadOnly f_Db As CompanyDatabase
+    Private ReadOnly f_Service As New AOEOWebService.AOOService
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+    End Sub
+
+    <Fact>
+    Public Sub TimeEntries_SavedWithATokenAreReadBack_AndAnUnknownTokenIsRefused()
+        f_Db.NewSession()
+        Dim ls_Project As String = Guid.NewGuid.ToString
+        Dim lo_Sql As New SQLNative
+        lo_Sql.AddParameter("@id", SqlDbType.UniqueIdentifier, New Guid(ls_Project))
+        lo_Sql.ExecuteSql("INSERT INTO project (project_id, project_name, ol_client_id) VALUES (@id, 'Library', 1);", True)
+        Dim ls_Token As String = AOEOWebService.AOOService.gf_OpenServiceSession(CompanyDatabase.AdminID, New AOEOWebService.AOEOOHostWebServices.AOEOConnection With {
+            .ServerName = CompanyDatabase.Server, .DatabaseName = f_Db.Name, .UserID = "sa", .Password = "sa"}).TokenID
+
+        Dim lo_Saved = f_Service.SaveTimeEntryData(ls_Token, "", New List(Of AOEOWebService.SaveTimeEntry) From {
+            New AOEOWebService.SaveTimeEntry With {.ProjectID = ls_Project, .SlipDate = "2026-12-01", .Hours = 2.5, .Description = "Site visit"},
+            New AOEOWebService.SaveTimeEntry With {.ProjectID = ls_Project, .SlipDate = "2026-12-02", .Hours = 4, .Description = "Drawings"}})
+        Assert.All(lo_Saved, Sub(s) Assert.True(s.Status, s.Message))
+
+        Dim lo_Read = f_Service.GetTimeEntry(ls_Token, "", "")
+        Assert.Equal({"Drawings", "Site visit"}, lo_Read.Select(Function(t) t.Description).ToArray)
+        Assert.Equal(6.5, lo_Read.Sum(Function(t) t.Hours))
+        Assert.Equal("Library", lo_Read(0).ProjectName)
+
+        Dim lo_Refused = Assert.Throws(Of AOEOWebService.AOOServiceException)(Function() f_Service.GetTimeEntry(Guid.NewGuid.ToString, "", ""))
+        Assert.Equal(Net.HttpStatusCode.Unauthorized, lo_Refused.StatusCode)
+    End Sub
+
+End Class
