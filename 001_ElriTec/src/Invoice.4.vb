@@ -123,7 +123,7 @@ Partial Public Class Invoice
                 objLineItem.invoice_bill_fees = dt.Rows(i).Item("invoice_bill_fees")
                 objLineItem.clc_invoiced_fees_remaining = dt.Rows(i).Item("clc_invoiced_fees_remaining")
                 objLineItem.node_expanded_for_billing = dt.Rows(i).Item("node_expanded_for_billing")
-                objLineItem.flag_show_on_invoice = dt.Rows(i).Item("flag_show_on_invoice")
+                objLineItem.flag_show_on_invoice = CInt(dt.Rows(i).Item("flag_show_on_invoice"))
                 If dt.Rows(i).Item("flag_hourly_fee") = 1 Or objinv.invoice_method = "Hourly Rate" Or objinv.invoice_method = "Multiple DSE/DPE" Then
                     sSQL = "SELECT ROUND(SUM(te.invoiced_amount),2) FROM time_expense te WHERE te.phase_id = '" & dt.Rows(i).Item("project_phase_id").ToString() & "' AND te.slip_type_id = 1 AND te.job_code_id IN (SELECT pj.project_job_code_id FROM project_job_code pj WHERE pj.project_id = '{" & objinv.project_id.ToString() & "}' AND pj.flag_cap = 1) AND te.invoice_id = '{" & objinv.invoice_id.ToString() & "}'"
                     hrAmt = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session.Item("cnGlobal")) ' sum all hourly amounts

@@ -348,6 +348,7 @@ Public Class pref_User_functions
         Dim cls_contact As Contact
         Dim cls_contact_field As Contact
         Dim dtTable As DataTable
+        Dim dtCheckBoxes As DataTable
         Dim dtAddress As DataTable
         Dim ds_dt As DataTable
         Dim dsData As DataTable
@@ -493,10 +494,10 @@ Public Class pref_User_functions
         ''to insert a CheckBoxDetails
 
         cls_contact_field = New Contact
-        dtTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), "SELECT vl_values_id,sort_order,description,0 AS is_selected FROM value_lists_values  WHERE vl_id= 20 ORDER BY description DESC ")
+        dtCheckBoxes = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), "SELECT vl_values_id,sort_order,description,0 AS is_selected FROM value_lists_values  WHERE vl_id= 20 ORDER BY description DESC ")
         Dim i As Integer
 
-        For i = 0 To dtTable.Rows.Count - 1
+        For i = 0 To dtCheckBoxes.Rows.Count - 1
 
             cls_contact_field.contact_check_box_id = System.Guid.NewGuid
             cls_contact_field.contact_id = cls_contact.contact_id
@@ -504,7 +505,7 @@ Public Class pref_User_functions
             cls_contact_field.is_visible = 1
             cls_contact_field.ol_client_id = HttpContext.Current.Session("gs_ol_client")
             cls_contact_field.sort_order = 1
-            cls_contact_field.vl_values_id = If(dtTable.Rows(i).Item("vl_values_id") Is Nothing, Guid.Empty, dtTable.Rows(i).Item("vl_values_id"))
+            cls_contact_field.vl_values_id = If(dtCheckBoxes.Rows(i).Item("vl_values_id") Is Nothing, Guid.Empty, dtCheckBoxes.Rows(i).Item("vl_values_id"))
             cls_contact_field.InsertCheckBoxDtails()
         Next i
 

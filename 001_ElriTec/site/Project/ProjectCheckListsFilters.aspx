@@ -31,16 +31,16 @@
                         <a href="#" onclick="document.getElementById('hdnSelectedTaskId').value='<%# Trim(Eval("project_task_id") & "") %>'; return false;"><%# Eval("task") %></a>
                         <asp:GridView ID="gridCheckListBottom1" runat="server" AutoGenerateColumns="false" ShowHeader="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns>                <asp:TemplateField HeaderText="Task">
                     <ItemTemplate>
-                        <asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Trim(Eval("project_task_id")  "") %>' />
+                        <asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Trim(Eval("project_task_id") & "") %>' />
                         <asp:HiddenField ID="hdnStatus" runat="server" />
                         <asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' />
-                        <a href="#" onclick="document.getElementById('hdnSelectedTaskId').value='<%# Trim(Eval("project_task_id")  "") %>'; return false;"><%# Eval("task") %></a>
+                        <a href="#" onclick="document.getElementById('hdnSelectedTaskId').value='<%# Trim(Eval("project_task_id") & "") %>'; return false;"><%# Eval("task") %></a>
                         <asp:GridView ID="gridCheckListBottom2" runat="server" AutoGenerateColumns="false" ShowHeader="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns>                <asp:TemplateField HeaderText="Task">
                     <ItemTemplate>
-                        <asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Trim(Eval("project_task_id")  "") %>' />
+                        <asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Trim(Eval("project_task_id") & "") %>' />
                         <asp:HiddenField ID="hdnStatus" runat="server" />
                         <asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' />
-                        <a href="#" onclick="document.getElementById('hdnSelectedTaskId').value='<%# Trim(Eval("project_task_id")  "") %>'; return false;"><%# Eval("task") %></a>
+                        <a href="#" onclick="document.getElementById('hdnSelectedTaskId').value='<%# Trim(Eval("project_task_id") & "") %>'; return false;"><%# Eval("task") %></a>
                         
                     </ItemTemplate>
                 </asp:TemplateField>
@@ -49,7 +49,7 @@
                 <asp:BoundField DataField="clc_actual_hours" HeaderText="Actual hrs" DataFormatString="{0:0.##}" />
                 <asp:TemplateField HeaderText="Status"><ItemTemplate><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' onclick="fp_ToggleTaskStatus(this);" /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" OnClientClick="return false;" /></ItemTemplate></asp:TemplateField>
-                <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Trim(Eval("project_task_id")  "") %>' /></ItemTemplate></asp:TemplateField></Columns></asp:GridView>
+                <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Trim(Eval("project_task_id") & "") %>' /></ItemTemplate></asp:TemplateField></Columns></asp:GridView>
                     </ItemTemplate>
                 </asp:TemplateField>
                 <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date", "{0:d}") %>' /></ItemTemplate></asp:TemplateField>
@@ -57,7 +57,7 @@
                 <asp:BoundField DataField="clc_actual_hours" HeaderText="Actual hrs" DataFormatString="{0:0.##}" />
                 <asp:TemplateField HeaderText="Status"><ItemTemplate><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' onclick="fp_ToggleTaskStatus(this);" /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" OnClientClick="return false;" /></ItemTemplate></asp:TemplateField>
-                <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Trim(Eval("project_task_id")  "") %>' /></ItemTemplate></asp:TemplateField></Columns></asp:GridView>
+                <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Trim(Eval("project_task_id") & "") %>' /></ItemTemplate></asp:TemplateField></Columns></asp:GridView>
                     </ItemTemplate>
                 </asp:TemplateField>
                 <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date", "{0:d}") %>' /></ItemTemplate></asp:TemplateField>
