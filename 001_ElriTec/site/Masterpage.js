@@ -1420,3 +1420,12 @@ function fp_restorelinks() { }
 function fp_RestoreNewState() { }
 // A popup whose record is deleted: close it and refresh its opener.
 function _RefreshParent() { try { window.opener.refreshPage(''); } catch (e) { } window.close(); }
+// Log popups: the contact chosen in ddlprojectContact goes to hdn_contact (and its name to hdnContactName).
+function fp_PickContact() {
+    var d = document.getElementById('ddlprojectContact');
+    if (!d || !d.value || d.value == '00000000-0000-0000-0000-000000000000') { alert('Please choose a contact.'); return false; }
+    document.getElementById('hdn_contact').value = d.value;
+    var n = document.getElementById('hdnContactName');
+    if (n) n.value = d.options[d.selectedIndex].text.split(', ')[0];
+    return true;
+}

@@ -132,10 +132,10 @@ Public Class Document
     ''' <summary>Deletes the document rows of a folder or file path, and their project links.</summary>
     Public Function Delete_document_Template(ByVal pPath As String) As Boolean
         Dim nativeSql As New SQLNative
-        nativeSql.AddParameter("@file_unc_path", SqlDbType.NVarChar, lf_Path(pPath))
+        nativeSql.AddParameter("@file_unc_path", SqlDbType.NVarChar, pPath.Replace("/", "\"))
         nativeSql.ExecuteSql("DELETE FROM document_project WHERE document_id IN (SELECT document_id FROM document WHERE file_unc_path = @file_unc_path);", False)
         nativeSql = New SQLNative
-        nativeSql.AddParameter("@file_unc_path", SqlDbType.NVarChar, lf_Path(pPath))
+        nativeSql.AddParameter("@file_unc_path", SqlDbType.NVarChar, pPath.Replace("/", "\"))
         Return nativeSql.ExecuteSql("DELETE FROM document WHERE file_unc_path = @file_unc_path;", False) <> 0
     End Function
 
@@ -152,7 +152,7 @@ Public Class Document
 
     ''' <summary>
     ''' pMode 0: the folder of project pId; 1: the templates folder; 2: the folder that holds the
-    ''' contacts' "C" + contact id folders, on this machine's disk. Each ends with the path separator; "" when the path is not set or the project is not found.
+    ''' contacts' "C" + contact id folders. Each ends with "\"; "" when the path is not set or the project is not found.
     ''' </summary>
     Public Shared Function DocumentPath(ByVal pId As Object, ByVal pMode As Integer) As String
         Dim dtPref As DataTable = lf_GetDataTable("SELECT doc_storage_path_win, doc_link_path_win FROM preferences;", Nothing)
@@ -172,9 +172,9 @@ Public Class Document
                 lsPath = lf_JoinPath(dtPref.Rows(0)("doc_link_path_win").ToString, "Storage\Project Docs\" & dtProject.Rows(0)("folder").ToString)
             End If
         End If
-        lsPath = lf_Path(lsPath.Trim)
+        lsPath = lsPath.Trim.Replace("/", "\")
         If lsPath = "" Then Return ""
-        Return lsPath.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
+        Return lsPath.TrimEnd("\"c) & "\"
     End Function
 
     Public Shared Function get_DocumentPath(ByVal pId As Object, ByVal pMode As Integer) As String
@@ -183,7 +183,7 @@ Public Class Document
 
     ''' <summary>The project's document folder without the closing "\"; "" when it has none.</summary>
     Public Shared Function gf_GetProjectDocPath(ByVal pProjectId As Object) As String
-        Return DocumentPath(pProjectId, 0).TrimEnd(Path.DirectorySeparatorChar)
+        Return DocumentPath(pProjectId, 0).TrimEnd("\"c)
     End Function
 
     ''' <summary>
@@ -208,7 +208,7 @@ Public Class Document
         Dim lsProjectId As Guid
         Dim nativeSql As New SQLNative
         Dim lsSQL As String = "SELECT document_id FROM document WHERE file_unc_path = @file_unc_path"
-        nativeSql.AddParameter("@file_unc_path", SqlDbType.NVarChar, lf_Path(Convert.ToString(pPath)))
+        nativeSql.AddParameter("@file_unc_path", SqlDbType.NVarChar, Convert.ToString(pPath).Replace("/", "\"))
         If Guid.TryParse(Convert.ToString(pProjectId), lsProjectId) Then
             lsSQL = lsSQL & " AND clc_project_id = @project_id"
             nativeSql.AddParameter("@project_id", SqlDbType.UniqueIdentifier, lsProjectId)
@@ -217,13 +217,13 @@ Public Class Document
     End Function
 
     Public Shared Sub gf_Create_Directory(ByVal pPath As String)
-        If Not String.IsNullOrEmpty(pPath) AndAlso Not Directory.Exists(pPath) Then Directory.CreateDirectory(pPath)
+        If Not String.IsNullOrEmpty(pPath) AndAlso Not Directory.Exists(TimeLockRegLic.ff_LocalPath(pPath)) Then Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(pPath))
     End Sub
 
     ''' <summary>Stores pPath as the project's own document folder (project.project_folder_path).</summary>
     Public Shared Sub gf_UpdateProjectCustomFolderPath(ByVal pProjectId As Object, ByVal pPath As String)
         Dim nativeSql As New SQLNative
-        nativeSql.AddParameter("@project_folder_path", SqlDbType.NVarChar, lf_Path(pPath).TrimEnd(Path.DirectorySeparatorChar))
+        nativeSql.AddParameter("@project_folder_path", SqlDbType.NVarChar, pPath.Replace("/", "\").TrimEnd("\"c))
         nativeSql.AddParameter("@project_id", SqlDbType.UniqueIdentifier, Guid.Parse(Convert.ToString(pProjectId)))
         nativeSql.ExecuteSql("UPDATE project SET project_folder_path = @project_folder_path WHERE project_id = @project_id;", False)
     End Sub
@@ -239,6 +239,7 @@ Public Class Document
     End Sub
 
     Private Shared Sub gf_DownloadFile(ByVal pResponse As HttpResponse, ByVal pFilePath As String, ByVal pFileName As String)
+        pFilePath = TimeLockRegLic.ff_LocalPath(pFilePath)
         If String.IsNullOrEmpty(pFilePath) OrElse Not File.Exists(pFilePath) Then Exit Sub
         If String.IsNullOrEmpty(pFileName) Then pFileName = Path.GetFileName(pFilePath)
         pResponse.Clear()
@@ -316,14 +317,14 @@ Public Class Document
             .ol_client_id = 1
             .title = pFileName
             .file_name = pFileName
-            .file_unc_path = lf_Path(pFilePath)
+            .file_unc_path = pFilePath.Replace("/", "\")
             .doc_path = .file_unc_path
             .document_status = "Active"
             .clc_project_id = lsProjectId
             .clc_project_number = Convert.ToString(lsSession("pnum"))
             .clc_project_name = Convert.ToString(lsSession("pname"))
             Dim lsParentId As Guid
-            If Guid.TryParse(gf_GetIdFromPath(lf_Path(pFolderPath).TrimEnd(Path.DirectorySeparatorChar), lsProjectId.ToString), lsParentId) Then .parent_id = lsParentId
+            If Guid.TryParse(gf_GetIdFromPath(pFolderPath.Replace("/", "\").TrimEnd("\"c), lsProjectId.ToString), lsParentId) Then .parent_id = lsParentId
             Dim lsTypeId As String
             If pType = "Folder" Then
                 .is_folder = 1
@@ -358,11 +359,6 @@ Public Class Document
         Dim nativeSql As New SQLNative
         If pId.HasValue Then nativeSql.AddParameter("@id", SqlDbType.UniqueIdentifier, pId.Value)
         Return nativeSql.ExecuteSqlDatatable(pSQL)
-    End Function
-
-    ''' <summary>A stored or typed path as a path on this machine's disk: "/" and "\" become the platform's separator.</summary>
-    Private Shared Function lf_Path(ByVal pPath As String) As String
-        Return TimeLockRegLic.ff_LocalPath(pPath.Replace("/", "\"))
     End Function
 
     Private Shared Function lf_JoinPath(ByVal pRoot As String, ByVal pSub As String) As String

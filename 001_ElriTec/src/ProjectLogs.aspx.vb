@@ -950,7 +950,9 @@ Public Class ProjectLogs
             blrfiContact = New rfi_contact
             blrfiproj = New rfi_project
             blRFI.Delete_rfi(rfiid)
-            blevent.DeleteEntry(e.Item.Cells(0).Text)
+            Dim lo_Cmd As New SqlCommand("SELECT event_id FROM event WHERE rfi_id = @rfi_id;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            lo_Cmd.Parameters.AddWithValue("@rfi_id", rfiid)
+            blevent.DeleteEntry(lo_Cmd.ExecuteScalar())
             blrfiContact.Delete_rfi_contact(rfiid)
             blrfiproj.Delete_rfi_project(rfiid)
             fp_FillGridRFI()

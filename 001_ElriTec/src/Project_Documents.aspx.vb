@@ -166,8 +166,8 @@ Partial Public Class Project_Documents
                 doc_contact.Delete_document_contact(Guid.Parse(lsDocId), lsDocId)
 
                 If DocType = "Both" Then
-                    If File.Exists(lsDocPath) Then
-                        File.Delete(lsDocPath)
+                    If File.Exists(TimeLockRegLic.ff_LocalPath(lsDocPath)) Then
+                        File.Delete(TimeLockRegLic.ff_LocalPath(lsDocPath))
                     End If
                 End If
             Catch ex As Exception
@@ -280,7 +280,7 @@ Partial Public Class Project_Documents
 
     Private Sub fp_CreatechildLevelTemplates(ByVal prefDocpath As String, ByVal dtTemp As DataTable, ByVal parentId As String)
         Try
-            Dim dirInfo As New DirectoryInfo(prefDocpath)
+            Dim dirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(prefDocpath))
             If Not dirInfo.Exists Then
                 Exit Sub
             End If
@@ -357,9 +357,9 @@ Partial Public Class Project_Documents
 
             lsDocpath = tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\")
             Dim lsridPath As String = Document.get_DocumentPath(Session("pid"), 0) & tvDocuments.SelectedNode.Text
-            If Directory.Exists(lsDocpath) Then
+            If Directory.Exists(TimeLockRegLic.ff_LocalPath(lsDocpath)) Then
                 If fp_checkIsLinkDoc(lsDocpath) = False Then
-                    Directory.Delete(lsDocpath, True)
+                    Directory.Delete(TimeLockRegLic.ff_LocalPath(lsDocpath), True)
                 End If
 
                 lsDocpath = lsDocpath.Replace("'", "''")
@@ -770,7 +770,7 @@ Partial Public Class Project_Documents
     ' Adds the physical files that are not in the database to the table
     Private Sub Match_SPhysicalFiles(ByVal node As TreeNode, ByVal dirPath As String, ByVal dt As DataTable, Optional ByVal IsNodeUnsaved As String = "")
         Try
-            Dim dirInfo As New DirectoryInfo(dirPath)
+            Dim dirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(dirPath))
             Dim nonExistentFiles As Integer = dt.Rows.Count
             Dim lDtTemp As New DataTable
 
@@ -815,7 +815,7 @@ Partial Public Class Project_Documents
                 dRow("title") = lFile.Name
                 dRow("description") = ""
                 dRow("file_unc_path") = lFile.FullName.Replace("/", "\")
-                dRow("document_date") = File.GetLastWriteTime(dRow("file_unc_path").ToString)
+                dRow("document_date") = File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(dRow("file_unc_path").ToString))
                 dRow("created_by_id") = Session("gs_user_id")
                 dRow("clc_user_name") = ""
                 dt.Rows.Add(dRow)
@@ -887,7 +887,7 @@ Partial Public Class Project_Documents
                 docuFullName = HttpUtility.UrlEncode(docuFullName)
                 If ViewState("ShowDocColorScheme") = True AndAlso (CType(e.Item.FindControl("lblType"), System.Web.UI.WebControls.Label).Text.ToUpper <> "EMAIL") Then
                     ' Check if link is broken (file Exist)
-                    If Not File.Exists(e.Item.Cells(1).Text) Then
+                    If Not File.Exists(TimeLockRegLic.ff_LocalPath(e.Item.Cells(1).Text)) Then
                         e.Item.Style.Add("color", "red")
                     End If
                     If documentId = Guid.Empty.ToString Then
@@ -946,14 +946,14 @@ Partial Public Class Project_Documents
                 Exit Sub
             Else
                 lsDBPath = Document.get_DocumentPath(Session("pid"), 1)
-                If Not Directory.Exists(lsphysicalPath) Then
+                If Not Directory.Exists(TimeLockRegLic.ff_LocalPath(lsphysicalPath)) Then
                     lsphysicalPath = lsphysicalPath.Replace("/", "\")
                     lsDBPath = lsDBPath.Replace("/", "\")
                 End If
                 hdnDocPath.Value = lsphysicalPath & "^" & lsDBPath
             End If
 
-            If Directory.Exists(lsphysicalPath) Then
+            If Directory.Exists(TimeLockRegLic.ff_LocalPath(lsphysicalPath)) Then
                 FillChildNodes(rootNode, lsphysicalPath)
                 tvDocuments.Nodes(0).Expanded = True
             End If
@@ -986,7 +986,7 @@ Partial Public Class Project_Documents
                 .create_date = Date.Now
 
                 Try
-                    .modify_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(fileUncPath))
+                    .modify_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(fileUncPath)))
                     .document_date = docDate
                 Catch ex As Exception
                     .modify_date = Date.Now
@@ -1132,7 +1132,7 @@ Partial Public Class Project_Documents
     Private Sub FillChildNodes(ByVal node As TreeNode, ByVal fullpath As String, Optional ByVal IsLinkeddoc As Boolean = False)
 
         Try
-            Dim dirInfo As New DirectoryInfo(fullpath)
+            Dim dirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(fullpath))
             For Each child As DirectoryInfo In dirInfo.GetDirectories
                 Dim Childnode As TreeNode
 
@@ -1184,7 +1184,7 @@ Partial Public Class Project_Documents
             Dim dtb As New DataTable
             dtb = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), lsql)
             If dtb IsNot Nothing AndAlso dtb.Rows.Count > 0 Then
-                Dim lsRootDir As New DirectoryInfo(dtb.Rows(0)("file_unc_path"))
+                Dim lsRootDir As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(dtb.Rows(0)("file_unc_path")))
                 Dim lsRootNode As New TreeNode(lsRootDir.Name)
                 lsRootNode.Value = "folder" & "^^" & lsRootDir.FullName & "^" & lsRootDir.Name & "^" & lsRootDir.CreationTime & "^0"
                 node.ChildNodes.Add(lsRootNode)
@@ -1205,7 +1205,7 @@ Partial Public Class Project_Documents
 
     Private Sub fp_FillChildDirs(ByVal node As TreeNode, ByVal fullpath As String, Optional ByVal IsLinkeddoc As Boolean = False)
         Try
-            Dim dirInfo As New DirectoryInfo(fullpath)
+            Dim dirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(fullpath))
 
             For Each directory1 As DirectoryInfo In dirInfo.GetDirectories
                 Dim node1 As TreeNode
@@ -1251,7 +1251,7 @@ Partial Public Class Project_Documents
     Private Sub fill_SubChildNodes(ByVal node As TreeNode, ByVal dirPath As String)
 
         Try
-            Dim dirInfo As New DirectoryInfo(dirPath)
+            Dim dirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(dirPath))
             Dim lsDocId As String
 
             For Each fileItem As FileInfo In dirInfo.GetFiles
@@ -1302,7 +1302,7 @@ Partial Public Class Project_Documents
             If hdnNewFolder.Value.Trim = "" Then Exit Sub
 
             Dim lsNewFolderPath As String = ViewState("StoragePathWin") & hdnNewFolder.Value.Trim
-            If System.IO.Directory.Exists(lsNewFolderPath) Then Exit Sub
+            If System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(lsNewFolderPath)) Then Exit Sub
 
             Dim lsDocTitle As String = lsNewFolderPath.Substring(lsNewFolderPath.LastIndexOf("/") + 1, lsNewFolderPath.Length - lsNewFolderPath.LastIndexOf("/") - 1)
             Dim lsFiletype As String = lsDocTitle.Substring(lsDocTitle.LastIndexOf(".") + 1, lsDocTitle.Length - lsDocTitle.LastIndexOf(".") - 1)
@@ -1316,7 +1316,7 @@ Partial Public Class Project_Documents
 
             tvDocuments.Nodes(0).ChildNodes.Add(newUncnode)
             newUncnode.Selected = True
-            System.IO.Directory.CreateDirectory(lsNewFolderPath)
+            System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(lsNewFolderPath))
 
             tvDocuments_SelectedNodeChanged("dummy", Nothing)
 
@@ -1342,11 +1342,11 @@ Partial Public Class Project_Documents
             If hdnNewFolder.Value.Trim = "" Then Exit Sub
 
             lsNewFolderPath = tvDocuments.SelectedNode.Value.Split("^")(2) & "/" & hdnNewFolder.Value.Trim
-            If System.IO.Directory.Exists(lsNewFolderPath) Then Exit Sub
+            If System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(lsNewFolderPath)) Then Exit Sub
 
 
             lsParentID = Document.gf_GetIdFromPath(tvDocuments.SelectedNode.Value.Split("^")(2), "")
-            lsNewFolderPath = TimeLockRegLic.ff_LocalPath(lsNewFolderPath.Replace("/", "\"))
+            lsNewFolderPath = lsNewFolderPath.Replace("/", "\")
 
             Dim lsDocTitle As String = lsNewFolderPath.Substring(lsNewFolderPath.LastIndexOf("/") + 1, lsNewFolderPath.Length - lsNewFolderPath.LastIndexOf("/") - 1)
             Dim lsFiletype As String = lsDocTitle.Substring(lsDocTitle.LastIndexOf(".") + 1, lsDocTitle.Length - lsDocTitle.LastIndexOf(".") - 1)
@@ -1361,7 +1361,7 @@ Partial Public Class Project_Documents
 
             tvDocuments.SelectedNode.ChildNodes.Add(newUncnode)
             newUncnode.Selected = True
-            System.IO.Directory.CreateDirectory(lsNewFolderPath)
+            System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(lsNewFolderPath))
 
             tvDocuments_SelectedNodeChanged("dummy", Nothing)
 
@@ -1386,8 +1386,8 @@ Partial Public Class Project_Documents
             With lDocument
                 .document_id = Guid.NewGuid
                 .create_date = Date.Now
-                .modify_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(uncpath))
-                .document_date = AOCulture.gf_ConvertToSystemDate(File.GetCreationTime(uncpath))
+                .modify_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(uncpath)))
+                .document_date = AOCulture.gf_ConvertToSystemDate(File.GetCreationTime(TimeLockRegLic.ff_LocalPath(uncpath)))
                 .pref_document_type_id = Guid.Parse(prefdoctypeid)
                 .title = hdnNewFolder.Value
                 .ol_client_id = 1
@@ -1451,7 +1451,7 @@ Partial Public Class Project_Documents
                 With Document
                     .document_id = Guid.NewGuid()
                     .create_date = Date.Now
-                    .modify_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(e.Item.Cells(1).Text))
+                    .modify_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(e.Item.Cells(1).Text)))
                     .document_date = AOCulture.gf_ConvertToSystemDate(CType(e.Item.FindControl("lbldocdate"), Label).Text)
                     .last_viewed_by_id = Guid.Parse(Session("gs_user_id"))
                     .last_viewed_date = Date.Now
@@ -1759,11 +1759,11 @@ Partial Public Class Project_Documents
                     If lFileFullnames.Item(ii).ToString = "" Then
                         Continue For
                     End If
-                    Dim parentDir As New DirectoryInfo(lFileFullnames.Item(ii))
+                    Dim parentDir As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(lFileFullnames.Item(ii)))
                     Dim sFileParentPath = parentDir.Parent.FullName
                     lsFilePath = lFileFullnames.Item(ii)
                     lsFilePath = lsFilePath.Remove(lsFilePath.LastIndexOf("\"))
-                    dirInfo = New DirectoryInfo(lsFilePath)
+                    dirInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(lsFilePath))
                     If dirInfo.Exists Then
                         Dim newNode As New TreeNode(dirInfo.Name)
                         newNode.Text = dirInfo.Name
@@ -1792,8 +1792,8 @@ Partial Public Class Project_Documents
         Try
             Dim lsSourceUncPath As String = uncPath
             If uncPath.Contains(Session("pnum")) Then
-                Dim lsDirectoryInfo As New DirectoryInfo(uncPath)
-                If Directory.Exists(uncPath) Then
+                Dim lsDirectoryInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(uncPath))
+                If Directory.Exists(TimeLockRegLic.ff_LocalPath(uncPath)) Then
                     Dim newNode As New TreeNode(lsDirectoryInfo.FullName)
                     If ViewState("ShowDocColorScheme") = True Then
                         If Not CheckNodeIsSaved(newNode, lsDirectoryInfo.FullName, dtDocumentIds) Then
@@ -1824,7 +1824,7 @@ Partial Public Class Project_Documents
                                     If uncPath.StartsWith("\\") AndAlso Not lsAddPath.StartsWith("\\") Then
                                         lsAddPath = "\\" + lsAddPath
                                     End If
-                                    Dim lsNewAddPath As New DirectoryInfo(lsAddPath)
+                                    Dim lsNewAddPath As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(lsAddPath))
                                     If lsNewAddPath.Exists Then
                                         Dim newNodeptr As New TreeNode
                                         If ViewState("ShowDocColorScheme") = True Then
@@ -1896,7 +1896,7 @@ Partial Public Class Project_Documents
     Private Sub fpChildNodes(ByVal uncPath As String, ByVal pNodePath As String, ByVal pNode As TreeNode)
         Try
 
-            Dim rootdir As New DirectoryInfo(pNodePath)
+            Dim rootdir As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pNodePath))
             For Each child In rootdir.GetDirectories
                 If uncPath.Contains(child.Name) Then
                     Dim newNodeChild As New TreeNode(child.FullName)
@@ -1975,8 +1975,8 @@ Partial Public Class Project_Documents
             Dim lsFileType As String
             With Document
                 If pPhysicalPath <> "" Then
-                    If Not Directory.Exists(pPhysicalPath) Then
-                        Directory.CreateDirectory(pPhysicalPath)
+                    If Not Directory.Exists(TimeLockRegLic.ff_LocalPath(pPhysicalPath)) Then
+                        Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(pPhysicalPath))
                     End If
                 End If
 
@@ -2010,8 +2010,8 @@ Partial Public Class Project_Documents
                 If parentid <> "" Then
                     .parent_id = Guid.Parse(parentid)
                 End If
-                If Directory.Exists(lsTempPath) AndAlso Not Directory.Exists(pPhysicalPath) Then
-                    Directory.CreateDirectory(pPhysicalPath)
+                If Directory.Exists(TimeLockRegLic.ff_LocalPath(lsTempPath)) AndAlso Not Directory.Exists(TimeLockRegLic.ff_LocalPath(pPhysicalPath)) Then
+                    Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(pPhysicalPath))
                 End If
                 If pParentId <> "" Then
                     .parent_id = Guid.Parse(pParentId)
@@ -2064,7 +2064,7 @@ Partial Public Class Project_Documents
                 If Not lsPath.StartsWith("\\") Then
                     Exit Sub
                 End If
-                If Directory.Exists(lsPath) Then
+                If Directory.Exists(TimeLockRegLic.ff_LocalPath(lsPath)) Then
                     Document.gf_UpdateProjectCustomFolderPath(Session("pid"), lsPath)
                     fp_getDocumentTemplates()
                 End If
@@ -2085,7 +2085,7 @@ Partial Public Class Project_Documents
     End Sub
 
     Private Sub fp_GetPhysicalParentFolders(ByVal pPath As String)
-        Dim rootdir As New DirectoryInfo(pPath)
+        Dim rootdir As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
         For Each child In rootdir.GetDirectories
             fp_SaveAllDocuments(child.Name, child.CreationTime, child.FullName.Replace("/", "\"), child.FullName.Replace("\" & child.Name, ""), "Folder")
             ' *********** Get Files
@@ -2095,7 +2095,7 @@ Partial Public Class Project_Documents
     End Sub
 
     Private Sub fp_GetPhysicalSubFolders(ByVal pPath As String)
-        Dim rootdir As New DirectoryInfo(pPath)
+        Dim rootdir As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
         For Each child In rootdir.GetDirectories
             fp_SaveAllDocuments(child.Name, child.CreationTime, child.FullName.Replace("/", "\"), child.FullName.Replace("\" & child.Name, ""), "Folder")
             fp_GetFiles(child.FullName.Replace("/", "\"))
@@ -2105,7 +2105,7 @@ Partial Public Class Project_Documents
 
     Private Sub fp_GetFiles(ByVal pPath As String)
         Try
-            Dim rootdir As New DirectoryInfo(pPath)
+            Dim rootdir As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
             For Each child In rootdir.GetFiles
                 Dim newNodeChild As New TreeNode(child.Name)
                 fp_SaveAllDocuments(child.Name, child.CreationTime, child.FullName.Replace("/", "\"), child.FullName.Replace("\" & child.Name, ""), "File")
@@ -2138,7 +2138,7 @@ Partial Public Class Project_Documents
                 .file_name = docName
                 .create_date = Date.Now
                 Try
-                    .modify_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(fileUncPath))
+                    .modify_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(fileUncPath)))
                 Catch ex As Exception
                     .modify_date = Date.Now
                 End Try
@@ -2146,7 +2146,7 @@ Partial Public Class Project_Documents
                 .title = docName
 
                 Try
-                    .document_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(fileUncPath))
+                    .document_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(fileUncPath)))
                 Catch ex As Exception
                     .document_date = docDate
                 End Try
@@ -2192,7 +2192,7 @@ Partial Public Class Project_Documents
                     ' Assign file ext and icon
                     lsExt = System.IO.Path.GetExtension(fileUncPath)
                     .clc_file_ext = lsExt
-                    Dim ffi As New FileInfo(.file_name)
+                    Dim ffi As New FileInfo(TimeLockRegLic.ff_LocalPath(.file_name))
                     Dim xExt As String = ffi.Extension
                     If xExt <> "" Then
                         lsFiletype = pref_document_type.gf_GetDocType(xExt.Split(".")(1), False)
@@ -2290,9 +2290,9 @@ Partial Public Class Project_Documents
                     Else
                         lsDocid = docIdPath.Split("*")(1)
                         ' Move physically
-                        Dim fileMove As New FileInfo(docIdPath.Split("*")(0))
+                        Dim fileMove As New FileInfo(TimeLockRegLic.ff_LocalPath(docIdPath.Split("*")(0)))
                         If fileMove.Exists Then
-                            fileMove.MoveTo(hdnNodePath.Value & "\" & fileMove.Name)
+                            fileMove.MoveTo(TimeLockRegLic.ff_LocalPath(hdnNodePath.Value & "\" & fileMove.Name))
                             lsDocOrFilepath = hdnNodePath.Value & "\" & fileMove.Name
                         End If
                         lsql = "UPDATE document set parent_id='" & lsParentId & "', file_unc_path='" & lsDocOrFilepath.Replace("'", "''") & "' WHERE document_id='" & lsDocid.Replace("'", "''") & "';"
@@ -2308,9 +2308,9 @@ Partial Public Class Project_Documents
                 End If
                 ' ***********************************************************************
                 ' Move Directory
-                Dim dirs As New DirectoryInfo(hdnSelectedMoveFolder.Value.Split("^")(2))
+                Dim dirs As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(hdnSelectedMoveFolder.Value.Split("^")(2)))
                 If dirs.Exists Then
-                    dirs.MoveTo(hdnNodePath.Value & "\" & dirs.Name)
+                    dirs.MoveTo(TimeLockRegLic.ff_LocalPath(hdnNodePath.Value & "\" & dirs.Name))
                 End If
                 tvDocuments.Nodes.Clear()
                 fp_PopulateRootLevel()
@@ -2327,11 +2327,11 @@ Partial Public Class Project_Documents
             Dim lsProjectId As String = Session("pid").ToString()
 
             Dim UncId As String
-            Dim dirPath As DirectoryInfo = New DirectoryInfo(hdnSelectedMoveFolder.Value.Split("^")(2))
+            Dim dirPath As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(hdnSelectedMoveFolder.Value.Split("^")(2)))
 
             If dirPath.Exists Then
                 Dim newPath As DirectoryInfo
-                newPath = New DirectoryInfo(NewUncpath)
+                newPath = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(NewUncpath))
                 If newPath.FullName.Contains(dirPath.FullName) Then
                     Me.ViewState("InvalidMove") = True
                     ScriptManager.RegisterStartupScript(Page, Me.GetType(), "validateDir", "alert('Either source and destination are same or you cannot move a parent folder in a child folder!')", True)
@@ -2360,7 +2360,7 @@ Partial Public Class Project_Documents
 
     Private Sub fp_MoveSubFolderwithFiles(ByVal fromPath As String, ByVal parentid As String, ByVal NewUncpath As String)
         Try
-            Dim dirInfo As New DirectoryInfo(fromPath)
+            Dim dirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(fromPath))
             Dim UncId As String
             Dim lsProjectId As String = Session("pid").ToString()
             For Each child As DirectoryInfo In dirInfo.GetDirectories()
@@ -2382,7 +2382,7 @@ Partial Public Class Project_Documents
 
     Private Sub fp_MoveSubChildFolderwithFiles(ByVal fromPath As String, ByVal parentid As String, ByVal NewUncpath As String)
         Try
-            Dim dirInfo As New DirectoryInfo(fromPath)
+            Dim dirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(fromPath))
             Dim UncId As String
             Dim lsProjectId As String = Session("pid").ToString()
             For Each child As DirectoryInfo In dirInfo.GetDirectories()
@@ -2409,7 +2409,7 @@ Partial Public Class Project_Documents
     Private Sub fp_movefiles(ByVal dirPath As String, ByVal parentid As String, ByVal NewUncpath As String)
         Try
             Dim lsProjectId As String = Session("pid").ToString()
-            Dim dirInfo As New DirectoryInfo(dirPath)
+            Dim dirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(dirPath))
             Dim UncId As String
             For Each child As FileInfo In dirInfo.GetFiles()
                 If child.Exists Then
@@ -2457,7 +2457,7 @@ Partial Public Class Project_Documents
             If docpath = "" Then
                 Exit Sub
             End If
-            Dim lsDocFile As New FileInfo(docpath)
+            Dim lsDocFile As New FileInfo(TimeLockRegLic.ff_LocalPath(docpath))
             If Not fp_IsTreeFolder(tvDocuments.Nodes, lsDocFile.DirectoryName.TrimEnd("\"c)) Then
                 Exit Sub
             End If

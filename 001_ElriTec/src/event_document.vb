@@ -84,7 +84,7 @@ Public Class event_document
 
             ' WHERE 1=2 loads the table structure only, giving an empty table to add the new row
             ' to.
-            _da_event_document = New SqlClient.SqlDataAdapter("SELECT * FROM event_document WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+            _da_event_document = New SqlClient.SqlDataAdapter("SELECT * FROM event_document WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             _ds_event_document = New DataSet()
             _da_event_document.Fill(_ds_event_document)
 
@@ -122,7 +122,7 @@ Public Class event_document
 
         Try
 
-            _da_event_document = New SqlClient.SqlDataAdapter("SELECT * FROM event_document WHERE event_document_id = '" & p_id.ToString() & "';", CStr(HttpContext.Current.Session("cnGlobal")))
+            _da_event_document = New SqlClient.SqlDataAdapter("SELECT * FROM event_document WHERE event_document_id = '" & p_id.ToString() & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             _ds_event_document = New DataSet()
             _da_event_document.Fill(_ds_event_document)
 

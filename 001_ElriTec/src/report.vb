@@ -155,7 +155,7 @@ Public Class report
         If (HttpContext.Current.Session("Mode") = "HOST") AndAlso ((HttpContext.Current.Session("isCustomReport") = True) Or (HttpContext.Current.Session("isCustomInvoice") = True)) Then
             ReportFile = ReportPath
         Else
-            ReportFile = HttpContext.Current.Server.MapPath(ReportPath)
+            ReportFile = HttpContext.Current.Server.MapPath(ReportPath).Replace("/", "\")
         End If
         Dim tableLogonInfos As CrystalDecisions.Shared.TableLogOnInfos = New CrystalDecisions.Shared.TableLogOnInfos()
         Dim lo_tableLogonInfo As CrystalDecisions.Shared.TableLogOnInfo = New CrystalDecisions.Shared.TableLogOnInfo()
@@ -1250,7 +1250,7 @@ Public Class report
         _RptDoc_view_report.VerifyDatabase()
 
         'create the export folder next to the reports folder
-        Dim oLen As Integer = InStr(HttpContext.Current.Server.MapPath(ReportPath), "\Reports\")
+        Dim oLen As Integer = InStr(HttpContext.Current.Server.MapPath(ReportPath).Replace("/", "\"), "\Reports\")
         If Not IO.Directory.Exists(HttpContext.Current.Server.MapPath(ReportPath).Remove(oLen) & "ReportExport") Then
             IO.Directory.CreateDirectory(HttpContext.Current.Server.MapPath(ReportPath).Remove(oLen) & "ReportExport")
         End If
@@ -1286,6 +1286,7 @@ Public Class report
                 Else
                     ReportFile = ReportFile.Replace("\Reports\", "\ReportExport\")
                 End If
+                ReportFile = TimeLockRegLic.ff_LocalPath(ReportFile)
 
                 'delete any old report with same name
                 gp_ApplyFolderPermission(dirReportExport)
@@ -1315,6 +1316,7 @@ Public Class report
                 Else
                     ReportFile = ReportFile.Replace("\Reports\", "\ReportExport\")
                 End If
+                ReportFile = TimeLockRegLic.ff_LocalPath(ReportFile)
 
                 'delete any old report with same name
                 gp_ApplyFolderPermission(dirReportExport)
@@ -1344,6 +1346,7 @@ Public Class report
                 Else
                     ReportFile = ReportFile.Replace("\Reports\", "\ReportExport\")
                 End If
+                ReportFile = TimeLockRegLic.ff_LocalPath(ReportFile)
 
 
                 Dim CrExportOptions As CrystalDecisions.Shared.ExportOptions

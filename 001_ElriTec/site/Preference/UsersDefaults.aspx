@@ -41,7 +41,7 @@
             <asp:Panel ID="PanEmp" runat="server">
                 <asp:DataGrid ID="gridUsersForNotification" runat="server" AutoGenerateColumns="False">
                     <Columns>
-                        <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSelect" runat="server" Checked='<%# CStr(Eval("cSEL")) = "1" %>' /></ItemTemplate></asp:TemplateColumn>
+                        <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSelect" runat="server" Checked='<%# CStr(Eval("cSEL")) = "1" %>' onclick="fp_SetVal('CountHiddenField', document.querySelectorAll('#gridUsersForNotification input:checked').length)" /></ItemTemplate></asp:TemplateColumn>
                         <asp:BoundColumn DataField="user_logon" HeaderText="User" />
                         <asp:BoundColumn DataField="user_id" Visible="False" />
                     </Columns>
@@ -49,7 +49,7 @@
             </asp:Panel>
         </asp:Panel>
         <asp:HiddenField ID="hdnDecimalSeparator" runat="server" />
-        <asp:HiddenField ID="CountHiddenField" runat="server" />
+        <asp:HiddenField ID="CountHiddenField" runat="server" Value="0" />
         <asp:HiddenField ID="hdnBufferState" runat="server" />
     </form>
 </body>

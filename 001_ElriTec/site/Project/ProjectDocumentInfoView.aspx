@@ -42,7 +42,7 @@
         </div>
         <asp:Label ID="Label25" runat="server" Text="Contacts" />
         <asp:DropDownList ID="ddlprojectContact" runat="server" />
-        <asp:Button ID="btnAddContact" runat="server" Text="Add contact" />
+        <asp:Button ID="btnAddContact" runat="server" Text="Add contact" OnClientClick="return fp_PickContact();" />
         <asp:Button ID="btnAddAllContact" runat="server" Text="Add all" />
         <asp:Button ID="btnContactSearch" runat="server" Text="Find contact" Visible="false" />
         <asp:DataGrid ID="grd_Contacts" runat="server" AutoGenerateColumns="false">

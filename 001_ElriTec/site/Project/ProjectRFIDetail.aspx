@@ -28,7 +28,7 @@
         </div>
         <asp:Label ID="Label1" runat="server" Text="Contacts" />
         <asp:DropDownList ID="ddlprojectContact" runat="server" />
-        <asp:Button ID="btnAddContact" runat="server" Text="Add contact" />
+        <asp:Button ID="btnAddContact" runat="server" Text="Add contact" OnClientClick="return fp_PickContact();" />
         <asp:Button ID="btnAddAllContact" runat="server" Text="Add all" />
         <asp:Button ID="btnContactSearch" runat="server" Text="Find contact" OnClientClick="__doPostBack('fp_AssignContacts()',''); return false;" />
         <asp:DataGrid ID="gridContact" runat="server" AutoGenerateColumns="false">
