@@ -1,6 +1,8 @@
 ' The Documents module's data and file work (Document.vb, Linker's document_contact, project_doc_mergefield)
 ' on a new company file (CompanyDatabase) with the administrator's session open; the document folders
-' (preferences.doc_link_path_win, doc_storage_path_win) in a temporary folder on this machine's disk.
+' (preferences.doc_link_path_win, doc_storage_path_win) in a temporary folder on this machine's disk. The code keeps
+' paths with "\" (as stored in the company file) and turns them into this machine's paths where it opens a file.
+
 Public Class DocumentTests
     Implements IClassFixture(Of CompanyDatabase)
 
@@ -10,6 +12,10 @@ Public Class DocumentTests
     Public Sub New(ByVal pDb As CompanyDatabase)
         f_Db = pDb
     End Sub
+
+    Private Shared Function fp_Local(ByVal pPath As String) As String
+        Return TimeLockRegLic.ff_LocalPath(pPath)
+    End Function
 
     Private Function fp_Scalar(ByVal pSQL As String) As String
         Return gf_ExecuteQueryScalar(pSQL, f_Db.Connection) & ""
@@ -41,17 +47,17 @@ Public Class DocumentTests
     Public Sub UploadIntoNewProjectFolder()
         Dim lo_Project As Guid = fp_Project("D-1", "Depot")
         Dim ls_ProjectPath As String = Document.DocumentPath(lo_Project, 0)
-        Assert.Equal(IO.Path.Combine(f_Root, "Storage", "Project Docs", "D-1") & IO.Path.DirectorySeparatorChar, ls_ProjectPath)
+        Assert.Equal(f_Root.Replace("/", "\") & "\Storage\Project Docs\D-1\", ls_ProjectPath)
 
         Dim ls_Folder As String = ls_ProjectPath & "Drawings"
         Document.gf_Create_Directory(ls_Folder)
         Dim lo_Page As Web.UI.Page = fp_Page()
         Dim lo_FolderId As Guid = Document.gf_SaveDocument(lo_Page, "Drawings", ls_Folder, ls_ProjectPath, "Folder")
-        Dim ls_File As String = IO.Path.Combine(ls_Folder, "plan.txt")
-        IO.File.WriteAllText(ls_File, "ground floor")
+        Dim ls_File As String = ls_Folder & "\plan.txt"
+        IO.File.WriteAllText(fp_Local(ls_File), "ground floor")
         Dim lo_FileId As Guid = Document.gf_SaveDocument(lo_Page, "plan.txt", ls_File, ls_Folder, "File")
 
-        Assert.True(IO.Directory.Exists(ls_Folder))
+        Assert.True(IO.Directory.Exists(fp_Local(ls_Folder)))
         Assert.Equal(lo_FolderId.ToString, fp_Scalar("SELECT parent_id FROM document WHERE document_id = '" & lo_FileId.ToString & "'").ToLower)
         Assert.Equal("1", fp_Scalar("SELECT is_folder FROM document WHERE document_id = '" & lo_FolderId.ToString & "'"))
         Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM document_project WHERE project_id = '" & lo_Project.ToString & "'"))
@@ -64,8 +70,8 @@ Public Class DocumentTests
     Public Sub UnlinkFromOneContactKeepsTheOthers()
         Dim lo_Project As Guid = fp_Project("D-2", "Dock")
         Dim ls_File As String = Document.DocumentPath(lo_Project, 0) & "letter.txt"
-        Document.gf_Create_Directory(IO.Path.GetDirectoryName(ls_File))
-        IO.File.WriteAllText(ls_File, "dear client")
+        Document.gf_Create_Directory(Document.DocumentPath(lo_Project, 0))
+        IO.File.WriteAllText(fp_Local(ls_File), "dear client")
         Dim lo_Doc As Guid = Document.gf_SaveDocument(fp_Page(), "letter.txt", ls_File, Document.DocumentPath(lo_Project, 0), "File")
         Dim lo_Contacts As Guid() = {Guid.NewGuid(), Guid.NewGuid()}
         For Each lo_Contact As Guid In lo_Contacts
@@ -81,7 +87,7 @@ Public Class DocumentTests
         Assert.False(Document.Delete_document_Link(lo_Doc, lo_Contacts(0), "CONTACT"))
         Assert.Equal(lo_Contacts(1).ToString, fp_Scalar("SELECT contact_id FROM document_contact WHERE document_id = '" & lo_Doc.ToString & "'").ToLower)
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document_project WHERE document_id = '" & lo_Doc.ToString & "'"))
-        Assert.True(IO.File.Exists(ls_File))
+        Assert.True(IO.File.Exists(fp_Local(ls_File)))
     End Sub
 
     ' A new document from a template: its name takes the project prefix, and its merge fields the project's values.
@@ -92,14 +98,14 @@ Public Class DocumentTests
         Assert.Equal("D-3 Dam Letter.rtf", ls_Name)
 
         Dim ls_File As String = Document.DocumentPath(lo_Project, 0) & ls_Name
-        Document.gf_Create_Directory(IO.Path.GetDirectoryName(ls_File))
-        IO.File.WriteAllText(ls_File, "{\rtf1 Project <<ProjectName>> (<<ProjectNumber>>)\par}")
+        Document.gf_Create_Directory(Document.DocumentPath(lo_Project, 0))
+        IO.File.WriteAllText(fp_Local(ls_File), "{\rtf1 Project <<ProjectName>> (<<ProjectNumber>>)\par}")
         Dim lo_Merge As New project_doc_mergefield
         lo_Merge.pProjID = lo_Project.ToString
         lo_Merge.pUserID = CompanyDatabase.AdminID
 
-        Assert.Equal(0S, lo_Merge.gf_ReplaceMergeFields(ls_File))
-        Dim ls_Text As String = IO.File.ReadAllText(ls_File)
+        Assert.Equal(0S, lo_Merge.gf_ReplaceMergeFields(fp_Local(ls_File)))
+        Dim ls_Text As String = IO.File.ReadAllText(fp_Local(ls_File))
         Assert.Contains("Project Dam (D-3)", ls_Text)
         Assert.DoesNotContain("<<", ls_Text)
     End Sub
