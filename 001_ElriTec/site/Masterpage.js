@@ -1237,10 +1237,13 @@ function fp_ShowLogPanel(psPanel) {
     var h = document.getElementById('hdnPanelToShow');
     if (h) h.value = psPanel;
 }
-// New log item: hdnNew holds the insert rights "notes&drawings&RFIs&submittals" (1 = allowed).
+// New log item: hdnNew holds the insert rights "notes&drawings&RFIs&submittals" (1 = allowed); the
+// new record belongs to the tab's project (hdnProjectIDForSBMTL).
 function fp_NewLogItem(psUrl, piRight) {
     var h = document.getElementById('hdnNew');
     if (h && h.value.split('&')[piRight] == '0') { ShowSecurityMessage('Insert', 'Logs'); return; }
+    var p = document.getElementById('hdnProjectIDForSBMTL');
+    if (p && p.value) psUrl += '&Project_ID=' + encodeURIComponent(p.value);
     window.open(psUrl, 'newwin', 'toolbar=no,menubar=no,scrollbars=yes,resizable=yes,height=660,width=1108,left=80,top=10');
 }
 // Clears the text boxes named and refreshes the grid through the last box's change.
@@ -1429,3 +1432,129 @@ function fp_PickContact() {
     if (n) n.value = d.options[d.selectedIndex].text.split(', ')[0];
     return true;
 }
+
+// ---- Report center (ReportCenter/reports.aspx) ----
+// The hidden fields the page sets from the Reports privileges: no run (hdnRunReport), no save (hdnSaveModify),
+// no sharing (hdnShowChkShared).
+function fp_ReportsInit() {
+    if (fp_Val('hdnRunReport') == 'false') { var r = document.getElementById('btnRunReport'); if (r) r.style.display = 'none'; }
+    if (fp_Val('hdnSaveModify') == 'false') { var s = document.getElementById('btnSaveReport'); if (s) s.style.display = 'none'; }
+    if (fp_Val('hdnShowChkShared') == 'false') { var c = document.getElementById('chkSharedReport'); if (c) c.parentNode.style.display = 'none'; }
+}
+// A changed description is saved on the selected report (ReportAjax SAVEREPORTDESCRIPTION answers true/false).
+function fp_SaveReportDescription() {
+    var t = document.getElementById('txtDescription');
+    if (!t || t.value == fp_Val('hiddenDescriptionOldValue')) return;
+    var xhr = new XMLHttpRequest();
+    xhr.open('POST', 'ReportAjax.ashx?operation=SAVEREPORTDESCRIPTION&nocache=' + new Date().getTime(), true);
+    xhr.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    xhr.onreadystatechange = function () {
+        if (xhr.readyState != 4) return;
+        if (xhr.responseText == 'true') { fp_SetVal('hiddenDescriptionOldValue', t.value); gf_DisplayUpdateAddMessage('Saved successfully.'); }
+        else alert('The description was not saved.');
+    };
+    xhr.send('txtDescription=' + encodeURIComponent(t.value));
+}
+function fp_ShowSaveCustomReport(pbShow) {
+    document.getElementById('pnlSaveCustomReport').style.display = pbShow ? '' : 'none';
+}
+// The custom report's name and shared flag go to the hidden fields the save reads.
+function fp_SaveCustomReport() {
+    fp_SetVal('hdnCustomReportName', fp_Val('txtCustomName'));
+    var c = document.getElementById('chkSharedReport');
+    fp_SetVal('hdnFlagPublic', c && c.checked ? '1' : '0');
+}
+// A report the licensed edition lacks (1: not in Basic, 2: not in Basic or Professional).
+function js_FlavourAlert(pnLevel) {
+    alert(pnLevel == 1 ? 'This report is not available in the Basic edition.' : 'This report is not available in the Basic and Professional editions.');
+}
+
+// Event list: the open and delete images of a row only navigate or open the delete dialog; their
+// click must not also post the form back.
+document.addEventListener('click', function (e) {
+    var t = e.target;
+    if (t.tagName == 'INPUT' && t.type == 'image' && /^gridEventList_/.test(t.id) && /window\.location|ShowConfirmationDialog/.test(t.getAttribute('onclick') || '')) e.preventDefault();
+}, true);
+// Checklist tasks: the selected task, its sort order and parent (for sub task and move up/down).
+function fp_SelectTask(psId, psSort, psParent) {
+    document.getElementById('hdnSelectedTaskId').value = psId;
+    document.getElementById('hdnSortOrder').value = psSort;
+    document.getElementById('hdnParentId').value = psParent;
+}
+// DocumentManagement/Documents.aspx (NewContactDocument): tabs, the folder dialog and create.
+function fp_NewDocTab(psTab) {
+    fp_SetVal('hdnDocType', psTab);
+    document.getElementById('panelquickdocs').style.display = psTab == 'QuickDocks' ? '' : 'none';
+    document.getElementById('panelalldocs').style.display = psTab == 'AllDocks' ? '' : 'none';
+    document.getElementById('panelattach').style.display = psTab == 'AttachTab' ? '' : 'none';
+    return false;
+}
+function reOpenDocStructureDialog() { fp_DocShow('dlgStructure', true); }
+function fp_showAlertIfNodocExists() { fp_DocShow('dlgNoDoc', true); }
+// no folder chosen (hdnNodePath empty): the document goes to the project's default folder
+function fp_NewDocFolderOk() { fp_DocShow('dlgStructure', false); return false; }
+function fp_NewDocCreate() {
+    if (fp_Val('txt_title').replace(/\s/g, '') == '' && fp_Val('hdnDocType') != 'AttachTab') { alert('Please enter a title.'); return false; }
+    return true;
+}
+// A search form opened from the report center ("Search...") reports how many records it found to the report
+// center and closes.
+function fp_SetRecordCount(pnCount) {
+    var w = window.opener;
+    if (w && !w.closed) { var l = w.document.getElementById('lblRecordCount'); if (l) l.innerHTML = pnCount + ' Records found'; }
+    window.close();
+}
+
+// ---- Search forms (Search/) and result lists (ListForms/) ----
+// "Clear": empties the search fields (text, check boxes, radio lists, date ranges) of pnlmain.
+function fp_SearchClear() {
+    var p = document.getElementById('pnlmain');
+    if (!p) return;
+    var els = p.getElementsByTagName('input');
+    for (var i = 0; i < els.length; i++) {
+        if (els[i].type == 'text' || els[i].type == 'hidden') els[i].value = '';
+        else if (els[i].type == 'checkbox' || els[i].type == 'radio') els[i].checked = false;
+    }
+    var sel = p.getElementsByTagName('select');
+    for (var j = 0; j < sel.length; j++) sel[j].selectedIndex = 0;
+}
+// A search opened from the report center: the opener (ReportCenter/reports.aspx) posts back to show the found set.
+function fp_SetRecordCount(pnCount) {
+    alert(pnCount + ' record(s) found.');
+    if (window.opener && !window.opener.closed && window.opener.__doPostBack) window.opener.__doPostBack('', '');
+    window.close();
+}
+// Transaction list: opens a transaction unless hdntransactionEdit names a missing privilege ("0&name").
+function fp_TransactionOpen(psTransId) {
+    var s = fp_Val('hdntransactionEdit').split('&');
+    if (s[0] == '0') { ShowSecurityMessage(s[1], 'Billing & Payments'); return; }
+    window.open('../Billing/TransactionDetail.aspx?TransID=' + psTransId + '&RQF=LIST', 'TransactionDetail', 'toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=765,width=965,left=150,top=40');
+}
+
+// ---- Preferences shell and settings pages (Preference/Preference.aspx and its frame ifPreference) ----
+var sNodeText = '';
+// The page a saved node "Group:Page" names (two pages have other file names).
+function fp_PrefUrl(psNode) {
+    var p = (psNode.split(':')[1] || '');
+    if (p == 'BillingDefaults') return 'frmbillingdefaults.aspx';
+    if (p == 'DocumentsTemplate') return 'PreferencesTempaletesEditor.aspx';
+    return p + '.aspx';
+}
+function fp_PrefNode(psNode) { sNodeText = psNode; }
+// Opens the page saved last (gf_SetUserPageView sets sNodeText), else the first one the menu shows.
+function fp_PrefRestore() {
+    var f = document.getElementById('ifPreference');
+    if (!f) return;
+    if (sNodeText != '') { f.src = fp_PrefUrl(sNodeText); return; }
+    var a = document.getElementById('pnlLeft').getElementsByTagName('a');
+    for (var i = 0; i < a.length; i++) if (a[i].target == 'ifPreference') { f.src = a[i].getAttribute('href'); return; }
+}
+// Shows the Users group of the menu (the only group left without the preferences privilege).
+function expandUserLst() { var d = document.getElementById('usrdiv'); if (d) d.style.display = 'block'; }
+// Marks the selected node of a tree (templates editor).
+function ApplyCssSelectNode(psId) {
+    var el = document.getElementById(psId);
+    if (el) { el.style.fontWeight = 'bold'; el.style.backgroundColor = '#dde8f5'; }
+}
+// Custom reports: taking a report off the list asks first.
+function cfirm(poChk) { return poChk.checked || confirm('Are you sure you want to remove this report?'); }

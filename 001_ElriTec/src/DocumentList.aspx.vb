@@ -78,7 +78,7 @@ Public Class DocumentList
             obj_document_project.Delete_document_project(Guid.Parse(_docId), _docId)
             obj_document_contact.Delete_document_contact(Guid.Parse(_docId), _docId)
             If DocType = "Both" Then
-                If File.Exists(_file_Unc_Path) Then File.Delete(_file_Unc_Path)
+                If File.Exists(TimeLockRegLic.ff_LocalPath(_file_Unc_Path)) Then File.Delete(TimeLockRegLic.ff_LocalPath(_file_Unc_Path))
             End If
             If Me.ViewState("FindAll") = True Then  'Show All Document Not just current projects
                 lf_BindGrid(True)
@@ -304,7 +304,7 @@ Public Class DocumentList
                 _fileUNCPath = CType(e.Row.FindControl("lblFileUncPath"), Label).Text
                 _fileUNCPath = System.Web.HttpUtility.UrlEncode(_fileUNCPath)
                 If Me.ViewState("ShowDocColorScheme") = True Then
-                    If CType(e.Row.FindControl("lblFileUncPath"), Label).Text <> "" AndAlso Not System.IO.File.Exists(CType(e.Row.FindControl("lblFileUncPath"), Label).Text) Then
+                    If CType(e.Row.FindControl("lblFileUncPath"), Label).Text <> "" AndAlso Not System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(CType(e.Row.FindControl("lblFileUncPath"), Label).Text)) Then
                         e.Row.Style.Add("color", "red")
                     End If
                 End If

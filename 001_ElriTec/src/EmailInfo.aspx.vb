@@ -244,23 +244,23 @@ Public Class EmailInfo
                         folderpath = folderpath.Replace("[DocTypeNO]", "C" & drw("contact_id").ToString())
 
                         If drw("is_default_contact").ToString().Equals("1") Then
-                            If Not Directory.Exists(folderpath + filepath) Then
-                                Directory.CreateDirectory(folderpath + filepath)
+                            If Not Directory.Exists(TimeLockRegLic.ff_LocalPath(folderpath + filepath)) Then
+                                Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(folderpath + filepath))
                             End If
-                            arr = Directory.GetFiles(folderpath + filepath)
+                            arr = Directory.GetFiles(TimeLockRegLic.ff_LocalPath(folderpath + filepath))
                             Exit For
                         Else
-                            If (Directory.Exists(folderpath + filepath)) Then
-                                arr = Directory.GetFiles(folderpath + filepath)
+                            If (Directory.Exists(TimeLockRegLic.ff_LocalPath(folderpath + filepath))) Then
+                                arr = Directory.GetFiles(TimeLockRegLic.ff_LocalPath(folderpath + filepath))
                             End If
 
                         End If
                     Next
                 Else
-                    If (Directory.Exists(folderpath + filepath)) Then
+                    If (Directory.Exists(TimeLockRegLic.ff_LocalPath(folderpath + filepath))) Then
 
 
-                        arr = Directory.GetFiles(folderpath + filepath)
+                        arr = Directory.GetFiles(TimeLockRegLic.ff_LocalPath(folderpath + filepath))
 
                     End If
 
@@ -272,8 +272,8 @@ Public Class EmailInfo
                 If delete = True Then
 
                     If Not String.IsNullOrEmpty(filepath) Then
-                        If File.Exists(filepath) Then
-                            File.Delete(filepath)
+                        If File.Exists(TimeLockRegLic.ff_LocalPath(filepath)) Then
+                            File.Delete(TimeLockRegLic.ff_LocalPath(filepath))
                         Else
                             Exit Sub
                         End If
@@ -281,7 +281,7 @@ Public Class EmailInfo
                 Else
 
 
-                    If File.Exists(filepath) Then
+                    If File.Exists(TimeLockRegLic.ff_LocalPath(filepath)) Then
 
                         Dim fileName1 As String = Nothing
                         For Each t As String In arr

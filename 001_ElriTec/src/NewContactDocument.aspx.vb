@@ -51,8 +51,8 @@ Public Class NewContactDocument
                     If Request.QueryString("Page") = "Project" And Session("contactid") = Nothing Then
                         Hidden_Project_Number.Value = Session("pid")
                         Hidden_Project_Name.Value = Session("pid") & "|." & Session("pid")
-                        If System.IO.Directory.Exists(hdnDocPath.Value & "_Temp") Then
-                            Directory.Delete(hdnDocPath.Value & "_Temp", True)
+                        If System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(hdnDocPath.Value & "_Temp")) Then
+                            Directory.Delete(TimeLockRegLic.ff_LocalPath(hdnDocPath.Value & "_Temp"), True)
                         End If
                     End If
                 Else
@@ -73,8 +73,8 @@ Public Class NewContactDocument
 
                     hdnDocPath.Value = Document.get_DocumentPath(Session("contactid").ToString, 2)
                     hdnDocPath.Value = hdnDocPath.Value.Replace("/", "\") & "C" & hdn_contact.Value & "\"
-                    If System.IO.Directory.Exists(hdnDocPath.Value & "_Temp") Then
-                        Directory.Delete(hdnDocPath.Value & "_Temp", True)
+                    If System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(hdnDocPath.Value & "_Temp")) Then
+                        Directory.Delete(TimeLockRegLic.ff_LocalPath(hdnDocPath.Value & "_Temp"), True)
                     End If
                 End If
                 fp_Fill_Project_Contact_Dropdownlist()
@@ -227,11 +227,11 @@ Public Class NewContactDocument
 
                 LsContactPath = Document.get_DocumentPath("", 2) + "C" & Session("contactid")
                 LsContactPath = LsContactPath.Replace("/", "\")
-                If Not System.IO.Directory.Exists(LsContactPath) Then
+                If Not System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(LsContactPath)) Then
 
-                    System.IO.Directory.CreateDirectory(LsContactPath)
+                    System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(LsContactPath))
                     Dim dirl As DirectoryInfo
-                    dirl = New DirectoryInfo(LsContactPath)
+                    dirl = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(LsContactPath))
                     gp_ApplyFolderPermission(dirl)
                 End If
 
@@ -261,7 +261,7 @@ Public Class NewContactDocument
             If Request.QueryString("pass_id") <> Nothing Then
 
                 sPath = Request.QueryString("pass_id").Split("^")(1)
-                Dim dir As DirectoryInfo = New DirectoryInfo(sPath)
+                Dim dir As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(sPath))
                 Dim treenode = New TreeNode
                 treenode.Text = "ElriTec Templates"
                 treenode.Text = treenode.Text.Replace("ElriTec", gs_ProductMode)
@@ -274,7 +274,7 @@ Public Class NewContactDocument
                 tv.Nodes(0).Selected = True
             Else
                 sPath = Document.get_DocumentPath(Session("pid"), 1)
-                Dim dir As DirectoryInfo = New DirectoryInfo(sPath)
+                Dim dir As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(sPath))
                 Dim treenode = New TreeNode
                 treenode.Text = "ElriTec Templates"
                 treenode.Text = treenode.Text.Replace("ElriTec", gs_ProductMode)
@@ -293,7 +293,7 @@ Public Class NewContactDocument
     End Sub
     Private Sub FillChildNodes(ByVal pPath As String, ByVal node As TreeNode, Optional ByVal TreeViewName As String = "")
         Try
-            Dim di As DirectoryInfo = New DirectoryInfo(pPath)
+            Dim di As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
             Dim child As DirectoryInfo
             For Each child In di.GetDirectories()
                 If child.Attributes = (FileAttributes.Hidden Or FileAttributes.Directory) Then
@@ -328,7 +328,7 @@ Public Class NewContactDocument
     End Sub
 
     Private Sub fill_SubChildNodes(ByVal pPath As String, ByVal node As TreeNode, Optional ByVal TreeViewName As String = "")
-        Dim di As DirectoryInfo = New DirectoryInfo(pPath)
+        Dim di As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
         Dim child As FileInfo
         For Each child In di.GetFiles()
             If child.Attributes = (FileAttributes.Hidden Or FileAttributes.Archive) Or child.Attributes = FileAttributes.Hidden Then
@@ -360,7 +360,7 @@ Public Class NewContactDocument
             For Each row In dataset.Tables(0).Rows
                 templatefile = New TreeNode
                 If Me.ViewState("ShowDocColorScheme") = True Then
-                    If File.Exists(row("file_unc_path")) Then
+                    If File.Exists(TimeLockRegLic.ff_LocalPath(row("file_unc_path"))) Then
                         templatefile.Text = row("file_name")
                     Else
                         templatefile.Text = "<FONT COLOR='red'>" + row("file_name") + "</FONT>"
@@ -533,7 +533,7 @@ Public Class NewContactDocument
                 hdnIsSystemDoc.Value = "Yes"
                 Return
             End If
-            Dim dir As New DirectoryInfo(result)
+            Dim dir As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(result))
             If dir.Exists = False Then
                 hdnIsSystemDoc.Value = "Yes"
             End If
@@ -563,13 +563,13 @@ Public Class NewContactDocument
             End If
 
             FilePath = FilePath.Replace("/", "\")
-            If System.IO.Directory.Exists(FilePath) Then
-                Directory.Delete(FilePath, True)
-                System.IO.Directory.CreateDirectory(FilePath)
+            If System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(FilePath)) Then
+                Directory.Delete(TimeLockRegLic.ff_LocalPath(FilePath), True)
+                System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(FilePath))
             Else
-                System.IO.Directory.CreateDirectory(FilePath)
+                System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(FilePath))
             End If
-            Dim dic As New DirectoryInfo(FilePath)
+            Dim dic As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(FilePath))
             Try
                 Call gp_ApplyFolderPermission(dic)
             Catch ex As Exception
@@ -581,7 +581,7 @@ Public Class NewContactDocument
                         Alert.Show("Please select a file.")
                         Return
                     End If
-                    fileUploaddocument.SaveAs(FilePath + fileUploaddocument.FileName)
+                    fileUploaddocument.SaveAs(TimeLockRegLic.ff_LocalPath(FilePath + fileUploaddocument.FileName))
 
                     If Not Session("ClientDate") Is Nothing Then
                         Me.txt_date.Text = Session("ClientDate").Date()
@@ -593,7 +593,7 @@ Public Class NewContactDocument
 
                     Call gp_ApplyFolderFilePermission(FilePath + fileUploaddocument.FileName)
 
-                    If IO.File.Exists(FilePath & "/" & fileUploaddocument.FileName) Then
+                    If IO.File.Exists(TimeLockRegLic.ff_LocalPath(FilePath & "/" & fileUploaddocument.FileName)) Then
                         txt_pathdesc.Text = (FilePath + fileUploaddocument.FileName)
                         btn_view.Enabled = True
                     End If
@@ -601,7 +601,7 @@ Public Class NewContactDocument
                 Case "Move Folder"
 
                 Case "Duplicate File"
-                    fileUploaddocument.SaveAs(FilePath + fileUploaddocument.FileName)
+                    fileUploaddocument.SaveAs(TimeLockRegLic.ff_LocalPath(FilePath + fileUploaddocument.FileName))
 
                 Case "Duplicate Folder"
 
@@ -652,10 +652,10 @@ Public Class NewContactDocument
             Else
                 path = Document.get_DocumentPath("", 2) + "C" & Session("contactid")
                 path = path.Replace("/", "\")
-                If Not System.IO.Directory.Exists(path) Then
-                    System.IO.Directory.CreateDirectory(path)
+                If Not System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(path)) Then
+                    System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(path))
                     Dim dirl As DirectoryInfo
-                    dirl = New DirectoryInfo(path)
+                    dirl = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(path))
                     gp_ApplyFolderPermission(dirl)
                 End If
 
@@ -667,13 +667,13 @@ Public Class NewContactDocument
             Select Case docType
                 Case "Move File"
                     Dim path1 As String()
-                    path1 = Directory.GetFiles(Me.ViewState("TempDoc"))
+                    path1 = Directory.GetFiles(TimeLockRegLic.ff_LocalPath(Me.ViewState("TempDoc")))
                     For Each Filepath As String In path1
-                        Dim objfileinfo As FileInfo = New FileInfo(Filepath)
+                        Dim objfileinfo As FileInfo = New FileInfo(TimeLockRegLic.ff_LocalPath(Filepath))
                         targetedPath = path + "/" + objfileinfo.Name
-                        objfileinfo.CopyTo(targetedPath, True)
-                        If File.Exists(targetedPath) Then
-                            File.Delete(Me.ViewState("TempDoc") + "/" + objfileinfo.Name)
+                        objfileinfo.CopyTo(TimeLockRegLic.ff_LocalPath(targetedPath), True)
+                        If File.Exists(TimeLockRegLic.ff_LocalPath(targetedPath)) Then
+                            File.Delete(TimeLockRegLic.ff_LocalPath(Me.ViewState("TempDoc") + "/" + objfileinfo.Name))
                         End If
 
                         Dim tempdate As DateTime
@@ -690,19 +690,19 @@ Public Class NewContactDocument
                     btn_view.Enabled = True
                 Case "Move Folder"
                     If fp_SaveAttachDocs(path, False) Then
-                        System.IO.Directory.Delete(hdnAttachmentDocPath.Value, True)
+                        System.IO.Directory.Delete(TimeLockRegLic.ff_LocalPath(hdnAttachmentDocPath.Value), True)
                     End If
                 Case "Duplicate File"
                     Dim path1 As String()
-                    path1 = Directory.GetFiles(Me.ViewState("TempDoc"))
+                    path1 = Directory.GetFiles(TimeLockRegLic.ff_LocalPath(Me.ViewState("TempDoc")))
                     For Each Filepath As String In path1
-                        Dim objfileinfo As FileInfo = New FileInfo(Filepath)
+                        Dim objfileinfo As FileInfo = New FileInfo(TimeLockRegLic.ff_LocalPath(Filepath))
                         targetedPath = path & "/" & objfileinfo.Name
-                        objfileinfo.CopyTo(targetedPath, True)
+                        objfileinfo.CopyTo(TimeLockRegLic.ff_LocalPath(targetedPath), True)
                         InsertAttachMentDocument(objfileinfo.Name, objfileinfo.CreationTime, path, "File", targetedPath)
 
-                        If System.IO.Directory.Exists(Me.ViewState("TempDoc")) Then
-                            System.IO.Directory.Delete(Me.ViewState("TempDoc"), True)
+                        If System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(Me.ViewState("TempDoc"))) Then
+                            System.IO.Directory.Delete(TimeLockRegLic.ff_LocalPath(Me.ViewState("TempDoc")), True)
                             Exit For
                         End If
                     Next
@@ -713,7 +713,7 @@ Public Class NewContactDocument
 
                 Case "Link File"
                     Dim fileInfo As FileInfo
-                    fileInfo = New FileInfo(hdnAttachmentDocPath.Value)
+                    fileInfo = New FileInfo(TimeLockRegLic.ff_LocalPath(hdnAttachmentDocPath.Value))
                     If Not fileInfo.Exists Then
                         Alert.Show("Selected file does not exist or you are trying to link a folder")
                         Return
@@ -722,8 +722,8 @@ Public Class NewContactDocument
                 Case "Link Folder"
                     fp_SaveLinkFileFolder(path, hdnAttachmentDocPath.Value, "Folder")
             End Select
-            If System.IO.Directory.Exists(Me.ViewState("TempDoc")) Then
-                System.IO.Directory.Delete(Me.ViewState("TempDoc"), True)
+            If System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(Me.ViewState("TempDoc"))) Then
+                System.IO.Directory.Delete(TimeLockRegLic.ff_LocalPath(Me.ViewState("TempDoc")), True)
             End If
 
             Dim LauncFileuncpath As String
@@ -744,7 +744,7 @@ Public Class NewContactDocument
             Const folder = "Folder"
             Const file = "File"
             Dim objdirlist As DirectoryInfo
-            objdirlist = New DirectoryInfo(hdnAttachmentDocPath.Value)
+            objdirlist = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(hdnAttachmentDocPath.Value))
             Dim lsType As String = "Folder"
             Dim dirName As String = objdirlist.Name
             Dim docDate As DateTime = objdirlist.CreationTime
@@ -760,16 +760,16 @@ Public Class NewContactDocument
             End If
 
             If lsType = folder Then
-                System.IO.Directory.CreateDirectory(fileUncPath & "\" & dirName)
-                Dim di_permission As New DirectoryInfo(fileUncPath & "\" & dirName)
+                System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(fileUncPath & "\" & dirName))
+                Dim di_permission As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(fileUncPath & "\" & dirName))
                 gp_ApplyFolderPermission(di_permission)
                 Dim path As String()
-                path = Directory.GetFiles(hdnAttachmentDocPath.Value)
+                path = Directory.GetFiles(TimeLockRegLic.ff_LocalPath(hdnAttachmentDocPath.Value))
                 For Each Filepath As String In path
-                    Dim objfileinfo As FileInfo = New FileInfo(Filepath)
+                    Dim objfileinfo As FileInfo = New FileInfo(TimeLockRegLic.ff_LocalPath(Filepath))
                     InsertAttachMentDocument(objfileinfo.Name, objfileinfo.CreationTime, fileUncPath & "\" & dirName, "File", objfileinfo.FullName)
 
-                    objfileinfo.CopyTo(fileUncPath & "\" & dirName & "\" & objfileinfo.Name, True)
+                    objfileinfo.CopyTo(TimeLockRegLic.ff_LocalPath(fileUncPath & "\" & dirName & "\" & objfileinfo.Name), True)
                 Next
                 getSubFolders(objdirlist.Name, di_permission.FullName, hdnAttachmentDocPath.Value)
             End If
@@ -790,7 +790,7 @@ Public Class NewContactDocument
                 Return
             End If
             Dim objdirlist As DirectoryInfo
-            objdirlist = New DirectoryInfo(hdnAttachmentDocPath.Value)
+            objdirlist = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(hdnAttachmentDocPath.Value))
             Const folder = "Folder"
             Const file = "File"
             Dim lsType As String = pType
@@ -845,7 +845,7 @@ Public Class NewContactDocument
                     End If
                 End If
 
-                .modify_date = File.GetLastWriteTime(fileUncPath)
+                .modify_date = File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(fileUncPath))
                 .create_date = DateTime.Now
                 .description = txt_Description.Text
                 .title = docName
@@ -972,7 +972,7 @@ Public Class NewContactDocument
                 End If
 
                 .create_date = DateTime.Now
-                .modify_date = File.GetLastWriteTime(fileUncPath)
+                .modify_date = File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(fileUncPath))
                 .description = txt_Description.Text
                 .title = docName
                 Dim path As String = fileUncPath & "/" & docName
@@ -1063,22 +1063,22 @@ Public Class NewContactDocument
 
         Dim objdirlist As DirectoryInfo
         Try
-            objdirlist = New DirectoryInfo(orignialPath)
+            objdirlist = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(orignialPath))
             For Each di1 As DirectoryInfo In objdirlist.GetDirectories()
                 Dim path As String = di1.FullName
                 Dim subObjdirlist As DirectoryInfo
                 InsertAttachMentDocument(di1.Name, di1.CreationTime, fileUncPath, "Folder", di1.FullName)
-                System.IO.Directory.CreateDirectory(fileUncPath & "\" & di1.Name)
-                subObjdirlist = New DirectoryInfo(fileUncPath & "\" & di1.Name)
+                System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(fileUncPath & "\" & di1.Name))
+                subObjdirlist = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(fileUncPath & "\" & di1.Name))
 
                 gp_ApplyFolderPermission(subObjdirlist)
 
                 Dim Objfileinfo As FileInfo
 
-                For Each fname As String In Directory.GetFiles(path)
-                    Objfileinfo = New FileInfo(fname)
+                For Each fname As String In Directory.GetFiles(TimeLockRegLic.ff_LocalPath(path))
+                    Objfileinfo = New FileInfo(TimeLockRegLic.ff_LocalPath(fname))
                     InsertAttachMentDocument(Objfileinfo.Name, Objfileinfo.CreationTime, subObjdirlist.FullName, "File", Objfileinfo.FullName)
-                    Objfileinfo.CopyTo(subObjdirlist.FullName & "\" + Objfileinfo.Name, True)
+                    Objfileinfo.CopyTo(TimeLockRegLic.ff_LocalPath(subObjdirlist.FullName & "\" + Objfileinfo.Name), True)
                 Next
                 getSubFolders(di1.Name, subObjdirlist.FullName, di1.FullName)
             Next
@@ -1211,13 +1211,13 @@ Public Class NewContactDocument
                     AssignDocumentContact()
                     If LsfileExt = "" Then
                         lspref_document_template = lspref_document_template & "\" & .file_name
-                        If System.IO.File.Exists(.file_unc_path) = False Then
-                            System.IO.File.Copy(lspref_document_template, .file_unc_path)
+                        If System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(.file_unc_path)) = False Then
+                            System.IO.File.Copy(TimeLockRegLic.ff_LocalPath(lspref_document_template), TimeLockRegLic.ff_LocalPath(.file_unc_path))
 
                         End If
                     Else
-                        If System.IO.File.Exists(.file_unc_path) = False Then
-                            System.IO.File.Copy(lspref_document_template, .file_unc_path)
+                        If System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(.file_unc_path)) = False Then
+                            System.IO.File.Copy(TimeLockRegLic.ff_LocalPath(lspref_document_template), TimeLockRegLic.ff_LocalPath(.file_unc_path))
 
                             If DT.Rows(0)("macro_created_file").ToString = "1" Then
                                 lsObjProjectDocMergefield = New project_doc_mergefield
@@ -1235,7 +1235,7 @@ Public Class NewContactDocument
                         End If
 
                     End If
-                    .modify_date = IO.File.GetLastWriteTime(.file_unc_path)
+                    .modify_date = IO.File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(.file_unc_path))
                 End With
                 If LsProjectID <> "" Then
                     With objDocProject
@@ -1366,18 +1366,18 @@ Public Class NewContactDocument
                         LsfileExt = System.IO.Path.GetExtension(lspref_document_template)
                         If LsfileExt = "" Then
                             lspref_document_template = lspref_document_template & "\" & .file_name
-                            If System.IO.File.Exists(.file_unc_path) = False Then
-                                System.IO.File.Copy(lspref_document_template, .file_unc_path)
+                            If System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(.file_unc_path)) = False Then
+                                System.IO.File.Copy(TimeLockRegLic.ff_LocalPath(lspref_document_template), TimeLockRegLic.ff_LocalPath(.file_unc_path))
                             End If
                         Else
                             .clc_file_ext = LsfileExt
-                            If System.IO.File.Exists(.file_unc_path) = False Then
-                                System.IO.File.Copy(lspref_document_template, .file_unc_path)
+                            If System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(.file_unc_path)) = False Then
+                                System.IO.File.Copy(TimeLockRegLic.ff_LocalPath(lspref_document_template), TimeLockRegLic.ff_LocalPath(.file_unc_path))
                             End If
                         End If
 
                     End If
-                    .modify_date = IO.File.GetLastWriteTime(.file_unc_path)
+                    .modify_date = IO.File.GetLastWriteTime(TimeLockRegLic.ff_LocalPath(.file_unc_path))
                     If DT.Rows(0)("clc_file_type_id").ToString <> Nothing Then
                         .clc_file_type_id = DT.Rows(0)("clc_file_type_id")
                         Dim ls_sql As String = "SELECT  ext_type,clc_image_scaled from pref_document_type where pref_document_type_id='" & .clc_file_type_id.ToString & "';"
@@ -1769,8 +1769,8 @@ Public Class NewContactDocument
         End Try
     End Sub
     Protected Sub btn_cancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btn_cancel.Click
-        If Not Me.ViewState("TempDoc") Is Nothing AndAlso System.IO.Directory.Exists(Me.ViewState("TempDoc")) Then
-            Directory.Delete(Me.ViewState("TempDoc"), True)
+        If Not Me.ViewState("TempDoc") Is Nothing AndAlso System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(Me.ViewState("TempDoc"))) Then
+            Directory.Delete(TimeLockRegLic.ff_LocalPath(Me.ViewState("TempDoc")), True)
         End If
         ClientScript.RegisterStartupScript(Page.GetType, "closeme", "<script> window.close();</script>")
     End Sub
@@ -1930,15 +1930,15 @@ Public Class NewContactDocument
                 If lsGroupdocs(i).ToString = "" Then
                     Continue For
                 End If
-                Dim ParentDir = New DirectoryInfo(lsGroupdocs(i))
+                Dim ParentDir = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(lsGroupdocs(i)))
                 Dim ParentDirPath As String = ParentDir.Parent.FullName 'Parent dir
                 lsParentDocUncPath = lsGroupdocs(i).Remove(lsGroupdocs(i).LastIndexOf("\"))
-                Dim dir As New DirectoryInfo(lsParentDocUncPath)
+                Dim dir As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(lsParentDocUncPath))
                 FolderTree.Text = dir.Name
                 FolderTree.Value = "folder^^" & dir.FullName & "^" & dir.Name & "^" & dir.CreationTime & "^0"
                 If dir.Exists Then
                     If lsParentDocUncPath & "\" = tv.Nodes(0).Value.Split("^")(2) Then
-                        Dim ChildFile = New FileInfo(lsGroupdocs(i).ToString)
+                        Dim ChildFile = New FileInfo(TimeLockRegLic.ff_LocalPath(lsGroupdocs(i).ToString))
                         Dim FileTree As New TreeNode(ChildFile.Name)
                         FileTree.Value = "file" & "^" & ChildFile.Extension & "^" & ChildFile.FullName & "^" & ChildFile.Name & "^" & ChildFile.CreationTime & "^" & ChildFile.Length
                         tv.Nodes(0).ChildNodes.Add(FileTree)
@@ -1960,7 +1960,7 @@ Public Class NewContactDocument
                             End If
                         Next
 
-                        Dim Childfile = New FileInfo(lsGroupdocs(i).ToString)
+                        Dim Childfile = New FileInfo(TimeLockRegLic.ff_LocalPath(lsGroupdocs(i).ToString))
                         Dim filetree As New TreeNode(Childfile.Name)
                         filetree.Value = "file" & "^" & Childfile.Extension & "^" & Childfile.FullName & "^" & Childfile.Name & "^" & Childfile.CreationTime & "^" & Childfile.Length
                         FolderTree.ChildNodes.Add(filetree)
@@ -2024,7 +2024,7 @@ Public Class NewContactDocument
             End If
             ls_sql = mdlData.gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal"))
             If Not ls_sql = "" Then
-                If File.Exists(ls_sql) Then
+                If File.Exists(TimeLockRegLic.ff_LocalPath(ls_sql)) Then
                     Return True
                 Else
                     ScriptManager.RegisterStartupScript(Me, Me.GetType(), "docnotexists", "fp_showAlertIfNodocExists('NotPhysical');", True)

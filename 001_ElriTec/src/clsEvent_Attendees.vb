@@ -185,7 +185,7 @@ Public Class clsEvent_Attendees
                 sqlExist = "SELECT COUNT(*) FROM Event_attendee LEFT JOIN contact ON Event_attendee.contact_id = contact.contact_id WHERE event_id = " & Event_id_Attendee & " AND (contact.user_id = '" & pEAID.ToString.Replace("'", "''") & "' OR Event_attendee.user_id = '" & pEAID.ToString.Replace("'", "''") & "')"
             End If
 
-            If gf_ExecuteQueryScalar(sqlExist, HttpContext.Current.Session(""), "Integer") > 0 Then Return True
+            If gf_ExecuteQueryScalar(sqlExist, HttpContext.Current.Session("cnGlobal"), "Integer") > 0 Then Return True
             Return False
 
         Catch ex As Exception

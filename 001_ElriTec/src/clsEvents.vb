@@ -614,7 +614,7 @@ Public Class clsEvents
 
         Try
 
-            Dim lsResult As String = gf_ExecuteQueryScalar(lsSql, HttpContext.Current.Session(""))
+            Dim lsResult As String = gf_ExecuteQueryScalar(lsSql, HttpContext.Current.Session("cnGlobal"))
 
             Return lsResult
 

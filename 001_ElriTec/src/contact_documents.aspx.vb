@@ -110,8 +110,8 @@ Partial Public Class contact_documents
                 DocContact.Delete_document_contact(Guid.Parse(lsDocId), lsDocId)
                 If DocType = "Both" Then
                     'delete Document from user disk also
-                    If File.Exists(MainDocPath) Then
-                        File.Delete(MainDocPath)
+                    If File.Exists(TimeLockRegLic.ff_LocalPath(MainDocPath)) Then
+                        File.Delete(TimeLockRegLic.ff_LocalPath(MainDocPath))
                     End If
                 End If
             End If
@@ -324,7 +324,7 @@ Partial Public Class contact_documents
             Dim lsDocPath As String = e.Item.Cells(1).Text
             If ViewState("ShowDocColorScheme") = True Then
                 If Not (lsDocPath = "") And Not (lsDocPath = "&nbsp;") Then
-                    If Not System.IO.File.Exists(lsDocPath) Then
+                    If Not System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(lsDocPath)) Then
                         e.Item.Style.Add("color", "red")
                     End If
                 End If

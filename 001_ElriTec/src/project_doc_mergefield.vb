@@ -123,7 +123,7 @@ Public Class project_doc_mergefield
 
             dsCurrentAddress = sqlQueries(arrPlaceholders)
 
-            myStream = New FileStream(strFilePath, FileMode.Open, FileAccess.Read)
+            myStream = New FileStream(TimeLockRegLic.ff_LocalPath(strFilePath), FileMode.Open, FileAccess.Read)
             stream = New StreamReader(myStream)
             stream.BaseStream.Seek(0, SeekOrigin.Begin)
             strOutput = stream.ReadToEnd()
@@ -244,7 +244,7 @@ Public Class project_doc_mergefield
 
             ' The file is rewritten only after every replacement has succeeded in memory, so an
             ' exception before this point leaves the template as it was.
-            WriteStream = New FileStream(strFilePath, FileMode.Create, FileAccess.ReadWrite)
+            WriteStream = New FileStream(TimeLockRegLic.ff_LocalPath(strFilePath), FileMode.Create, FileAccess.ReadWrite)
             outfile = New StreamWriter(WriteStream)
             outfile.WriteLine(strOutput)
             outfile.Flush()
@@ -269,7 +269,7 @@ Public Class project_doc_mergefield
         Dim fname As String = fileToParse
         Dim strTxt As String
         Dim x As Integer = 0
-        Dim Input As StreamReader = New StreamReader(fname)
+        Dim Input As StreamReader = New StreamReader(TimeLockRegLic.ff_LocalPath(fname))
         strTxt = Input.ReadToEnd
         Input.Close()
 

@@ -105,6 +105,8 @@ Public Class Engine
     Public Sub Use(name As String, w As TdsWriter, Optional login As Boolean = False)
         SyncLock Gate
             Dim old = If(Db Is Nothing, "master", Db.Name)
+            ' only CREATE DATABASE makes a database; master is always there
+            If Not SqliteDb.Exists(name) AndAlso Not name.Equals("master", StringComparison.OrdinalIgnoreCase) Then Throw New SqlError(911, "Database '" & name & "' does not exist. Make sure that the name is entered correctly.")
             Db = SqliteDb.Open(name)
             If login Then LoginDb = name
             w.EnvChange(1, name, old)
@@ -496,6 +498,8 @@ Public Class Engine
         Try
             Dim n = SQLitePCL.raw.sqlite3_column_count(st)
             Dim els = If(spec Is Nothing OrElse spec.SelectElements.Any(Function(x) TypeOf x Is SelectStarExpression) OrElse spec.SelectElements.Count <> n, Nothing, spec.SelectElements)
+            Dim starTypes = If(els Is Nothing AndAlso spec IsNot Nothing AndAlso spec.SelectElements.Any(Function(x) TypeOf x Is SelectStarExpression), t.SelectTypes(spec), Nothing)
+            If starTypes IsNot Nothing AndAlso starTypes.Count <> n Then starTypes = Nothing
             For i = 0 To n - 1
                 Dim c As New Col With {.Name = SQLitePCL.raw.sqlite3_column_name(st, i).utf8_to_string(), .Type = Nothing}
                 Dim tbl = SQLitePCL.raw.sqlite3_column_table_name(st, i).utf8_to_string()
@@ -507,6 +511,8 @@ Public Class Engine
                     While TypeOf ex Is ParenthesisExpression : ex = DirectCast(ex, ParenthesisExpression).Expression : End While
                     c.Name = If(e?.ColumnName?.Value, If(TypeOf ex Is ColumnReferenceExpression, DirectCast(ex, ColumnReferenceExpression).MultiPartIdentifier.Identifiers.Last().Value, ""))
                     If decl Is Nothing AndAlso e IsNot Nothing Then decl = t.InferType(e.Expression)
+                ElseIf decl Is Nothing AndAlso starTypes IsNot Nothing Then
+                    decl = starTypes(i)
                 End If
                 If tbl IsNot Nothing Then
                     Dim orig = SQLitePCL.raw.sqlite3_column_origin_name(st, i).utf8_to_string(), dt As String = Nothing, coll As String = Nothing

@@ -122,7 +122,8 @@ Public Class Session
         Try
             Ex.Use(db, w, True)
         Catch e As SqlError
-            w.Message(4060, 11, "Cannot open database """ & db & """ requested by the login. The login failed. " & e.Message)
+            w.Message(4060, 11, "Cannot open database """ & db & """ requested by the login. The login failed.")
+            w.Message(18456, 14, "Login failed for user '" & Encoding.Unicode.GetString(d, BitConverter.ToUInt16(d, 40), BitConverter.ToUInt16(d, 42) * 2) & "'.")
             w.Done(TdsWriter.DONE_ERROR, 0, 0)
             Return w.Ms.ToArray()
         End Try

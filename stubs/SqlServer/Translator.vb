@@ -8,9 +8,9 @@ Public Class Translator
     ReadOnly E As Engine, Toks As IList(Of TSqlParserToken)
     ReadOnly Rw As New Dictionary(Of Integer, List(Of TSqlFragment)), Active As New HashSet(Of TSqlFragment), DateLits As New HashSet(Of TSqlFragment)
     ReadOnly Aliases As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-    ReadOnly Derived As New Dictionary(Of String, (Query As QueryExpression, Cols As IList(Of Identifier)))(StringComparer.OrdinalIgnoreCase)
+    ReadOnly Derived As New Dictionary(Of String, List(Of (Query As QueryExpression, Cols As IList(Of Identifier))))(StringComparer.OrdinalIgnoreCase)
     Public SetVarMode As Boolean
-    ReadOnly Rounded As New HashSet(Of TSqlFragment)
+    ReadOnly Rounded As New HashSet(Of TSqlFragment), Resolving As New HashSet(Of QueryExpression)
     Dim Depth As Integer
     Shared ReadOnly SqliteOnlyKeywords As String() = {"limit", "notnull", "autoincrement", "deferrable", "returning", "glob", "regexp", "offset", "nothing"}
     Shared ReadOnly GuidRx As New Regex("^\{?[0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12}\}?$")
@@ -40,11 +40,17 @@ Public Class Translator
                 If Not Aliases.ContainsKey(name) Then Aliases(name) = name
             Case TypeOf n Is QueryDerivedTable
                 Dim d = CType(n, QueryDerivedTable)
-                If d.Alias IsNot Nothing Then Derived(d.Alias.Value) = (d.QueryExpression, d.Columns)
+                If d.Alias IsNot Nothing Then AddDerived(d.Alias.Value, d.QueryExpression, d.Columns)
             Case TypeOf n Is CommonTableExpression
                 Dim c = CType(n, CommonTableExpression)
-                Derived(c.ExpressionName.Value) = (c.QueryExpression, c.Columns)
+                AddDerived(c.ExpressionName.Value, c.QueryExpression, c.Columns)
         End Select
+    End Sub
+
+    ' Derived tables and CTEs by name; nested ones may share a name (outer first).
+    Sub AddDerived(name As String, q As QueryExpression, cols As IList(Of Identifier))
+        If Not Derived.ContainsKey(name) Then Derived(name) = New List(Of (Query As QueryExpression, Cols As IList(Of Identifier)))
+        Derived(name).Add((q, cols))
     End Sub
 
     Sub Reg(n As TSqlFragment)
@@ -358,23 +364,91 @@ Public Class Translator
         Return CType(q, QuerySpecification)
     End Function
 
-    Function ColumnOf(source As String, col As String) As String
-        Dim d As (Query As QueryExpression, Cols As IList(Of Identifier)) = Nothing
-        If Derived.TryGetValue(source, d) Then
-            Dim spec = FirstSpec(d.Query)
-            If spec Is Nothing Then Return Nothing
-            Dim idx = If(d.Cols Is Nothing, -1, d.Cols.ToList().FindIndex(Function(c) String.Equals(c.Value, col, StringComparison.OrdinalIgnoreCase)))
-            For i = 0 To spec.SelectElements.Count - 1
-                Dim s = TryCast(spec.SelectElements(i), SelectScalarExpression)
-                If s Is Nothing Then Continue For
-                Dim name = If(s.ColumnName?.Value, TryCast(s.Expression, ColumnReferenceExpression)?.MultiPartIdentifier?.Identifiers.Last().Value)
-                If i = idx OrElse (idx < 0 AndAlso String.Equals(name, col, StringComparison.OrdinalIgnoreCase)) Then Return InferType(s.Expression)
+    ''' <summary>The type of each column of a select list with * in it, the * expanded over its sources; Nothing where unknown.</summary>
+    Public Function SelectTypes(spec As QuerySpecification) As List(Of String)
+        Dim r As New List(Of String), sources As New List(Of TableReference)
+        Dim addSources As Action(Of TableReference) = Sub(t)
+                                                          If TypeOf t Is JoinTableReference Then
+                                                              addSources(CType(t, JoinTableReference).FirstTableReference) : addSources(CType(t, JoinTableReference).SecondTableReference)
+                                                          ElseIf TypeOf t Is JoinParenthesisTableReference Then
+                                                              addSources(CType(t, JoinParenthesisTableReference).Join)
+                                                          Else
+                                                              sources.Add(t)
+                                                          End If
+                                                      End Sub
+        For Each t In If(spec.FromClause?.TableReferences, New List(Of TableReference))
+            addSources(t)
+        Next
+        For Each el In spec.SelectElements
+            Dim st = TryCast(el, SelectStarExpression)
+            If st Is Nothing Then r.Add(InferType(TryCast(el, SelectScalarExpression)?.Expression)) : Continue For
+            For Each src In sources
+                Dim nt = TryCast(src, NamedTableReference), dt = TryCast(src, QueryDerivedTable), cols As IEnumerable(Of String) = Nothing
+                Dim name = If(nt IsNot Nothing, If(nt.Alias?.Value, nt.SchemaObject.BaseIdentifier.Value), dt?.Alias?.Value)
+                If st.Qualifier IsNot Nothing AndAlso Not String.Equals(st.Qualifier.Identifiers.Last().Value, name, StringComparison.OrdinalIgnoreCase) Then Continue For
+                Dim key = If(dt IsNot Nothing, name, nt?.SchemaObject.BaseIdentifier.Value)
+                If key IsNot Nothing AndAlso Derived.ContainsKey(key) Then
+                    Dim given = If(dt IsNot Nothing, dt.Columns, Derived(key)(0).Cols), els = FirstSpec(If(dt?.QueryExpression, Derived(key)(0).Query))?.SelectElements
+                    If given IsNot Nothing AndAlso given.Count > 0 Then
+                        cols = given.Select(Function(c) c.Value)
+                    ElseIf els IsNot Nothing AndAlso els.All(Function(x) TypeOf x Is SelectScalarExpression) Then
+                        cols = els.Cast(Of SelectScalarExpression)().Select(Function(x) If(x.ColumnName?.Value, TryCast(x.Expression, ColumnReferenceExpression)?.MultiPartIdentifier?.Identifiers.Last().Value))
+                    Else
+                        Return Nothing
+                    End If
+                    r.AddRange(cols.Select(Function(c) If(c Is Nothing, Nothing, ColumnOf(key, c))).ToList())
+                ElseIf nt IsNot Nothing Then
+                    Using c = E.Db.Conn.CreateCommand()
+                        c.CommandText = "SELECT type FROM pragma_table_info(@t)"
+                        c.Parameters.AddWithValue("@t", If(Aliases.ContainsKey(name), Aliases(name), key))
+                        Using rd = c.ExecuteReader()
+                            While rd.Read() : r.Add(If(rd.GetString(0) = "", Nothing, rd.GetString(0).ToLowerInvariant())) : End While
+                        End Using
+                    End Using
+                Else
+                    Return Nothing
+                End If
             Next
-            Return Nothing
+        Next
+        Return r
+    End Function
+
+    Function ColumnOf(source As String, col As String) As String
+        Dim ds As List(Of (Query As QueryExpression, Cols As IList(Of Identifier))) = Nothing, seen = False
+        ' a derived table's columns are looked up inside it (never again in itself), where a name may be that of the table it reads
+        If Derived.TryGetValue(source, ds) Then
+            For Each d In ds
+                If Not Resolving.Add(d.Query) Then Continue For
+                seen = True
+                Try
+                    Dim spec = FirstSpec(d.Query)
+                    If spec Is Nothing Then Continue For
+                    Dim idx = If(d.Cols Is Nothing, -1, d.Cols.ToList().FindIndex(Function(c) String.Equals(c.Value, col, StringComparison.OrdinalIgnoreCase)))
+                    For i = 0 To spec.SelectElements.Count - 1
+                        Dim s = TryCast(spec.SelectElements(i), SelectScalarExpression)
+                        If s Is Nothing Then Continue For
+                        Dim name = If(s.ColumnName?.Value, TryCast(s.Expression, ColumnReferenceExpression)?.MultiPartIdentifier?.Identifiers.Last().Value)
+                        If i = idx OrElse (idx < 0 AndAlso String.Equals(name, col, StringComparison.OrdinalIgnoreCase)) Then Return InferType(s.Expression)
+                    Next
+                Finally
+                    Resolving.Remove(d.Query)
+                End Try
+            Next
+            If seen Then Return Nothing
         End If
         Dim table As String = Nothing
         If Aliases.TryGetValue(source, table) Then Return E.Db.ColumnType(table, col)
         Return Nothing
+    End Function
+
+    Shared ReadOnly Precedence As String() = {"datetime2", "datetime", "smalldatetime", "date", "float", "real", "decimal", "numeric", "money", "smallmoney", "bigint", "int", "integer", "smallint", "tinyint", "bit", "ntext", "text", "uniqueidentifier", "nvarchar", "nchar", "varchar", "char"}
+    ''' <summary>The type of a CASE/COALESCE/IIF over these result types: the known one of highest precedence.</summary>
+    Shared Function Wider(ts As IList(Of String)) As String
+        For Each k In Precedence
+            Dim t = ts.FirstOrDefault(Function(x) x IsNot Nothing AndAlso Base(x) = k)
+            If t IsNot Nothing Then Return t
+        Next
+        Return ts.FirstOrDefault(Function(x) x IsNot Nothing)
     End Function
 
     ''' <summary>The SQL Server type of an expression (e.g. "nvarchar(50)"), or Nothing when unknown.</summary>
@@ -413,15 +487,15 @@ Public Class Translator
                     Dim spec = FirstSpec(CType(x, ScalarSubquery).QueryExpression), s = TryCast(spec?.SelectElements.FirstOrDefault(), SelectScalarExpression)
                     Return If(s Is Nothing, Nothing, InferType(s.Expression))
                 Case TypeOf x Is CoalesceExpression
-                    Return CType(x, CoalesceExpression).Expressions.Select(AddressOf InferType).FirstOrDefault(Function(t) t IsNot Nothing)
+                    Return Wider(CType(x, CoalesceExpression).Expressions.Select(AddressOf InferType).ToList())
                 Case TypeOf x Is NullIfExpression : Return InferType(CType(x, NullIfExpression).FirstExpression)
-                Case TypeOf x Is IIfCall : Return If(InferType(CType(x, IIfCall).ThenExpression), InferType(CType(x, IIfCall).ElseExpression))
+                Case TypeOf x Is IIfCall : Return Wider({InferType(CType(x, IIfCall).ThenExpression), InferType(CType(x, IIfCall).ElseExpression)})
                 Case TypeOf x Is SearchedCaseExpression
                     Dim c = CType(x, SearchedCaseExpression)
-                    Return If(c.WhenClauses.Select(Function(w) InferType(w.ThenExpression)).FirstOrDefault(Function(t) t IsNot Nothing), InferType(c.ElseExpression))
+                    Return Wider(c.WhenClauses.Select(Function(w) InferType(w.ThenExpression)).Append(InferType(c.ElseExpression)).ToList())
                 Case TypeOf x Is SimpleCaseExpression
                     Dim c = CType(x, SimpleCaseExpression)
-                    Return If(c.WhenClauses.Select(Function(w) InferType(w.ThenExpression)).FirstOrDefault(Function(t) t IsNot Nothing), InferType(c.ElseExpression))
+                    Return Wider(c.WhenClauses.Select(Function(w) InferType(w.ThenExpression)).Append(InferType(c.ElseExpression)).ToList())
                 Case TypeOf x Is ParameterlessCall
                     Return If(CType(x, ParameterlessCall).ParameterlessCallType = ParameterlessCallType.CurrentTimestamp, "datetime", "nvarchar")
                 Case TypeOf x Is GlobalVariableExpression
@@ -443,7 +517,12 @@ Public Class Translator
                         Case "newid" : Return "uniqueidentifier"
                         Case "count", "len", "datediff", "datepart", "year", "month", "day", "charindex", "isnumeric", "isdate", "datalength" : Return "int"
                         Case "count_big", "rank", "row_number", "dense_rank", "ntile" : Return "bigint"
-                        Case "isnull", "sum", "max", "min", "abs", "round", "floor", "ceiling", "avg" : Return If(p.Count > 0, InferType(p(0)), Nothing)
+                        Case "isnull", "max", "min", "abs", "round", "floor", "ceiling" : Return If(p.Count > 0, InferType(p(0)), Nothing)
+                        Case "sum", "avg"
+                            Dim t = If(p.Count > 0, InferType(p(0)), Nothing), b = Base(t)
+                            If b = "tinyint" OrElse b = "smallint" Then Return "int"
+                            If b = "real" Then Return "float"
+                            Return If(b = "decimal" OrElse b = "numeric", "decimal(38," & If(Args(t).Length > 1, Args(t)(1), "0") & ")", t)
                         Case "power", "sqrt", "square", "log", "exp", "rand", "pi" : Return "float"
                         Case "scope_identity", "ident_current" : Return "numeric(38,0)"
                         Case "upper", "lower", "ltrim", "rtrim", "trim", "substring", "replace", "reverse", "stuff"

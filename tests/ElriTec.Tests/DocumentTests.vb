@@ -104,7 +104,7 @@ Public Class DocumentTests
         lo_Merge.pProjID = lo_Project.ToString
         lo_Merge.pUserID = CompanyDatabase.AdminID
 
-        Assert.Equal(0S, lo_Merge.gf_ReplaceMergeFields(fp_Local(ls_File)))
+        Assert.Equal(0S, lo_Merge.gf_ReplaceMergeFields(ls_File))
         Dim ls_Text As String = IO.File.ReadAllText(fp_Local(ls_File))
         Assert.Contains("Project Dam (D-3)", ls_Text)
         Assert.DoesNotContain("<<", ls_Text)

@@ -22,21 +22,27 @@
             Phase <asp:TextBox ID="txtPhase" runat="server" ReadOnly="true" />
             Type <asp:TextBox ID="txttype" runat="server" ReadOnly="true" />
             Task <asp:TextBox ID="txtTask" runat="server" />
-            Status <span id="spnStatus" onclick="fp_ToggleTaskStatus(this);"><%= HttpUtility.HtmlEncode(hdnStatus.Value) %></span>
+            <asp:Label ID="Label7" runat="server" Text="Status" /> <asp:Label ID="lblStatus" runat="server" onclick="fp_ToggleTaskStatus(this);" />
         </div>
-        <asp:Panel ID="pnlbudget" runat="server">Budget:
+        <asp:Label ID="Label9" runat="server" Text="Start" /> <asp:Label ID="Label10" runat="server" Text="End" /> <asp:Label ID="Label11" runat="server" Text="Hours" /> <asp:Label ID="Label12" runat="server" Text="Amount" />
+        <asp:Panel ID="pnlbudget" runat="server"><asp:Label ID="Label1" runat="server" Text="Budget" />
             <asp:TextBox ID="txtstart" runat="server" /> <asp:TextBox ID="txtend" runat="server" /> <asp:TextBox ID="txthrs" runat="server" /> <asp:TextBox ID="txtamount" runat="server" />
         </asp:Panel>
-        <asp:Panel ID="pnlactual" runat="server">Actual:
+        <asp:Panel ID="pnlactual" runat="server"><asp:Label ID="Label2" runat="server" Text="Actual" />
             <asp:TextBox ID="txtactstart" runat="server" /> <asp:TextBox ID="txtactend" runat="server" /> <asp:TextBox ID="txtacthrs" runat="server" /> <asp:TextBox ID="txtactamt" runat="server" />
         </asp:Panel>
-        <asp:Panel ID="pnlvariance" runat="server">Variance:
+        <asp:Panel ID="pnlvariance" runat="server"><asp:Label ID="Label3" runat="server" Text="Variance" /> <asp:Label ID="lblVarStDays" runat="server" /> <asp:Label ID="lblVarEndDays" runat="server" />
             <asp:TextBox ID="txtvstrat" runat="server" /> <asp:TextBox ID="txtvsend" runat="server" /> <asp:TextBox ID="txtvhrs" runat="server" /> <asp:TextBox ID="txtvamt" runat="server" />
         </asp:Panel>
         <div>
-            Progress <asp:TextBox ID="txtactual" runat="server" ReadOnly="true" /> Estimated <asp:TextBox ID="txtestimated" runat="server" />
-            Description <asp:TextBox ID="txtdescription" runat="server" TextMode="MultiLine" />
+            <asp:Label ID="lblactual" runat="server" Text="Progress" /> <asp:TextBox ID="txtactual" runat="server" ReadOnly="true" />
+            <asp:Label ID="lblestimated" runat="server" Text="Estimated" /> <asp:TextBox ID="txtestimated" runat="server" />
+            <asp:Label ID="Label4" runat="server" Text="Description" /> <asp:TextBox ID="txtdescription" runat="server" TextMode="MultiLine" />
+            <asp:Label ID="Label5" runat="server" /> <asp:Label ID="Label6" runat="server" /> <asp:Label ID="Label8" runat="server" /> <asp:Label ID="Label13" runat="server" />
+            <asp:Label ID="Label14" runat="server" /> <asp:Label ID="Label15" runat="server" /> <asp:Label ID="Label16" runat="server" /> <asp:Label ID="Label17" runat="server" />
         </div>
+        <asp:Label ID="lblMessage" runat="server" />
+        <asp:Label ID="lblcontact" runat="server" Text="Contacts" />
         <asp:GridView ID="gridcontact" runat="server" AutoGenerateColumns="false">
             <Columns>
                 <asp:TemplateField><ItemTemplate><asp:CheckBox ID="chkAssign" runat="server" Checked='<%# Eval("chk") = 1 %>' /><asp:HiddenField ID="hdnPTCId" runat="server" Value='<%# Eval("project_task_contact_id") %>' /><asp:Label ID="lblContact_id" runat="server" CssClass="hid" Text='<%# Eval("contact_id") %>' /></ItemTemplate></asp:TemplateField>
@@ -44,6 +50,7 @@
                 <asp:BoundField DataField="contact_role" HeaderText="Role" />
             </Columns>
         </asp:GridView>
+        <asp:Label ID="lblprojteam" runat="server" Text="Team" />
         <asp:GridView ID="gridprojectteam" runat="server" AutoGenerateColumns="false">
             <Columns>
                 <asp:TemplateField><ItemTemplate><asp:CheckBox ID="chkprjAssign" runat="server" Checked='<%# Eval("chk") = 1 %>' /><asp:Label ID="lbluser_id" runat="server" CssClass="hid" Text='<%# Eval("user_id") %>' /><asp:Label ID="lblproject_task_user_id" runat="server" CssClass="hid" Text='<%# Eval("project_task_user_id") %>' /></ItemTemplate></asp:TemplateField>

@@ -28,19 +28,19 @@
                         <asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Trim(Eval("project_task_id") & "") %>' />
                         <asp:HiddenField ID="hdnStatus" runat="server" />
                         <asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' />
-                        <a href="#" onclick="document.getElementById('hdnSelectedTaskId').value='<%# Trim(Eval("project_task_id") & "") %>'; return false;"><%# Eval("task") %></a>
+                        <a href="#" onclick="fp_SelectTask('<%# Trim(Eval("project_task_id") & "") %>', '<%# Eval("sort_order") %>', '<%# Trim(Eval("parent_id") & "") %>'); return false;"><%# Eval("task") %></a>
                         <asp:GridView ID="gridCheckListBottom1" runat="server" AutoGenerateColumns="false" ShowHeader="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns>                <asp:TemplateField HeaderText="Task">
                     <ItemTemplate>
                         <asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Trim(Eval("project_task_id") & "") %>' />
                         <asp:HiddenField ID="hdnStatus" runat="server" />
                         <asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' />
-                        <a href="#" onclick="document.getElementById('hdnSelectedTaskId').value='<%# Trim(Eval("project_task_id") & "") %>'; return false;"><%# Eval("task") %></a>
+                        <a href="#" onclick="fp_SelectTask('<%# Trim(Eval("project_task_id") & "") %>', '<%# Eval("sort_order") %>', '<%# Trim(Eval("parent_id") & "") %>'); return false;"><%# Eval("task") %></a>
                         <asp:GridView ID="gridCheckListBottom2" runat="server" AutoGenerateColumns="false" ShowHeader="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns>                <asp:TemplateField HeaderText="Task">
                     <ItemTemplate>
                         <asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Trim(Eval("project_task_id") & "") %>' />
                         <asp:HiddenField ID="hdnStatus" runat="server" />
                         <asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' />
-                        <a href="#" onclick="document.getElementById('hdnSelectedTaskId').value='<%# Trim(Eval("project_task_id") & "") %>'; return false;"><%# Eval("task") %></a>
+                        <a href="#" onclick="fp_SelectTask('<%# Trim(Eval("project_task_id") & "") %>', '<%# Eval("sort_order") %>', '<%# Trim(Eval("parent_id") & "") %>'); return false;"><%# Eval("task") %></a>
                         
                     </ItemTemplate>
                 </asp:TemplateField>

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="vb" CodeBehind="ReportAjax.vb" Class="ElriTec.ReportAjax" %>
