@@ -1210,7 +1210,7 @@ function fp_DateRangeCustom(poBox) {
 }
 
 // Slip filter (TEFilter.aspx): the bulk-change dialogs.
-function lf_showDialog(psId) { document.getElementById(psId).style.display = 'block'; return false; }
+function lf_showDialog(psId, psMsg) { if (psMsg) { alert(psMsg); return false; } document.getElementById(psId).style.display = 'block'; return false; }
 function lf_hideDialog(psId) { document.getElementById(psId).style.display = 'none'; return false; }
 // Phase and/or job code dialog: hdnoptionChose 0 both, 1 phase only, 2 job code only.
 function lf_showPhJb(psOption) {
@@ -1266,15 +1266,19 @@ function fp_AssignDocuments() { fp_OpenAssign('../Search/DocumentsSearch.aspx?As
 function RefreshbottomGrid(psPid, psId) {
     var f = document.getElementById('ifBottom');
     if (!f) return;
-    var q = window.location.search ? window.location.search.substring(1) : '';
-    if (psPid) q += '&Project_ID=' + encodeURIComponent(psPid);
-    if (psId) q += '&' + f.getAttribute('data-key') + '=' + encodeURIComponent(psId);
+    var v = {}, k = [], a = window.location.search ? window.location.search.substring(1).split('&') : [];
+    function put(n, x) { if (!(n.toLowerCase() in v)) k.push(n); v[n.toLowerCase()] = [n, x]; }
+    for (var i = 0; i < a.length; i++) if (a[i]) { var p = a[i].split('='); put(decodeURIComponent(p[0]), decodeURIComponent((p[1] || '').replace(/\+/g, ' '))); }
+    if (psPid) put('Project_ID', psPid);
+    if (psId) put(f.getAttribute('data-key'), psId);
     var fl = (f.getAttribute('data-fields') || '').split(',');
     for (var i = 0; i < fl.length; i++) {
         var kv = fl[i].split(':'), e = kv.length == 2 ? document.getElementById(kv[1]) : null;
-        if (e) q += '&' + kv[0] + '=' + encodeURIComponent(e.value);
+        if (e) put(kv[0], e.value);
     }
-    f.src = f.getAttribute('data-page') + '?' + q;
+    var q = [];
+    for (var i = 0; i < k.length; i++) { var e = v[k[i].toLowerCase()]; q.push(encodeURIComponent(e[0]) + '=' + encodeURIComponent(e[1])); }
+    f.src = f.getAttribute('data-page') + '?' + q.join('&');
 }
 // Project billing tab: sub-tabs by privilege (hdnbillingtab "1&1&0&1&1" in the order below); BillingTab or InnerLink picks one.
 var ga_ProjectBillingTabs = [['btnsummary', 'ProjectSummary.aspx', 'Summary'], ['budgetBtn', 'ProjectBugdets.aspx', 'Budget'], ['InvoiceBtn', 'ProjectInvoices.aspx', 'Invoices'],
@@ -1328,7 +1332,7 @@ function fp_DocClearRows() {
 function fp_DocMove() {
     var f = fp_Val('hdnSelectedMoveFolder').split('^')[2];
     if (!f || document.getElementById('taSelecedRowsinfo').value == '') { alert('Check the documents, then choose the folder to move them to.'); return false; }
-    fp_SetVal('hdnNodePath', encodeURIComponent(f).replace(/%5C/gi, '*|*'));
+    fp_SetVal('hdnNodePath', encodeURIComponent(f.replace(/\//g, '\\')).replace(/%5C/gi, '*|*'));
     __doPostBack('MoveDoc', '');
     return false;
 }
@@ -1491,8 +1495,13 @@ function fp_NewDocTab(psTab) {
 }
 function reOpenDocStructureDialog() { fp_DocShow('dlgStructure', true); }
 function fp_showAlertIfNodocExists() { fp_DocShow('dlgNoDoc', true); }
-// no folder chosen (hdnNodePath empty): the document goes to the project's default folder
-function fp_NewDocFolderOk() { fp_DocShow('dlgStructure', false); return false; }
+// the folder chosen in tvProjectStructure (its value "folder^^path^...") as hdnNodePath, each "/" or "\" written as "*|*"
+function fp_NewDocFolderOk() {
+    var p = (fp_Val('tvProjectStructure_SelectedValue').split('^')[2] || '').replace(/\//g, '\\');
+    fp_SetVal('hdnNodePath', encodeURIComponent(p).replace(/%5C/gi, '*|*'));
+    fp_DocShow('dlgStructure', false);
+    return false;
+}
 function fp_NewDocCreate() {
     if (fp_Val('txt_title').replace(/\s/g, '') == '' && fp_Val('hdnDocType') != 'AttachTab') { alert('Please enter a title.'); return false; }
     return true;
@@ -1558,3 +1567,61 @@ function ApplyCssSelectNode(psId) {
 }
 // Custom reports: taking a report off the list asks first.
 function cfirm(poChk) { return poChk.checked || confirm('Are you sure you want to remove this report?'); }
+
+// ---- Billing II: transaction popup (Billing/TransactionDetail.aspx) and its frame ifTransItems ----
+// A retainer is applied to a project (TransactionDetailPojectList), the other types to invoices or projects (TransactionDetailInvoiceList).
+function fp_TransType(poRdo) {
+    fp_SetVal('selectedtranstype', poRdo.id);
+    if (poRdo.id == 'retainerRdo' && fp_Val('hndTransactionTypeStatus') == 'NEW') fp_SetVal('_paymentToRetainer', '1');
+    fp_TransFrame();
+}
+function fp_TransFrame() {
+    var f = document.getElementById('ifTransItems');
+    if (!f) return;
+    var page = fp_Val('selectedtranstype') == 'retainerRdo' ? 'TransactionDetailPojectList.aspx' : 'TransactionDetailInvoiceList.aspx';
+    if (f.src.indexOf(page) < 0) f.src = page;
+}
+// A new amount keeps what is already applied: to apply = amount - (old amount - old to apply).
+function fp_TransAmountFocus(poBox) { poBox.setAttribute('data-old', poBox.value); }
+function fp_TransAmount(poBox) {
+    var n = function (s) { return parseFloat(String(s).replace(/[^0-9.\-]/g, '')) || 0; };
+    var applied = n(poBox.getAttribute('data-old')) - n(fp_Val('amounttoapplyTxt'));
+    fp_SetVal('amounttoapplyTxt', (n(poBox.value) - applied).toFixed(2));
+}
+// The frame posts the popup's fields with its own (transFieldspnl) and hands the amounts left to apply back.
+function fp_TransToFrame(poDoc) {
+    var set = function (id, v) { var e = poDoc.getElementById(id); if (e) e.value = v; };
+    var acct = document.querySelector('#creditaccountlst input:checked');
+    set('_transDate', fp_Val('transDate')); set('_transNotes', fp_Val('notesTxt')); set('_transAmount', fp_Val('amountTxt'));
+    set('_transAmountApply', fp_Val('amounttoapplyTxt')); set('_transAmountRemaing', fp_Val('amountremaingTxt'));
+    set('_transType', fp_Val('selectedtranstype')); set('_paymentToRetainer', fp_Val('_paymentToRetainer'));
+    set('hdnTransItemProjectID', fp_Val('hdntranProjectID'));
+    set('_transCreditCode', acct ? acct.value : ''); set('_transCreditName', acct ? acct.parentNode.textContent.trim() : '');
+}
+function fp_TransFromFrame(poDoc) {
+    var a = poDoc.getElementById('_transAmountApply'), r = poDoc.getElementById('_transAmountRemaing');
+    if (a && a.value !== '') fp_SetVal('amounttoapplyTxt', a.value);
+    if (r && r.value !== '') fp_SetVal('amountremaingTxt', r.value);
+}
+// Done: an amount is needed; what is left to apply is first allocated to a project (divAllocate, btnallocatfund).
+function fp_TransDone() {
+    var n = function (s) { return parseFloat(String(s).replace(/[^0-9.\-]/g, '')) || 0; };
+    if (n(fp_Val('amountTxt')) == 0) { alert('Please enter an amount.'); return false; }
+    if (fp_Val('selectedtranstype') != 'refundRdo' && n(fp_Val('amounttoapplyTxt')) > 0 && document.getElementById('divAllocate').style.display == 'none') {
+        fp_SetVal('ddlaccountcode', fp_Val('_creditAcCode'));
+        return lf_showDialog('divAllocate');
+    }
+    return true;
+}
+function fp_TransDelete() {
+    if (fp_Val('hdnDelTran') == '0') { ShowSecurityMessage('Delete Transaction', 'Billing & Payments'); return false; }
+    if (fp_Val('hndTransactionTypeStatus') == 'NEW') { window.close(); return false; }
+    if (confirm('Delete this transaction and its items?')) __doPostBack('Delete', '');
+    return false;
+}
+// Project billing "Transactions" tab: a new transaction for the project, unless hdntransactionsNew denies it.
+function fp_ProjectNewTransaction() {
+    if (fp_Val('hdntransactionsNew') == '0') { ShowSecurityMessage('Create Transaction', 'Billing & Payments'); return false; }
+    window.open('TransactionDetail.aspx?TransID=New&RQF=PROJECT&ContactID=' + fp_Val('hdnclientid'), 'TransactionDetail', 'height=765,width=965,scrollbars=1,resizable=1');
+    return false;
+}

@@ -169,7 +169,7 @@ Partial Public Class TransactionDetail
             If Me.Page.IsPostBack AndAlso IsNothing(Request.Form(postEventSourceID)) = False AndAlso Request.Form(postEventSourceID).Trim = "Delete" Then
                 If _transaction.gf_Delete() = -1 Then
                     'The project has some payment from retainer
-                    ClientScript.RegisterStartupScript(Me.Page.GetType, "showRetainer", "<script>lf_showDialog($('#amountTxt'),'The project has some payment from retainer. You cannot delete this retainer');</script>")
+                    ClientScript.RegisterStartupScript(Me.Page.GetType, "showRetainer", "<script>lf_showDialog('amountTxt','The project has some payment from retainer. You cannot delete this retainer');</script>")
                 Else
                     ClientScript.RegisterStartupScript(Me.Page.GetType, "close", "<script>closeMe();</script>")
                 End If
@@ -690,7 +690,7 @@ Partial Public Class TransactionDetail
 
     ''' <summary>
     ''' Allocates the amount still to apply to the project picked in ddlproject (a credit to the
-    ''' account code picked in ddlaccountcode), as an item without invoice.
+    ''' account code picked in ddlaccountcode), as an item without invoice, and saves as Done does.
     ''' </summary>
     Protected Sub btnallocatfund_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnallocatfund.Click
         Try
@@ -707,8 +707,7 @@ Partial Public Class TransactionDetail
             lf_AddTransactionItem(_transaction, projectId, amount, Nothing)
             updateTransactionProjectTbl(_transaction, _transaction.HelperTable, "project_id", projectId, -amount, Transaction.gf_GetTransactionType(_transaction.clc_transaction_type))
             Session("transObj") = _transaction
-            amounttoapplyTxt.Text = _transaction.amounttoapply
-            amountremaingTxt.Text = _transaction.clc_amount_remaining
+            donBtn_Click(sender, e)
         Catch ex As Exception
         End Try
     End Sub
@@ -716,7 +715,9 @@ Partial Public Class TransactionDetail
     ''' <summary>
     ''' Adds an item of pAmount for project pProjectId to the transaction, paid on pInvoice when one is
     ''' given (its paid and remaining amounts change and it is saved with the transaction), and takes
-    ''' pAmount off the amount still to apply. The caller updates the project balances.
+    ''' pAmount off the amount still to apply. A payment put on no invoice is an overpayment (invoice
+    ''' finalization moves it onto the next invoice); a refund item holds the amount as positive.
+    ''' The caller updates the project balances.
     ''' </summary>
     Public Shared Function lf_AddTransactionItem(ByVal pTransaction As Transaction, ByVal pProjectId As Guid, ByVal pAmount As Decimal, ByVal pInvoice As Invoice) As TransactionItem
         Dim item As New TransactionItem
@@ -727,8 +728,8 @@ Partial Public Class TransactionDetail
             .ol_client_id = 1
             .project_id = pProjectId
             .contact_id = pTransaction.contact_id
-            .amount = pAmount
-            .trans_type = pTransaction.clc_transaction_type
+            .amount = If(pTransaction.flag_refund = 1, Math.Abs(pAmount), pAmount)
+            .trans_type = If(pInvoice Is Nothing AndAlso pTransaction.flag_payment = 1, "Overpayment", pTransaction.clc_transaction_type)
             .tran_item_date = pTransaction.transaction_date
             .notes = pTransaction.notes
             .flag_payment = pTransaction.flag_payment

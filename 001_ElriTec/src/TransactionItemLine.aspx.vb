@@ -37,6 +37,15 @@ Partial Public Class TransactionItemLine
 
         End Try
 
+        ' The item lines of the transaction being edited (Session("transObj")), but not the ones taken off.
+        Dim trans As Transaction = TryCast(Session("transObj"), Transaction)
+        If trans IsNot Nothing AndAlso Not IsPostBack Then
+            Dim items = trans.TransactionItems.Where(Function(t) t.State <> BoState.Deleted).ToList()
+            transItemDetailGrd.DataSource = items
+            transItemDetailGrd.DataBind()
+            amountappliedTxt.Text = items.Sum(Function(t) t.amount.GetValueOrDefault).ToString("N2")
+        End If
+
     End Sub
 
 

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="NewContactDocument.aspx.vb" Inherits="ElriTec.NewContactDocument" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- New document for a project or contact: from a template (quick documents / all templates) or an attached file
      (uploaded into the folder's _Temp with post-back "Attach_Document"); contacts to link; the project folder to
      save into (tvProjectStructure; hdnNodePath is the folder path with "\" written as "*|*"). The tab in use is
@@ -82,10 +83,11 @@
             <asp:TextBox ID="txt_filter" runat="server" CssClass="hid" />
         </div>
         <asp:Button ID="btn_create" runat="server" Text="Create" OnClientClick="return fp_NewDocCreate();" />
+        <input type="button" value="Folder..." onclick="reOpenDocStructureDialog();" />
         <asp:Button ID="btn_cancel" runat="server" Text="Cancel" />
         <div id="dlgStructure" class="dlg" style="display: none;">
-            Save into folder:
-            <asp:TreeView ID="tvProjectStructure" runat="server" ShowLines="true" PopulateNodesFromClient="false" />
+            Save into folder (choose one, then OK):
+            <host:ValueTreeView ID="tvProjectStructure" runat="server" ShowLines="true" PopulateNodesFromClient="false" />
             <asp:Button ID="btnOk" runat="server" Text="OK" OnClientClick="return fp_NewDocFolderOk();" />
             <asp:Button ID="btnCancel" runat="server" Text="Cancel" OnClientClick="fp_DocShow('dlgStructure', false); return false;" />
         </div>

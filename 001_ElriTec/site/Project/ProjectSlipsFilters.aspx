@@ -11,9 +11,9 @@
         <asp:Panel ID="pnlMain" runat="server">
             <asp:Label ID="lbldisplayEmpName" runat="server" /> <asp:Label ID="lbldisplayPhaseName" runat="server" />
             <span id="spanView" runat="server">
-                <asp:RadioButton ID="radBasic" runat="server" GroupName="view" AutoPostBack="true" Text="Basic" Checked="true" />
+                <asp:RadioButton ID="radBasic" runat="server" GroupName="view" AutoPostBack="true" Text="Basic" />
                 <asp:RadioButton ID="radAdditional" runat="server" GroupName="view" AutoPostBack="true" Text="Additional" />
-                <asp:RadioButton ID="radBoth" runat="server" GroupName="view" AutoPostBack="true" Text="Both" />
+                <asp:RadioButton ID="radBoth" runat="server" GroupName="view" AutoPostBack="true" Text="Both" Checked="true" />
             </span>
             Rows <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem>10</asp:ListItem><asp:ListItem Selected="True">20</asp:ListItem><asp:ListItem>50</asp:ListItem></asp:DropDownList>
             <asp:Label ID="lblFrom" runat="server" Text="From" /> <asp:TextBox ID="txtFrom" runat="server" AutoPostBack="true" />

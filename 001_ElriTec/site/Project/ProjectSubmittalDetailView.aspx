@@ -52,7 +52,7 @@
             <asp:TextBox ID="txtCopyReferred" runat="server" /> <asp:TextBox ID="txtCopyGC" runat="server" />
         </div>
         <div>
-            <asp:LinkButton ID="lnkCreateToDo" runat="server" Text="Create to-do" />
+            <asp:LinkButton ID="lnkCreateToDo" runat="server" Text="Create Todo" />
             <asp:LinkButton ID="lnkViewToDo" runat="server" Text="View to-do" />
             <asp:CheckBox ID="chkToDo" runat="server" />
             <asp:Label ID="Label16" runat="server" Text="Planned" /> <asp:TextBox ID="txtPlanned" runat="server" />
