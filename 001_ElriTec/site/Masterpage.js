@@ -1598,6 +1598,12 @@ function fp_TransToFrame(poDoc) {
     set('hdnTransItemProjectID', fp_Val('hdntranProjectID'));
     set('_transCreditCode', acct ? acct.value : ''); set('_transCreditName', acct ? acct.parentNode.textContent.trim() : '');
 }
+function fp_TransApply(psGrid, pnRow) {
+    parent.fp_TransToFrame(document);
+    fp_SetVal('rowid', pnRow); fp_SetVal('gridname', psGrid);
+    document.getElementById('btnapplyamount').click();
+    return false;
+}
 function fp_TransFromFrame(poDoc) {
     var a = poDoc.getElementById('_transAmountApply'), r = poDoc.getElementById('_transAmountRemaing');
     if (a && a.value !== '') fp_SetVal('amounttoapplyTxt', a.value);
@@ -1624,4 +1630,9 @@ function fp_ProjectNewTransaction() {
     if (fp_Val('hdntransactionsNew') == '0') { ShowSecurityMessage('Create Transaction', 'Billing & Payments'); return false; }
     window.open('TransactionDetail.aspx?TransID=New&RQF=PROJECT&ContactID=' + fp_Val('hdnclientid'), 'TransactionDetail', 'height=765,width=965,scrollbars=1,resizable=1');
     return false;
+}
+// The report viewer window (ReportCenter/ReportView.aspx) is closing: the page closes its report document.
+function fp_ReportViewClosing() {
+    var l = document.getElementById('lblReportIndex');
+    if (l && l.innerHTML && navigator.sendBeacon) navigator.sendBeacon('ReportView.aspx?IsClosing=1&ID=' + encodeURIComponent(l.innerHTML));
 }

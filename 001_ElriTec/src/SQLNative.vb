@@ -88,11 +88,11 @@ Public Class SQLNative
         End Try
     End Function
 
-    ''' <summary>The first column of the first row as text; "" for no row or NULL.</summary>
+    ''' <summary>The first column of the first row as text; Nothing for no row or NULL.</summary>
     Public Function ExecuteScalar(ByVal sql As String) As String
         Try
             Dim lo_Value As Object = lf_Command(sql, CommandType.Text).ExecuteScalar()
-            If lo_Value Is Nothing OrElse IsDBNull(lo_Value) Then Return ""
+            If lo_Value Is Nothing OrElse IsDBNull(lo_Value) Then Return Nothing
             Return lo_Value.ToString
         Finally
             If _autoCloseConnection Then lf_Close()

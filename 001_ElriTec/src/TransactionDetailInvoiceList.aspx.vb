@@ -303,8 +303,9 @@ Partial Public Class TransactionDetailInvoiceList
         If projects.Columns.Contains("clc_project_retainer_balance") Then _retainderbalance = Val(projects.Compute("Sum(clc_project_retainer_balance)", "").ToString)
     End Sub
 
-    ''' <summary>Posts the amount still to apply and the amount applied back to the parent page's fields.</summary>
+    ''' <summary>Brings the footer totals up to date and posts the amount still to apply and the amount applied back to the parent page's fields.</summary>
     Private Sub lf_SetPbalance()
+        setinvoiceFooter()
         _transAmountApply.Value = _transaction.amounttoapply
         _transAmountRemaing.Value = _transaction.clc_amount_remaining
         _transAppliedAmount.Value = _transaction.TransactionItems.Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) CDec(t.amount.GetValueOrDefault))

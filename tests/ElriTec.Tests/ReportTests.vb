@@ -1,0 +1,189 @@
+' The report center (ReportCenter/) on a new company file (CompanyDatabase) behind the licence gate:
+' the report tree a user may see, a standard report run with criteria and exported (report.vb with
+' the report files of 001_ElriTec/site/Reports), and ReportAjax's SAVEREPORTDESCRIPTION.
+Public Class ReportTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private Const fc_Project1 As String = "0000e100-0000-0000-0000-000000000001"
+    Private Const fc_Project2 As String = "0000e100-0000-0000-0000-000000000002"
+    Private Const fc_Bea As String = "0000e200-0000-0000-0000-000000000001"
+    Private ReadOnly f_Db As CompanyDatabase
+    Private ReadOnly f_Site As String = AppDomain.CurrentDomain.BaseDirectory
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+        ' The test's folder is the web root: Server.MapPath("../Reports/...") from ReportCenter/ finds the report
+        ' files there, and the exports go to its ReportExport folder.
+        If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
+            AppDomain.CurrentDomain.SetData(".appVPath", "/")
+            AppDomain.CurrentDomain.SetData(".appPath", f_Site)
+        End If
+        Dim ls_Reports As String = IO.Path.GetFullPath(IO.Path.Combine(f_Site, "..", "..", "..", "001_ElriTec", "site", "Reports"))
+        IO.Directory.CreateDirectory(IO.Path.Combine(f_Site, "Reports"))
+        For Each ls_File As String In IO.Directory.GetFiles(ls_Reports, "*.rpt")
+            IO.File.Copy(ls_File, IO.Path.Combine(f_Site, "Reports", IO.Path.GetFileName(ls_File)), True)
+        Next
+        fp_Session(CompanyDatabase.AdminID)
+        If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM project WHERE project_id = '" & fc_Project1 & "';", f_Db.Connection) = "0" Then
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, status, department, ol_client_id) VALUES " & _
+                            "('" & fc_Project1 & "', 'R-100', 'Library Renovation', 'Active', 'Design', 1), ('" & fc_Project2 & "', 'R-200', 'Harbor Bridge', 'InActive', 'Structures', 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO invoice (invoice_id, project_id, invoice_number, invoice_date, invoice_amount, invoice_paid, invoice_remaining, ol_client_id) VALUES " & _
+                            "('0000e300-0000-0000-0000-000000000001', '" & fc_Project1 & "', 'INV-1001', '2026-10-05', 1500, 1500, 0, 1), " & _
+                            "('0000e300-0000-0000-0000-000000000002', '" & fc_Project1 & "', 'INV-1002', '2026-11-05', 2400, 400, 2000, 1), " & _
+                            "('0000e300-0000-0000-0000-000000000003', '" & fc_Project2 & "', 'INV-2001', '2026-11-20', 980.5, 0, 980.5, 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, slip_date, hours, total, slip_type_id, description, ol_client_id) VALUES " & _
+                            "('0000e400-0000-0000-0000-000000000001', '" & fc_Project1 & "', '2026-12-01', 6.5, 650, 1, 'Site survey', 1), " & _
+                            "('0000e400-0000-0000-0000-000000000002', '" & fc_Project2 & "', '2026-12-03', 3, 300, 1, 'Load calculations', 1);")
+            ' Bea may run the project schedule only: the collection report is refused to her, the AR detail not granted.
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO user_table (user_id, user_logon, user_password, clc_user_name, is_active, is_deleted, status, ol_client_id, security_group_id) VALUES " & _
+                            "('" & fc_Bea & "', 'Bea', 'Bea', 'Bea Stone', 1, 0, 'Active', 1, '00000002-0000-0000-0000-000000000000');")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO user_security_report (users_security_report_id, user_id, report_id, is_allowed, is_custom, ol_client_id) VALUES " & _
+                            "('0000e500-0000-0000-0000-000000000001', '" & fc_Bea & "', '000002A0-0000-0000-0000-000000000000', 1, 0, 1), " & _
+                            "('0000e500-0000-0000-0000-000000000002', '" & fc_Bea & "', '00000001-0000-0000-0000-000000000000', 0, 0, 1), " & _
+                            "('0000e500-0000-0000-0000-000000000003', '" & fc_Bea & "', '000002A2-0000-0000-0000-000000000000', 1, 0, 1), " & _
+                            "('0000e500-0000-0000-0000-000000000004', '" & fc_Bea & "', '00000092-0000-0000-0000-000000000000', 1, 0, 1);")
+        End If
+    End Sub
+
+    ' The user's session (opened as the login does), on a request of the report center page: the report
+    ' paths are relative to it.
+    Private Function fp_Session(ByVal pUserID As String) As Web.SessionState.HttpSessionState
+        Dim lo_Session = fp_Request(f_Db.NewSession(pUserID), New lc_Request("ReportCenter/reports.aspx", "", Nothing, New IO.StringWriter()))
+        lo_Session("Mode") = ""
+        lo_Session("IR_InvNum") = ""
+        Return lo_Session
+    End Function
+
+    ' A request of the web root in the session of the current request; gives the session.
+    Private Function fp_Request(ByVal pSession As Web.SessionState.HttpSessionState, ByVal pRequest As Web.HttpWorkerRequest) As Web.SessionState.HttpSessionState
+        Dim lo_Context As New Web.HttpContext(pRequest)
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+        Web.HttpContext.Current = lo_Context
+        Return lo_Context.Session
+    End Function
+
+    ' What Reports.btnRunReport does for a standard report: the report row's sql_query, the report file, the
+    ' selection formula and parameters, in the output format asked; gives the export file's path.
+    Private Function fp_RunReport(ByVal pReportID As String, ByVal pFormat As String, ByVal pSelection As String, ByVal pNames() As String, ByVal pValues() As String) As String
+        Dim lo_Row As DataRow = gf_GetDataTable2(f_Db.Connection, "SELECT name, sql_query FROM report WHERE report_id = '" & pReportID & "';").Rows(0)
+        Dim lo_Data As DataSet = New SQLNative().ExecuteSqlDataSet(lo_Row("sql_query"), "ReportDS")
+        Dim ls_File As String = IO.Path.Combine(f_Site, "ReportExport", lo_Row("name") & "_" & CompanyDatabase.AdminID & If(pFormat = "EXPORT", ".csv", "." & pFormat.ToLower))
+        If IO.File.Exists(ls_File) Then IO.File.Delete(ls_File)
+        Dim lo_Report As New report With {.ReportPath = "../Reports/" & lo_Row("name") & ".rpt", .sViewOption = pFormat, .dsViewReport = New DataView(lo_Data.Tables(0))}
+        lo_Report.Load_report(pSelection, If(pNames Is Nothing, 0, pNames.Length), pNames, pValues, True, "")
+        Return ls_File
+    End Function
+
+    ' The report tree as Reports.aspx fills it for the session's user (node texts, headings first).
+    Private Function fp_Tree() As List(Of String)
+        Dim lo_Page As New Reports
+        Dim lo_Tree As New Web.UI.WebControls.TreeView
+        GetType(Reports).GetProperty("tvStandardReports", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, lo_Tree)
+        GetType(Reports).GetMethod("fp_PopulateRootLevel", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, Nothing)
+        Dim lo_Names As New List(Of String)
+        For Each lo_Node As Web.UI.WebControls.TreeNode In lo_Tree.Nodes
+            lo_Names.Add(lo_Node.Text)
+            For Each lo_Child As Web.UI.WebControls.TreeNode In lo_Node.ChildNodes
+                lo_Names.Add(lo_Node.Text & "/" & lo_Child.Text)
+            Next
+        Next
+        Return lo_Names
+    End Function
+
+    <Fact>
+    Public Sub ReportTree_ShowsTheUsersReportsOnly()
+        fp_Session(CompanyDatabase.AdminID)
+        Assert.Contains("Billing Reports/Collection Report", fp_Tree())
+
+        fp_Session(fc_Bea)
+        Dim lo_Tree = fp_Tree()
+        Assert.Contains("Project Reports/Project Schedule Summary Report", lo_Tree)
+        Assert.DoesNotContain("Billing Reports/Collection Report", lo_Tree)
+        Assert.DoesNotContain("Billing Reports/AR Detail Report", lo_Tree)
+    End Sub
+
+    ' The time report with a date range (the selection Reports.btnRunReport builds for it), exported for Excel.
+    <Fact>
+    Public Sub TimeReport_DateRange_ExportsTheSlipsInTheRange()
+        fp_Session(CompanyDatabase.AdminID)
+
+        Dim ls_File = fp_RunReport("0000001D-0000-0000-0000-000000000000", "EXPORT", _
+            "({Report_DataTable.INVDATE} >= Date(2026, 12, 2) AND {Report_DataTable.INVDATE} <= Date(2026, 12, 31))", Nothing, Nothing)
+
+        Dim ls_Csv As String = IO.File.ReadAllText(ls_File)
+        Assert.Contains("R-200,Harbor Bridge", ls_Csv)
+        Assert.DoesNotContain("R-100", ls_Csv)
+    End Sub
+
+    ' The collection report as of today with "Show Outstanding Only": the paid invoice is left out; to PDF.
+    <Fact>
+    Public Sub CollectionReport_OutstandingOnly_ExportsToPdfAndRtf()
+        fp_Session(CompanyDatabase.AdminID)
+        Dim ls_AsOf As String = "((({Report_DataTable.INVDATE} <=Date(2026, 12, 14) AND IsNUll({Report_DataTable.PAYDATE})) OR  (({Report_DataTable.PAYDATE} <=Date(2026, 12, 14)))))"
+
+        Dim ls_Pdf = fp_RunReport("00000001-0000-0000-0000-000000000000", "PDF", ls_AsOf, {"ASOFDate", "SHOWADDITIONAL"}, {"""12/14/2026""", "True"})
+        Dim ls_Rtf = fp_RunReport("00000001-0000-0000-0000-000000000000", "RTF", ls_AsOf, {"ASOFDate", "SHOWADDITIONAL"}, {"""12/14/2026""", "True"})
+
+        Assert.StartsWith("%PDF", IO.File.ReadAllText(ls_Pdf).Substring(0, 4))
+        Dim ls_Text As String = IO.File.ReadAllText(ls_Rtf)
+        Assert.Contains("INV-1002", ls_Text)
+        Assert.Contains("INV-2001", ls_Text)
+        Assert.DoesNotContain("INV-1001", ls_Text)
+    End Sub
+
+    ' One ReportAjax.ashx request in the session: the posted description of the session's report.
+    Private Function fp_SaveDescription(ByVal pSession As Web.SessionState.HttpSessionState, ByVal pText As String) As String
+        Dim lo_Out As New IO.StringWriter()
+        fp_Request(pSession, New lc_Request("ReportCenter/ReportAjax.ashx", "operation=SAVEREPORTDESCRIPTION", "txtDescription=" & Web.HttpUtility.UrlEncode(pText), lo_Out))
+        Call New ReportAjax().ProcessRequest(Web.HttpContext.Current)
+        Web.HttpContext.Current.Response.Flush()
+        Return lo_Out.ToString()
+    End Function
+
+    ' A request of a page of the web root (Mono's SimpleWorkerRequest takes a page's folder for the page), a
+    ' form post when it has a body.
+    Private Class lc_Request
+        Inherits Web.Hosting.SimpleWorkerRequest
+        Private ReadOnly f_Page As String, f_Body() As Byte
+        Public Sub New(ByVal pPage As String, ByVal pQuery As String, ByVal pBody As String, ByVal pOut As IO.TextWriter)
+            MyBase.New(pPage, pQuery, pOut)
+            f_Page = "/" & pPage
+            If pBody IsNot Nothing Then f_Body = Text.Encoding.UTF8.GetBytes(pBody)
+        End Sub
+        Public Overrides Function GetFilePath() As String
+            Return f_Page
+        End Function
+        Public Overrides Function GetUriPath() As String
+            Return f_Page
+        End Function
+        Public Overrides Function GetPathInfo() As String
+            Return ""
+        End Function
+        Public Overrides Function GetHttpVerbName() As String
+            Return If(f_Body Is Nothing, "GET", "POST")
+        End Function
+        Public Overrides Function GetKnownRequestHeader(ByVal pIndex As Integer) As String
+            If f_Body IsNot Nothing AndAlso pIndex = HeaderContentType Then Return "application/x-www-form-urlencoded"
+            If f_Body IsNot Nothing AndAlso pIndex = HeaderContentLength Then Return CStr(f_Body.Length)
+            Return MyBase.GetKnownRequestHeader(pIndex)
+        End Function
+        Public Overrides Function GetPreloadedEntityBody() As Byte()
+            Return f_Body
+        End Function
+        Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
+            Return f_Body IsNot Nothing
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub SaveReportDescription_SavesOnTheSelectedReport_AndRefusesWithoutOne()
+        Dim lo_Session = fp_Session(CompanyDatabase.AdminID)
+        Assert.Equal("false", fp_SaveDescription(lo_Session, "No report chosen yet"))
+
+        lo_Session("Reports_report_id") = "00000092-0000-0000-0000-000000000000"
+        Assert.Equal("true", fp_SaveDescription(lo_Session, "Projects with status and department"))
+
+        Assert.Equal("Projects with status and department", gf_ExecuteQueryScalar("SELECT description FROM report WHERE report_id = '00000092-0000-0000-0000-000000000000';", f_Db.Connection))
+    End Sub
+
+End Class
