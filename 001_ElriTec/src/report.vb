@@ -2313,7 +2313,7 @@ Public Class report
             Return ws_rptID
         End If
 
-        Return CType(result, Guid)
+        Return New Guid(CStr(result))
     End Function
     '++IsCategory function determines whether a report row is actually a 'reference' to other rows.
     Public Shared Function fp_IsCategory(ByVal pRptID As String) As Boolean

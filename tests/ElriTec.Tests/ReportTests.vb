@@ -48,14 +48,15 @@ Public Class ReportTests
     ' The user's session (opened as the login does), on a request of the report center page: the report
     ' paths are relative to it.
     Private Function fp_Session(ByVal pUserID As String) As Web.SessionState.HttpSessionState
-        Dim lo_Session = fp_Request(f_Db.NewSession(pUserID), New lc_Request("ReportCenter/reports.aspx", "", Nothing, New IO.StringWriter()))
+        f_Db.NewSession(pUserID)
+        Dim lo_Session = fp_Request(New lc_Request("ReportCenter/reports.aspx", "", Nothing, New IO.StringWriter()))
         lo_Session("Mode") = ""
         lo_Session("IR_InvNum") = ""
         Return lo_Session
     End Function
 
     ' A request of the web root in the session of the current request; gives the session.
-    Private Function fp_Request(ByVal pSession As Web.SessionState.HttpSessionState, ByVal pRequest As Web.HttpWorkerRequest) As Web.SessionState.HttpSessionState
+    Private Function fp_Request(ByVal pRequest As Web.HttpWorkerRequest) As Web.SessionState.HttpSessionState
         Dim lo_Context As New Web.HttpContext(pRequest)
         Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
         Web.HttpContext.Current = lo_Context
@@ -131,10 +132,10 @@ Public Class ReportTests
         Assert.DoesNotContain("INV-1001", ls_Text)
     End Sub
 
-    ' One ReportAjax.ashx request in the session: the posted description of the session's report.
-    Private Function fp_SaveDescription(ByVal pSession As Web.SessionState.HttpSessionState, ByVal pText As String) As String
+    ' One ReportAjax.ashx request in the current session: the posted description of the session's report.
+    Private Function fp_SaveDescription(ByVal pText As String) As String
         Dim lo_Out As New IO.StringWriter()
-        fp_Request(pSession, New lc_Request("ReportCenter/ReportAjax.ashx", "operation=SAVEREPORTDESCRIPTION", "txtDescription=" & Web.HttpUtility.UrlEncode(pText), lo_Out))
+        fp_Request(New lc_Request("ReportCenter/ReportAjax.ashx", "operation=SAVEREPORTDESCRIPTION", "txtDescription=" & Web.HttpUtility.UrlEncode(pText), lo_Out))
         Call New ReportAjax().ProcessRequest(Web.HttpContext.Current)
         Web.HttpContext.Current.Response.Flush()
         Return lo_Out.ToString()
@@ -178,10 +179,10 @@ Public Class ReportTests
     <Fact>
     Public Sub SaveReportDescription_SavesOnTheSelectedReport_AndRefusesWithoutOne()
         Dim lo_Session = fp_Session(CompanyDatabase.AdminID)
-        Assert.Equal("false", fp_SaveDescription(lo_Session, "No report chosen yet"))
+        Assert.Equal("false", fp_SaveDescription("No report chosen yet"))
 
         lo_Session("Reports_report_id") = "00000092-0000-0000-0000-000000000000"
-        Assert.Equal("true", fp_SaveDescription(lo_Session, "Projects with status and department"))
+        Assert.Equal("true", fp_SaveDescription("Projects with status and department"))
 
         Assert.Equal("Projects with status and department", gf_ExecuteQueryScalar("SELECT description FROM report WHERE report_id = '00000092-0000-0000-0000-000000000000';", f_Db.Connection))
     End Sub
