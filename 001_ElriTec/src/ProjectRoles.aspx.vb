@@ -162,13 +162,13 @@ Partial Public Class ProjectRoles
                 CType(gridRoles.Items(x).FindControl("hdnRowChanged"), HiddenField).Value = ""
 
                 obj.description = CType(gridRoles.Items(x).FindControl("txtDescription"), TextBox).Text.Trim
-                lsTemp = "SELECT count(description) from value_lists_values WHERE description='" & Replace(obj.description, "'", "''") & "' and vl_values_id = 5"
+                lsTemp = "SELECT count(description) from value_lists_values WHERE description='" & Replace(obj.description, "'", "''") & "' and vl_id = " & CType(ddList.SelectedItem.Value, Integer)
                 lsTemp = gf_ExecuteQueryScalar(lsTemp, clsEvents.Connection)
 
                 ' An empty scalar result counts as zero, so CInt does not throw.
                 If lsTemp = "" Then lsTemp = "0"
                 If CInt(lsTemp) > 0 Then
-                    ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "alert('Project role already exists!'); return false;", True)
+                    ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "alert('Project role already exists!');", True)
                     CType(gridRoles.Items(x).FindControl("txtDescription"), TextBox).Text = ""
                     ' Rows after the duplicate are not saved on this pass, while rows before it
                     ' are already written. When called from btnAddRecord_Click, that method goes

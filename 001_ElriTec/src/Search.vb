@@ -4,7 +4,23 @@ Imports System.Web.UI.WebControls
 
 Public Class Search
 
-    Public Shared SearchedDataTable As New DataTable
+    Private Shared ls_SearchedDataTable As New DataTable
+    ''' <summary>
+    ''' The rows the list shows after a search. The forms set it last (a widened or narrowed result), so the
+    ''' session's result set that the list binds follows it.
+    ''' </summary>
+    Public Shared Property SearchedDataTable As DataTable
+        Get
+            Return ls_SearchedDataTable
+        End Get
+        Set(ByVal value As DataTable)
+            ls_SearchedDataTable = value
+            Dim lo_Page As Page = TryCast(HttpContext.Current?.Handler, Page)
+            If lo_Page IsNot Nothing AndAlso value IsNot Nothing AndAlso HttpContext.Current.Session IsNot Nothing Then
+                SearchedResultSet.GetSearchedResultSet(lo_Page).DataTable = value
+            End If
+        End Set
+    End Property
     Public Shared currentTable As String = String.Empty
 
     Public Shared CurrentSession_Search As String = String.Empty

@@ -11,6 +11,7 @@ Public Class Translator
     ReadOnly Derived As New Dictionary(Of String, List(Of (Query As QueryExpression, Cols As IList(Of Identifier))))(StringComparer.OrdinalIgnoreCase)
     Public SetVarMode As Boolean
     ReadOnly Rounded As New HashSet(Of TSqlFragment), Resolving As New HashSet(Of QueryExpression)
+    ReadOnly OrderBinds As New Dictionary(Of TSqlFragment, ScalarExpression)
     Dim Depth As Integer
     Shared ReadOnly SqliteOnlyKeywords As String() = {"limit", "notnull", "autoincrement", "deferrable", "returning", "glob", "regexp", "offset", "nothing"}
     Shared ReadOnly GuidRx As New Regex("^\{?[0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12}\}?$")
@@ -112,6 +113,7 @@ Public Class Translator
                 Dim a = CType(n, AssignmentSetClause)
                 If a.Column IsNot Nothing Then DateWith(a.Column, a.NewValue)
         End Select
+        If TypeOf n Is QueryExpression AndAlso CType(n, QueryExpression).OrderByClause IsNot Nothing Then BindOrderBy(CType(n, QueryExpression))
         Dim ins = TryCast(n, InsertSpecification)
         If ins IsNot Nothing AndAlso TypeOf ins.InsertSource Is ValuesInsertSource AndAlso TypeOf ins.Target Is NamedTableReference Then
             Dim table = CType(ins.Target, NamedTableReference).SchemaObject.BaseIdentifier.Value
@@ -121,6 +123,21 @@ Public Class Translator
                 Next
             Next
         End If
+    End Sub
+
+    ' SQL Server binds a bare ORDER BY name to the output column of that name (its alias, or an unaliased column's own name)
+    ' before the FROM tables; SQLite matches aliases only, so such a name goes out as that column's expression.
+    Sub BindOrderBy(q As QueryExpression)
+        Dim spec = FirstSpec(q)
+        If spec Is Nothing Then Return
+        For Each el In q.OrderByClause.OrderByElements
+            Dim c = TryCast(el.Expression, ColumnReferenceExpression)
+            If c?.MultiPartIdentifier Is Nothing OrElse c.MultiPartIdentifier.Count <> 1 Then Continue For
+            Dim name = c.MultiPartIdentifier.Identifiers(0).Value
+            Dim hits = spec.SelectElements.OfType(Of SelectScalarExpression)().Where(Function(s) String.Equals(If(s.ColumnName?.Value, TryCast(s.Expression, ColumnReferenceExpression)?.MultiPartIdentifier?.Identifiers.Last().Value), name, StringComparison.OrdinalIgnoreCase)).ToList()
+            If hits.Select(Function(s) Raw(s.Expression).ToLowerInvariant()).Distinct().Count() > 1 Then Throw New SqlError(209, "Ambiguous column name '" & name & "'.")
+            If hits.Count > 0 AndAlso hits(0).ColumnName Is Nothing Then OrderBinds(c) = hits(0).Expression : Reg(c)
+        Next
     End Sub
 
     '---------------------------------------------------------------- emitting
@@ -230,6 +247,7 @@ Public Class Translator
                 Dim t = CType(n, NamedTableReference)
                 Return Emit(t.SchemaObject) & If(t.Alias Is Nothing, "", " " & Raw(t.Alias))
             Case TypeOf n Is ColumnReferenceExpression
+                If OrderBinds.ContainsKey(n) Then Return Emit(OrderBinds(n))
                 Dim ids = CType(n, ColumnReferenceExpression).MultiPartIdentifier.Identifiers
                 Dim col = If(ids.Count > 2, Engine.Q(ids(ids.Count - 2).Value) & "." & Engine.Q(ids.Last().Value), Emit(n))
                 If Not Rounded.Contains(n) Then Return col

@@ -110,4 +110,52 @@ Public Class DocumentTests
         Assert.DoesNotContain("<<", ls_Text)
     End Sub
 
+    ' An e-mail recorded for a contact and a project with two attachments: its document is linked to both, the
+    ' attachments to the e-mail, and an empty subject takes the project's number and name.
+    <Fact>
+    Public Sub RecordedEmailIsOnTheContactWithItsAttachments()
+        Dim lo_Project As Guid = fp_Project("D-4", "Dyke")
+        Dim lo_Contact As New Guid(fp_Scalar("SELECT contact_id FROM project WHERE project_id = '" & lo_Project.ToString & "'"))
+        Dim lo_Mail As New EmailBLL
+        lo_Mail.contact_id = lo_Contact
+        lo_Mail.Email_From_id = New Guid(CompanyDatabase.AdminID)
+        lo_Mail.modified_by_id = lo_Mail.Email_From_id
+        lo_Mail.create_date = Date.Now
+        lo_Mail.project_id = lo_Project
+        lo_Mail.email_to = "client@example.com"
+        lo_Mail.email_text_body = "Minutes attached."
+        For Each ls_Name As String In {"minutes.pdf", "photo.jpg"}
+            Dim lo_Att As New EmailAttactmentBLL
+            lo_Att.email_attachment_id = Guid.NewGuid()
+            lo_Att.filename_original = ls_Name
+            lo_Att.ol_client_id = 1
+            lo_Mail.Attachments.Add(lo_Att)
+        Next
+        lo_Mail.gf_save()
+
+        Dim ls_Doc As String = fp_Scalar("SELECT document_id FROM email WHERE email_id = '" & lo_Mail.email_id.ToString & "'")
+        Assert.NotEqual("", ls_Doc)
+        Assert.Equal("[D-4][Dyke]", fp_Scalar("SELECT email_subject FROM email WHERE email_id = '" & lo_Mail.email_id.ToString & "'"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document_contact WHERE document_id = '" & ls_Doc & "' AND contact_id = '" & lo_Contact.ToString & "'"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document_project WHERE document_id = '" & ls_Doc & "' AND project_id = '" & lo_Project.ToString & "'"))
+        Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM email_attachment WHERE email_id = '" & lo_Mail.email_id.ToString & "' AND document_id = '" & ls_Doc & "'"))
+    End Sub
+
+    ' Deleting a folder's documents by its path removes its rows and project links, and no other document's.
+    <Fact>
+    Public Sub DeleteByPathRemovesOnlyThatDocument()
+        Dim lo_Project As Guid = fp_Project("D-5", "Dune")
+        Dim ls_Path As String = Document.DocumentPath(lo_Project, 0)
+        Document.gf_Create_Directory(ls_Path & "Old")
+        Document.gf_Create_Directory(ls_Path & "Kept")
+        Dim lo_Old As Guid = Document.gf_SaveDocument(fp_Page(), "Old", ls_Path & "Old", ls_Path, "Folder")
+        Dim lo_Kept As Guid = Document.gf_SaveDocument(fp_Page(), "Kept", ls_Path & "Kept", ls_Path, "Folder")
+
+        Assert.True(New Document().Delete_document_Template(ls_Path & "Old"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM document WHERE document_id = '" & lo_Old.ToString & "'"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM document_project WHERE document_id = '" & lo_Old.ToString & "'"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document_project WHERE document_id = '" & lo_Kept.ToString & "'"))
+        Assert.False(New Document().Delete_document_Template(ls_Path & "Old"))
+    End Sub
+
 End Class

@@ -34,7 +34,7 @@
             </Columns>
         </asp:DataGrid>
         <asp:Button ID="btnUpdate" runat="server" Text="btnUpdate" />
-        <asp:ImageButton ID="imageAddDocTypesRow" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="imageAddDocTypesRow" ToolTip="imageAddDocTypesRow" />
+        <asp:ImageButton ID="imageAddDocTypesRow" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Add type" ToolTip="Adds the type typed in txtDocumentType" OnClientClick="fp_SetVal('hdnNewDocumentType', fp_Val('txtDocumentType'));" />
         <asp:TextBox ID="txtFolderPrefix" runat="server" />
         <asp:Label ID="lblProjectFolderPrefix" runat="server" />
         <asp:TextBox ID="txtSampleFolder" runat="server" />

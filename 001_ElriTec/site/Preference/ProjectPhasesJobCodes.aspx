@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectPhasesJobCodes.aspx.vb" Inherits="ElriTec.ProjectPhasesJobCodes" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectPhasesJobCodes.aspx.vb" Inherits="ElriTec.ProjectPhasesJobCodes" EnableEventValidation="false" %>
 <%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Preferences: ProjectPhasesJobCodes --%>
 <!DOCTYPE html>
@@ -61,13 +61,13 @@
         <asp:TextBox ID="txtJobCodeDetails" runat="server" />
         <asp:TextBox ID="txtBillRate" runat="server" />
         <asp:CheckBox ID="chkJobAdd" runat="server" Text="chkJobAdd" />
-        <asp:RadioButton ID="radBasic" runat="server" Text="radBasic" />
+        <asp:RadioButton ID="radBasic" runat="server" GroupName="grpPhaseType" Text="radBasic" />
         <asp:Label ID="Label25" runat="server" />
         <asp:TextBox ID="txtJobcodeParent" runat="server" />
         <asp:ImageButton ID="cmdClearJobCodeParent" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="cmdClearJobCodeParent" ToolTip="cmdClearJobCodeParent" />
         <asp:Label ID="Label26" runat="server" />
         <asp:CheckBox ID="chkJovcodeActive" runat="server" Text="chkJovcodeActive" />
-        <asp:RadioButton ID="radAdditional" runat="server" Text="radAdditional" />
+        <asp:RadioButton ID="radAdditional" runat="server" GroupName="grpPhaseType" Text="radAdditional" />
         <asp:DataGrid ID="DataGrid1" runat="server" AutoGenerateColumns="false" AllowSorting="true">
             <Columns>
                 <asp:BoundColumn DataField="description" HeaderText="Description" />

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectSubmittals.aspx.vb" Inherits="ElriTec.ProjectSubmittals" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectSubmittals.aspx.vb" Inherits="ElriTec.ProjectSubmittals" EnableEventValidation="false" %>
 <%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Preferences: ProjectSubmittals --%>
 <!DOCTYPE html>
@@ -18,8 +18,8 @@
         <asp:Panel ID="pnlCSI" runat="server"></asp:Panel>
         <asp:Label ID="Label1" runat="server" />
         <asp:Panel ID="Panel2" runat="server"></asp:Panel>
-        <asp:RadioButton ID="opt1995" runat="server" Text="opt1995" AutoPostBack="true" />
-        <asp:RadioButton ID="opt2004" runat="server" Text="opt2004" AutoPostBack="true" />
+        <asp:RadioButton ID="opt1995" runat="server" GroupName="grpCSI" Text="opt1995" AutoPostBack="true" />
+        <asp:RadioButton ID="opt2004" runat="server" GroupName="grpCSI" Text="opt2004" AutoPostBack="true" />
         <asp:ImageButton ID="cmdSave" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="cmdSave" ToolTip="cmdSave" />
         <asp:Panel ID="Panel4" runat="server"></asp:Panel>
         <asp:DataGrid ID="gridSubmittals" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="15">

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectTeams.aspx.vb" Inherits="ElriTec.ProjectTeams" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectTeams.aspx.vb" Inherits="ElriTec.ProjectTeams" EnableEventValidation="false" %>
 <%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Preferences: ProjectTeams --%>
 <!DOCTYPE html>
@@ -56,8 +56,8 @@
         <asp:Panel ID="pnlAssignProject" runat="server"></asp:Panel>
         <asp:Label ID="lblTN" runat="server" />
         <asp:Panel ID="Panel2" runat="server"></asp:Panel>
-        <asp:RadioButton ID="radProjectType" runat="server" Text="radProjectType" />
-        <asp:RadioButton ID="radProject" runat="server" Text="radProject" />
+        <asp:RadioButton ID="radProjectType" runat="server" GroupName="grpAssign" Text="radProjectType" />
+        <asp:RadioButton ID="radProject" runat="server" GroupName="grpAssign" Text="radProject" />
         <asp:Label ID="lblCaption" runat="server" />
         <asp:DropDownList ID="ddListProject" runat="server"></asp:DropDownList>
         <asp:DropDownList ID="ddListProjectTypes" runat="server"></asp:DropDownList>

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="SystemBackup.aspx.vb" Inherits="ElriTec.SystemBackup" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="SystemBackup.aspx.vb" Inherits="ElriTec.SystemBackup" EnableEventValidation="false" %>
 <%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Preferences: SystemBackup --%>
 <!DOCTYPE html>
@@ -25,8 +25,8 @@
         <asp:ImageButton ID="imgBackupPath" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="imgBackupPath" ToolTip="imgBackupPath" />
         <asp:Label ID="Label5" runat="server" />
         <asp:Panel ID="Panel2" runat="server"></asp:Panel>
-        <asp:RadioButton ID="optDaily" runat="server" Text="optDaily" />
-        <asp:RadioButton ID="optHourly" runat="server" Text="optHourly" />
+        <asp:RadioButton ID="optDaily" runat="server" GroupName="grpBackup" Text="optDaily" />
+        <asp:RadioButton ID="optHourly" runat="server" GroupName="grpBackup" Text="optHourly" />
         <asp:Panel ID="pnlDaily" runat="server"></asp:Panel>
         <asp:Label ID="Label6" runat="server" />
         <asp:DropDownList ID="ddBackupHour" runat="server"></asp:DropDownList>

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="frmbillingdefaults.aspx.vb" Inherits="ElriTec.BillingDefaults" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="frmbillingdefaults.aspx.vb" Inherits="ElriTec.BillingDefaults" EnableEventValidation="false" %>
 <%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Preferences: frmbillingdefaults --%>
 <!DOCTYPE html>
@@ -26,8 +26,8 @@
         <asp:CheckBox ID="chkShowBillingHeaderFooter" runat="server" Text="chkShowBillingHeaderFooter" />
         <asp:Label ID="Label4" runat="server" />
         <asp:Panel ID="Panel2" runat="server"></asp:Panel>
-        <asp:RadioButton ID="optShowProjectBalance" runat="server" Text="optShowProjectBalance" />
-        <asp:RadioButton ID="optShowInvoiceTotal" runat="server" Text="optShowInvoiceTotal" />
+        <asp:RadioButton ID="optShowProjectBalance" runat="server" GroupName="grpBalance" Text="optShowProjectBalance" />
+        <asp:RadioButton ID="optShowInvoiceTotal" runat="server" GroupName="grpBalance" Text="optShowInvoiceTotal" />
         <asp:Label ID="Label5" runat="server" />
         <asp:TextBox ID="txtExpenseMarkup" runat="server" />
         <asp:Label ID="Label6" runat="server" />
@@ -41,9 +41,9 @@
         <asp:DropDownList ID="ddInvoiceTemplate" runat="server"></asp:DropDownList>
         <asp:Label ID="Label10" runat="server" />
         <asp:Panel ID="Panel4" runat="server"></asp:Panel>
-        <asp:RadioButton ID="optViewer" runat="server" Text="optViewer" />
-        <asp:RadioButton ID="optPDF" runat="server" Text="optPDF" />
-        <asp:RadioButton ID="optRTF" runat="server" Text="optRTF" />
+        <asp:RadioButton ID="optViewer" runat="server" GroupName="grpOutput" Text="optViewer" />
+        <asp:RadioButton ID="optPDF" runat="server" GroupName="grpOutput" Text="optPDF" />
+        <asp:RadioButton ID="optRTF" runat="server" GroupName="grpOutput" Text="optRTF" />
         <asp:Label ID="Label11" runat="server" />
         <asp:ImageButton ID="ImgPC" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="ImgPC" ToolTip="ImgPC" />
         <asp:TextBox ID="txtInvoicePathPC" runat="server" />

@@ -1,0 +1,76 @@
+' Preferences I (company settings, pick-lists, module defaults) on a new company file (CompanyDatabase)
+' with the administrator's session open, through the data classes the settings pages call: a pick-list
+' value added, renamed and deleted (SystemDefaults, ContactDefaults, ProjectDefaults, ProjectRoles),
+' the company's date format (SystemFormats), the billing defaults (frmbillingdefaults).
+Public Class PreferenceTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private ReadOnly f_Db As CompanyDatabase
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+    End Sub
+
+    Private Function fp_Scalar(ByVal pSQL As String) As String
+        Return gf_ExecuteQueryScalar(pSQL, f_Db.Connection)
+    End Function
+
+    <Fact>
+    Public Sub PickList_AddRenameDelete_ChangesTheListTheFormsOffer()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+
+        ' "Add" inserts an empty row into the list chosen (Contact Types), "Save" writes its text.
+        Dim lo_Value As New value_lists_values
+        lo_Value.vl_values_id = Guid.NewGuid
+        lo_Value.sort_order = 0
+        lo_Value.description = ""
+        lo_Value.ol_client_id = 1
+        lo_Value.vl_id = 2
+        lo_Value.Insert_value_lists_values()
+        Dim lo_Edit As New value_lists_values
+        lo_Edit.description = "Supplier"
+        lo_Edit.Update_value_lists_values(lo_Value.vl_values_id)
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM value_lists_values WHERE vl_id = 2 AND description = 'Supplier';"))
+        ' Another list keeps its own values.
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM value_lists_values WHERE vl_id = 8 AND description = 'Supplier';"))
+
+        lo_Edit.Delete_value_lists_values(lo_Value.vl_values_id)
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM value_lists_values WHERE vl_id = 2 AND description = 'Supplier';"))
+        Assert.Equal("4", fp_Scalar("SELECT COUNT(*) FROM value_lists_values WHERE vl_id = 2;"))
+    End Sub
+
+    <Fact>
+    Public Sub DateFormat_Saved_IsTheFormatPagesShowDatesIn()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_LocaleID As String = pref_User_functions.gf_GetPreferenceLocaleValue("preferences_locale_id")
+        AOCulture.gf_Reset()
+        Assert.Equal("03/16/2026", AOCulture.gf_ApplyDateFormat("2026-03-16"))
+
+        Dim lo_Locale As New preferences_locale
+        lo_Locale.date_format = "dd/MM/yyyy"
+        lo_Locale.Update_preferences_locale(Guid.Parse(ls_LocaleID))
+        AOCulture.gf_Reset()
+        Try
+            Assert.Equal("16/03/2026", AOCulture.gf_ApplyDateFormat("2026-03-16"))
+        Finally
+            lo_Locale.date_format = "MM/dd/yyyy"
+            lo_Locale.Update_preferences_locale(Guid.Parse(ls_LocaleID))
+            AOCulture.gf_Reset()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BillingDefaults_Saved_AreTheCompanysInvoiceDefaults()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_ID As String = fp_Scalar("SELECT invoice_defaults_id FROM invoice_defaults WHERE ol_client_id = '1';")
+
+        Dim lo_Defaults As New invoice_defaults
+        lo_Defaults.invoice_number = "2000"
+        lo_Defaults.timer_round_to_minutes = 6
+        lo_Defaults.billing_period_timespan = "Monthly"
+        lo_Defaults.Update(Guid.Parse(ls_ID))
+
+        Assert.Equal("2000|6|Monthly", fp_Scalar("SELECT invoice_number + '|' + CAST(timer_round_to_minutes AS varchar(10)) + '|' + billing_period_timespan FROM invoice_defaults WHERE invoice_defaults_id = '" & ls_ID & "';"))
+    End Sub
+
+End Class
