@@ -1578,6 +1578,8 @@ function fp_TransType(poRdo) {
 function fp_TransFrame() {
     var f = document.getElementById('ifTransItems');
     if (!f) return;
+    var r = document.querySelector('input[name=transtype]:checked');
+    if (!fp_Val('selectedtranstype') && r) fp_SetVal('selectedtranstype', r.id);
     var page = fp_Val('selectedtranstype') == 'retainerRdo' ? 'TransactionDetailPojectList.aspx' : 'TransactionDetailInvoiceList.aspx';
     if (f.src.indexOf(page) < 0) f.src = page;
 }

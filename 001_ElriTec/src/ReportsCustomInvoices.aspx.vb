@@ -92,7 +92,7 @@ Partial Class ReportsCustomInvoices
                 ' Strips the folder and the ".rpc" extension, leaving only the bare name. For
                 ' "C:\R\Custom\Inv.rpc" (length 19, last "\" at 11) this gives Substring(12, 19 -
                 ' 11 - 5 = 3) = "Inv".
-                sReportsFilesList(i) = sReportsFilesList(i).Substring(sReportsFilesList(i).LastIndexOf("\") + 1, sReportsFilesList(i).Length - sReportsFilesList(i).LastIndexOf("\") - 5)
+                sReportsFilesList(i) = sReportsFilesList(i).Substring(sReportsFilesList(i).LastIndexOf(Path.DirectorySeparatorChar) + 1, sReportsFilesList(i).Length - sReportsFilesList(i).LastIndexOf(Path.DirectorySeparatorChar) - 5)
                 ' Single quotes are doubled so a file name containing an apostrophe still forms a
                 ' valid DataTable.Select literal.
                 drs = dt.Select("file_name = '" & sReportsFilesList(i).Replace("'", "''") & "'")
@@ -266,7 +266,7 @@ Partial Class ReportsCustomInvoices
                         pTmp.is_invoice = 2
                         pTmp.sort_order = 0
                         pTmp.ol_client_id = Session("gs_ol_client")
-                        pTmp.created_by_id = Guid.Parse(Session("gs_userid").ToString)
+                        pTmp.created_by_id = Guid.Parse(Session("gs_user_id").ToString)
                         pTmp.Insert_pref_document_template()
                         ' The new id is written into the cached table so later lookups by id in
                         ' this save find the row.

@@ -85,7 +85,7 @@ Public Class ReportsCustomReports
             Dim i As Integer
 
             For i = 0 To s_Files.Length - 1
-                s_Files(i) = s_Files(i).Substring(s_Files(i).LastIndexOf("\") + 1, s_Files(i).Length - s_Files(i).LastIndexOf("\") - 5)
+                s_Files(i) = s_Files(i).Substring(s_Files(i).LastIndexOf(Path.DirectorySeparatorChar) + 1, s_Files(i).Length - s_Files(i).LastIndexOf(Path.DirectorySeparatorChar) - 5)
                 dr_Rows = dt.Select("name = '" + s_Files(i) + "'")
                 If Not dr_Rows Is Nothing AndAlso dr_Rows.Length > 0 Then
                     dr_Rows(0)("IsAdded") = 1

@@ -677,7 +677,10 @@ Partial Public Class TransactionDetail
         Try
             If _transaction Is Nothing Then Exit Sub
             lf_SetTransactionFromPage()
-            If _transaction.State = BoState.New Then _transaction.created_by_id = New Guid(Session("gs_user_id").ToString)
+            If _transaction.State = BoState.New Then
+                _transaction.created_by_id = New Guid(Session("gs_user_id").ToString)
+                _transaction.cl_client_id = 1
+            End If
             _transaction.modified_by_id = New Guid(Session("gs_user_id").ToString)
             _transaction.Modify_date = Date.Now
             _transaction.gf_save()
@@ -769,7 +772,7 @@ Partial Public Class TransactionDetail
     ''' <summary>
     ''' Takes an item off the transaction (an unsaved one is dropped, a saved one marked Deleted) and
     ''' undoes what it did: its amount goes back to the amount to apply, to its invoice's remaining
-    ''' amount and to its project's balance in pProjectTable.
+    ''' amount (the invoice is listed as unpaid again) and to its project's balance in pProjectTable.
     ''' </summary>
     Public Shared Sub deleteTransactionItem(ByVal pTransaction As Transaction, ByVal pItemId As Guid, ByVal pItems As List(Of TransactionItem), ByVal pInvoices As List(Of Invoice), ByVal pProjectTable As DataTable)
         Dim item As TransactionItem = pItems.FirstOrDefault(Function(i) i.transaction_item_id = pItemId)
@@ -783,6 +786,7 @@ Partial Public Class TransactionDetail
                 inv.flag_fully_paid = 0
                 inv.State = BoState.Dirty
                 If Not pTransaction.AfecttedInvoices.Contains(inv) Then pTransaction.AfecttedInvoices.Add(inv)
+                If Not pInvoices.Contains(inv) Then pInvoices.Add(inv)
             End If
         End If
         If item.State = BoState.New Then pItems.Remove(item) Else item.State = BoState.Deleted

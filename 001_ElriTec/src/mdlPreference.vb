@@ -410,6 +410,8 @@ Module mdlPreference
     Public Function gp_AddFile(ByRef pFile As System.Web.UI.WebControls.FileUpload, Optional ByVal pExt As String = "", Optional ByVal pFolderPath As String = "~\Reports\Custom", Optional ByRef pReturnMsg As String = "") As Boolean
         Try
             If Not pFolderPath.EndsWith("\") Then pFolderPath = pFolderPath & "\"
+            ' A virtual path (not host mode) is mapped with "/", which the web server takes on every platform.
+            If System.Web.HttpContext.Current.Session("Mode") <> "HOST" Then pFolderPath = pFolderPath.Replace("\", "/")
 
             ' This Sub Routine is Defined as Function - Developer Please Take Care
             ' Check if folder path exists.

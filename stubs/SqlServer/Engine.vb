@@ -259,6 +259,8 @@ Public Class Engine
                 n = 208 : msg = "Invalid object name '" & m.Substring(15) & "'." & stmt
             ElseIf m.StartsWith("no such column: ") Then
                 n = 207 : msg = "Invalid column name '" & m.Substring(16) & "'." & stmt
+            ElseIf m.StartsWith("ambiguous column name: ") Then
+                n = 209 : msg = "Ambiguous column name '" & m.Substring(23) & "'." & stmt
             ElseIf m.StartsWith("UNIQUE constraint failed") Then
                 n = 2627 : msg = "Violation of PRIMARY KEY or UNIQUE KEY constraint. Cannot insert duplicate key (" & m.Substring(26) & ")." & stmt
             ElseIf m.StartsWith("CHECK constraint failed: tisguid") Then

@@ -73,4 +73,20 @@ Public Class PreferenceTests
         Assert.Equal("2000|6|Monthly", fp_Scalar("SELECT invoice_number + '|' + CAST(timer_round_to_minutes AS varchar(10)) + '|' + billing_period_timespan FROM invoice_defaults WHERE invoice_defaults_id = '" & ls_ID & "';"))
     End Sub
 
+    <Fact>
+    Public Sub Maintenance_RemovesOrphans_AndGivesAProjectItsBillingOptions()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        ' A contact check box of a contact that is gone, and a project saved without billing options.
+        Dim ls_Orphan As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO contact_checkbox (contact_check_box_id, contact_id, vl_values_id) VALUES ('" & ls_Orphan & "', '" & Guid.NewGuid.ToString & "', '00001401-0000-0000-0000-000000000000');")
+        Dim ls_Project As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, project_type_id, ol_client_id) VALUES ('" & ls_Project & "', 'M-1', 'Depot', '00000001-0000-0000-0000-000000000000', 1);")
+
+        Assert.True(DataRepaireUtility.gf_RemoveOrphanedRecords(False))
+        Assert.True(DataRepaireUtility.gf_CheckProjectBill())
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM contact_checkbox WHERE contact_check_box_id = '" & ls_Orphan & "';"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project_bill WHERE project_id = '" & ls_Project & "';"))
+    End Sub
+
 End Class

@@ -47,7 +47,7 @@
         </div>
         <div>
             <asp:Label ID="lblAcctBalance" runat="server" Text="Account balance" /> <asp:Label ID="lnkrefundAmount" runat="server" />
-            <asp:LinkButton ID="lnkrefund" runat="server" Text="Refund" Visible="false" OnClientClick="fp_ContactNewTransaction('&amp;Refund=1');return false;" />
+            <asp:LinkButton ID="lnkrefund" runat="server" Text="Refund" Visible="false" OnClientClick="fp_ContactNewTransaction('&amp;Refund=' + fp_Val('hdnrefundamount'));return false;" />
         </div>
         <asp:HiddenField ID="hdn_project_Id" runat="server" />
         <asp:HiddenField ID="hdnCanCreateTran" runat="server" />

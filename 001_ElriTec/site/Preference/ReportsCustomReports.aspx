@@ -42,7 +42,7 @@
         <asp:TextBox ID="txtDescription" runat="server" />
         <asp:Label ID="lblMainReportSQL" runat="server" />
         <asp:Label ID="lblCategory" runat="server" />
-        <asp:DropDownList ID="ddCategory" runat="server"><asp:ListItem Value="000002b0-0000-0000-0000-000000000000">Billing</asp:ListItem><asp:ListItem Value="000002b1-0000-0000-0000-000000000000">Time &amp; Expense</asp:ListItem><asp:ListItem Value="000002b2-0000-0000-0000-000000000000">Project</asp:ListItem></asp:DropDownList>
+        <asp:DropDownList ID="ddCategory" runat="server"><asp:ListItem Value="000002A0-0000-0000-0000-000000000000">Billing Reports</asp:ListItem><asp:ListItem Value="000002A1-0000-0000-0000-000000000000">Time &amp; Expense Reports</asp:ListItem><asp:ListItem Value="000002A2-0000-0000-0000-000000000000">Project Reports</asp:ListItem></asp:DropDownList>
         <asp:Label ID="lblBaseTable" runat="server" />
         <asp:DropDownList ID="ddbase_table_name" runat="server"><asp:ListItem Value="project">project</asp:ListItem><asp:ListItem Value="contact">contact</asp:ListItem><asp:ListItem Value="time_expense">time_expense</asp:ListItem><asp:ListItem Value="invoice">invoice</asp:ListItem><asp:ListItem Value="event">event</asp:ListItem></asp:DropDownList>
         <asp:HiddenField ID="hiddenSearchTable" runat="server" />

@@ -30,7 +30,7 @@
                 <asp:Label ID="Label1" runat="server" Text="Invoice method" />
                 <asp:TextBox ID="txtinvoice_method" runat="server" />
                 <br />
-                <asp:Label ID="Label2" runat="server" Text="Label3" />
+                <asp:Label ID="Label2" runat="server" Text="" />
                 <asp:Label ID="Label3" runat="server" Text="Project number" />
                 <asp:TextBox ID="txtproject_number_ft" runat="server" />
                 <br />

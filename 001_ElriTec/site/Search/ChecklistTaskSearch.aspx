@@ -23,7 +23,7 @@
                 <br />
                 <asp:TextBox ID="txtproject_Name_ft" runat="server" />
                 <br />
-                <asp:Label ID="lblPrjType" runat="server" Text="Panel5" />
+                <asp:Label ID="lblPrjType" runat="server" Text="PrjType" />
             </asp:Panel>
             <asp:Panel ID="Panel5" runat="server">
                 <asp:CheckBox ID="chkflag_billable_ft" runat="server" Text="Flag billable" />
@@ -42,13 +42,13 @@
                 <br />
             </asp:Panel>
             <asp:Panel ID="Panel1" runat="server">
-                <asp:Label ID="Label17" runat="server" Text="Label9" />
+                <asp:Label ID="Label17" runat="server" Text="" />
                 <asp:Label ID="Label9" runat="server" Text="Budget start date" />
                 <asp:TextBox ID="txtbudget_start_date" runat="server" />
                 <br />
                 <asp:TextBox ID="txtbudget_hours" runat="server" />
                 <br />
-                <asp:Label ID="Label8" runat="server" Text="Label10" />
+                <asp:Label ID="Label8" runat="server" Text="" />
                 <asp:Label ID="Label10" runat="server" Text="Budget complete date" />
                 <asp:TextBox ID="txtbudget_complete_date" runat="server" />
                 <br />
@@ -56,13 +56,13 @@
                 <br />
             </asp:Panel>
             <asp:Panel ID="Panel2" runat="server">
-                <asp:Label ID="Label12" runat="server" Text="Label13" />
+                <asp:Label ID="Label12" runat="server" Text="" />
                 <asp:Label ID="Label13" runat="server" Text="Actual start date" />
                 <asp:TextBox ID="txtclc_actual_start_date" runat="server" />
                 <br />
                 <asp:TextBox ID="txtclc_actual_hours" runat="server" />
                 <br />
-                <asp:Label ID="Label15" runat="server" Text="Label16" />
+                <asp:Label ID="Label15" runat="server" Text="" />
                 <asp:Label ID="Label16" runat="server" Text="Actual complete date" />
                 <asp:TextBox ID="txtclc_actual_complete_date" runat="server" />
                 <br />
@@ -70,15 +70,15 @@
                 <br />
             </asp:Panel>
             <asp:Panel ID="Panel3" runat="server">
-                <asp:Label ID="Label18" runat="server" Text="Label19" />
+                <asp:Label ID="Label18" runat="server" Text="" />
                 <asp:Label ID="Label19" runat="server" Text="Variance start date" />
                 <asp:TextBox ID="txtclc_variance_start_date" runat="server" />
                 <br />
-                <asp:Label ID="Label26" runat="server" Text="Label25" />
+                <asp:Label ID="Label26" runat="server" Text="" />
                 <asp:Label ID="Label25" runat="server" Text="Variance hours" />
                 <asp:TextBox ID="txtclc_variance_hours" runat="server" />
                 <br />
-                <asp:Label ID="Label20" runat="server" Text="Label21" />
+                <asp:Label ID="Label20" runat="server" Text="" />
                 <asp:Label ID="Label21" runat="server" Text="Variance complete date" />
                 <asp:TextBox ID="txtclc_variance_complete_date" runat="server" />
                 <br />
@@ -110,7 +110,7 @@
                 <asp:Label ID="lblDescr" runat="server" Text="Task comment" />
                 <asp:TextBox ID="txttask_comment" runat="server" />
                 <br />
-                <asp:Label ID="lblExample" runat="server" Text="Completed by" />
+                <asp:Label ID="lblExample" runat="server" Text="Example" />
                 <asp:HiddenField ID="hdncompleted_by_id" runat="server" />
                 <asp:HiddenField ID="hdncontact_id_ft" runat="server" />
                 <asp:HiddenField ID="hdnuser_id_ft" runat="server" />

@@ -95,7 +95,7 @@
                 <br />
                 <asp:TextBox ID="txtextension_ft" runat="server" />
                 <br />
-                <asp:Label ID="lblmisc" runat="server" Text="Lblcomments" />
+                <asp:Label ID="lblmisc" runat="server" Text="misc" />
                 <asp:Label ID="lblcomments" runat="server" Text="Misc comments" />
                 <asp:TextBox ID="txtmisc_comments" runat="server" />
                 <br />

@@ -19,7 +19,7 @@
         </asp:Panel>
         <asp:Panel ID="pnlmain" runat="server">
             <asp:Panel ID="leftPanelSubmittalssSearch" runat="server">
-                <asp:Label ID="lblProjNo" runat="server" Text="LblProjNm" />
+                <asp:Label ID="lblProjNo" runat="server" Text="ProjNo" />
                 <asp:Label ID="lblProjNm" runat="server" Text="Project number" />
                 <asp:TextBox ID="txtproject_number_ft" runat="server" />
                 <br />
@@ -40,8 +40,8 @@
                 <asp:Label ID="lblFindPath" runat="server" Text="File path" />
                 <asp:TextBox ID="txtclc_file_path" runat="server" />
                 <br />
-                <asp:Label ID="lblFileNm" runat="server" Text="LblFileExt" />
-                <asp:Label ID="lblFileExt" runat="server" Text="LblFileType" />
+                <asp:Label ID="lblFileNm" runat="server" Text="FileNm" />
+                <asp:Label ID="lblFileExt" runat="server" Text="FileExt" />
                 <asp:Label ID="lblFileType" runat="server" Text="File name" />
                 <asp:TextBox ID="txtfile_name" runat="server" />
                 <br />
@@ -49,13 +49,13 @@
                 <br />
                 <asp:TextBox ID="txtclc_file_type" runat="server" />
                 <br />
-                <asp:Label ID="lblCreateDate" runat="server" Text="LblBy" />
+                <asp:Label ID="lblCreateDate" runat="server" Text="CreateDate" />
                 <asp:Label ID="lblBy" runat="server" Text="Create date" />
                 <asp:TextBox ID="txtcreate_date" runat="server" />
                 <br />
                 <asp:TextBox ID="txtcclc_user_name_ft" runat="server" />
                 <br />
-                <asp:Label ID="lblModDate" runat="server" Text="LblModifBy" />
+                <asp:Label ID="lblModDate" runat="server" Text="ModDate" />
                 <asp:Label ID="lblModifBy" runat="server" Text="Modify date" />
                 <asp:TextBox ID="txtmodify_date" runat="server" />
                 <br />
@@ -63,7 +63,7 @@
                 <br />
             </asp:Panel>
             <asp:Panel ID="rightPanelDocumentssSearch" runat="server">
-                <asp:Label ID="LblEmail" runat="server" Text="LblSentOn" />
+                <asp:Label ID="LblEmail" runat="server" Text="LblEmail" />
                 <asp:Label ID="lblSentOn" runat="server" Text="Email sent on" />
                 <asp:TextBox ID="txtemail_sent_on_ft" runat="server" />
                 <br />

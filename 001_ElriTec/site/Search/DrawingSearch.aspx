@@ -16,7 +16,7 @@
         <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" Visible="false" />
         <asp:Panel ID="pnlmain" runat="server">
             <asp:Panel ID="panelDrawingSearch" runat="server">
-                <asp:Label ID="lblProjNo" runat="server" Text="LblProjNm" />
+                <asp:Label ID="lblProjNo" runat="server" Text="ProjNo" />
                 <asp:Label ID="lblProjNm" runat="server" Text="Project number" />
                 <asp:TextBox ID="txtproject_number_fm" runat="server" />
                 <br />
@@ -43,13 +43,13 @@
                 <asp:Label ID="lblComments" runat="server" Text="Comments" />
                 <asp:TextBox ID="txtcomments" runat="server" />
                 <br />
-                <asp:Label ID="lblCreateDate" runat="server" Text="LblBy" />
+                <asp:Label ID="lblCreateDate" runat="server" Text="CreateDate" />
                 <asp:Label ID="lblBy" runat="server" Text="Create date" />
                 <asp:TextBox ID="txtcreate_date" runat="server" />
                 <br />
                 <asp:TextBox ID="txt_created_by_id" runat="server" />
                 <br />
-                <asp:Label ID="lblModifDate" runat="server" Text="LblModifBy" />
+                <asp:Label ID="lblModifDate" runat="server" Text="ModifDate" />
                 <asp:Label ID="lblModifBy" runat="server" Text="Modify date" />
                 <asp:TextBox ID="txtmodify_date" runat="server" />
                 <br />

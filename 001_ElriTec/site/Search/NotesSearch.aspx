@@ -18,8 +18,8 @@
         </asp:Panel>
         <asp:Panel ID="pnlmain" runat="server">
             <asp:Panel ID="panelNotesSearch" runat="server">
-                <asp:Label ID="lblProjNo" runat="server" Text="LblProjNm" />
-                <asp:Label ID="lblProjNm" runat="server" Text="LblProjType" />
+                <asp:Label ID="lblProjNo" runat="server" Text="ProjNo" />
+                <asp:Label ID="lblProjNm" runat="server" Text="ProjNm" />
                 <asp:Label ID="lblProjType" runat="server" Text="Project number" />
                 <asp:TextBox ID="txtproject_number_ft" runat="server" />
                 <br />

@@ -103,9 +103,9 @@
                 <asp:Label ID="Label12" runat="server" Text="Phase name" />
                 <asp:TextBox ID="txtphase_name_ft" runat="server" />
                 <br />
-                <asp:Label ID="Label13" runat="server" Text="Label18" />
-                <asp:Label ID="Label18" runat="server" Text="Label23" />
-                <asp:Label ID="Label23" runat="server" Text="Label24" />
+                <asp:Label ID="Label13" runat="server" Text="" />
+                <asp:Label ID="Label18" runat="server" Text="" />
+                <asp:Label ID="Label23" runat="server" Text="" />
                 <asp:Label ID="Label24" runat="server" Text="Flag approve slips" />
                 <asp:CheckBox ID="chkflag_approve_slips_ft" runat="server" Text="Flag approve slips" />
                 <br />
@@ -118,8 +118,8 @@
                 <br />
                 <asp:TextBox ID="txtbill_rate_ft" runat="server" />
                 <br />
-                <asp:Label ID="Label15" runat="server" Text="Label16" />
-                <asp:Label ID="Label16" runat="server" Text="Label17" />
+                <asp:Label ID="Label15" runat="server" Text="" />
+                <asp:Label ID="Label16" runat="server" Text="" />
                 <asp:Label ID="Label17" runat="server" Text="Is default" />
                 <asp:CheckBox ID="chkis_default_ft" runat="server" Text="Is default" />
                 <br />

@@ -18,7 +18,7 @@
         </asp:Panel>
         <asp:Panel ID="pnlmain" runat="server">
             <asp:Panel ID="panelRFISearch" runat="server">
-                <asp:Label ID="lblprojNo" runat="server" Text="LblProjNm" />
+                <asp:Label ID="lblprojNo" runat="server" Text="projNo" />
                 <asp:Label ID="lblProjNm" runat="server" Text="Project number" />
                 <asp:TextBox ID="txtproject_number_ft" runat="server" />
                 <br />
@@ -39,13 +39,13 @@
                 <asp:Label ID="lbldesc" runat="server" Text="Description" />
                 <asp:TextBox ID="txtdescription" runat="server" />
                 <br />
-                <asp:Label ID="lblCreatedate" runat="server" Text="LbyCreatedBy" />
+                <asp:Label ID="lblCreatedate" runat="server" Text="Createdate" />
                 <asp:Label ID="lbyCreatedBy" runat="server" Text="Create date" />
                 <asp:TextBox ID="txtcreate_date" runat="server" />
                 <br />
                 <asp:TextBox ID="txtcreated_by_id" runat="server" />
                 <br />
-                <asp:Label ID="lblModifDate" runat="server" Text="LblModifBy" />
+                <asp:Label ID="lblModifDate" runat="server" Text="ModifDate" />
                 <asp:Label ID="lblModifBy" runat="server" Text="Modify date" />
                 <asp:TextBox ID="txtmodify_date" runat="server" />
                 <br />

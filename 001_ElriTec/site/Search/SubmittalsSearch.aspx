@@ -18,7 +18,7 @@
         </asp:Panel>
         <asp:Panel ID="pnlmain" runat="server">
             <asp:Panel ID="leftPanelSubmittalssSearch" runat="server">
-                <asp:Label ID="lblProjNo" runat="server" Text="LblProjnm" />
+                <asp:Label ID="lblProjNo" runat="server" Text="ProjNo" />
                 <asp:Label ID="lblProjnm" runat="server" Text="Project number" />
                 <asp:TextBox ID="txtproject_number_ft" runat="server" />
                 <br />
@@ -31,7 +31,7 @@
                 <asp:TextBox ID="txtcsi_nrI" runat="server" />
                 <br />
                 <asp:Label ID="lblDesc" runat="server" Text="Submittal type" />
-                <asp:TextBox ID="txtsubmittal_type_ft" runat="server" />
+                <asp:TextBox ID="txtsubmittal_type_ft" runat="server" tablename="value_lists_values" />
                 <br />
                 <asp:Label ID="lblResp" runat="server" Text="Responsible user" />
                 <asp:TextBox ID="txtresponsible_user_id" runat="server" />
@@ -41,8 +41,8 @@
                 <br />
             </asp:Panel>
             <asp:Panel ID="rightPanelSubmittalssSearch" runat="server">
-                <asp:Label ID="lblSubNo" runat="server" Text="LblSubType" />
-                <asp:Label ID="lblSubType" runat="server" Text="LblSubStatus" />
+                <asp:Label ID="lblSubNo" runat="server" Text="SubNo" />
+                <asp:Label ID="lblSubType" runat="server" Text="SubType" />
                 <asp:Label ID="lblSubStatus" runat="server" Text="Submittal nr" />
                 <asp:TextBox ID="txtsubmittal_nr" runat="server" />
                 <br />
@@ -56,10 +56,10 @@
                 <asp:Label ID="lblMatSel" runat="server" Text="Material selected" />
                 <asp:TextBox ID="txtmaterial_selected" runat="server" />
                 <br />
-                <asp:Label ID="lblDate" runat="server" Text="LblRec" />
-                <asp:Label ID="lblRec" runat="server" Text="LblRet" />
-                <asp:Label ID="lblRet" runat="server" Text="LblRef" />
-                <asp:Label ID="lblRef" runat="server" Text="LblRetToGC" />
+                <asp:Label ID="lblDate" runat="server" Text="Date" />
+                <asp:Label ID="lblRec" runat="server" Text="Rec" />
+                <asp:Label ID="lblRet" runat="server" Text="Ret" />
+                <asp:Label ID="lblRef" runat="server" Text="Ref" />
                 <asp:Label ID="lblRetToGC" runat="server" Text="Event date" />
                 <asp:TextBox ID="txtclc_event_date" runat="server" />
                 <br />

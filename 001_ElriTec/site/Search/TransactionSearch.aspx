@@ -27,7 +27,7 @@
                 <asp:Label ID="Label13" runat="server" Text="Amount" />
                 <asp:TextBox ID="txtamount" runat="server" />
                 <br />
-                <asp:Label ID="Label2" runat="server" Text="Label3" />
+                <asp:Label ID="Label2" runat="server" Text="" />
                 <asp:Label ID="Label3" runat="server" Text="Project number" />
                 <asp:TextBox ID="txtproject_number_ft" runat="server" />
                 <br />

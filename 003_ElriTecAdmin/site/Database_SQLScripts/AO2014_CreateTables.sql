@@ -3430,6 +3430,24 @@ GO
 INSERT INTO [invoice_defaults] (invoice_defaults_id, ol_client_id, invoice_number, invoices_path_pc, invoice_output_method, payment_terms_days, interest_terms_days, invoice_balance_due, expense_markup, expense_markup_use_percent, slips_require_approval, start_of_week_day_number, timer_round_to_minutes, flag_inv_incmplt_slips_time, flag_inv_incmplt_slips_expense, flag_show_header_footer, billing_eff_target_prcnt) VALUES
     ('00000001-0000-0000-0000-000000000000', 1, N'1000', N'', N'PDF', '00000602-0000-0000-0000-000000000000', NULL, 0, 0, 1, 0, 1, 15, 0, 0, 1, 0)
 GO
+-- invoice labels the report code looks up by section (Preferences > Billing > Labels changes their text)
+INSERT INTO [pref_bill_label] (pref_bill_label_id, rep_section, display_label, paramvalue, sort_order, ol_client_id) VALUES
+    ('00000001-0b11-0000-0000-000000000000', N'InvoiceHeaderA', N'Date', N'Date', 1, 1),
+    ('00000002-0b11-0000-0000-000000000000', N'InvoiceHeaderA', N'Invoice No', N'Invoice No', 2, 1),
+    ('00000003-0b11-0000-0000-000000000000', N'InvoiceHeaderA', N'BALANCE DUE', N'BALANCE DUE', 3, 1),
+    ('00000004-0b11-0000-0000-000000000000', N'InvoiceHeaderB', N'INVOICE NUMBER', N'INVOICE NUMBER', 4, 1),
+    ('00000005-0b11-0000-0000-000000000000', N'InvoiceHeaderB', N'BALANCE DUE', N'BALANCE DUE', 5, 1),
+    ('00000006-0b11-0000-0000-000000000000', N'InvoiceSlips', N'Date', N'Date', 6, 1),
+    ('00000007-0b11-0000-0000-000000000000', N'InvoiceSlips', N'Hours', N'Hours', 7, 1),
+    ('00000008-0b11-0000-0000-000000000000', N'InvoiceSlips', N'Code', N'Code', 8, 1),
+    ('00000009-0b11-0000-0000-000000000000', N'InvoiceOutstanding', N'Outstanding Invoices', N'Outstanding Invoices', 9, 1),
+    ('0000000A-0b11-0000-0000-000000000000', N'InvoiceOutstanding', N'Invoice Number', N'Invoice Number', 10, 1),
+    ('0000000B-0b11-0000-0000-000000000000', N'InvoiceOutstanding', N'Invoice Date', N'Invoice Date', 11, 1),
+    ('0000000C-0b11-0000-0000-000000000000', N'InvoiceOutstanding', N'Invoice Amount', N'Invoice Amount', 12, 1),
+    ('0000000D-0b11-0000-0000-000000000000', N'InvoiceOutstanding', N'Paid', N'Paid', 13, 1),
+    ('0000000E-0b11-0000-0000-000000000000', N'InvoiceOutstanding', N'Remaining', N'Remaining', 14, 1),
+    ('0000000F-0b11-0000-0000-000000000000', N'InvoiceMatrix', N'Remaining', N'Remaining', 15, 1)
+GO
 INSERT INTO [tax] (tax_id, ol_client_id, tax_label1, tax_label2, rate1_percent, rate2_percent, flat_rate_percent, tax_method, time_slip_rate_is_default, expense_slip_rate_is_default, time_slip_rate_percent, expense_slip_rate_percent, modify_date) VALUES
     ('00000001-0000-0000-0000-000000000000', 1, N'Tax 1', N'Tax 2', 0, 0, 0, N'None', 0, 0, 0, 0, GETDATE())
 GO
@@ -3462,6 +3480,10 @@ INSERT INTO [pref_document_type] (pref_document_type_id, ext_type, ext_pc, ext_m
     ('00000004-0000-0000-0000-000000000000', N'Image', N'jpg', N'jpg', N'', 1),
     ('00000005-0000-0000-0000-000000000000', N'Text', N'txt', N'txt', N'', 1),
     ('00000006-0000-0000-0000-000000000000', N'E-mail', N'msg', N'eml', N'', 1)
+GO
+-- The standard invoice template (Reports/Invoice.rpc), the one a project's billing options start with.
+INSERT INTO [pref_document_template] (pref_document_template_id, file_title, file_name, is_invoice, is_system_folder, ol_client_id) VALUES
+    ('00000001-0000-0000-0000-000000000000', N'Standard Invoice', N'Invoice', 1, 0, 1)
 GO
 INSERT INTO [pref_communication_types] (communication_type_id, description, system_type_id, is_system_type, addflag, sort_order, shuffle, item_image, ol_client_id) VALUES
     ('00000001-0000-0000-0000-000000000000', N'Phone', 1, 1, 1, 1, 0, 0, 1),
@@ -3628,14 +3650,29 @@ INSERT INTO [report] (report_id, parent_id, name, title, code, base_table_name, 
 GO
 -- the list reports that the result lists (ListForms/) print: their rows are the list's ids (NOTEID, DOCID, ...)
 INSERT INTO [report] (report_id, parent_id, name, title, code, base_table_name, sql_query, flag_system, flag_active, flag_public, IsCustom, ol_client_id, sort_order) VALUES
-    ('00000E01-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Note List', N'Note List', N'Note List', N'note', N'SELECT CONVERT(varchar(36), N.note_id) AS NOTEID, N.create_date, P.project_number, P.project_name, N.clc_contact_name, N.note_comment FROM note N LEFT JOIN note_project NP ON NP.note_id = N.note_id LEFT JOIN project P ON P.project_id = NP.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 20),
-    ('00000E02-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Document List', N'Document List', N'Document List', N'document', N'SELECT CONVERT(varchar(36), D.document_id) AS DOCID, D.title, D.description, D.file_name, D.clc_file_type, D.create_date FROM document D WHERE 1 = 1', 1, 1, 1, 0, 1, 21),
-    ('00000E03-0000-0000-0000-000000000000', '000002A0-0000-0000-0000-000000000000', N'Invoice List', N'Invoice List', N'Invoice List', N'invoice', N'SELECT CONVERT(varchar(36), I.invoice_id) AS INVID, I.invoice_number, I.invoice_date, P.project_number, P.project_name, I.invoice_amount FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 22),
-    ('00000E04-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Request for Information (RFI) Log', N'Request for Information (RFI) Log', N'Request for Information (RFI) Log', N'rfi', N'SELECT CONVERT(varchar(36), R.rfi_id) AS RFIID, P.project_number, P.project_name, R.description, R.date_received, R.clc_due_date, R.date_returned FROM rfi R LEFT JOIN rfi_project RP ON RP.rfi_id = R.rfi_id LEFT JOIN project P ON P.project_id = RP.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 23),
-    ('00000E05-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Submittal List', N'Submittal List', N'Submittal List', N'submittal', N'SELECT CONVERT(varchar(36), S.submittal_id) AS SUBMITTALID, S.submittal_nr, S.clc_event_description, P.project_number, P.project_name, S.date_returned FROM submittal S LEFT JOIN submittal_project SP ON SP.submittal_id = S.submittal_id LEFT JOIN project P ON P.project_id = SP.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 24),
-    ('00000E06-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Drawing Register', N'Drawing Register', N'Drawing Register', N'drawing', N'SELECT CONVERT(varchar(36), D.drawing_id) AS DRAWINGID, D.drawing_nr, D.title, D.latest_revision, D.date_issued, P.project_number, P.project_name FROM drawing D LEFT JOIN drawing_project DP ON DP.drawing_id = D.drawing_id LEFT JOIN project P ON P.project_id = DP.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 25),
-    ('00000E07-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Task List', N'Task List', N'Task List', N'project_task', N'SELECT CONVERT(varchar(36), T.project_task_id) AS TASKID, P.project_number, P.project_name, PH.phase_name, T.task, T.status FROM project_task T LEFT JOIN project_phase PH ON PH.project_phase_id = T.phase_id LEFT JOIN project P ON P.project_id = T.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 26),
-    ('00000E08-0000-0000-0000-000000000000', '000002A0-0000-0000-0000-000000000000', N'Transaction List', N'Transaction List', N'Transaction List', N'transaction_table', N'SELECT CONVERT(varchar(36), T.trans_id) AS TRANSID, T.trans_no, T.transaction_date, T.clc_contact_name, T.clc_transaction_type, T.amount FROM transaction_table T WHERE 1 = 1', 1, 1, 1, 0, 1, 27);
+    ('0000E101-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Note List', N'Note List', N'Note List', N'note', N'SELECT CONVERT(varchar(36), N.note_id) AS NOTEID, N.create_date, P.project_number, P.project_name, N.clc_contact_name, N.note_comment FROM note N LEFT JOIN note_project NP ON NP.note_id = N.note_id LEFT JOIN project P ON P.project_id = NP.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 20),
+    ('0000E102-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Document List', N'Document List', N'Document List', N'document', N'SELECT CONVERT(varchar(36), D.document_id) AS DOCID, D.title, D.description, D.file_name, D.clc_file_type, D.create_date FROM document D WHERE 1 = 1', 1, 1, 1, 0, 1, 21),
+    ('0000E103-0000-0000-0000-000000000000', '000002A0-0000-0000-0000-000000000000', N'Invoice List', N'Invoice List', N'Invoice List', N'invoice', N'SELECT CONVERT(varchar(36), I.invoice_id) AS INVID, I.invoice_number, I.invoice_date, P.project_number, P.project_name, I.invoice_amount FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 22),
+    ('0000E104-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Request for Information (RFI) Log', N'Request for Information (RFI) Log', N'Request for Information (RFI) Log', N'rfi', N'SELECT CONVERT(varchar(36), R.rfi_id) AS RFIID, P.project_number, P.project_name, R.description, R.date_received, R.clc_due_date, R.date_returned FROM rfi R LEFT JOIN rfi_project RP ON RP.rfi_id = R.rfi_id LEFT JOIN project P ON P.project_id = RP.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 23),
+    ('0000E105-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Submittal List', N'Submittal List', N'Submittal List', N'submittal', N'SELECT CONVERT(varchar(36), S.submittal_id) AS SUBMITTALID, S.submittal_nr, S.clc_event_description, P.project_number, P.project_name, S.date_returned FROM submittal S LEFT JOIN submittal_project SP ON SP.submittal_id = S.submittal_id LEFT JOIN project P ON P.project_id = SP.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 24),
+    ('0000E106-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Drawing Register', N'Drawing Register', N'Drawing Register', N'drawing', N'SELECT CONVERT(varchar(36), D.drawing_id) AS DRAWINGID, D.drawing_nr, D.title, D.latest_revision, D.date_issued, P.project_number, P.project_name FROM drawing D LEFT JOIN drawing_project DP ON DP.drawing_id = D.drawing_id LEFT JOIN project P ON P.project_id = DP.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 25),
+    ('0000E107-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Task List', N'Task List', N'Task List', N'project_task', N'SELECT CONVERT(varchar(36), T.project_task_id) AS TASKID, P.project_number, P.project_name, PH.phase_name, T.task, T.status FROM project_task T LEFT JOIN project_phase PH ON PH.project_phase_id = T.phase_id LEFT JOIN project P ON P.project_id = T.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 26),
+    ('0000E108-0000-0000-0000-000000000000', '000002A0-0000-0000-0000-000000000000', N'Transaction List', N'Transaction List', N'Transaction List', N'transaction_table', N'SELECT CONVERT(varchar(36), T.trans_id) AS TRANSID, T.trans_no, T.transaction_date, T.clc_contact_name, T.clc_transaction_type, T.amount FROM transaction_table T WHERE 1 = 1', 1, 1, 1, 0, 1, 27);
+GO
+-- the reports the module pages print by name (lists by their ids CONID, PROJID, EVENTID; cards and statements by user, project, client);
+-- 95 and 96 run with the week's first day (DATEFIRST), 28 takes @FromDate/@ToDate and 119 @PROJID (report.PrintReport)
+INSERT INTO [report] (report_id, parent_id, name, title, code, base_table_name, sql_query, flag_system, flag_active, flag_public, IsCustom, ol_client_id, sort_order) VALUES
+    ('00000D01-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Contact List', N'Contact List', N'Contact List', N'contact', N'SELECT CONVERT(varchar(36), C.contact_id) AS CONID, C.last_name AS CONLAST, C.contact_name, C.company_name, C.contact_type, C.job_title FROM contact C WHERE 1 = 1', 1, 1, 1, 0, 1, 30),
+    ('00000D02-0000-0000-0000-000000000000', '000002A0-0000-0000-0000-000000000000', N'Invoice Statement by Client', N'Invoice Statement by Client', N'Invoice Statement by Client', N'invoice', N'SELECT CONVERT(varchar(36), I.contact_id) AS CONID, I.clc_contact_name, P.project_number AS PROJNO, P.project_name, I.invoice_number AS INVNO, I.invoice_date, I.invoice_amount, I.invoice_paid, I.invoice_remaining FROM invoice I INNER JOIN project P ON I.project_id = P.project_id WHERE I.flag_finalized = 1', 1, 1, 1, 0, 1, 31),
+    ('00000D03-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Project List', N'Project List', N'Project List', N'project', N'SELECT CONVERT(varchar(36), P.project_id) AS PROJID, P.project_number, P.project_name, P.clc_contact_name, P.status FROM project P WHERE 1 = 1', 1, 1, 1, 0, 1, 32),
+    ('00000D04-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Event List', N'Event List', N'Event List', N'event', N'SELECT E.event_id AS EVENTID, E.start_datetime, E.name, E.event_type, E.clc_project_number, E.clc_project_name, E.clc_assigned_user FROM event E WHERE 1 = 1', 1, 1, 1, 0, 1, 33),
+    ('00000D05-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Note Detail', N'Note Detail', N'Note Detail', N'note', N'SELECT CONVERT(varchar(36), N.note_id) AS NOTEID, N.create_date, N.clc_note_type, N.clc_contact_name, P.project_number, P.project_name, N.note_comment FROM note N LEFT JOIN note_project NP ON NP.note_id = N.note_id LEFT JOIN project P ON P.project_id = NP.project_id WHERE 1 = 1', 1, 1, 1, 0, 1, 34),
+    ('00000D06-0000-0000-0000-000000000000', '000002A0-0000-0000-0000-000000000000', N'Invoice Statement', N'Invoice Statement', N'Invoice Statement', N'invoice', N'SELECT P.project_number AS PROJNO, P.project_name, I.clc_contact_name, I.invoice_number AS INVNO, I.invoice_date, I.invoice_amount, I.invoice_paid, I.invoice_remaining FROM invoice I INNER JOIN project P ON I.project_id = P.project_id WHERE I.flag_finalized = 1', 1, 1, 1, 0, 1, 35),
+    ('00000D07-0000-0000-0000-000000000000', '000002A0-0000-0000-0000-000000000000', N'Print Summary', N'Print Summary', N'Print Summary', N'invoice', N'SELECT P.project_number AS PROJNO, P.project_name, COUNT(I.invoice_id) AS invoices, SUM(I.invoice_amount) AS invoiced, SUM(I.invoice_paid) AS paid, SUM(I.invoice_remaining) AS due FROM invoice I INNER JOIN project P ON I.project_id = P.project_id WHERE I.flag_finalized = 1 GROUP BY P.project_number, P.project_name', 1, 1, 1, 0, 1, 36),
+    ('00000119-0000-0000-0000-000000000000', '000002A2-0000-0000-0000-000000000000', N'Project Summary', N'Project Summary', N'Project Summary', N'project_phase', N'SELECT P.project_number AS PROJNO, P.project_name, PH.phase_name, PH.budget_hours, (SELECT SUM(TE.hours) FROM time_expense TE WHERE TE.phase_id = PH.project_phase_id AND TE.slip_type_id = 1) AS actual_hours, (SELECT SUM(TE.total) FROM time_expense TE WHERE TE.phase_id = PH.project_phase_id AND TE.slip_type_id = 1) AS actual_fees, (SELECT SUM(TE.total) FROM time_expense TE WHERE TE.phase_id = PH.project_phase_id AND TE.slip_type_id = 2) AS expenses FROM project_phase PH INNER JOIN project P ON P.project_id = PH.project_id WHERE PH.project_id = @PROJID', 1, 1, 1, 0, 1, 37),
+    ('00000095-0000-0000-0000-000000000000', '000002A1-0000-0000-0000-000000000000', N'Time Card', N'Time Card', N'Time Card', N'time_expense', N'SELECT CONVERT(varchar(36), TE.user_id) AS USERID, U.clc_user_name, TE.slip_date AS SLIPDATE, P.project_number, P.project_name, TE.description, TE.hours, TE.total FROM time_expense TE INNER JOIN project P ON TE.project_id = P.project_id LEFT JOIN user_table U ON U.user_id = TE.user_id WHERE TE.slip_type_id = 1', 1, 1, 1, 0, 1, 38),
+    ('00000096-0000-0000-0000-000000000000', '000002A1-0000-0000-0000-000000000000', N'Expense Card', N'Expense Card', N'Expense Card', N'time_expense', N'SELECT CONVERT(varchar(36), TE.user_id) AS USERID, U.clc_user_name, TE.slip_date AS SLIPDATE, P.project_number, P.project_name, TE.description, TE.total FROM time_expense TE INNER JOIN project P ON TE.project_id = P.project_id LEFT JOIN user_table U ON U.user_id = TE.user_id WHERE TE.slip_type_id = 2', 1, 1, 1, 0, 1, 39),
+    ('00000028-0000-0000-0000-000000000000', '000002A1-0000-0000-0000-000000000000', N'Employee Performance', N'Employee Performance', N'Employee Performance', N'time_expense', N'SELECT CONVERT(varchar(36), U.user_id) AS USERID, U.clc_user_name, SUM(CASE WHEN ISNULL(P.flag_internal, 0) = 0 AND ISNULL(TE.total, 0) <> 0 THEN TE.hours ELSE 0 END) AS chargeable, SUM(CASE WHEN ISNULL(P.flag_internal, 0) = 0 AND ISNULL(TE.total, 0) = 0 THEN TE.hours ELSE 0 END) AS non_chargeable, SUM(CASE WHEN ISNULL(P.flag_internal, 0) = 1 THEN TE.hours ELSE 0 END) AS internal, SUM(TE.hours) AS total_hours FROM time_expense TE INNER JOIN project P ON TE.project_id = P.project_id INNER JOIN user_table U ON U.user_id = TE.user_id WHERE TE.slip_type_id = 1 AND (@FromDate = '''' OR TE.slip_date >= @FromDate) AND (@ToDate = '''' OR TE.slip_date <= @ToDate) GROUP BY U.user_id, U.clc_user_name', 1, 1, 1, 0, 1, 40);
 GO
 -- report categories (the Reports pages of Users and WorkGroups list the reports of one category)
 INSERT INTO [report_category] (report_category_id, name) VALUES
@@ -3674,6 +3711,44 @@ INSERT INTO [user_security_report] (users_security_report_id, user_id, report_id
     ('00003106-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000017-0000-0000-0000-000000000000', 1, 0, 1),
     ('00003107-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '0000001D-0000-0000-0000-000000000000', 1, 0, 1),
     ('00003108-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000092-0000-0000-0000-000000000000', 1, 0, 1)
+GO
+-- the module print reports above: allowed to the two groups and the administrator, as the seeded reports
+INSERT INTO [security_group_report] (security_group_report_id, security_group_id, report_id, is_allowed, ol_client_id) VALUES
+    ('00003021-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D01-0000-0000-0000-000000000000', 1, 1),
+    ('00003022-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D02-0000-0000-0000-000000000000', 1, 1),
+    ('00003023-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D03-0000-0000-0000-000000000000', 1, 1),
+    ('00003024-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D04-0000-0000-0000-000000000000', 1, 1),
+    ('00003025-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D05-0000-0000-0000-000000000000', 1, 1),
+    ('00003026-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D06-0000-0000-0000-000000000000', 1, 1),
+    ('00003027-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D07-0000-0000-0000-000000000000', 1, 1),
+    ('00003028-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000119-0000-0000-0000-000000000000', 1, 1),
+    ('00003029-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000095-0000-0000-0000-000000000000', 1, 1),
+    ('0000302A-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000096-0000-0000-0000-000000000000', 1, 1),
+    ('0000302B-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000028-0000-0000-0000-000000000000', 1, 1),
+    ('00003031-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000D01-0000-0000-0000-000000000000', 1, 1),
+    ('00003032-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000D02-0000-0000-0000-000000000000', 1, 1),
+    ('00003033-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000D03-0000-0000-0000-000000000000', 1, 1),
+    ('00003034-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000D04-0000-0000-0000-000000000000', 1, 1),
+    ('00003035-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000D05-0000-0000-0000-000000000000', 1, 1),
+    ('00003036-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000D06-0000-0000-0000-000000000000', 1, 1),
+    ('00003037-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000D07-0000-0000-0000-000000000000', 1, 1),
+    ('00003038-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000119-0000-0000-0000-000000000000', 1, 1),
+    ('00003039-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000095-0000-0000-0000-000000000000', 1, 1),
+    ('0000303A-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000096-0000-0000-0000-000000000000', 1, 1),
+    ('0000303B-0000-0000-0000-000000000000', '00000002-0000-0000-0000-000000000000', '00000028-0000-0000-0000-000000000000', 1, 1)
+GO
+INSERT INTO [user_security_report] (users_security_report_id, user_id, report_id, is_allowed, is_custom, ol_client_id) VALUES
+    ('00003121-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D01-0000-0000-0000-000000000000', 1, 0, 1),
+    ('00003122-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D02-0000-0000-0000-000000000000', 1, 0, 1),
+    ('00003123-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D03-0000-0000-0000-000000000000', 1, 0, 1),
+    ('00003124-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D04-0000-0000-0000-000000000000', 1, 0, 1),
+    ('00003125-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D05-0000-0000-0000-000000000000', 1, 0, 1),
+    ('00003126-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D06-0000-0000-0000-000000000000', 1, 0, 1),
+    ('00003127-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000D07-0000-0000-0000-000000000000', 1, 0, 1),
+    ('00003128-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000119-0000-0000-0000-000000000000', 1, 0, 1),
+    ('00003129-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000095-0000-0000-0000-000000000000', 1, 0, 1),
+    ('0000312A-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000096-0000-0000-0000-000000000000', 1, 0, 1),
+    ('0000312B-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', '00000028-0000-0000-0000-000000000000', 1, 0, 1)
 GO
 -- project defaults copied into new projects (add_flag = 1): phases, job codes, their pairing, milestones
 INSERT INTO [pref_phases] (pref_phase_id, pref_project_types_id, description, parent_id, active_flag, add_flag, hourly_flag, allocated, sort_order, shuffle, ol_client_id) VALUES

@@ -1,0 +1,77 @@
+' Billing I (invoices), behind the licence gate: the Admin user's session is opened with the login's
+' session routine (gp_OpenUserSession) on a new company file, which gets two clients' billable projects
+' with their billing options (project_bill), an invoice template and time and expense slips. The
+' invoices are made, finalized, listed and deleted through the Invoice classes the billing pages call.
+Public Class BillingTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private Const fc_Harbor As String = "0000b101-0000-0000-0000-000000000000"   ' 2 time slips: 600 + 375
+    Private Const fc_Lakeside As String = "0000b102-0000-0000-0000-000000000000" ' 1 time slip 960, 1 expense slip 80
+    Private Const fc_Annex As String = "0000b103-0000-0000-0000-000000000000"    ' no slips
+    Private ReadOnly f_Db As CompanyDatabase
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        If fp_Scalar("SELECT COUNT(*) FROM project WHERE project_id = '" & fc_Harbor & "';") = "0" Then fp_AddProjects()
+    End Sub
+
+    Private Sub fp_AddProjects()
+        fp_Execute("INSERT INTO contact (contact_id, contact_name, company_name, contact_type, ol_client_id, clc_flag_active) VALUES " & _
+                   "('0000c101-0000-0000-0000-000000000000', 'Harbor Holdings', 'Harbor Holdings', 'Client', 1, 1), ('0000c102-0000-0000-0000-000000000000', 'Lakeside School Board', 'Lakeside School Board', 'Client', 1, 1);")
+        fp_Execute("INSERT INTO pref_document_template (pref_document_template_id, file_title, file_name, is_invoice, is_system_folder, ol_client_id) VALUES ('0000a901-0000-0000-0000-000000000000', 'Standard Invoice', 'Invoice', 1, 0, 1);")
+        Dim la_Projects = {fc_Harbor & "|2026-101|Harbor Offices|0000c101", fc_Lakeside & "|2026-102|Lakeside Gym|0000c102", fc_Annex & "|2026-103|Harbor Annex|0000c101"}
+        For li_Project As Integer = 0 To la_Projects.Length - 1
+            Dim la_Part = la_Projects(li_Project).Split("|"c)
+            Dim ls_Suffix As String = (li_Project + 1).ToString("000")
+            fp_Execute("INSERT INTO project (project_id, project_number, project_name, status, contact_id, project_leader_id, principle_id, flag_billable, ol_client_id, project_type_display) VALUES " & _
+                       "('" & la_Part(0) & "', '" & la_Part(1) & "', '" & la_Part(2) & "', 'Active', '" & la_Part(3) & "-0000-0000-0000-000000000000', '" & CompanyDatabase.AdminID & "', '" & CompanyDatabase.AdminID & "', 1, 1, 'Billable');")
+            fp_Execute("INSERT INTO project_phase (project_phase_id, project_id, phase_name, sort_order, flag_hourly_fee, flag_show_on_invoice, budget_fees_fixed, ol_client_id) VALUES " & _
+                       "('0000e" & ls_Suffix & "-0000-0000-0000-000000000000', '" & la_Part(0) & "', 'Design', 1, 0, 1, 10000, 1);")
+            fp_Execute("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, sort_order, flag_cap, ol_client_id) VALUES " & _
+                       "('0000f" & ls_Suffix & "-0000-0000-0000-000000000000', '" & la_Part(0) & "', 'Drawings', 1, 0, 1);")
+            fp_Execute("INSERT INTO project_bill (project_bill_id, project_id, ol_client_id, invoice_method, flag_invoice_time, flag_invoice_exp, invoice_report, tax_method, invoice_output, expense_markup_by, expense_markup_amount) VALUES " & _
+                       "(NEWID(), '" & la_Part(0) & "', 1, 'Hourly Rate', 1, 1, '0000a901-0000-0000-0000-000000000000', 'no_tax', 0, 0, 0);")
+        Next
+        fp_AddSlip("0000a101", fc_Harbor, "001", 1, "2026-12-01", 4, 150)
+        fp_AddSlip("0000a102", fc_Harbor, "001", 1, "2026-12-02", 2.5, 150)
+        fp_AddSlip("0000a103", fc_Lakeside, "002", 1, "2026-12-03", 8, 120)
+        fp_AddSlip("0000a104", fc_Lakeside, "002", 2, "2026-12-04", 1, 80)
+    End Sub
+
+    ' A completed, chargeable slip of the Admin user.
+    Private Sub fp_AddSlip(ByVal pID As String, ByVal pProject As String, ByVal pSuffix As String, ByVal pType As Integer, ByVal pDate As String, ByVal pHours As Double, ByVal pRate As Double)
+        fp_Execute("INSERT INTO time_expense (time_expense_id, project_id, phase_id, job_code_id, user_id, slip_type_id, slip_date, hours, bill_rate, rate_type_id, total, charge_status_id, completion_image, flag_reimbursable, ol_client_id) VALUES " & _
+                   "('" & pID & "-0000-0000-0000-000000000000', '" & pProject & "', '0000e" & pSuffix & "-0000-0000-0000-000000000000', '0000f" & pSuffix & "-0000-0000-0000-000000000000', '" & CompanyDatabase.AdminID & "', " & _
+                   pType & ", '" & pDate & "', " & pHours & ", " & pRate & ", 1, " & pHours * pRate & ", 1, '../AO_Images/slip_complete.png', " & If(pType = 2, 1, 0) & ", 1);")
+    End Sub
+
+    Private Sub fp_Execute(ByVal pSQL As String)
+        gf_ExecuteQuery(f_Db.Connection, pSQL)
+    End Sub
+
+    Private Function fp_Scalar(ByVal pSQL As String) As String
+        Return Convert.ToString(gf_ExecuteQueryScalar(pSQL, f_Db.Connection))
+    End Function
+
+    ' Billing_Projects' "Generate invoices" for one project: the draft's id ("" when none was made).
+    Private Function fp_Generate(ByVal pProject As String) As String
+        Dim ls_Number As String = Invoice.gf_GenerateInvoice(pProject, Nothing, New Date(2026, 12, 14), New Date(2000, 1, 1), New Date(2026, 12, 14))
+        If ls_Number = "" Then Return ""
+        Return fp_Scalar("SELECT invoice_id FROM invoice WHERE invoice_number = '" & ls_Number & "';")
+    End Function
+
+    <Fact>
+    Public Sub Draft_FromSlips_BillsTheProjectsUnbilledSlips()
+        Dim ls_Invoice As String = fp_Generate(fc_Harbor)
+        Try
+            Assert.NotEqual("", ls_Invoice)
+            Assert.Equal("1", fp_Scalar("SELECT flag_draft FROM invoice WHERE invoice_id = '" & ls_Invoice & "';"))
+            Assert.Equal(975.0, CDbl(fp_Scalar("SELECT invoice_amount FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
+            Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM time_expense WHERE invoice_id = '" & ls_Invoice & "' AND completion_image LIKE '%slip_draft%';"))
+        Finally
+            Invoice.deleteAnyInvoice(ls_Invoice, fc_Harbor, "1", True)
+        End Try
+    End Sub
+
+End Class

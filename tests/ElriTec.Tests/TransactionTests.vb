@@ -1,0 +1,151 @@
+' Billing II: payments, credits, refunds and retainers (Transaction.vb, TransactionDAL, TransactionItemDALC and
+' the apply steps of TransactionDetail / TransactionDetailInvoiceList) on a new company file (CompanyDatabase)
+' with the administrator's session open: a client with two projects, two finalized invoices on the first.
+Public Class TransactionTests
+    Implements IClassFixture(Of CompanyDatabase)
+
+    Private ReadOnly f_Db As CompanyDatabase
+    Private f_Client, f_Project, f_Project2, f_Invoice1, f_Invoice2 As Guid
+
+    Public Sub New(ByVal pDb As CompanyDatabase)
+        f_Db = pDb
+    End Sub
+
+    Private Function fp_Scalar(ByVal pSQL As String) As String
+        Return gf_ExecuteQueryScalar(pSQL, f_Db.Connection)
+    End Function
+
+    ' The client, its projects and invoices of 1000 and 500 (finalized, unpaid).
+    Private Sub fp_AddClient()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        f_Client = Guid.NewGuid : f_Project = Guid.NewGuid : f_Project2 = Guid.NewGuid : f_Invoice1 = Guid.NewGuid : f_Invoice2 = Guid.NewGuid
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES ('" & f_Client.ToString & "', 'Harbor Trust', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, status, contact_id, ol_client_id) VALUES " & _
+            "('" & f_Project.ToString & "', 'P-100', 'Harbor Library', 'Active', '" & f_Client.ToString & "', 1), ('" & f_Project2.ToString & "', 'P-200', 'Harbor Pier', 'Active', '" & f_Client.ToString & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO invoice (invoice_id, project_id, contact_id, invoice_number, invoice_date, invoice_amount, invoice_paid, invoice_remaining, flag_finalized, flag_draft, flag_fully_paid, ol_client_id, create_date) VALUES " & _
+            "('" & f_Invoice1.ToString & "', '" & f_Project.ToString & "', '" & f_Client.ToString & "', '1001', '2026-11-01', 1000, 0, 1000, 1, 0, 0, 1, '2026-11-01'), " & _
+            "('" & f_Invoice2.ToString & "', '" & f_Project.ToString & "', '" & f_Client.ToString & "', '1002', '2026-12-01', 500, 0, 500, 1, 0, 0, 1, '2026-12-01');")
+    End Sub
+
+    ' A new transaction of the project as TransactionDetail starts it and its Done button finishes it.
+    Private Function fp_NewTransaction(ByVal pType As String, ByVal pAmount As Decimal, Optional ByVal pProject As Guid? = Nothing) As Transaction
+        Dim lo_Trans As New Transaction(If(pProject, f_Project), f_Client, 1)
+        lo_Trans.trans_id = Guid.NewGuid
+        lo_Trans.cl_client_id = 1
+        lo_Trans.created_by_id = New Guid(CompanyDatabase.AdminID)
+        lo_Trans.transaction_date = Date.Today
+        lo_Trans.clc_transaction_type = pType
+        lo_Trans.flag_payment = If(pType = "Payment", 1, 0)
+        lo_Trans.flag_credit = If(pType = "Credit", 1, 0)
+        lo_Trans.flag_refund = If(pType = "Refund", 1, 0)
+        lo_Trans.flag_retainer = If(pType = "Retainer", 1, 0)
+        lo_Trans.amount = pAmount
+        lo_Trans.amounttoapply = pAmount
+        lo_Trans.InvoiceCollection = Invoice.gf_GetInvoicesByProjectID(If(pProject, f_Project), 1S)
+        lo_Trans.helperInvocieFields = "invoice_id,invoice_number, invoice_date, invoice_amount, invoice_method, invoice_paid, invoice_remaining, flag_fully_paid, project_id"
+        Return lo_Trans
+    End Function
+
+    Private Function fp_Invoice(ByVal pId As Guid) As String
+        Return fp_Scalar("SELECT CAST(invoice_paid AS varchar(20)) + '|' + CAST(invoice_remaining AS varchar(20)) + '|' + CAST(flag_fully_paid AS varchar(5)) FROM invoice WHERE invoice_id = '" & pId.ToString & "';")
+    End Function
+
+    Private Function fp_ProjectBalance(ByVal pProject As Guid) As Decimal
+        Return CDec(fp_Scalar("SELECT clc_t_project_balance FROM project WHERE project_id = '" & pProject.ToString & "';"))
+    End Function
+
+    <Fact>
+    Public Sub Payment_AppliedToTwoInvoices_PaysThemAndLowersTheBalance()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Payment", 1200)
+        Dim lo_Apply As New TransactionDetailInvoiceList
+        lo_Apply.applyToInvoice(f_Invoice1, 1000, lo_Trans)
+        lo_Apply.applyToInvoice(f_Invoice2, 500, lo_Trans)
+        Assert.Equal(1, lo_Trans.gf_save())
+
+        Assert.Equal("1000|0|1", fp_Invoice(f_Invoice1))
+        Assert.Equal("200|300|0", fp_Invoice(f_Invoice2))
+        Assert.Equal(300D, fp_ProjectBalance(f_Project))
+        Assert.Equal(1200D, Project.gf_ProjectTotalPaid(f_Project, 1))
+    End Sub
+
+    <Fact>
+    Public Sub Payment_WithNoAmount_AppliesNothing()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Payment", 0)
+        Call New TransactionDetailInvoiceList().applyToInvoice(f_Invoice1, 1000, lo_Trans)
+        Assert.Empty(lo_Trans.TransactionItems)
+        Assert.Equal("0|1000|0", fp_Invoice(f_Invoice1))
+    End Sub
+
+    ' More than is owed: the invoices are paid up, the rest is allocated to the project (btnallocatfund) as an
+    ' overpayment, and a refund then pays it back.
+    <Fact>
+    Public Sub Overpayment_IsAllocatedToTheProject_AndRefunded()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Payment", 1700)
+        Dim lo_Apply As New TransactionDetailInvoiceList
+        lo_Apply.applyToInvoice(f_Invoice1, 1000, lo_Trans)
+        lo_Apply.applyToInvoice(f_Invoice2, 500, lo_Trans)
+        Dim lo_Rest = TransactionDetail.lf_AddTransactionItem(lo_Trans, f_Project, lo_Trans.amounttoapply, Nothing)
+        Assert.Equal("Overpayment", lo_Rest.trans_type)
+        lo_Trans.gf_save()
+        Assert.Equal(-200D, fp_ProjectBalance(f_Project))
+
+        Dim lo_Refund = fp_NewTransaction("Refund", -200)
+        Dim lo_Item = TransactionDetail.lf_AddTransactionItem(lo_Refund, f_Project, lo_Refund.amounttoapply, Nothing)
+        Assert.Equal(200, lo_Item.amount)
+        lo_Refund.gf_save()
+        Assert.Equal(0D, fp_ProjectBalance(f_Project))
+    End Sub
+
+    <Fact>
+    Public Sub Credit_WithAccountCode_LowersWhatTheInvoiceOwes()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Credit", 100)
+        lo_Trans.account_code = "4900" : lo_Trans.account_name = "Discounts"
+        Call New TransactionDetailInvoiceList().applyToInvoice(f_Invoice2, 500, lo_Trans)
+        lo_Trans.gf_save()
+
+        Assert.Equal("100|400|0", fp_Invoice(f_Invoice2))
+        Assert.Equal("Credit|4900", fp_Scalar("SELECT trans_type + '|' + account_code FROM transaction_items WHERE trans_id = '" & lo_Trans.trans_id.ToString & "';"))
+    End Sub
+
+    <Fact>
+    Public Sub Retainer_PaidToTheOtherProject_RaisesItsRetainerBalance()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Retainer", 400)
+        lo_Trans.flag_payment_to_retainer = 1
+        Dim lo_Item = TransactionDetail.lf_AddTransactionItem(lo_Trans, f_Project2, 400, Nothing)
+        Assert.Equal("Retainer", lo_Item.trans_type)
+        lo_Trans.gf_save()
+
+        Assert.Equal(400D, CDec(fp_Scalar("SELECT clc_project_retainer_balance FROM project WHERE project_id = '" & f_Project2.ToString & "';")))
+        Assert.Equal(0D, CDec(fp_Scalar("SELECT ISNULL(clc_project_retainer_balance, 0) FROM project WHERE project_id = '" & f_Project.ToString & "';")))
+    End Sub
+
+    ' Editing takes an item off again (the invoice owes it again), deleting undoes the rest; the project's list shows them.
+    <Fact>
+    Public Sub Transaction_EditedAndDeleted_GivesTheInvoicesBack()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Payment", 1200)
+        Dim lo_Apply As New TransactionDetailInvoiceList
+        lo_Apply.applyToInvoice(f_Invoice1, 1000, lo_Trans)
+        lo_Apply.applyToInvoice(f_Invoice2, 500, lo_Trans)
+        lo_Trans.gf_save()
+        Assert.Equal(2, Transaction.gf_GetProjectTransactions(f_Project, 1).Rows.Count)
+
+        Dim lo_Edit = Transaction.gf_GetTransaction(lo_Trans.trans_id)
+        lo_Edit.helperInvocieFields = "invoice_id,invoice_number, invoice_date, invoice_amount, invoice_method, invoice_paid, invoice_remaining, flag_fully_paid"
+        Dim lo_Second = lo_Edit.TransactionItems.First(Function(i) i.invoice_id = f_Invoice2)
+        TransactionDetail.deleteTransactionItem(lo_Edit, lo_Second.transaction_item_id, lo_Edit.TransactionItems, lo_Edit.InvoiceCollection, lo_Edit.HelperTable)
+        lo_Edit.gf_save()
+        Assert.Equal("0|500|0", fp_Invoice(f_Invoice2))
+        Assert.Equal(1, Transaction.gf_GetProjectTransactions(f_Project, 1).Rows.Count)
+
+        Assert.Equal(1, Transaction.gf_GetTransaction(lo_Trans.trans_id).gf_Delete())
+        Assert.Equal("0|1000|0", fp_Invoice(f_Invoice1))
+        Assert.Equal(0, Transaction.gf_GetProjectTransactions(f_Project, 1).Rows.Count)
+    End Sub
+
+End Class
