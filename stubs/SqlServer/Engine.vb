@@ -98,6 +98,8 @@ Public Class Engine
     <ThreadStatic> Public Shared Current As Engine
 
     Public Shared Function Iso(d As Date) As String
+        ' datetime keeps 1/300 s, as SQL Server stores it: a value reads back as it was written
+        d = d.Date.AddTicks(CLng(Math.Round(d.TimeOfDay.Ticks * 0.00003, MidpointRounding.AwayFromZero) / 0.00003))
         Return d.ToString("yyyy-MM-dd HH:mm:ss.fff", Globalization.CultureInfo.InvariantCulture)
     End Function
 
