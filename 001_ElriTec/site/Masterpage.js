@@ -1547,6 +1547,8 @@ function fp_PrefUrl(psNode) {
     var p = (psNode.split(':')[1] || '');
     if (p == 'BillingDefaults') return 'frmbillingdefaults.aspx';
     if (p == 'DocumentsTemplate') return 'PreferencesTempaletesEditor.aspx';
+    // the project module's master lists open for billable projects (ID=1)
+    if (p == 'ProjectPhasesJobCodes' || p == 'ProjectTasks' || p == 'ProjectMilestones') return p + '.aspx?ID=1';
     return p + '.aspx';
 }
 function fp_PrefNode(psNode) { sNodeText = psNode; }
@@ -1637,4 +1639,12 @@ function fp_ProjectNewTransaction() {
 function fp_ReportViewClosing() {
     var l = document.getElementById('lblReportIndex');
     if (l && l.innerHTML && navigator.sendBeacon) navigator.sendBeacon('ReportView.aspx?IsClosing=1&ID=' + encodeURIComponent(l.innerHTML));
+}
+// Contact defaults: "Move" on a row marks it (its sort order^id into the hidden field), "Move" on another row swaps the two.
+function fp_MoveRow(poEl, psHdnFirst, pnSortCell) {
+    var row = poEl; while (row && row.tagName != 'TR') row = row.parentNode;
+    if (!row || fp_Val(psHdnFirst) != '') return true;
+    fp_SetVal(psHdnFirst, row.cells[pnSortCell].innerHTML.replace(/&nbsp;/g, '').trim() + '^' + row.cells[0].innerHTML.trim());
+    row.style.backgroundColor = '#dde8f5';
+    return false;
 }

@@ -11,7 +11,7 @@ Public Class Translator
     ReadOnly Derived As New Dictionary(Of String, List(Of (Query As QueryExpression, Cols As IList(Of Identifier))))(StringComparer.OrdinalIgnoreCase)
     Public SetVarMode As Boolean
     ReadOnly Rounded As New HashSet(Of TSqlFragment), Resolving As New HashSet(Of QueryExpression)
-    ReadOnly OrderBinds As New Dictionary(Of TSqlFragment, ScalarExpression)
+    ReadOnly OrderBinds As New Dictionary(Of TSqlFragment, ScalarExpression), OuterAggs As New HashSet(Of TSqlFragment)
     Dim Depth As Integer
     Shared ReadOnly SqliteOnlyKeywords As String() = {"limit", "notnull", "autoincrement", "deferrable", "returning", "glob", "regexp", "offset", "nothing"}
     Shared ReadOnly GuidRx As New Regex("^\{?[0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12}\}?$")
@@ -112,6 +112,17 @@ Public Class Translator
             Case TypeOf n Is AssignmentSetClause
                 Dim a = CType(n, AssignmentSetClause)
                 If a.Column IsNot Nothing Then DateWith(a.Column, a.NewValue)
+            Case TypeOf n Is WhereClause
+                ' an aggregate in a WHERE (not in a query of its own) is one of an outer query, which SQL Server evaluates there;
+                ' SQLite takes it so only from a select list, so it goes out as (SELECT agg(..)).
+                Dim inner As New List(Of TSqlFragment), aggs As New List(Of TSqlFragment)
+                n.Accept(New Walker(Sub(x)
+                                        If TypeOf x Is QuerySpecification Then inner.Add(x)
+                                        If TypeOf x Is FunctionCall AndAlso {"max", "min", "sum", "avg", "count", "count_big"}.Contains(CType(x, FunctionCall).FunctionName.Value.ToLowerInvariant()) Then aggs.Add(x)
+                                    End Sub))
+                For Each a In aggs.Where(Function(f) Not inner.Any(Function(q) q.FirstTokenIndex <= f.FirstTokenIndex AndAlso f.LastTokenIndex <= q.LastTokenIndex))
+                    If OuterAggs.Add(a) Then Reg(a)
+                Next
         End Select
         If TypeOf n Is QueryExpression AndAlso CType(n, QueryExpression).OrderByClause IsNot Nothing Then BindOrderBy(CType(n, QueryExpression))
         Dim ins = TryCast(n, InsertSpecification)
@@ -204,7 +215,7 @@ Public Class Translator
                     Case "dateadd", "datediff", "datepart", "datename"
                         Return name & "(" & Lit(Raw(f.Parameters(0)).Trim()) & ", " & String.Join(", ", f.Parameters.Skip(1).Select(Function(p) Emit(p))) & ")"
                 End Select
-                Return name & EmitRange(f.FunctionName.LastTokenIndex + 1, f.LastTokenIndex)
+                Return If(OuterAggs.Contains(n), "(SELECT ", "") & name & EmitRange(f.FunctionName.LastTokenIndex + 1, f.LastTokenIndex) & If(OuterAggs.Contains(n), ")", "")
             Case TypeOf n Is LeftFunctionCall
                 Return "tleft(" & String.Join(", ", CType(n, LeftFunctionCall).Parameters.Select(Function(p) Emit(p))) & ")"
             Case TypeOf n Is RightFunctionCall

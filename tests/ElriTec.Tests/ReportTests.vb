@@ -187,4 +187,19 @@ Public Class ReportTests
         Assert.Equal("Projects with status and department", gf_ExecuteQueryScalar("SELECT description FROM report WHERE report_id = '00000092-0000-0000-0000-000000000000';", f_Db.Connection))
     End Sub
 
+    ' A module page's print (ProjectList's lnkPrintProject): the report found by its name, its rows kept to the list's
+    ' ids, the document left in the session for the viewer.
+    <Fact>
+    Public Sub PrintReport_ProjectList_ListsTheListsProjectsOnly()
+        Dim lo_Session = fp_Session(CompanyDatabase.AdminID)
+
+        Assert.Equal("", report.PrintReport("Project List", 0, Nothing, Nothing, Nothing, Nothing, False, "PROJID IN ('" & fc_Project2 & "')", ""))
+
+        Dim ls_File As String = IO.Path.Combine(f_Site, "Project List_print.rtf")
+        CType(lo_Session("ReportDocument_Project List"), CrystalDecisions.CrystalReports.Engine.ReportDocument).ExportToDisk(CrystalDecisions.Shared.ExportFormatType.RichText, ls_File)
+        Dim ls_Text As String = IO.File.ReadAllText(ls_File)
+        Assert.Contains("Harbor Bridge", ls_Text)
+        Assert.DoesNotContain("Library Renovation", ls_Text)
+    End Sub
+
 End Class

@@ -47,7 +47,8 @@ Public Class TransactionTests
     End Function
 
     Private Function fp_Invoice(ByVal pId As Guid) As String
-        Return fp_Scalar("SELECT CAST(invoice_paid AS varchar(20)) + '|' + CAST(invoice_remaining AS varchar(20)) + '|' + CAST(flag_fully_paid AS varchar(5)) FROM invoice WHERE invoice_id = '" & pId.ToString & "';")
+        Dim lo_Row = gf_GetDataTable2(f_Db.Connection, "SELECT invoice_paid, invoice_remaining, flag_fully_paid FROM invoice WHERE invoice_id = '" & pId.ToString & "';").Rows(0)
+        Return CDec(lo_Row("invoice_paid")) & "|" & CDec(lo_Row("invoice_remaining")) & "|" & CInt(lo_Row("flag_fully_paid"))
     End Function
 
     Private Function fp_ProjectBalance(ByVal pProject As Guid) As Decimal
@@ -73,7 +74,8 @@ Public Class TransactionTests
     Public Sub Payment_WithNoAmount_AppliesNothing()
         fp_AddClient()
         Dim lo_Trans = fp_NewTransaction("Payment", 0)
-        Call New TransactionDetailInvoiceList().applyToInvoice(f_Invoice1, 1000, lo_Trans)
+        Dim lo_Apply As New TransactionDetailInvoiceList
+        lo_Apply.applyToInvoice(f_Invoice1, 1000, lo_Trans)
         Assert.Empty(lo_Trans.TransactionItems)
         Assert.Equal("0|1000|0", fp_Invoice(f_Invoice1))
     End Sub
@@ -104,7 +106,8 @@ Public Class TransactionTests
         fp_AddClient()
         Dim lo_Trans = fp_NewTransaction("Credit", 100)
         lo_Trans.account_code = "4900" : lo_Trans.account_name = "Discounts"
-        Call New TransactionDetailInvoiceList().applyToInvoice(f_Invoice2, 500, lo_Trans)
+        Dim lo_Apply As New TransactionDetailInvoiceList
+        lo_Apply.applyToInvoice(f_Invoice2, 500, lo_Trans)
         lo_Trans.gf_save()
 
         Assert.Equal("100|400|0", fp_Invoice(f_Invoice2))

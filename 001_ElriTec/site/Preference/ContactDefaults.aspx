@@ -31,7 +31,7 @@
                 <asp:TemplateColumn HeaderText="Icon"><ItemTemplate><asp:ImageButton ID="imgcom" runat="server" CommandName="Icon" /></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="system_type_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" FooterStyle-CssClass="hid" />
                 <asp:TemplateColumn HeaderText="Add to new contacts"><ItemTemplate><asp:CheckBox ID="chkAddFlag" runat="server" Checked='<%# Not IsDBNull(Eval("addflag")) AndAlso CBool(Eval("addflag")) %>' /></ItemTemplate></asp:TemplateColumn>
-                <asp:ButtonColumn CommandName="Moveupdown" Text="Move" />
+                <asp:TemplateColumn HeaderText="Move"><ItemTemplate><asp:LinkButton ID="lnkMove" runat="server" CommandName="Moveupdown" Text="Move" ToolTip="Click the row to move, then the row to swap it with" OnClientClick="return fp_MoveRow(this, 'hdnCommTypesSortOrderFirst', 11);" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn HeaderText="Delete"><ItemTemplate><asp:ImageButton ID="lnkDelete" runat="server" CommandName="Delete" ImageUrl="~/AO_Images/btn_cancel.svg" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="inUse" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" FooterStyle-CssClass="hid" />
@@ -48,7 +48,7 @@
                 </asp:TemplateColumn>
                 <asp:BoundColumn DataField="sort_order" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" FooterStyle-CssClass="hid" />
                 <asp:TemplateColumn HeaderText="Add to new contacts"><ItemTemplate><asp:CheckBox ID="chkAddFlag" runat="server" Checked='<%# Not IsDBNull(Eval("addflag")) AndAlso CBool(Eval("addflag")) %>' /></ItemTemplate></asp:TemplateColumn>
-                <asp:ButtonColumn CommandName="Moveupdown" Text="Move" />
+                <asp:TemplateColumn HeaderText="Move"><ItemTemplate><asp:LinkButton ID="lnkMove" runat="server" CommandName="Moveupdown" Text="Move" ToolTip="Click the row to move, then the row to swap it with" OnClientClick="return fp_MoveRow(this, 'hdnAddressTypesSortOrderFirst', 2);" /></ItemTemplate></asp:TemplateColumn>
                 <asp:ButtonColumn CommandName="Delete" Text="Delete" />
             </Columns>
         </asp:DataGrid>
