@@ -208,7 +208,7 @@ Public Class OptionsFrm
             End If
 
             If Not IsNothing(cmd.Item("invoice_report")) Then
-                invoicetemplateLst.SelectedValue = cmd.Item("invoice_report") & ""
+                invoicetemplateLst.SelectedValue = cmd.Item("invoice_report").ToString
             End If
             invoicemessageTxt.Text = cmd.Item("invoice_message") & ""
 

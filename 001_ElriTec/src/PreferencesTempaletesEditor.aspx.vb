@@ -178,7 +178,7 @@ Partial Public Class DocumentsTemplate
                     ImgType.ImageUrl = dr("clc_image_scaled").ToString() & ""
 
                     ' Get the Modify Date and Size of the file
-                    Dim docFileInfo As New FileInfo(dr("file_unc_path").ToString)
+                    Dim docFileInfo As New FileInfo(TimeLockRegLic.ff_LocalPath(dr("file_unc_path").ToString))
 
                     If txtTemplate.Text <> "Folder" AndAlso txtTemplate.Text <> "" Then
                         txtSize.Text = docFileInfo.Length
@@ -223,7 +223,7 @@ Partial Public Class DocumentsTemplate
 
                         Try
                             If txtFilePathPC.Text.Trim <> "" Then
-                                Dim fileLocal As New FileInfo(txtFilePathPC.Text)
+                                Dim fileLocal As New FileInfo(TimeLockRegLic.ff_LocalPath(txtFilePathPC.Text))
                                 txtModifyDate.Text = FormatDateTime(fileLocal.LastWriteTime, DateFormat.GeneralDate)
                             End If
                         Catch ex As Exception
@@ -570,7 +570,7 @@ Partial Public Class DocumentsTemplate
                 If tvTemplate.SelectedNode.ChildNodes.Count > 0 Then
                     Dim node As TreeNode
                     For Each node In tvTemplate.SelectedNode.ChildNodes
-                        Dim ldPref_Document_Template_ID As String = pref_document_template.gf_GetIdFromPath(node.Value.Split("^")(2))
+                        Dim ldPref_Document_Template_ID As String = pref_document_template.gf_GetIdFromPath(node.Value.Split("^")(2).Replace("/", "\"))
 
                         If ldPref_Document_Template_ID <> "" Then
                             odoc_template.Delete_pref_document_template(Guid.Parse(ldPref_Document_Template_ID))
@@ -598,12 +598,12 @@ Partial Public Class DocumentsTemplate
             Dim selNode As TreeNode = tvTemplate.SelectedNode
 
             If pIsLinkOnly = False Then
-                If selNode.Value.Split("^")(0) = "file" And File.Exists(selNode.Value.Split("^")(2)) Then
+                If selNode.Value.Split("^")(0) = "file" And File.Exists(TimeLockRegLic.ff_LocalPath(selNode.Value.Split("^")(2))) Then
 
-                    File.Delete(selNode.Value.Split("^")(2))
+                    File.Delete(TimeLockRegLic.ff_LocalPath(selNode.Value.Split("^")(2)))
 
-                ElseIf Directory.Exists(selNode.Value.Split("^")(2)) Then
-                    Directory.Delete(selNode.Value.Split("^")(2), True)
+                ElseIf Directory.Exists(TimeLockRegLic.ff_LocalPath(selNode.Value.Split("^")(2))) Then
+                    Directory.Delete(TimeLockRegLic.ff_LocalPath(selNode.Value.Split("^")(2)), True)
 
                 End If
             End If
@@ -866,7 +866,7 @@ Partial Public Class DocumentsTemplate
     Private Sub fp_PopulateRootLevel(Optional ByVal chkDoc As Char = "N"c)
         Try
             Dim rootPath As String = ViewState("StoragePathWin")
-            Dim di As DirectoryInfo = New DirectoryInfo(rootPath)
+            Dim di As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(rootPath))
 
             If di.Exists Then
 
@@ -1110,7 +1110,7 @@ Partial Public Class DocumentsTemplate
                 lsPath = ViewState("StoragePathWin") & Path.GetFileName(dlgFileUpload.FileName)
             End If
 
-            dlgFileUpload.SaveAs(lsPath.Replace("/", "\"))
+            dlgFileUpload.SaveAs(TimeLockRegLic.ff_LocalPath(lsPath.Replace("/", "\")))
 
 
             Dim node As New TreeNode
@@ -1176,7 +1176,7 @@ Partial Public Class DocumentsTemplate
                     gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), lsQuery)
 
 
-                    dlgFileUpload.SaveAs(lsPath)
+                    dlgFileUpload.SaveAs(TimeLockRegLic.ff_LocalPath(lsPath))
 
 
                     tvTemplate.Nodes.Clear()
@@ -1228,7 +1228,7 @@ Partial Public Class DocumentsTemplate
         Try
             'Fill with directories
             Dim rootDirectory As DirectoryInfo
-            Dim dirInfo As DirectoryInfo = New DirectoryInfo(pPath)
+            Dim dirInfo As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
 
             For Each rootDirectory In dirInfo.GetDirectories
                 If rootDirectory.Attributes = (FileAttributes.Directory Or FileAttributes.Hidden) Then
@@ -1270,7 +1270,7 @@ Partial Public Class DocumentsTemplate
         Try
 
             ' Fill with files
-            Dim myDirInfo As New DirectoryInfo(pPath)
+            Dim myDirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
 
             If myDirInfo.Exists Then 'in case file was moved out of folder
                 Dim rootFile As FileInfo
@@ -1389,7 +1389,7 @@ Partial Public Class DocumentsTemplate
 
             tvTemplate_SelectedNodeChanged("dummy", Nothing)
 
-            Directory.CreateDirectory(lsPath)
+            Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(lsPath))
             hdnParentID.Value = "None"
             ff_New(False, lsFileName, lsPath, lsDocTypeID)
 
@@ -1443,7 +1443,7 @@ Partial Public Class DocumentsTemplate
 
             tvTemplate_SelectedNodeChanged("dummy", Nothing)
 
-            Directory.CreateDirectory(lsPath)
+            Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(lsPath))
 
             ff_New(False, lsFileName, lsPath, lsDocTypeID)
         Catch ex As Exception
@@ -1451,8 +1451,8 @@ Partial Public Class DocumentsTemplate
     End Sub
 
     Private Function fp_IsWithinFolder(ByVal pBaseFolder As String, ByVal pPath As String) As Boolean
-        Dim lsBase As String = Path.GetFullPath(If(String.IsNullOrEmpty(pBaseFolder), ".", pBaseFolder))
-        Dim lsFull As String = Path.GetFullPath(pPath)
+        Dim lsBase As String = Path.GetFullPath(If(String.IsNullOrEmpty(pBaseFolder), ".", TimeLockRegLic.ff_LocalPath(pBaseFolder)))
+        Dim lsFull As String = Path.GetFullPath(TimeLockRegLic.ff_LocalPath(pPath))
         If Not lsBase.EndsWith(Path.DirectorySeparatorChar.ToString()) Then
             lsBase &= Path.DirectorySeparatorChar
         End If
@@ -1472,7 +1472,7 @@ Partial Public Class DocumentsTemplate
     End Sub
 
     Private Sub fp_GetPhysicalParentFolders(ByVal pPath As String)
-        Dim di As DirectoryInfo = New DirectoryInfo(pPath)
+        Dim di As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
         Dim isSystemFolder As Boolean
         Dim systemFolders As String
         For Each SubFolder As DirectoryInfo In di.GetDirectories
@@ -1491,7 +1491,7 @@ Partial Public Class DocumentsTemplate
     End Sub
 
     Private Sub fp_GetPhysicalSubFolders(ByVal pPath As String)
-        Dim di As DirectoryInfo = New DirectoryInfo(pPath)
+        Dim di As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
 
         For Each SubFolder As DirectoryInfo In di.GetDirectories
             fp_SaveAllDocuments(SubFolder.Name, SubFolder.CreationTime, SubFolder.FullName.Replace("/", "\"), SubFolder.FullName.Replace("\" + SubFolder.Name, ""), "Folder")
@@ -1512,7 +1512,7 @@ Partial Public Class DocumentsTemplate
                 isSystemFileFolder = True
             End If
 
-            SubFolder = New DirectoryInfo(pPath)
+            SubFolder = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
 
             For Each RootFile As FileInfo In SubFolder.GetFiles
                 Dim newnode As New TreeNode(RootFile.Name)

@@ -57,8 +57,8 @@ Partial Public Class ProjectOptions
                         Else
                             ' VB True is -1, so the product stores 1 for checked and 0 for
                             ' unchecked. The same applies to every Checked * -1 below.
-                            lp_projctjobcode.tax_tworates_userate1 = IIf(CType(rowItem.FindControl("chkPST"), CheckBox).Checked = True, True, False) * -1
-                            lp_projctjobcode.tax_tworates_userate2 = IIf(CType(rowItem.FindControl("chkGST"), CheckBox).Checked = True, True, False) * -1
+                            lp_projctjobcode.tax_tworates_userate1 = CShort(IIf(CType(rowItem.FindControl("chkPST"), CheckBox).Checked = True, True, False) * -1)
+                            lp_projctjobcode.tax_tworates_userate2 = CShort(IIf(CType(rowItem.FindControl("chkGST"), CheckBox).Checked = True, True, False) * -1)
                         End If
                         ' Guid.Parse throws if the jcid hidden field is empty or not a GUID.
                         lp_projctjobcode.Update_project_job_code(Guid.Parse(lv_JCID))
@@ -104,7 +104,7 @@ Partial Public Class ProjectOptions
             If IsNumeric(CType(rowItem.FindControl(Gridname & "hdncurrinvpct"), HiddenField).Value) Then
                 lp_projphase.invoice_bill_percent = CDbl(CType(rowItem.FindControl(Gridname & "hdncurrinvpct"), HiddenField).Value)
             End If
-            lp_projphase.flag_show_on_invoice = IIf(CType(rowItem.FindControl(Gridname & "showchkbox"), CheckBox).Checked = True, True, False) * -1
+            lp_projphase.flag_show_on_invoice = CShort(IIf(CType(rowItem.FindControl(Gridname & "showchkbox"), CheckBox).Checked = True, True, False) * -1)
 
             If IsNumeric(CType(rowItem.FindControl(Gridname & "hdnPastPercent"), HiddenField).Value) Then
                 lp_projphase.clc_invoiced_percent = CType(rowItem.FindControl(Gridname & "hdnPastPercent"), HiddenField).Value

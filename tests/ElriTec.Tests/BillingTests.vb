@@ -69,8 +69,77 @@ Public Class BillingTests
             Assert.Equal("1", fp_Scalar("SELECT flag_draft FROM invoice WHERE invoice_id = '" & ls_Invoice & "';"))
             Assert.Equal(975.0, CDbl(fp_Scalar("SELECT invoice_amount FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
             Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM time_expense WHERE invoice_id = '" & ls_Invoice & "' AND completion_image LIKE '%slip_draft%';"))
+            ' Billing_Drafts' list.
+            Dim lo_Drafts As DataTable = Invoice.gf_GetBillingDraftInvoices(New Guid(fc_Harbor), New Date(2000, 1, 1), New Date(2100, 1, 1), Nothing, Nothing, "")
+            Assert.Equal(ls_Invoice, lo_Drafts.Rows(0)("invoice_id").ToString())
         Finally
             Invoice.deleteAnyInvoice(ls_Invoice, fc_Harbor, "1", True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SecondDraft_ForAProjectWithADraft_IsNotMade()
+        Dim ls_Invoice As String = fp_Generate(fc_Harbor)
+        Try
+            Assert.Equal("", fp_Generate(fc_Harbor))
+            Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM invoice WHERE project_id = '" & fc_Harbor & "';"))
+        Finally
+            Invoice.deleteAnyInvoice(ls_Invoice, fc_Harbor, "1", True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Draft_WithoutAnInvoiceTemplate_IsNotMade()
+        fp_Execute("UPDATE project_bill SET invoice_report = NULL WHERE project_id = '" & fc_Annex & "';")
+        Try
+            Assert.Equal("", fp_Generate(fc_Annex))
+            Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM invoice WHERE project_id = '" & fc_Annex & "';"))
+        Finally
+            fp_Execute("UPDATE project_bill SET invoice_report = '0000a901-0000-0000-0000-000000000000' WHERE project_id = '" & fc_Annex & "';")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DeletedDraft_GivesItsSlipsBackToBilling()
+        Dim ls_Invoice As String = fp_Generate(fc_Lakeside)
+        Invoice.deleteAnyInvoice(ls_Invoice, fc_Lakeside, "1", True)
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM invoice WHERE invoice_id = '" & ls_Invoice & "';"))
+        Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM time_expense WHERE project_id = '" & fc_Lakeside & "' AND completion_image LIKE '%slip_complete%';"))
+    End Sub
+
+    <Fact>
+    Public Sub FinalizedInvoice_TakesTheNextNumberAndIsOutstanding()
+        Dim ls_Next As String = fp_Scalar("SELECT invoice_number FROM invoice_defaults;")
+        Dim ls_Invoice As String = fp_Generate(fc_Lakeside)
+        Invoice.finalizeInvoice(fc_Lakeside)
+        Try
+            Dim ls_Number As String = fp_Scalar("SELECT invoice_number FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")
+            ' invoice_defaults keeps the next number: this invoice has it and the next one moves on.
+            Assert.Equal(ls_Next, ls_Number)
+            Assert.Equal(CInt(ls_Next) + 1, CInt(fp_Scalar("SELECT invoice_number FROM invoice_defaults;")))
+            Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM time_expense WHERE invoice_id = '" & ls_Invoice & "' AND completion_image LIKE '%slip_billed%';"))
+            ' Billing_Outstanding's list: the invoice, its amount and nothing paid.
+            Dim lo_Row As DataRow = Invoice.gf_GetBillingOutstandings(New Guid(fc_Lakeside), New Date(2000, 1, 1), New Date(2100, 1, 1), Nothing, Nothing, "", 0).Rows(0)
+            Assert.Equal(ls_Number, lo_Row("invoice_number").ToString())
+            Assert.Equal(960.0, CDbl(lo_Row("REMAINING")))
+        Finally
+            Invoice.deleteAnyInvoice(ls_Invoice, fc_Lakeside, "1", False)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FixedFeeDraft_BillsThePhasesCurrentAmount()
+        ' The options page saves the method and the phase's current percent and amount of its budget.
+        fp_Execute("UPDATE project_bill SET invoice_method = 'Stipulated Sum' WHERE project_id = '" & fc_Annex & "';")
+        fp_Execute("UPDATE project_phase SET invoice_bill_percent = 0.25, invoice_bill_fees = 2500 WHERE project_id = '" & fc_Annex & "';")
+        Dim ls_Invoice As String = fp_Generate(fc_Annex)
+        Try
+            Assert.Equal(2500.0, CDbl(fp_Scalar("SELECT invoice_amount FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
+            Assert.Equal(2500.0, CDbl(fp_Scalar("SELECT amount FROM invoice_lineitems WHERE invoice_id = '" & ls_Invoice & "';")))
+        Finally
+            Invoice.deleteAnyInvoice(ls_Invoice, fc_Annex, "1", True)
+            fp_Execute("UPDATE project_bill SET invoice_method = 'Hourly Rate' WHERE project_id = '" & fc_Annex & "';")
         End Try
     End Sub
 

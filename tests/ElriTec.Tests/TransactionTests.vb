@@ -32,6 +32,7 @@ Public Class TransactionTests
         Dim lo_Trans As New Transaction(If(pProject, f_Project), f_Client, 1)
         lo_Trans.trans_id = Guid.NewGuid
         lo_Trans.cl_client_id = 1
+        lo_Trans.flag_exported_to_accounting = 0
         lo_Trans.created_by_id = New Guid(CompanyDatabase.AdminID)
         lo_Trans.transaction_date = Date.Today
         lo_Trans.clc_transaction_type = pType
@@ -44,6 +45,11 @@ Public Class TransactionTests
         lo_Trans.InvoiceCollection = Invoice.gf_GetInvoicesByProjectID(If(pProject, f_Project), 1S)
         lo_Trans.helperInvocieFields = "invoice_id,invoice_number, invoice_date, invoice_amount, invoice_method, invoice_paid, invoice_remaining, flag_fully_paid, project_id"
         Return lo_Trans
+    End Function
+
+    ' The apply frame's page object as ProjectOptions uses it (no request here: its constructor is skipped).
+    Private Function fp_ApplyPage() As TransactionDetailInvoiceList
+        Return CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(TransactionDetailInvoiceList)), TransactionDetailInvoiceList)
     End Function
 
     Private Function fp_Invoice(ByVal pId As Guid) As String
@@ -59,7 +65,7 @@ Public Class TransactionTests
     Public Sub Payment_AppliedToTwoInvoices_PaysThemAndLowersTheBalance()
         fp_AddClient()
         Dim lo_Trans = fp_NewTransaction("Payment", 1200)
-        Dim lo_Apply As New TransactionDetailInvoiceList
+        Dim lo_Apply = fp_ApplyPage()
         lo_Apply.applyToInvoice(f_Invoice1, 1000, lo_Trans)
         lo_Apply.applyToInvoice(f_Invoice2, 500, lo_Trans)
         Assert.Equal(1, lo_Trans.gf_save())
@@ -74,7 +80,7 @@ Public Class TransactionTests
     Public Sub Payment_WithNoAmount_AppliesNothing()
         fp_AddClient()
         Dim lo_Trans = fp_NewTransaction("Payment", 0)
-        Dim lo_Apply As New TransactionDetailInvoiceList
+        Dim lo_Apply = fp_ApplyPage()
         lo_Apply.applyToInvoice(f_Invoice1, 1000, lo_Trans)
         Assert.Empty(lo_Trans.TransactionItems)
         Assert.Equal("0|1000|0", fp_Invoice(f_Invoice1))
@@ -86,7 +92,7 @@ Public Class TransactionTests
     Public Sub Overpayment_IsAllocatedToTheProject_AndRefunded()
         fp_AddClient()
         Dim lo_Trans = fp_NewTransaction("Payment", 1700)
-        Dim lo_Apply As New TransactionDetailInvoiceList
+        Dim lo_Apply = fp_ApplyPage()
         lo_Apply.applyToInvoice(f_Invoice1, 1000, lo_Trans)
         lo_Apply.applyToInvoice(f_Invoice2, 500, lo_Trans)
         Dim lo_Rest = TransactionDetail.lf_AddTransactionItem(lo_Trans, f_Project, lo_Trans.amounttoapply, Nothing)
@@ -106,7 +112,7 @@ Public Class TransactionTests
         fp_AddClient()
         Dim lo_Trans = fp_NewTransaction("Credit", 100)
         lo_Trans.account_code = "4900" : lo_Trans.account_name = "Discounts"
-        Dim lo_Apply As New TransactionDetailInvoiceList
+        Dim lo_Apply = fp_ApplyPage()
         lo_Apply.applyToInvoice(f_Invoice2, 500, lo_Trans)
         lo_Trans.gf_save()
 
@@ -132,7 +138,7 @@ Public Class TransactionTests
     Public Sub Transaction_EditedAndDeleted_GivesTheInvoicesBack()
         fp_AddClient()
         Dim lo_Trans = fp_NewTransaction("Payment", 1200)
-        Dim lo_Apply As New TransactionDetailInvoiceList
+        Dim lo_Apply = fp_ApplyPage()
         lo_Apply.applyToInvoice(f_Invoice1, 1000, lo_Trans)
         lo_Apply.applyToInvoice(f_Invoice2, 500, lo_Trans)
         lo_Trans.gf_save()
