@@ -1582,6 +1582,7 @@ function fp_TransFrame() {
     if (!f) return;
     var r = document.querySelector('input[name=transtype]:checked');
     if (!fp_Val('selectedtranstype') && r) fp_SetVal('selectedtranstype', r.id);
+    if (fp_Val('hdnTransactionAmount') && fp_Val('hndTransactionTypeStatus') == 'NEW' && !parseFloat(fp_Val('amounttoapplyTxt'))) fp_SetVal('amounttoapplyTxt', fp_Val('hdnTransactionAmount'));
     var page = fp_Val('selectedtranstype') == 'retainerRdo' ? 'TransactionDetailPojectList.aspx' : 'TransactionDetailInvoiceList.aspx';
     if (f.src.indexOf(page) < 0) f.src = page;
 }

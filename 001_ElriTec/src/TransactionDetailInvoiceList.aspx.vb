@@ -282,7 +282,7 @@ Partial Public Class TransactionDetailInvoiceList
         Dim item As TransactionItem = TransactionDetail.lf_AddTransactionItem(_transaction, _projectId.Value, amount, Nothing)
         item._tProjectName = pProjectName
         item._tProjectnumber = pProjectNumber
-        TransactionDetail.updateTransactionProjectTbl(_transaction, _transaction.HelperTable, "project_id", _projectId.Value, -amount, Transaction.gf_GetTransactionType(If(_transaction.clc_transaction_type, "Payment")))
+        TransactionDetail.updateTransactionProjectTbl(_transaction, _transaction.HelperTable, "project_id", _projectId.Value, -CDec(item.amount), Transaction.gf_GetTransactionType(If(_transaction.clc_transaction_type, "Payment")))
         Session("transObj") = _transaction
         lf_SetPbalance()
     End Sub

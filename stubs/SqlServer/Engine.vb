@@ -480,7 +480,7 @@ Public Class Engine
             Return
         End If
         Dim sql = t.Emit(s)
-        Dim cols = Describe(sql, t, spec)
+        Dim cols = Describe(sql, t, s.QueryExpression)
         Dim rows As New List(Of Object())
         If Not FmtOnly Then
             Using c = Cmd(sql), r = c.ExecuteReader()
@@ -495,8 +495,8 @@ Public Class Engine
     End Sub
 
     ''' <summary>Result columns of a query: declared types for table columns, inferred ones for expressions.</summary>
-    Function Describe(sql As String, t As Translator, spec As QuerySpecification) As List(Of Col)
-        Dim st As SQLitePCL.sqlite3_stmt = Nothing, cols As New List(Of Col)
+    Function Describe(sql As String, t As Translator, q As QueryExpression) As List(Of Col)
+        Dim st As SQLitePCL.sqlite3_stmt = Nothing, cols As New List(Of Col), spec = Translator.FirstSpec(q)
         Dim rc = SQLitePCL.raw.sqlite3_prepare_v2(Db.Conn.Handle, sql, st)
         If rc <> 0 Then Throw New SqliteException("SQLite Error " & rc & ": '" & SQLitePCL.raw.sqlite3_errmsg(Db.Conn.Handle).utf8_to_string() & "'.", rc)
         Try
@@ -514,7 +514,7 @@ Public Class Engine
                     Dim ex As ScalarExpression = e?.Expression
                     While TypeOf ex Is ParenthesisExpression : ex = DirectCast(ex, ParenthesisExpression).Expression : End While
                     c.Name = If(e?.ColumnName?.Value, If(TypeOf ex Is ColumnReferenceExpression, DirectCast(ex, ColumnReferenceExpression).MultiPartIdentifier.Identifiers.Last().Value, ""))
-                    If decl Is Nothing AndAlso e IsNot Nothing Then decl = t.InferType(e.Expression)
+                    If decl Is Nothing AndAlso e IsNot Nothing Then decl = t.ColType(q, i)
                 ElseIf decl Is Nothing AndAlso starTypes IsNot Nothing Then
                     decl = starTypes(i)
                 End If

@@ -393,25 +393,44 @@ Public Class Translator
         Return CType(q, QuerySpecification)
     End Function
 
-    ''' <summary>The type of each column of a select list with * in it, the * expanded over its sources; Nothing where unknown.</summary>
-    Public Function SelectTypes(spec As QuerySpecification) As List(Of String)
-        Dim r As New List(Of String), sources As New List(Of TableReference)
+    ''' <summary>Each query specification of a query: every side of a UNION/EXCEPT/INTERSECT.</summary>
+    Public Shared Function Specs(q As QueryExpression) As List(Of QuerySpecification)
+        Dim b = TryCast(q, BinaryQueryExpression), p = TryCast(q, QueryParenthesisExpression)
+        If b IsNot Nothing Then Return Specs(b.FirstQueryExpression).Concat(Specs(b.SecondQueryExpression)).ToList()
+        If p IsNot Nothing Then Return Specs(p.QueryExpression)
+        Return If(TypeOf q Is QuerySpecification, New List(Of QuerySpecification) From {CType(q, QuerySpecification)}, New List(Of QuerySpecification))
+    End Function
+
+    ''' <summary>The type of a query's i-th column: the one of highest precedence over the sides of a UNION, as SQL Server gives it.</summary>
+    Public Function ColType(q As QueryExpression, i As Integer) As String
+        Return Wider(Specs(q).Select(Function(s) If(i < s.SelectElements.Count, InferType(TryCast(s.SelectElements(i), SelectScalarExpression)?.Expression), Nothing)).ToList())
+    End Function
+
+    ''' <summary>The tables and derived tables a query reads, its joins taken apart.</summary>
+    Shared Function Sources(spec As QuerySpecification) As List(Of TableReference)
+        Dim r As New List(Of TableReference)
         Dim addSources As Action(Of TableReference) = Sub(t)
                                                           If TypeOf t Is JoinTableReference Then
                                                               addSources(CType(t, JoinTableReference).FirstTableReference) : addSources(CType(t, JoinTableReference).SecondTableReference)
                                                           ElseIf TypeOf t Is JoinParenthesisTableReference Then
                                                               addSources(CType(t, JoinParenthesisTableReference).Join)
                                                           Else
-                                                              sources.Add(t)
+                                                              r.Add(t)
                                                           End If
                                                       End Sub
         For Each t In If(spec.FromClause?.TableReferences, New List(Of TableReference))
             addSources(t)
         Next
+        Return r
+    End Function
+
+    ''' <summary>The type of each column of a select list with * in it, the * expanded over its sources; Nothing where unknown.</summary>
+    Public Function SelectTypes(spec As QuerySpecification) As List(Of String)
+        Dim r As New List(Of String)
         For Each el In spec.SelectElements
             Dim st = TryCast(el, SelectStarExpression)
             If st Is Nothing Then r.Add(InferType(TryCast(el, SelectScalarExpression)?.Expression)) : Continue For
-            For Each src In sources
+            For Each src In Sources(spec)
                 Dim nt = TryCast(src, NamedTableReference), dt = TryCast(src, QueryDerivedTable), cols As IEnumerable(Of String) = Nothing
                 Dim name = If(nt IsNot Nothing, If(nt.Alias?.Value, nt.SchemaObject.BaseIdentifier.Value), dt?.Alias?.Value)
                 If st.Qualifier IsNot Nothing AndAlso Not String.Equals(st.Qualifier.Identifiers.Last().Value, name, StringComparison.OrdinalIgnoreCase) Then Continue For
@@ -454,10 +473,20 @@ Public Class Translator
                     If spec Is Nothing Then Continue For
                     Dim idx = If(d.Cols Is Nothing, -1, d.Cols.ToList().FindIndex(Function(c) String.Equals(c.Value, col, StringComparison.OrdinalIgnoreCase)))
                     For i = 0 To spec.SelectElements.Count - 1
+                        Dim star = TryCast(spec.SelectElements(i), SelectStarExpression)
+                        If star IsNot Nothing AndAlso idx < 0 Then
+                            ' a * gives the columns of its sources, typed as there
+                            For Each src In Sources(spec)
+                                Dim nt = TryCast(src, NamedTableReference), dt = TryCast(src, QueryDerivedTable)
+                                If star.Qualifier IsNot Nothing AndAlso Not String.Equals(star.Qualifier.Identifiers.Last().Value, If(nt?.Alias?.Value, If(nt?.SchemaObject.BaseIdentifier.Value, dt?.Alias?.Value)), StringComparison.OrdinalIgnoreCase) Then Continue For
+                                Dim t = If(nt IsNot Nothing OrElse dt?.Alias IsNot Nothing, ColumnOf(If(nt?.SchemaObject.BaseIdentifier.Value, dt.Alias.Value), col), Nothing)
+                                If t IsNot Nothing Then Return t
+                            Next
+                        End If
                         Dim s = TryCast(spec.SelectElements(i), SelectScalarExpression)
                         If s Is Nothing Then Continue For
                         Dim name = If(s.ColumnName?.Value, TryCast(s.Expression, ColumnReferenceExpression)?.MultiPartIdentifier?.Identifiers.Last().Value)
-                        If i = idx OrElse (idx < 0 AndAlso String.Equals(name, col, StringComparison.OrdinalIgnoreCase)) Then Return InferType(s.Expression)
+                        If i = idx OrElse (idx < 0 AndAlso String.Equals(name, col, StringComparison.OrdinalIgnoreCase)) Then Return ColType(d.Query, i)
                     Next
                 Finally
                     Resolving.Remove(d.Query)
@@ -512,9 +541,7 @@ Public Class Translator
                 Case TypeOf x Is LeftFunctionCall, TypeOf x Is RightFunctionCall : Return "varchar"
                 Case TypeOf x Is ParenthesisExpression : Return InferType(CType(x, ParenthesisExpression).Expression)
                 Case TypeOf x Is UnaryExpression : Return InferType(CType(x, UnaryExpression).Expression)
-                Case TypeOf x Is ScalarSubquery
-                    Dim spec = FirstSpec(CType(x, ScalarSubquery).QueryExpression), s = TryCast(spec?.SelectElements.FirstOrDefault(), SelectScalarExpression)
-                    Return If(s Is Nothing, Nothing, InferType(s.Expression))
+                Case TypeOf x Is ScalarSubquery : Return ColType(CType(x, ScalarSubquery).QueryExpression, 0)
                 Case TypeOf x Is CoalesceExpression
                     Return Wider(CType(x, CoalesceExpression).Expressions.Select(AddressOf InferType).ToList())
                 Case TypeOf x Is NullIfExpression : Return InferType(CType(x, NullIfExpression).FirstExpression)
