@@ -240,6 +240,7 @@ Public Class Translator
                 End If
                 If IsStr(ta) OrElse IsStr(tb) Then Return "(" & Emit(b.FirstExpression) & " || " & Emit(b.SecondExpression) & ")"
                 If IsDate(ta) AndAlso IsNum(tb) Then Return "dateadd('day', " & Emit(b.SecondExpression) & ", " & Emit(b.FirstExpression) & ")"
+                If IsNum(ta) AndAlso IsDate(tb) Then Return "dateadd('day', " & Emit(b.FirstExpression) & ", " & Emit(b.SecondExpression) & ")"
                 If IsNum(ta) AndAlso IsNum(tb) Then Return Emit(n)
                 Return "tadd(" & Emit(b.FirstExpression) & ", " & Emit(b.SecondExpression) & ")"
             Case TypeOf n Is QuerySpecification
@@ -442,7 +443,17 @@ Public Class Translator
                     ElseIf els IsNot Nothing AndAlso els.All(Function(x) TypeOf x Is SelectScalarExpression) Then
                         cols = els.Cast(Of SelectScalarExpression)().Select(Function(x) If(x.ColumnName?.Value, TryCast(x.Expression, ColumnReferenceExpression)?.MultiPartIdentifier?.Identifiers.Last().Value))
                     Else
-                        Return Nothing
+                        ' a * in it gives the columns of its own sources
+                        Dim q = If(dt?.QueryExpression, Derived(key)(0).Query)
+                        If FirstSpec(q) Is Nothing OrElse Not Resolving.Add(q) Then Return Nothing
+                        Try
+                            Dim inner = SelectTypes(FirstSpec(q))
+                            If inner Is Nothing Then Return Nothing
+                            r.AddRange(inner)
+                        Finally
+                            Resolving.Remove(q)
+                        End Try
+                        Continue For
                     End If
                     r.AddRange(cols.Select(Function(c) If(c Is Nothing, Nothing, ColumnOf(key, c))).ToList())
                 ElseIf nt IsNot Nothing Then
@@ -561,6 +572,7 @@ Public Class Translator
                     Dim ba = Base(ta), bb = Base(tb)
                     If IsStr(ba) OrElse IsStr(bb) Then Return If(ba = "nvarchar" OrElse bb = "nvarchar" OrElse ba = "ntext", "nvarchar", "varchar")
                     If IsDate(ba) Then Return ta
+                    If IsDate(bb) Then Return tb
                     For Each k In {"float", "real", "decimal", "numeric", "money", "smallmoney", "bigint", "int", "smallint", "tinyint", "bit"}
                         If ba = k Then Return ta
                         If bb = k Then Return tb
@@ -573,7 +585,8 @@ Public Class Translator
                         Case "newid" : Return "uniqueidentifier"
                         Case "count", "len", "datediff", "datepart", "year", "month", "day", "charindex", "isnumeric", "isdate", "datalength" : Return "int"
                         Case "count_big", "rank", "row_number", "dense_rank", "ntile" : Return "bigint"
-                        Case "isnull", "max", "min", "abs", "round", "floor", "ceiling" : Return If(p.Count > 0, InferType(p(0)), Nothing)
+                        Case "max", "min", "abs", "round", "floor", "ceiling" : Return If(p.Count > 0, InferType(p(0)), Nothing)
+                        Case "isnull" : Return If(p.Count > 1, If(InferType(p(0)), InferType(p(1))), Nothing)
                         Case "sum", "avg"
                             Dim t = If(p.Count > 0, InferType(p(0)), Nothing), b = Base(t)
                             If b = "tinyint" OrElse b = "smallint" Then Return "int"
