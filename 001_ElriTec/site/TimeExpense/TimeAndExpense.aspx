@@ -32,7 +32,7 @@
             <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="List" OnClientClick="location.href='TEList.aspx?Page=Time';return false;" /> |
             <asp:LinkButton ID="lnkfind" runat="server" Text="Find" OnClientClick="location.href='../Search/TimeSearch.aspx?Page=Time';return false;" /> |
             <asp:LinkButton ID="lnkrefind" runat="server" Text="Refind" OnClientClick="location.href='../Search/TimeSearch.aspx?Page=Time';return false;" /> |
-            <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" OnClientClick="window.frames['iframeTE'].print();return false;" />
+            <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" OnClientClick="window.frames['iframeTE'].__doPostBack('RunReport','');return false;" />
         </asp:Panel>
         <asp:Panel ID="pnlTabBox" runat="server">
             <asp:Panel ID="Time" runat="server" style="display:inline"><a href="#" onclick="return fp_TETab('Time')">Time</a></asp:Panel> |
