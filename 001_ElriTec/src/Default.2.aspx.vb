@@ -236,7 +236,9 @@ Public Class UsersDashBoardsDefault
         If ldefault_master_ID <> "" Then
             lHome.home_master_id = Guid.Parse(ldefault_master_ID)
         End If
+        Dim lNewHomeID As Guid = lHome.home_id
         lHome.Insert_home()
+        lHome.home_id = lNewHomeID
 
         Dim lHomeElement As New home_elements
         ' insert 6 times
@@ -313,7 +315,9 @@ Public Class UsersDashBoardsDefault
     If ldr("home_master_id") IsNot DBNull.Value Then lhome.home_master_id = ldr("home_master_id")
     If ldr("home_divider_location") IsNot DBNull.Value Then lhome.home_divider_location = ldr("home_divider_location")
 
+        Dim lNewHomeID As Guid = lhome.home_id
         lhome.Insert_home()
+        lhome.home_id = lNewHomeID
         'lets duplicate the items
     lSQLSel = "SELECT * FROM home_elements WHERE home_id = '" & fp_GuidText(gridExisting.SelectedItem.Cells(0).Text) & "'"
         ldt = gf_GetDataTable2(Session("cnGlobal"), lSQLSel)

@@ -1482,7 +1482,7 @@ Partial Public Class DocumentsTemplate
             If systemFolders.Contains(SubFolder.Name) Then
                 isSystemFolder = True
             End If
-            fp_SaveAllDocuments(SubFolder.Name, SubFolder.CreationTime, SubFolder.FullName.Replace("/", "\"), SubFolder.FullName.Replace("\" + SubFolder.Name, ""), "Folder", isSystemFolder)
+            fp_SaveAllDocuments(SubFolder.Name, SubFolder.CreationTime, SubFolder.FullName.Replace("/", "\"), SubFolder.FullName.Replace("/", "\").Replace("\" + SubFolder.Name, ""), "Folder", isSystemFolder)
 
             fp_GetPhysicalSubFolders(SubFolder.FullName.Replace("/", "\"))
             fp_GetFiles(SubFolder.FullName.Replace("/", "\"), isSystemFolder)
@@ -1494,7 +1494,7 @@ Partial Public Class DocumentsTemplate
         Dim di As DirectoryInfo = New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
 
         For Each SubFolder As DirectoryInfo In di.GetDirectories
-            fp_SaveAllDocuments(SubFolder.Name, SubFolder.CreationTime, SubFolder.FullName.Replace("/", "\"), SubFolder.FullName.Replace("\" + SubFolder.Name, ""), "Folder")
+            fp_SaveAllDocuments(SubFolder.Name, SubFolder.CreationTime, SubFolder.FullName.Replace("/", "\"), SubFolder.FullName.Replace("/", "\").Replace("\" + SubFolder.Name, ""), "Folder")
 
             fp_GetFiles(SubFolder.FullName.Replace("/", "\"))
 
@@ -1517,7 +1517,7 @@ Partial Public Class DocumentsTemplate
             For Each RootFile As FileInfo In SubFolder.GetFiles
                 Dim newnode As New TreeNode(RootFile.Name)
 
-                fp_SaveAllDocuments(RootFile.Name, RootFile.CreationTime, RootFile.FullName.Replace("/", "\"), RootFile.FullName.Replace("\" + RootFile.Name, ""), "File", isSystemFileFolder)
+                fp_SaveAllDocuments(RootFile.Name, RootFile.CreationTime, RootFile.FullName.Replace("/", "\"), RootFile.FullName.Replace("/", "\").Replace("\" + RootFile.Name, ""), "File", isSystemFileFolder)
 
             Next
         Catch ex As Exception

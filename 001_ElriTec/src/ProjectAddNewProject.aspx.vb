@@ -489,7 +489,7 @@ Public Class ProjectAddNewProject
                 Return False
             End If
             strDestinationPath = pNum
-            IO.Directory.CreateDirectory(sSearch)
+            Document.gf_Create_Directory(sSearch)
             ' Only folder template rows flagged for new projects, with a UNC path and not system
             ' folders, are used.
             Dim sSql As String = "SELECT * FROM pref_document_template WHERE add_to_projects=1 AND file_unc_path IS NOT NULL " &
@@ -515,13 +515,11 @@ Public Class ProjectAddNewProject
     Private Function CopyDirectory(SourcePath As String, DestinationPath As String, ByVal overwriteexisting As Boolean) As Boolean
         Dim SourceDir As IO.DirectoryInfo
         Try
-            If IO.Directory.Exists(SourcePath) Then
-                If Not IO.Directory.Exists(DestinationPath) Then
-                    IO.Directory.CreateDirectory(DestinationPath)
-                End If
+            If IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(SourcePath)) Then
+                Document.gf_Create_Directory(DestinationPath)
 
                 Dim sdir As String
-                For Each sdir In IO.Directory.GetDirectories(SourcePath)
+                For Each sdir In IO.Directory.GetDirectories(TimeLockRegLic.ff_LocalPath(SourcePath))
                     SourceDir = New IO.DirectoryInfo(sdir)
 
                     Dim pUNCFolderPath = DestinationPath + SourceDir.Name

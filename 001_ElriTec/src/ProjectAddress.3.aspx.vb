@@ -151,7 +151,7 @@ Partial Public Class ProjectAddress
                 ' separators are trimmed first so GetDirectoryName returns the parent rather than
                 ' the folder itself, e.g. "D:\Docs\P-100\" gives "D:\Docs". A new path outside
                 ' that root ends the sub before any rename or database change.
-                Dim strDocRoot As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(strOldDocPath).TrimEnd(System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar))
+                Dim strDocRoot As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(TimeLockRegLic.ff_LocalPath(strOldDocPath)).TrimEnd(System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar))
                 If Not fp_IsPathInFolder(strPrjDocPath, strDocRoot) Then
                     Exit Sub
                 End If
@@ -165,7 +165,7 @@ Partial Public Class ProjectAddress
                 Dim dInfoNew As New System.IO.DirectoryInfo(ViewState("pDocPath"))
 
                 'if directory exists then rename it
-                Rename(ViewState("pDocPath"), strPrjDocPath)
+                Rename(ViewState("pDocPath"), TimeLockRegLic.ff_LocalPath(strPrjDocPath))
 
                 'code to update  physical folder name
 
@@ -192,7 +192,7 @@ Partial Public Class ProjectAddress
     Private Function fp_IsPathInFolder(ByVal strPath As String, ByVal strBaseFolder As String) As Boolean
         ' Returns True only when strPath, once made absolute, lies under strBaseFolder. The base
         ' folder itself does not count as inside, since "D:\Docs" does not start with "D:\Docs\".
-        Dim strFull As String = System.IO.Path.GetFullPath(strPath)
+        Dim strFull As String = System.IO.Path.GetFullPath(TimeLockRegLic.ff_LocalPath(strPath))
         Dim strBase As String = System.IO.Path.GetFullPath(strBaseFolder).TrimEnd(System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
         ' The base always ends with a separator, so "D:\Docs2\P-1" is not accepted as inside
         ' "D:\Docs". Both paths go through GetFullPath first, so ".." segments are resolved before

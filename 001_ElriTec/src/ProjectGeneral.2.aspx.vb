@@ -97,9 +97,9 @@ Partial Public Class ProjectGeneral
                                 Dim strMsg As String
                                 strSubFolder = Document.DocumentPath(Session("pid"), 0)
                                 strSubFolder = strSubFolder + ("/Project_Photos\" + Session("pid"))
-                                bFolderExists = System.IO.Directory.Exists(strSubFolder)
+                                bFolderExists = System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(strSubFolder))
                                 If Not bFolderExists Then
-                                    System.IO.Directory.CreateDirectory(strSubFolder)
+                                    System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(strSubFolder))
                                 End If
                                 FileName = uploadPhoto.FileName
                                 FileExten = FileName.Substring(FileName.LastIndexOf(".") + 1)
@@ -107,13 +107,13 @@ Partial Public Class ProjectGeneral
                                 ifound = 1
                                 strMsg = String.Empty
 
-                                While System.IO.File.Exists(strSubFolder & "/" & FileName)
+                                While System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(strSubFolder & "/" & FileName))
                                     FileName = Left(uploadPhoto.PostedFile.FileName, uploadPhoto.PostedFile.FileName.Length - 5) & ifound.ToString() & "." & FileExten
                                     strMsg = "project photo with the same name already exists for this Project \n The photo has been renamed to:[" & HttpUtility.JavaScriptStringEncode(FileName) & "]"
                                     ifound = ifound + 1
                                 End While
                                 Document.gf_SaveDocument(Me, FileName, strSubFolder.Trim & "\" & FileName, strSubFolder, "File")
-                                uploadPhoto.SaveAs(strSubFolder & "/" & FileName)
+                                uploadPhoto.SaveAs(TimeLockRegLic.ff_LocalPath(strSubFolder & "/" & FileName))
                                 fp_FillProjectPhotoGrid(String.Empty)
                                 If Not String.IsNullOrEmpty(strMsg) Then
                                     ScriptManager.RegisterStartupScript(Me, Me.GetType(), "msg", "PhotoExists('" & strMsg & "');", True)
@@ -153,8 +153,8 @@ Partial Public Class ProjectGeneral
             document_project.Delete_document_project(Guid.Parse(strDocId), strDocId)
             document_contact.Delete_document_contact(Guid.Parse(strDocId), strDocId)
             If DocType = "Both" Then
-                If fp_IsInDocumentFolder(StrFilePath) AndAlso System.IO.File.Exists(StrFilePath) Then
-                    System.IO.File.Delete(StrFilePath)
+                If fp_IsInDocumentFolder(StrFilePath) AndAlso System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(StrFilePath)) Then
+                    System.IO.File.Delete(TimeLockRegLic.ff_LocalPath(StrFilePath))
                 End If
             End If
 

@@ -183,7 +183,7 @@ Partial Public Class ProjectGeneral
             tvProjectStructure.Nodes.Add(objNode)
 
             sUNCPath = vl_strPath
-            If Directory.Exists(sUNCPath) Then
+            If Directory.Exists(TimeLockRegLic.ff_LocalPath(sUNCPath)) Then
 
                 FillChildNodes(sUNCPath, objNode, "ProjectDocs")
                 tvProjectStructure.Nodes(0).Expand()
@@ -196,7 +196,7 @@ Partial Public Class ProjectGeneral
     End Sub
     Private Sub FillChildNodes(ByVal pPath As String, ByVal node As TreeNode, Optional ByVal TreeViewName As String = "")
         Try
-            Dim objDirInfo As New DirectoryInfo(pPath)
+            Dim objDirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
 
             For Each objSubDirInfo As DirectoryInfo In objDirInfo.GetDirectories
                 Dim objSubNode As New TreeNode(objSubDirInfo.Name)
@@ -223,7 +223,7 @@ Partial Public Class ProjectGeneral
 
     Private Sub fill_SubChildNodes(ByVal pPath As String, ByVal node As TreeNode)
 
-        Dim objDirInfo As New DirectoryInfo(pPath)
+        Dim objDirInfo As New DirectoryInfo(TimeLockRegLic.ff_LocalPath(pPath))
         Dim objSubNode As TreeNode
 
         For Each objFileInfo As FileInfo In objDirInfo.GetFiles

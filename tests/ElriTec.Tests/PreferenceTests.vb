@@ -89,4 +89,34 @@ Public Class PreferenceTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project_bill WHERE project_id = '" & ls_Project & "';"))
     End Sub
 
+    ' Templates editor: a template registered from the path its tree node holds (this machine's full name of the
+    ' file) is stored with "\", is found by that stored form, and the stored form still reaches the file on disk.
+    <Fact>
+    Public Sub Template_RegisteredFromTheTree_IsStoredWithBackslashesAndReachesItsFile()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_File As New IO.FileInfo(IO.Path.Combine(IO.Path.GetTempPath(), "ElriTecTpl_" & Guid.NewGuid.ToString("N"), "Letter.rtf"))
+        lo_File.Directory.Create()
+        IO.File.WriteAllText(lo_File.FullName, "{\rtf1 Dear <<ContactName>>\par}")
+
+        Dim lo_Template As New pref_document_template
+        lo_Template.pref_document_template_id = Guid.NewGuid
+        lo_Template.ol_client_id = 1
+        lo_Template.file_title = "Letter"
+        lo_Template.file_name = lo_File.Name
+        lo_Template.file_unc_path = lo_File.FullName
+        lo_Template.file_path_pc = lo_File.FullName
+        lo_Template.sort_order = 0
+        lo_Template.macro_created_file = 1
+        lo_Template.Insert_pref_document_template()
+
+        Dim ls_Stored As String = fp_Scalar("SELECT file_unc_path FROM pref_document_template WHERE pref_document_template_id = '" & lo_Template.pref_document_template_id.ToString & "';")
+        Assert.Equal(lo_File.FullName.Replace("/", "\"), ls_Stored)
+        Assert.Equal(lo_Template.pref_document_template_id.ToString, pref_document_template.gf_GetIdFromPath(ls_Stored).ToString.ToLower)
+        Assert.Equal(lo_File.Length, New IO.FileInfo(TimeLockRegLic.ff_LocalPath(ls_Stored)).Length)
+
+        lo_Template.Delete_pref_document_template(lo_Template.pref_document_template_id)
+        Assert.Equal("", fp_Scalar("SELECT pref_document_template_id FROM pref_document_template WHERE file_unc_path = '" & ls_Stored.Replace("'", "''") & "';") & "")
+        lo_File.Directory.Delete(True)
+    End Sub
+
 End Class

@@ -35,16 +35,16 @@
         <asp:DataGrid ID="grid_event" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true">
             <Columns>
                 <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmd_EditEvent" runat="server" AlternateText="Open in calendar" /></ItemTemplate></asp:TemplateColumn>
-                <asp:BoundColumn DataField="event_date" HeaderText="Date" SortExpression="event_date" DataFormatString="{0:d}" />
+                <asp:BoundColumn DataField="event_date" HeaderText="Date" SortExpression="event_date" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
                 <asp:BoundColumn DataField="event_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" />
-                <asp:BoundColumn DataField="start_datetime_timeonly" HeaderText="Start" SortExpression="start_datetime" />
+                <asp:BoundColumn DataField="start_datetime_timeonly" HeaderText="Start" SortExpression="start_datetime" HeaderStyle-CssClass="gridHeaderNoSort" />
                 <asp:BoundColumn DataField="end_datetime" HeaderText="End" />
                 <asp:BoundColumn DataField="clc_duration" HeaderText="Duration" />
-                <asp:BoundColumn DataField="name" HeaderText="Title" SortExpression="name" />
-                <asp:BoundColumn DataField="event_type" HeaderText="Type" SortExpression="event_type" />
-                <asp:BoundColumn DataField="clc_assigned_user" HeaderText="Assigned to" SortExpression="clc_assigned_user" />
-                <asp:BoundColumn DataField="clc_assigned_contact" HeaderText="Contact" SortExpression="clc_assigned_contact" />
-                <asp:BoundColumn DataField="clc_eventstatus" HeaderText="Status" SortExpression="clc_eventstatus" />
+                <asp:BoundColumn DataField="name" HeaderText="Title" SortExpression="name" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundColumn DataField="event_type" HeaderText="Type" SortExpression="event_type" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundColumn DataField="clc_assigned_user" HeaderText="Assigned to" SortExpression="clc_assigned_user" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundColumn DataField="clc_assigned_contact" HeaderText="Contact" SortExpression="clc_assigned_contact" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundColumn DataField="clc_eventstatus" HeaderText="Status" SortExpression="clc_eventstatus" HeaderStyle-CssClass="gridHeaderNoSort" />
                 <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmd_deleteEvent" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="created_by_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" />
             </Columns>

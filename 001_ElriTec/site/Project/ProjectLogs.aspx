@@ -38,11 +38,11 @@
             <asp:DataGrid ID="grid" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="20" AllowSorting="true">
                 <Columns>
                     <asp:BoundColumn DataField="note_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" />
-                    <asp:BoundColumn DataField="create_date" HeaderText="Date" SortExpression="create_date" DataFormatString="{0:d}" />
+                    <asp:BoundColumn DataField="create_date" HeaderText="Date" SortExpression="create_date" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
                     <asp:BoundColumn DataField="create_Time" HeaderText="Time" />
-                    <asp:BoundColumn DataField="clc_user_name" HeaderText="By" SortExpression="clc_user_name" />
-                    <asp:BoundColumn DataField="description" HeaderText="Type" SortExpression="description" />
-                    <asp:BoundColumn DataField="clc_contact_name" HeaderText="Contact" SortExpression="clc_contact_name" />
+                    <asp:BoundColumn DataField="clc_user_name" HeaderText="By" SortExpression="clc_user_name" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="description" HeaderText="Type" SortExpression="description" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="clc_contact_name" HeaderText="Contact" SortExpression="clc_contact_name" HeaderStyle-CssClass="gridHeaderNoSort" />
                     <asp:BoundColumn DataField="note_comment" HeaderText="Note" />
                     <asp:TemplateColumn>
                         <ItemTemplate><asp:HiddenField ID="hdnuserid" runat="server" Value='<%# Eval("created_by_id") %>' /><asp:Image ID="btnEditNote" runat="server" AlternateText="Open" ToolTip="Open" /></ItemTemplate>
@@ -66,13 +66,13 @@
             <asp:DataGrid ID="gridsubmitals" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="20" AllowSorting="true">
                 <Columns>
                     <asp:BoundColumn DataField="submittal_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" />
-                    <asp:BoundColumn DataField="submittal_nr" HeaderText="Number" SortExpression="submittal_nr" />
-                    <asp:BoundColumn DataField="csi_nr" HeaderText="CSI" SortExpression="csi_nr" />
-                    <asp:BoundColumn DataField="Type" HeaderText="Type" SortExpression="Type" />
-                    <asp:BoundColumn DataField="status" HeaderText="Status" SortExpression="status" />
-                    <asp:BoundColumn DataField="status_date" HeaderText="Status date" SortExpression="status_date" DataFormatString="{0:d}" />
-                    <asp:BoundColumn DataField="clc_event_description" HeaderText="Description" SortExpression="clc_event_description" />
-                    <asp:BoundColumn DataField="event_date" HeaderText="To-do" SortExpression="event_date" DataFormatString="{0:d}" />
+                    <asp:BoundColumn DataField="submittal_nr" HeaderText="Number" SortExpression="submittal_nr" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="csi_nr" HeaderText="CSI" SortExpression="csi_nr" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="Type" HeaderText="Type" SortExpression="Type" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="status" HeaderText="Status" SortExpression="status" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="status_date" HeaderText="Status date" SortExpression="status_date" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
+                    <asp:BoundColumn DataField="clc_event_description" HeaderText="Description" SortExpression="clc_event_description" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="event_date" HeaderText="To-do" SortExpression="event_date" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
                     <asp:BoundColumn DataField="clc_eventstatus" HeaderText="To-do status" />
                     <asp:TemplateColumn>
                         <ItemTemplate><asp:Image ID="cmd_EditSubmittal" runat="server" AlternateText="Open" ToolTip="Open" /></ItemTemplate>
@@ -104,12 +104,12 @@
             <asp:DataGrid ID="gridDrawing" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="20" AllowSorting="true">
                 <Columns>
                     <asp:BoundColumn DataField="drawing_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" />
-                    <asp:BoundColumn DataField="drawing_nr" HeaderText="Drawing no." SortExpression="drawing_nr" />
-                    <asp:BoundColumn DataField="title" HeaderText="Title" SortExpression="title" />
-                    <asp:BoundColumn DataField="latest_revision" HeaderText="Latest rev." SortExpression="latest_revision" />
-                    <asp:BoundColumn DataField="description" HeaderText="Status" SortExpression="description" />
-                    <asp:BoundColumn DataField="date_issued" HeaderText="Issued" SortExpression="date_issued" DataFormatString="{0:d}" />
-                    <asp:BoundColumn DataField="clc_user_name" HeaderText="By" SortExpression="clc_user_name" />
+                    <asp:BoundColumn DataField="drawing_nr" HeaderText="Drawing no." SortExpression="drawing_nr" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="title" HeaderText="Title" SortExpression="title" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="latest_revision" HeaderText="Latest rev." SortExpression="latest_revision" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="description" HeaderText="Status" SortExpression="description" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="date_issued" HeaderText="Issued" SortExpression="date_issued" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
+                    <asp:BoundColumn DataField="clc_user_name" HeaderText="By" SortExpression="clc_user_name" HeaderStyle-CssClass="gridHeaderNoSort" />
                     <asp:TemplateColumn>
                         <ItemTemplate><asp:HiddenField ID="hdndrawinguserid" runat="server" Value='<%# Eval("created_by_id") %>' /><asp:Image ID="cmd_EditDrawing" runat="server" AlternateText="Open" ToolTip="Open" /></ItemTemplate>
                     </asp:TemplateColumn>
@@ -130,11 +130,11 @@
             <asp:DataGrid ID="gridRFI" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="20" AllowSorting="true">
                 <Columns>
                     <asp:BoundColumn DataField="rfi_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" />
-                    <asp:BoundColumn DataField="date_received" HeaderText="Received" SortExpression="date_received" DataFormatString="{0:d}" />
-                    <asp:BoundColumn DataField="clc_due_date" HeaderText="Due" SortExpression="clc_due_date" DataFormatString="{0:d}" />
-                    <asp:BoundColumn DataField="date_returned" HeaderText="Returned" SortExpression="date_returned" DataFormatString="{0:d}" />
-                    <asp:BoundColumn DataField="clc_user_name" HeaderText="By" SortExpression="clc_user_name" />
-                    <asp:BoundColumn DataField="description" HeaderText="Description" SortExpression="description" />
+                    <asp:BoundColumn DataField="date_received" HeaderText="Received" SortExpression="date_received" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
+                    <asp:BoundColumn DataField="clc_due_date" HeaderText="Due" SortExpression="clc_due_date" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
+                    <asp:BoundColumn DataField="date_returned" HeaderText="Returned" SortExpression="date_returned" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
+                    <asp:BoundColumn DataField="clc_user_name" HeaderText="By" SortExpression="clc_user_name" HeaderStyle-CssClass="gridHeaderNoSort" />
+                    <asp:BoundColumn DataField="description" HeaderText="Description" SortExpression="description" HeaderStyle-CssClass="gridHeaderNoSort" />
                     <asp:TemplateColumn>
                         <ItemTemplate><asp:HiddenField ID="hdnRFIuserid" runat="server" Value='<%# Eval("created_by_id") %>' /><asp:Image ID="cmd_EditRfi" runat="server" AlternateText="Open" ToolTip="Open" /></ItemTemplate>
                     </asp:TemplateColumn>

@@ -30,25 +30,25 @@
         <asp:DataGrid ID="gridDetails" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true" ShowFooter="true" OnItemDataBound="SlipTimeFooterTotals">
             <Columns>
                 <asp:BoundColumn DataField="time_expense_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" FooterStyle-CssClass="hid" />
-                <asp:BoundColumn DataField="slip_date" HeaderText="Date" SortExpression="slip_date" DataFormatString="{0:d}" />
-                <asp:BoundColumn DataField="clc_user_name" HeaderText="Employee" SortExpression="clc_user_name" />
-                <asp:BoundColumn DataField="clc_display_phasename" HeaderText="Phase" SortExpression="clc_display_phasename" />
-                <asp:BoundColumn DataField="clc_display_jobcodename" HeaderText="Job code" SortExpression="clc_display_jobcodename" />
+                <asp:BoundColumn DataField="slip_date" HeaderText="Date" SortExpression="slip_date" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
+                <asp:BoundColumn DataField="clc_user_name" HeaderText="Employee" SortExpression="clc_user_name" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundColumn DataField="clc_display_phasename" HeaderText="Phase" SortExpression="clc_display_phasename" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundColumn DataField="clc_display_jobcodename" HeaderText="Job code" SortExpression="clc_display_jobcodename" HeaderStyle-CssClass="gridHeaderNoSort" />
                 <asp:BoundColumn DataField="description" HeaderText="Description" />
-                <asp:BoundColumn DataField="hours" HeaderText="Hours" SortExpression="hours" DataFormatString="{0:0.##}" />
-                <asp:BoundColumn DataField="total" HeaderText="Total" SortExpression="total" DataFormatString="{0:0.00}" />
+                <asp:BoundColumn DataField="hours" HeaderText="Hours" SortExpression="hours" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:0.##}" />
+                <asp:BoundColumn DataField="total" HeaderText="Total" SortExpression="total" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:0.00}" />
                 <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmd_EditTime" runat="server" AlternateText="Open" /><asp:ImageButton ID="cmd_CompStatus" runat="server" AlternateText='<%# Eval("Completion_Image") %>' OnClientClick="return false;" /></ItemTemplate></asp:TemplateColumn>
             </Columns>
         </asp:DataGrid>
         <asp:DataGrid ID="gridExpense" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true" ShowFooter="true" OnItemDataBound="SlipExpenseFooterTotals">
             <Columns>
                 <asp:BoundColumn DataField="time_expense_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" FooterStyle-CssClass="hid" />
-                <asp:BoundColumn DataField="slip_date" HeaderText="Date" SortExpression="slip_date" DataFormatString="{0:d}" />
-                <asp:BoundColumn DataField="name" HeaderText="Expense" SortExpression="name" />
-                <asp:BoundColumn DataField="clc_display_phasename" HeaderText="Phase" SortExpression="clc_display_phasename" />
+                <asp:BoundColumn DataField="slip_date" HeaderText="Date" SortExpression="slip_date" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
+                <asp:BoundColumn DataField="name" HeaderText="Expense" SortExpression="name" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundColumn DataField="clc_display_phasename" HeaderText="Phase" SortExpression="clc_display_phasename" HeaderStyle-CssClass="gridHeaderNoSort" />
                 <asp:BoundColumn DataField="description" HeaderText="Description" />
                 <asp:BoundColumn DataField="hours" HeaderText="Units" DataFormatString="{0:0.##}" />
-                <asp:BoundColumn DataField="total" HeaderText="Total" SortExpression="total" DataFormatString="{0:0.00}" />
+                <asp:BoundColumn DataField="total" HeaderText="Total" SortExpression="total" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:0.00}" />
                 <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmd_EditExpense" runat="server" AlternateText="Open" /><asp:ImageButton ID="cmd_CompStatus" runat="server" AlternateText='<%# Eval("Completion_Image") %>' OnClientClick="return false;" /></ItemTemplate></asp:TemplateColumn>
             </Columns>
         </asp:DataGrid>

@@ -89,20 +89,20 @@
         </div>
         <asp:GridView ID="gridTimeExpense" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true" PagerSettings-Visible="false">
             <Columns>
-                <asp:BoundField DataField="clc_display_receipt_attached" HeaderText="Receipt" SortExpression="clc_display_receipt_attached" />
+                <asp:BoundField DataField="clc_display_receipt_attached" HeaderText="Receipt" SortExpression="clc_display_receipt_attached" HeaderStyle-CssClass="gridHeaderNoSort" />
                 <asp:TemplateField><ItemTemplate><asp:Image ID="ImgAttach" runat="server" AlternateText="receipt" /></ItemTemplate></asp:TemplateField>
-                <asp:BoundField DataField="slip_date" HeaderText="Date" SortExpression="slip_date" DataFormatString="{0:d}" />
-                <asp:BoundField DataField="initials" HeaderText="Employee" SortExpression="initials" />
-                <asp:BoundField DataField="project_number" HeaderText="Project #" SortExpression="project_number" />
-                <asp:BoundField DataField="project_name" HeaderText="Project" SortExpression="project_name" />
-                <asp:BoundField DataField="phase_name" HeaderText="Phase" SortExpression="phase_name" />
-                <asp:BoundField DataField="job_code_name" HeaderText="Job code" SortExpression="job_code_name" />
-                <asp:BoundField DataField="description" HeaderText="Description" SortExpression="description" />
-                <asp:BoundField DataField="hours" HeaderText="Hours/Qty" SortExpression="hours" />
-                <asp:BoundField DataField="bill_rate" HeaderText="Rate" SortExpression="bill_rate" />
-                <asp:BoundField DataField="total" HeaderText="Total" SortExpression="total" DataFormatString="{0:0.00}" />
-                <asp:BoundField DataField="charge_status_id" HeaderText="Charge" SortExpression="charge_status_id" />
-                <asp:TemplateField HeaderText="Status" SortExpression="completion_image">
+                <asp:BoundField DataField="slip_date" HeaderText="Date" SortExpression="slip_date" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:d}" />
+                <asp:BoundField DataField="initials" HeaderText="Employee" SortExpression="initials" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundField DataField="project_number" HeaderText="Project #" SortExpression="project_number" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundField DataField="project_name" HeaderText="Project" SortExpression="project_name" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundField DataField="phase_name" HeaderText="Phase" SortExpression="phase_name" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundField DataField="job_code_name" HeaderText="Job code" SortExpression="job_code_name" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundField DataField="description" HeaderText="Description" SortExpression="description" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundField DataField="hours" HeaderText="Hours/Qty" SortExpression="hours" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundField DataField="bill_rate" HeaderText="Rate" SortExpression="bill_rate" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:BoundField DataField="total" HeaderText="Total" SortExpression="total" HeaderStyle-CssClass="gridHeaderNoSort" DataFormatString="{0:0.00}" />
+                <asp:BoundField DataField="charge_status_id" HeaderText="Charge" SortExpression="charge_status_id" HeaderStyle-CssClass="gridHeaderNoSort" />
+                <asp:TemplateField HeaderText="Status" SortExpression="completion_image" HeaderStyle-CssClass="gridHeaderNoSort">
                     <ItemTemplate><img src='<%# Eval("completion_image").ToString().Replace("media:///", "../AO_Images/") %>' alt='<%# System.IO.Path.GetFileNameWithoutExtension(Eval("completion_image").ToString()).Replace("slip_", "") %>' /></ItemTemplate>
                 </asp:TemplateField>
                 <asp:TemplateField>
