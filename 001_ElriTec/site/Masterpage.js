@@ -1504,6 +1504,8 @@ function fp_NewDocFolderOk() {
 }
 function fp_NewDocCreate() {
     if (fp_Val('txt_title').replace(/\s/g, '') == '' && fp_Val('hdnDocType') != 'AttachTab') { alert('Please enter a title.'); return false; }
+    // opened from a contact (not Page=Project): the page makes the document in the contact's folder (CreateContactDoc)
+    if (fp_Val('hdnDocType') != 'AttachTab' && !/[?&]Page=Project(&|$)/i.test(location.search)) { fp_SetVal('hdnCallFrom', 'Contact Document'); __doPostBack('CreateContactDoc', ''); return false; }
     return true;
 }
 // A search form opened from the report center ("Search...") reports how many records it found to the report

@@ -219,6 +219,7 @@ Public Class UsersDashBoardsDefault
     Private Sub btnDelete_Click(sender As Object, e As EventArgs) Handles btnDelete.Click
         Dim lHome As New home
         lHome.Delete_home(Guid.Parse(gridExisting.SelectedItem.Cells(0).Text))
+        Call New home_elements().Delete_home_elements_by_home_id(Guid.Parse(gridExisting.SelectedItem.Cells(0).Text))
         fp_fillDefaultDropDownNExistingGrid()
         fp_Refresh()
     End Sub

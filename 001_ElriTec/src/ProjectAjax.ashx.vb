@@ -17,7 +17,7 @@ Public Class ProjectAjax
         If context.Request.QueryString("LaungFunction") = "CheckDocIsAvailable" Then
             Dim strFileName As String = ""
             Dim strFileLocation As String = context.Request.QueryString("FileLocation")
-            If System.IO.File.Exists(strFileLocation) = False Then
+            If System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(strFileLocation)) = False Then
                 context.Response.Write("false")
             Else
                 context.Response.Write("true")

@@ -482,6 +482,7 @@ Partial Public Class ProjectGeneral
                 objEventsAttendee.Event_id_Attendee = eventId
                 objEventsAttendee.ol_client_id_Attendee = 1
                 objEventsAttendee.clc_user_name_Attendee = dt.Rows(0)("contact_name").ToString
+                objEventsAttendee.contact_id_Attendee = dt.Rows(0)("contact_id").ToString
                 objEventsAttendee.user_id_Attendee = Session("gs_user_id")
                 objEventsAttendee.Insert_AssignProjectContactstoAsAttendee("")
             End If

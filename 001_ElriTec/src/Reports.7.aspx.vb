@@ -312,7 +312,7 @@ Partial Public Class Reports
 
             Case ("Profitability - Accrued"), ("Profitability - Accrued With Expenses"), ("Profitability - Cash"), ("Profitability - Cash With Expenses"), ("Employee Performance"), ("WIP Reconciliation")
 
-                If Me.ViewState("CustomReportSelected") = True AndAlso rd.HasRows And rd("mreports_param11").ToString().Contains("|") Then
+                If Me.ViewState("CustomReportSelected") = True AndAlso rd.HasRows AndAlso rd("mreports_param11").ToString().Contains("|") Then
                     drsstart_date_ft.FromDate = rd("mreports_param11").ToString().Split("|")(0)
                     drsstart_date_ft.ToDate = rd("mreports_param11").ToString().Split("|")(1)
                 End If

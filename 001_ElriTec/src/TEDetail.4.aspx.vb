@@ -587,7 +587,7 @@ Partial Public Class TEDetail
             If String.IsNullOrEmpty(receiptName) Then
                 Exit Sub
             End If
-            Dim _ProjectFolderPath As String = Document.gf_GetProjectDocPath(project_id)
+            Dim _ProjectFolderPath As String = TimeLockRegLic.ff_LocalPath(Document.gf_GetProjectDocPath(project_id))
 
             Dim _IsReceiptFolder As Boolean
 
@@ -615,7 +615,7 @@ Partial Public Class TEDetail
 
             lf_DeleteRecipt(obj.project_id.ToString(), lnkrcpt.Text, _IsUpdate)
 
-            Dim DocMainPath As String = Document.get_DocumentPath(obj.project_id.ToString(), 0)
+            Dim DocMainPath As String = TimeLockRegLic.ff_LocalPath(Document.get_DocumentPath(obj.project_id.ToString(), 0))
 
 
             Dim _IsTEFolder As Boolean

@@ -360,7 +360,7 @@ Partial Public Class TEDetail
   Public Shared Function gf_GetReciptPath(filename As String, project_id As String) As String
     Try
       If String.IsNullOrEmpty(filename) OrElse String.IsNullOrEmpty(project_id) Then Return String.Empty
-      Dim _DocumentFolder As String = Document.DocumentPath(project_id, 0)
+      Dim _DocumentFolder As String = TimeLockRegLic.ff_LocalPath(Document.DocumentPath(project_id, 0))
       If _DocumentFolder.EndsWith("/") = True Or _DocumentFolder.EndsWith("\") = True Then
         _DocumentFolder += "Expense_Receipts"
       Else

@@ -179,7 +179,8 @@ Public Class AOOService
 
     ''' <summary>
     ''' A request context with a session holding the open company connection and the settings
-    ''' file, as gp_LoadApplicationSettings and gp_cnGlobal leave them before the login runs.
+    ''' file, as gp_LoadApplicationSettings and gp_cnGlobal leave them before the login runs, and the
+    ''' contact details that the login page (Default.aspx) sets for the licence messages.
     ''' </summary>
     Private Function lf_LoginContext(ByVal pCn As SqlClient.SqlConnection) As HttpContext
         Dim lo_Context As New HttpContext(New HttpRequest("", "http://127.0.0.1/AOOService.svc/ValidateUser", ""), New HttpResponse(IO.TextWriter.Null))
@@ -195,6 +196,8 @@ Public Class AOOService
             .Item("gs_SettingPath") = ls_Ini
             .Item("gs_ConnectString") = pCn.ConnectionString
             .Item("cnGlobal") = pCn
+            .Item("PhoneNo") = "(555) 010-0199"
+            .Item("Email") = "sales@vendor.example"
         End With
         Return lo_Context
     End Function

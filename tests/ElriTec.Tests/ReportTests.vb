@@ -202,4 +202,14 @@ Public Class ReportTests
         Assert.DoesNotContain("Library Renovation", ls_Text)
     End Sub
 
+    ' The report center sorts the list reports by its own keys: "Client" of the project list is CONLAST, CONFIRST,
+    ' PROJNO, "Company Name" of the contact list Company, CONLAST, CONFIRST, TABNO.
+    <Fact>
+    Public Sub PrintReport_ListReports_SortByTheReportCentersKeys()
+        fp_Session(CompanyDatabase.AdminID)
+
+        Assert.Equal("", report.PrintReport("Project List", 0, Nothing, Nothing, Nothing, Nothing, False, "", "CONLAST, CONFIRST, PROJNO"))
+        Assert.Equal("", report.PrintReport("Contact List", 0, Nothing, Nothing, Nothing, Nothing, False, "", "Company, CONLAST, CONFIRST, TABNO"))
+    End Sub
+
 End Class

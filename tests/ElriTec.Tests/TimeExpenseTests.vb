@@ -148,6 +148,24 @@ Public Class TimeExpenseTests
         Assert.Equal("Bob Builder", ldt.Rows(0)("clc_user_name").ToString)
     End Sub
 
+    <Fact>
+    Public Sub ExpenseReceipt_FoundInTheProjectFolder_AsTheAdminPagesStoreIt()
+        ' The admin pages keep the document root with "\"; the receipt lies in <root>\Storage\Project Docs\<folder>\Expense_Receipts.
+        Dim ls_Root As String = IO.Path.Combine(IO.Path.GetTempPath(), "ElriTecReceipts_" & Guid.NewGuid.ToString("N"))
+        Dim ls_Folder As String = IO.Path.Combine(ls_Root, "Storage", "Project Docs", "R-1", "Expense_Receipts")
+        IO.Directory.CreateDirectory(ls_Folder)
+        IO.File.WriteAllText(IO.Path.Combine(ls_Folder, "hotel.pdf"), "receipt")
+        Try
+            gf_ExecuteQuery(f_Db.Connection, "UPDATE preferences SET doc_link_path_win = '" & ls_Root.Replace("/", "\") & "';")
+            gf_ExecuteQuery(f_Db.Connection, "UPDATE project SET folder = 'R-1' WHERE project_id = '" & TimeExpenseDatabase.Project & "';")
+
+            Assert.Equal(ls_Folder & "/hotel.pdf", TEDetail.gf_GetReciptPath("hotel.pdf", TimeExpenseDatabase.Project))
+            Assert.True(String.IsNullOrEmpty(TEDetail.gf_GetReciptPath("missing.pdf", TimeExpenseDatabase.Project)))
+        Finally
+            IO.Directory.Delete(ls_Root, True)
+        End Try
+    End Sub
+
 End Class
 
 ' The company file of CompanyDatabase with two employees on one project that asks for slip

@@ -4,12 +4,15 @@
 ' boxes the user changed, after Page_Load. Pages whose check handlers set Checked themselves (the
 ' project's phase/job-code trees) would recurse without end. This TreeView keeps the events of the
 ' posted check boxes and raises them where the .NET Framework does; others are not raised.
+' Mono's TreeNode.Selected setter likewise raises SelectedNodeChanged when page code selects a node; the
+' .NET Framework raises it only for the node the user selected (the tree's post-back event).
 Namespace ElriTecHost
 
     Public Class TreeView
         Inherits System.Web.UI.WebControls.TreeView
 
         Private f_LoadingPostData As Boolean
+        Private f_RaisingPostBack As Boolean
         Private ReadOnly f_Changed As New System.Collections.Generic.List(Of System.Web.UI.WebControls.TreeNode)
 
         Protected Overrides Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As System.Collections.Specialized.NameValueCollection) As Boolean
@@ -32,6 +35,19 @@ Namespace ElriTecHost
             For Each lo_Node In la_Nodes
                 MyBase.OnTreeNodeCheckChanged(New System.Web.UI.WebControls.TreeNodeEventArgs(lo_Node))
             Next
+        End Sub
+
+        Protected Overrides Sub RaisePostBackEvent(ByVal eventArgument As String)
+            f_RaisingPostBack = True
+            Try
+                MyBase.RaisePostBackEvent(eventArgument)
+            Finally
+                f_RaisingPostBack = False
+            End Try
+        End Sub
+
+        Protected Overrides Sub OnSelectedNodeChanged(ByVal e As System.EventArgs)
+            If f_RaisingPostBack Then MyBase.OnSelectedNodeChanged(e)
         End Sub
 
     End Class

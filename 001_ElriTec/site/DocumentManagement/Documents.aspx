@@ -20,7 +20,7 @@
             <a href="#" onclick="return fp_NewDocTab('AttachTab');">Attach a file</a>
         </div>
         <div id="panelquickdocs" runat="server"><asp:TreeView ID="tv_quickdocs" runat="server" ShowLines="true" PopulateNodesFromClient="false" /></div>
-        <div id="panelalldocs" runat="server" style="display: none;"><asp:TreeView ID="tv" runat="server" ShowLines="true" PopulateNodesFromClient="false" /></div>
+        <div id="panelalldocs" runat="server" style="display: none;"><host:TreeView ID="tv" runat="server" ShowLines="true" PopulateNodesFromClient="false" /></div>
         <asp:Panel ID="panelattach" runat="server" style="display: none;">
             <asp:Panel ID="pnl_selectfolder" runat="server">
                 <asp:RadioButtonList ID="rb_attachfolders" runat="server" RepeatDirection="Horizontal">

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Project_Documents.aspx.vb" Inherits="ElriTec.Project_Documents" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Documents tab of a project (Session("pid")): the project's folder tree on disk, the documents of the chosen
      folder, new folders, template folders, move, delete/unlink. The dialogs post back under the event names
      Page_Load reads (All, One, Link, Both, OpenDoc, MoveDoc, MoveFolder, fp_deleteRedDocs). --%>
@@ -11,6 +12,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <div>
             <asp:LinkButton ID="cmdAddRoot" runat="server" Text="New folder" OnClientClick="return fp_DocFolderDialog('cmdAddRoot');" />
             <asp:LinkButton ID="cmdAddChild" runat="server" Text="New sub-folder" OnClientClick="return fp_DocFolderDialog('cmdAddChild');" />
