@@ -83,8 +83,8 @@ Public Class Contact_Miscellaneous
                         Exit Sub
                     Else
                         ' The folder is created on the first upload.
-                        If System.IO.Directory.Exists(Server.MapPath("~\AOPhotos\ContactMisc")) = False Then
-                            System.IO.Directory.CreateDirectory(Server.MapPath("~\AOPhotos\ContactMisc"))
+                        If System.IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ContactMisc"))) = False Then
+                            System.IO.Directory.CreateDirectory(TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ContactMisc")))
                         End If
                     End If
                 End If
@@ -94,7 +94,7 @@ Public Class Contact_Miscellaneous
                 ' The file is named after the contact id plus the extension. A new upload with the
                 ' same extension overwrites the old file.
                 path = Server.MapPath("~\AOPhotos\ContactMisc\" & Session("ContactId") & extension)
-                Me.fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ContactMisc\" & Session("ContactId") & extension))
+                Me.fileUploaddocument.SaveAs(TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ContactMisc\" & Session("ContactId") & extension)))
                 LogoPic.ImageUrl = "..\AOPhotos\ContactMisc\" & Session("ContactId") & extension
                 ' fp_SaveMiscellaneousDetails writes this file name to misc_image only because the
                 ' value is non-empty.
@@ -105,7 +105,7 @@ Public Class Contact_Miscellaneous
                 ' The ViewState key is set only by bnnSave_Click. Without it this line throws and
                 ' the Catch ends the upload with nothing saved.
                 path = Server.MapPath("~\AOPhotos\ContactMisc\" & Me.ViewState("contacts_misc_id").ToString() & extension)
-                Me.fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ContactMisc\" & Me.ViewState("contacts_misc_id").ToString() & extension))
+                Me.fileUploaddocument.SaveAs(TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ContactMisc\" & Me.ViewState("contacts_misc_id").ToString() & extension)))
                 hdn_imgpath.Value = Me.ViewState("contacts_misc_id").ToString() & extension
                 Dim contacts_misc_id As Guid = Me.ViewState("contacts_misc_id")
                 Dim updatedata As New ContactMiscellaneousDetails(contacts_misc_id)
@@ -120,7 +120,7 @@ Public Class Contact_Miscellaneous
                 Dim strId As String = gridContactMiscellaneous.Rows(rowidx).Cells(0).Text.ToString()
                 Dim path As String
                 path = Server.MapPath("~\AOPhotos\ContactMisc\" & strId & extension)
-                Me.fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ContactMisc\" & strId & extension))
+                Me.fileUploaddocument.SaveAs(TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ContactMisc\" & strId & extension)))
                 hdn_imgpath.Value = strId.ToString() & extension
                 Dim contacts_misc_id As Guid = Guid.Parse(strId)
                 Dim updatedata As New ContactMiscellaneousDetails(contacts_misc_id)
@@ -398,7 +398,7 @@ Public Class Contact_Miscellaneous
         Try
             Dim CurrentLogoContact2014 As New Contact(Guid.Parse(Session("ContactId")))
             Dim FileName As String = LogoPic.ImageUrl
-            Dim fileInfo1 = New FileInfo(Server.MapPath(FileName))
+            Dim fileInfo1 = New FileInfo(TimeLockRegLic.ff_LocalPath(Server.MapPath(FileName)))
             ' Only files that resolve inside the ContactMisc folder are deleted, and only then is
             ' the record cleared.
             If fileInfo1.Exists AndAlso IsInContactMiscFolder(fileInfo1.FullName) Then
@@ -422,7 +422,7 @@ Public Class Contact_Miscellaneous
         Try
             Dim updatedata As New ContactMiscellaneousDetails(Guid.Parse(contact_misc_id))
             Dim FileName As String = CType(gridContactMiscellaneous.Rows(rowIndex).FindControl("LogoPicLineItem"), Image).ImageUrl
-            Dim fileInfo = New FileInfo(Server.MapPath(FileName))
+            Dim fileInfo = New FileInfo(TimeLockRegLic.ff_LocalPath(Server.MapPath(FileName)))
             If fileInfo.Exists AndAlso IsInContactMiscFolder(fileInfo.FullName) Then
                 fileInfo.Delete()
                 updatedata.image = System.DBNull.Value.ToString
@@ -439,7 +439,7 @@ Public Class Contact_Miscellaneous
     Private Function IsInContactMiscFolder(filePath As String) As Boolean
         ' A trailing separator is added so a sibling folder such as ContactMiscOld does not pass
         ' the prefix test.
-        Dim baseDir As String = System.IO.Path.GetFullPath(Server.MapPath("~\AOPhotos\ContactMisc")).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
+        Dim baseDir As String = System.IO.Path.GetFullPath(TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ContactMisc"))).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
         Return System.IO.Path.GetFullPath(filePath).StartsWith(baseDir, StringComparison.OrdinalIgnoreCase)
     End Function
 

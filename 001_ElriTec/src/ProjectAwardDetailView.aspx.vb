@@ -343,7 +343,7 @@ Partial Public Class ProjectAwardDetailView
             Dim strAwardId As String = AwardId.ToString()
 
             Document.gf_Create_Directory(Server.MapPath("~\AOPhotos\ProjectAwards"))
-            Dim destPath As String = Server.MapPath("~\AOPhotos\ProjectAwards\" & strAwardId & strExt)
+            Dim destPath As String = TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ProjectAwards\" & strAwardId & strExt))
             If File.Exists(destPath) = True Then File.Delete(destPath)
             fileUploaddocument.SaveAs(destPath)
 
@@ -367,7 +367,7 @@ Partial Public Class ProjectAwardDetailView
             Dim AwardInfo As New project_award
             Dim strImageFileName As String = ImgAward.ImageUrl
 
-            Dim fi As New System.IO.FileInfo(Server.MapPath(strImageFileName))
+            Dim fi As New System.IO.FileInfo(TimeLockRegLic.ff_LocalPath(Server.MapPath(strImageFileName)))
 
             ' Check if file exists
             If fi.Exists Then

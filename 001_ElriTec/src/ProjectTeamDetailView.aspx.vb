@@ -179,11 +179,11 @@ Partial Public Class ProjectTeamDetailView
                 ' The file is named "<member id><ext>". An older file with the same name is
                 ' deleted first so SaveAs replaces it. A file with a different extension is left
                 ' in place.
-                newFileName = Server.MapPath("~\AOPhotos\ProjectTeam\" + hdn_MemberId.Value + ext)
+                newFileName = TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ProjectTeam\" + hdn_MemberId.Value + ext))
                 If (System.IO.File.Exists(newFileName)) Then
                     System.IO.File.Delete(newFileName)
                 End If
-                fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ProjectTeam\" + hdn_MemberId.Value + ext))
+                fileUploaddocument.SaveAs(TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ProjectTeam\" + hdn_MemberId.Value + ext)))
                 hdn_imgpath.Value = ("..\AOPhotos\ProjectTeam\" + hdn_MemberId.Value + ext)
                 ImgMember.ImageUrl = hdn_imgpath.Value
 
@@ -249,7 +249,7 @@ Partial Public Class ProjectTeamDetailView
             End If
 
             tempfilepth = hdn_imgpath.Value
-            delfile = New System.IO.FileInfo(Server.MapPath(tempfilepth))
+            delfile = New System.IO.FileInfo(TimeLockRegLic.ff_LocalPath(Server.MapPath(tempfilepth)))
             ' Only files under the project-team photo folder are deleted. The stored path is
             ' cleared only when a file was deleted.
             If delfile.Exists AndAlso fp_IsInPhotoFolder(delfile.FullName) Then
@@ -276,8 +276,8 @@ Partial Public Class ProjectTeamDetailView
     ''' </summary>
     Private Function fp_IsInPhotoFolder(ByVal fullPath As String) As Boolean
         Dim target As String = System.IO.Path.GetFullPath(fullPath)
-        For Each baseFolder As String In New String() {Server.MapPath("~\AOPhotos\ProjectTeam"), Server.MapPath("..\AOPhotos\ProjectTeam")}
-            Dim root As String = System.IO.Path.GetFullPath(baseFolder).TrimEnd("\"c) & "\"
+        For Each baseFolder As String In New String() {TimeLockRegLic.ff_LocalPath(Server.MapPath("~\AOPhotos\ProjectTeam")), TimeLockRegLic.ff_LocalPath(Server.MapPath("..\AOPhotos\ProjectTeam"))}
+            Dim root As String = System.IO.Path.GetFullPath(baseFolder).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
             If target.StartsWith(root, StringComparison.OrdinalIgnoreCase) Then
                 Return True
             End If
@@ -316,7 +316,7 @@ Partial Public Class ProjectTeamDetailView
                 Dim delfile As System.IO.FileInfo
                 Dim fexists As Boolean = False
                 mimagepath = fp_GetImagePth()
-                delfile = New System.IO.FileInfo(Server.MapPath(mimagepath))
+                delfile = New System.IO.FileInfo(TimeLockRegLic.ff_LocalPath(Server.MapPath(mimagepath)))
                 If delfile.Exists Then
                     fexists = True
                 End If

@@ -310,7 +310,8 @@ Public Class AOOService
 
     ''' <summary>
     ''' Saves one slip: updates the employee's slip pID when there is one, else adds it (with pID
-    ''' when that is an id, so a client may choose it). pValues are the columns and values to write.
+    ''' when that is an id, so a client may choose it), chargeable (charge status 1) as a new slip of the
+    ''' slip page is. pValues are the columns and values to write.
     ''' </summary>
     Private Function lf_SaveSlip(ByVal pToken As AOOToken, ByVal pUserID As Guid, ByVal pID As String, ByVal pValues As Dictionary(Of String, Object)) As ReturnStatus
         Dim lo_ID As Guid
@@ -329,6 +330,7 @@ Public Class AOOService
             pValues("create_date") = Date.Now
             pValues("created_by_id") = pToken.UserID
             pValues("flag_approved") = 0
+            pValues("charge_status_id") = 1
         End If
         For Each lo_Pair In pValues
             lo_Sql.AddParameter("@" & lo_Pair.Key, lf_SqlType(lo_Pair.Value), lo_Pair.Value)
@@ -515,7 +517,7 @@ Public Class AOOService
     ''' <summary>The application's version as the login page shows it (file version, else the settings' AppVer), as text.</summary>
     Public Function GetVersion() As IO.Stream Implements IAOOService.GetVersion
         Dim ls_Version As String = FileVersionInfo.GetVersionInfo(GetType(SQLNative).Assembly.Location).FileVersion
-        If ls_Version Is Nothing OrElse ls_Version = "" OrElse ls_Version = "0.0.0.0" Then ls_Version = ff_GetSettings("APPSETTINGS", "AppVer", gf_SettingPath())
+        If String.IsNullOrEmpty(ls_Version) Then ls_Version = GetType(SQLNative).Assembly.GetName().Version.ToString
         WebOperationContext.Current.OutgoingResponse.ContentType = "text/plain; charset=utf-8"
         Return New IO.MemoryStream(Encoding.UTF8.GetBytes(ls_Version))
     End Function

@@ -30,6 +30,9 @@ Public Class RemoteEntryTests
         Assert.Equal({"Drawings", "Site visit"}, lo_Read.Select(Function(t) t.Description).ToArray)
         Assert.Equal(6.5, lo_Read.Sum(Function(t) t.Hours))
         Assert.Equal("Library", lo_Read(0).ProjectName)
+        ' chargeable, as a new slip of the slip page is: the quick view and billing count them
+        lo_Sql.AddParameter("@id", SqlDbType.UniqueIdentifier, New Guid(ls_Project))
+        Assert.Equal("2", lo_Sql.ExecuteScalar("SELECT COUNT(*) FROM time_expense WHERE project_id = @id AND charge_status_id = 1;"))
 
         Dim lo_Refused = Assert.Throws(Of AOEOWebService.AOOServiceException)(Function() f_Service.GetTimeEntry(Guid.NewGuid.ToString, "", ""))
         Assert.Equal(Net.HttpStatusCode.Unauthorized, lo_Refused.StatusCode)
