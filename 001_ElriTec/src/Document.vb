@@ -298,7 +298,7 @@ Public Class Document
 
     ''' <summary>
     ''' Records a file (pType "File") or folder saved into the current project's folders: a document
-    ''' row under the folder pFolderPath's document, linked to Session("pid").
+    ''' row under the folder pFolderPath's document (a file's folder gets its row when it has none), linked to Session("pid").
     ''' </summary>
     Public Shared Function gf_SaveDocument(ByVal pPage As System.Web.UI.Page, ByVal pFileName As String, ByVal pFilePath As String, ByVal pFolderPath As String, ByVal pType As String) As Guid
         Dim lsSession As System.Web.SessionState.HttpSessionState = pPage.Session
@@ -317,20 +317,25 @@ Public Class Document
             .ol_client_id = 1
             .title = pFileName
             .file_name = pFileName
-            .file_unc_path = pFilePath.Replace("/", "\")
+            .file_unc_path = lf_UncPath(pFilePath)
             .doc_path = .file_unc_path
             .document_status = "Active"
             .clc_project_id = lsProjectId
             .clc_project_number = Convert.ToString(lsSession("pnum"))
             .clc_project_name = Convert.ToString(lsSession("pname"))
             Dim lsParentId As Guid
-            If Guid.TryParse(gf_GetIdFromPath(pFolderPath.Replace("/", "\").TrimEnd("\"c), lsProjectId.ToString), lsParentId) Then .parent_id = lsParentId
+            Dim lsFolder As String = lf_UncPath(pFolderPath).TrimEnd("\"c)
+            If Guid.TryParse(gf_GetIdFromPath(lsFolder, lsProjectId.ToString), lsParentId) Then
+                .parent_id = lsParentId
+            ElseIf pType <> "Folder" AndAlso lsFolder.Contains("\") Then
+                ' a folder the page made on disk only (Project_Photos\<pid>): its row first, so the file has a parent
+                .parent_id = gf_SaveDocument(pPage, lsFolder.Substring(lsFolder.LastIndexOf("\"c) + 1), lsFolder, lsFolder.Substring(0, lsFolder.LastIndexOf("\"c)), "Folder")
+            End If
             Dim lsTypeId As String
             If pType = "Folder" Then
                 .is_folder = 1
                 lsTypeId = pref_document_type.gf_GetDocType(pType, True)
             Else
-                .is_folder = 0
                 .clc_file_ext = Path.GetExtension(pFileName)
                 lsTypeId = pref_document_type.gf_GetDocType(.clc_file_ext.TrimStart("."c), False)
             End If
@@ -359,6 +364,12 @@ Public Class Document
         Dim nativeSql As New SQLNative
         If pId.HasValue Then nativeSql.AddParameter("@id", SqlDbType.UniqueIdentifier, pId.Value)
         Return nativeSql.ExecuteSqlDatatable(pSQL)
+    End Function
+
+    ' "/" as "\", and no doubled "\" after a UNC path's leading "\\" (as "...\" & "/Project_Photos\" gives).
+    Private Shared Function lf_UncPath(ByVal pPath As String) As String
+        Dim lsPath As String = pPath.Replace("/", "\")
+        Return Left(lsPath, 1) & Mid(lsPath, 2).Replace("\\", "\")
     End Function
 
     Private Shared Function lf_JoinPath(ByVal pRoot As String, ByVal pSub As String) As String

@@ -65,6 +65,22 @@ Public Class DocumentTests
         Assert.Equal(ls_File, Document.getdocFileUNCPath(lo_FileId.ToString, False, ""))
     End Sub
 
+    ' Photos uploaded on the General tab (png and jpg) go into Project_Photos\<pid> as the page builds the path: the
+    ' folder gets its row, and each photo is an Image file (is_folder NULL) under it, as the photo grid selects them.
+    <Fact>
+    Public Sub UploadedPhotosAreImagesUnderThePhotoFolder()
+        Dim lo_Project As Guid = fp_Project("D-6", "Delta")
+        Dim ls_Folder As String = (Document.DocumentPath(lo_Project, 0) & "/Project_Photos\" & lo_Project.ToString).Replace("/", "\")
+        Document.gf_Create_Directory(ls_Folder)
+        Dim lo_Photo As Guid = Document.gf_SaveDocument(fp_Page(), "site.png", ls_Folder & "\site.png", ls_Folder, "File")
+        Document.gf_SaveDocument(fp_Page(), "gate.jpg", ls_Folder & "\gate.jpg", ls_Folder, "File")
+
+        Dim ls_FolderId As String = fp_Scalar("SELECT parent_id FROM document WHERE document_id = '" & lo_Photo.ToString & "'")
+        Assert.Equal("1", fp_Scalar("SELECT is_folder FROM document WHERE document_id = '" & ls_FolderId & "'"))
+        Assert.Equal(ls_FolderId.ToLower, Document.gf_GetIdFromPath(ls_Folder.Replace("\\", "\"), lo_Project.ToString).ToLower)
+        Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM document WHERE parent_id = '" & ls_FolderId & "' AND is_folder IS NULL AND clc_file_type = 'Image'"))
+    End Sub
+
     ' Unlinking a document from one contact keeps its other contact and its project.
     <Fact>
     Public Sub UnlinkFromOneContactKeepsTheOthers()

@@ -3477,7 +3477,7 @@ INSERT INTO [pref_document_type] (pref_document_type_id, ext_type, ext_pc, ext_m
     ('00000001-0000-0000-0000-000000000000', N'Word Document', N'doc', N'doc', N'', 1),
     ('00000002-0000-0000-0000-000000000000', N'Excel Workbook', N'xls', N'xls', N'', 1),
     ('00000003-0000-0000-0000-000000000000', N'PDF Document', N'pdf', N'pdf', N'', 1),
-    ('00000004-0000-0000-0000-000000000000', N'Image', N'jpg', N'jpg', N'', 1),
+    ('00000004-0000-0000-0000-000000000000', N'Image', N'jpg, jpeg, png, gif, bmp, tiff', N'jpg, jpeg, png, gif, bmp, tiff', N'', 1),
     ('00000005-0000-0000-0000-000000000000', N'Text', N'txt', N'txt', N'', 1),
     ('00000006-0000-0000-0000-000000000000', N'E-mail', N'msg', N'eml', N'', 1)
 GO
