@@ -20,41 +20,26 @@ Public Module mdlGlobalProcs
     End Sub
 
     ''' <summary>
-    ''' Gives the local Users group full control of a folder, inherited by its files and sub
-    ''' folders. Where the platform has no Windows ACLs the folder is left as it is.
+    ''' Gives the web server's accounts full control of a folder: the conversion tool's rules
+    ''' (AOConvertMain, 002), which 001 and the admin pages share. Where the platform has no
+    ''' Windows ACLs (Mono) the folder is left as it is.
     ''' </summary>
     Public Sub gp_ApplyFolderPermission(ByVal pDir As IO.DirectoryInfo)
         Try
-            If Not pDir.Exists Then Exit Sub
-            Dim lo_Sec As Global.System.Security.AccessControl.DirectorySecurity = pDir.GetAccessControl()
-            lo_Sec.AddAccessRule(New Global.System.Security.AccessControl.FileSystemAccessRule(lf_UsersSid(), Global.System.Security.AccessControl.FileSystemRights.FullControl, _
-                Global.System.Security.AccessControl.InheritanceFlags.ContainerInherit Or Global.System.Security.AccessControl.InheritanceFlags.ObjectInherit, _
-                Global.System.Security.AccessControl.PropagationFlags.None, Global.System.Security.AccessControl.AccessControlType.Allow))
-            pDir.SetAccessControl(lo_Sec)
+            AOConvert.AOConvertMain.gp_ApplyFolderPermission(pDir)
         Catch ex As Exception
         End Try
     End Sub
 
     ''' <summary>
-    ''' Same as gp_ApplyFolderPermission for a path that is either a folder or a file.
+    ''' The same for a file (AOConvertMain, 002).
     ''' </summary>
     Public Sub gp_ApplyFolderFilePermission(ByVal pPath As String)
         Try
-            If IO.Directory.Exists(pPath) Then
-                gp_ApplyFolderPermission(New IO.DirectoryInfo(pPath))
-            ElseIf IO.File.Exists(pPath) Then
-                Dim lo_File As New IO.FileInfo(pPath)
-                Dim lo_Sec As Global.System.Security.AccessControl.FileSecurity = lo_File.GetAccessControl()
-                lo_Sec.AddAccessRule(New Global.System.Security.AccessControl.FileSystemAccessRule(lf_UsersSid(), Global.System.Security.AccessControl.FileSystemRights.FullControl, Global.System.Security.AccessControl.AccessControlType.Allow))
-                lo_File.SetAccessControl(lo_Sec)
-            End If
+            AOConvert.AOConvertMain.gp_ApplyFolderFilePermission(pPath)
         Catch ex As Exception
         End Try
     End Sub
-
-    Private Function lf_UsersSid() As Global.System.Security.Principal.SecurityIdentifier
-        Return New Global.System.Security.Principal.SecurityIdentifier(Global.System.Security.Principal.WellKnownSidType.BuiltinUsersSid, Nothing)
-    End Function
 
     ''' <summary>
     ''' Appends the exception to ErrorLog.txt in the folder given by the ini's LogPath
