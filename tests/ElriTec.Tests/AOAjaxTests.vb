@@ -10,12 +10,6 @@ Public Class AOAjaxTests
 
     Public Sub New(ByVal pDb As CompanyDatabase)
         f_Db = pDb
-        ' The handler answers through JavaScriptSerializer, which reads its settings from the web
-        ' configuration of the application the request runs in: the test's folder stands in for it.
-        If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
-            AppDomain.CurrentDomain.SetData(".appVPath", "/")
-            AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
-        End If
         f_Db.NewSession(CompanyDatabase.AdminID)
         If fp_Scalar("SELECT COUNT(*) FROM project WHERE project_id = '" & fc_Project & "';") = "0" Then
             gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, status, ol_client_id) VALUES ('" & fc_Project & "', 'T-100', 'Harbor Library', 'Active', 1);")

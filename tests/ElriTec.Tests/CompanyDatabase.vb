@@ -12,6 +12,13 @@ Public Class CompanyDatabase
     Public Shared ReadOnly ScriptPath As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, _
         "..", "..", "..", "003_ElriTecAdmin", "site", "Database_SQLScripts", "AO2014_CreateTables.sql"))
 
+    ' The test's folder is the web root of every request (JavaScriptSerializer reads the web configuration
+    ' of the application the first time it is used, and Server.MapPath finds the report files there).
+    Shared Sub New()
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+    End Sub
+
     Public Sub New()
         Dim ls_Err As String = ""
         If Not NewCompanyFile(Name).gf_CreateDatabase(ls_Err) Then Throw New InvalidOperationException(ls_Err)

@@ -12,12 +12,8 @@ Public Class ReportTests
 
     Public Sub New(ByVal pDb As CompanyDatabase)
         f_Db = pDb
-        ' The test's folder is the web root: Server.MapPath("../Reports/...") from ReportCenter/ finds the report
+        ' The test's folder is the web root (CompanyDatabase): Server.MapPath("../Reports/...") from ReportCenter/ finds the report
         ' files there, and the exports go to its ReportExport folder.
-        If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
-            AppDomain.CurrentDomain.SetData(".appVPath", "/")
-            AppDomain.CurrentDomain.SetData(".appPath", f_Site)
-        End If
         Dim ls_Reports As String = IO.Path.GetFullPath(IO.Path.Combine(f_Site, "..", "..", "..", "001_ElriTec", "site", "Reports"))
         IO.Directory.CreateDirectory(IO.Path.Combine(f_Site, "Reports"))
         For Each ls_File As String In IO.Directory.GetFiles(ls_Reports, "*.rpt")
