@@ -377,7 +377,7 @@ function fp_NavigateButtons() {
     var inp = document.getElementsByTagName('input');
     for (var i = 0; i < inp.length; i++) {
         var f = inp[i].onclick;
-        if (inp[i].type == 'image' && f && /window\.location\s*=|window\.open\(/.test(inp[i].getAttribute('onclick')))
+        if (inp[i].type == 'image' && f && /window\.location\s*=/.test(inp[i].getAttribute('onclick')))
             inp[i].onclick = (function (g) { return function (e) { g.call(this, e); return false; }; })(f);
     }
 }
