@@ -169,7 +169,7 @@ Partial Public Class TransactionDetail
             If Me.Page.IsPostBack AndAlso IsNothing(Request.Form(postEventSourceID)) = False AndAlso Request.Form(postEventSourceID).Trim = "Delete" Then
                 If _transaction.gf_Delete() = -1 Then
                     'The project has some payment from retainer
-                    ClientScript.RegisterStartupScript(Me.Page.GetType, "showRetainer", "<script>lf_showDialog('amountTxt','The project has some payment from retainer. You cannot delete this retainer');</script>")
+                    ClientScript.RegisterStartupScript(Me.Page.GetType, "showRetainer", "<script>lf_showDialog($('#amountTxt'),'The project has some payment from retainer. You cannot delete this retainer');</script>")
                 Else
                     ClientScript.RegisterStartupScript(Me.Page.GetType, "close", "<script>closeMe();</script>")
                 End If

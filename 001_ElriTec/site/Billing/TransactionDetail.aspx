@@ -7,6 +7,9 @@
 <html>
 <head id="Head1" runat="server">
     <title>Transaction</title>
+    <link rel="stylesheet" type="text/css" href="../Scripts/jquery-ui/themes/base/jquery-ui.min.css" />
+    <script type="text/javascript" src="../Scripts/jquery.min.js"></script>
+    <script type="text/javascript" src="../Scripts/jquery-ui/jquery-ui.min.js"></script>
     <script type="text/javascript" src="../Masterpage.js"></script>
 </head>
 <body onload="fp_TransFrame()">

@@ -8,6 +8,9 @@
 <html>
 <head runat="server">
     <title>ElriTec - Home</title>
+    <link rel="stylesheet" type="text/css" href="../Scripts/jquery-ui/themes/base/jquery-ui.min.css" />
+    <script type="text/javascript" src="../Scripts/jquery.min.js"></script>
+    <script type="text/javascript" src="../Scripts/jquery-ui/jquery-ui.min.js"></script>
     <style type="text/css">
         .hid { display: none; }
         .widget { border: 1px solid #aaa; margin: 4px; padding: 4px; display: inline-block; vertical-align: top; min-width: 430px; }
