@@ -127,7 +127,7 @@ Public Class BillingDefaults
         If HttpContext.Current.Session("Mode") = ("HOST") Then
         Else
             sPageName = HttpContext.Current.Session("strAdminPage").ToString.Replace("frmStartupOptions.aspx", "frmOtherSettings.aspx?Mode=SavePrefInvoicePaths&DataProviderType=SQL")
-            ImgPC.Attributes.Add("onclick", "javascript:OpenCustomizedPage('" & sPageName & "&sfromPage=Preferences','frmOtherSettings','status=1,top=20,left=70,toolbar=0,width=850,height=650,scrollbars=1,resizable=1');")
+            ImgPC.Attributes.Add("onclick", "javascript:OpenCustomizedPage('" & sPageName & "&sfromPage=Preferences&SettingPath=" & Server.MapPath(Request.ApplicationPath).Replace("\", "/") & "/Setting/','frmOtherSettings','status=1,top=20,left=70,toolbar=0,width=850,height=650,scrollbars=1,resizable=1');")
         End If
     End Sub
 

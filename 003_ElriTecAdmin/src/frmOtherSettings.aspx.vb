@@ -42,7 +42,7 @@ Public Class frmOtherSettings
 
             If Request.QueryString("sfromPage") IsNot Nothing AndAlso Request.QueryString("sfromPage") = "Preferences" Then
                 psDetails = Request.QueryString("Mode")
-                If psDetails = "SavePrefDocPaths" Then
+                If psDetails = "SavePrefDocPaths" OrElse psDetails = "SavePrefInvoicePaths" Then
                     Call fp_GetSetPaths("open")
                 End If
             End If

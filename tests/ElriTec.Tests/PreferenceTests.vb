@@ -73,6 +73,56 @@ Public Class PreferenceTests
         Assert.Equal("2000|6|Monthly", fp_Scalar("SELECT invoice_number + '|' + CAST(timer_round_to_minutes AS varchar(10)) + '|' + billing_period_timespan FROM invoice_defaults WHERE invoice_defaults_id = '" & ls_ID & "';"))
     End Sub
 
+    ' A request for pPage (the worker request gives it the application's path) in pSession, as the current one.
+    Private Function fp_Request(ByVal pPage As String, ByVal pQuery As String, ByVal pSession As Web.SessionState.IHttpSessionState) As Web.HttpContext
+        Dim lo_Context As New Web.HttpContext(New Web.Hosting.SimpleWorkerRequest(pPage, pQuery, New IO.StringWriter()))
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, pSession)
+        Web.HttpContext.Current = lo_Context
+        Return lo_Context
+    End Function
+
+    ' A page of the current request as the server builds it, with the controls its code uses (Mono's Page constructor
+    ' needs a hosted application).
+    Private Function fp_Page(Of T As Web.UI.Page)(ByVal ParamArray pControls() As Web.UI.Control) As T
+        Dim lo_Page As T = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(T)), T)
+        GetType(Web.UI.Control).GetConstructor(Type.EmptyTypes).Invoke(lo_Page, Nothing)
+        GetType(Web.UI.Page).GetField("_request", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, Web.HttpContext.Current.Request)
+        For Each lo_Control As Web.UI.Control In pControls
+            GetType(T).GetProperty(lo_Control.ID, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, lo_Control)
+        Next
+        Return lo_Page
+    End Function
+
+    ' Billing > Defaults' folder button opens the admin application's path page (in that application's own session)
+    ' for the invoice path.
+    <Fact>
+    Public Sub InvoicePathButton_OpensTheAdminPathPageOnThisCompanysSettingsAndPath()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Main = fp_Request("Preference/frmbillingdefaults.aspx", "", Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+        lo_Main.Session("strAdminPage") = "http://127.0.0.1/Admin/frmStartupOptions.aspx?ReturnURL=http://127.0.0.1/Default.aspx&ReturnPath=/site"
+        Dim ls_Path As String = fp_Scalar("SELECT invoices_path_pc FROM invoice_defaults;")
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE invoice_defaults SET invoices_path_pc = '/data/invoices';")
+        Try
+            Dim lo_Button As New Web.UI.WebControls.ImageButton With {.ID = "ImgPC"}
+            GetType(BillingDefaults).GetMethod("Page_PreRender", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(fp_Page(Of BillingDefaults)(lo_Button), {Nothing, Nothing})
+            Dim ls_Url As String = Text.RegularExpressions.Regex.Match(lo_Button.Attributes("onclick"), "OpenCustomizedPage\('([^']*)'").Groups(1).Value
+
+            Dim lo_Admin = fp_Request("Admin/frmOtherSettings.aspx", ls_Url.Substring(ls_Url.IndexOf("?") + 1), New Web.SessionState.HttpSessionStateContainer("admin", _
+                New Web.SessionState.SessionStateItemCollection(), New Web.HttpStaticObjectsCollection(), 20, True, Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False))
+            lo_Admin.Session("cnGlobal") = f_Db.Connection
+            Dim lo_InvoicePath As New Web.UI.WebControls.TextBox With {.ID = "txtLegacyInvoicesLoc"}
+            Dim lo_Paths = fp_Page(Of ElriTecAdmin.frmOtherSettings)(New Web.UI.WebControls.Button With {.ID = "cmdCancel"}, New Web.UI.WebControls.Label With {.ID = "lblVersion"}, _
+                New Web.UI.WebControls.TextBox With {.ID = "txtTemplateLocation"}, New Web.UI.WebControls.TextBox With {.ID = "txtProjContactLocation"}, lo_InvoicePath, _
+                New Web.UI.WebControls.LinkButton With {.ID = "lnkHelp"}, New Web.UI.WebControls.ImageButton With {.ID = "cmdHelp"})
+            GetType(ElriTecAdmin.frmOtherSettings).GetMethod("Page_Load", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Paths, {Nothing, Nothing})
+
+            Assert.Equal(Web.HttpRuntime.AppDomainAppPath.TrimEnd("/"c) & "/Setting/AO2014Setting.ini", lo_Admin.Session("gs_SettingPath"))
+            Assert.Equal("/data/invoices", lo_InvoicePath.Text)
+        Finally
+            gf_ExecuteQuery(f_Db.Connection, "UPDATE invoice_defaults SET invoices_path_pc = '" & ls_Path & "';")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub Maintenance_RemovesOrphans_AndGivesAProjectItsBillingOptions()
         f_Db.NewSession(CompanyDatabase.AdminID)
