@@ -34,10 +34,10 @@ Public Enum RateTypes
     Custom_Rate = 2
 End Enum
 
-' invoice/project_bill.expense_markup_by, as expense_markup_use_percent: 1 percentage, 0 flat.
+' invoice/project_bill.expense_markup_by, as expense_markup_use_percent: 0 percentage (kept as a fraction), 1 flat.
 Public Enum Expense_markup_by_Options As Short
-    Flat = 0
-    Percentage = 1
+    Percentage = 0
+    Flat = 1
 End Enum
 
 ' How a change to a repeating event applies.

@@ -129,6 +129,22 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub Draft_MarksUpMarkedExpensesByTheProjectsPercent()
+        ' The options page keeps a 10 % markup as expense_markup_by 0 with 0.1; the slip's expense code is marked up.
+        fp_Execute("UPDATE project_bill SET expense_markup_by = 0, expense_markup_amount = 0.1 WHERE project_id = '" & fc_Lakeside & "';")
+        fp_Execute("UPDATE time_expense SET flag_markup = 1, flag_reimbursable = 0 WHERE time_expense_id = '0000a104-0000-0000-0000-000000000000';")
+        Dim ls_Invoice As String = fp_Generate(fc_Lakeside)
+        Try
+            Assert.Equal(8.0, CDbl(fp_Scalar("SELECT expense_markup_amount FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
+            Assert.Equal(1048.0, CDbl(fp_Scalar("SELECT invoice_amount FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
+        Finally
+            Invoice.deleteAnyInvoice(ls_Invoice, fc_Lakeside, "1", True)
+            fp_Execute("UPDATE time_expense SET flag_markup = 0, flag_reimbursable = 1 WHERE time_expense_id = '0000a104-0000-0000-0000-000000000000';")
+            fp_Execute("UPDATE project_bill SET expense_markup_amount = 0 WHERE project_id = '" & fc_Lakeside & "';")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FixedFeeDraft_BillsThePhasesCurrentAmount()
         ' The options page saves the method and the phase's current percent and amount of its budget.
         fp_Execute("UPDATE project_bill SET invoice_method = 'Stipulated Sum' WHERE project_id = '" & fc_Annex & "';")

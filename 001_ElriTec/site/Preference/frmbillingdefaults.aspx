@@ -32,7 +32,7 @@
         <asp:TextBox ID="txtExpenseMarkup" runat="server" />
         <asp:Label ID="Label6" runat="server" />
         <asp:TextBox ID="txtTimerRound" runat="server" />
-        <asp:DropDownList ID="ddExpenseMarkup" runat="server"><asp:ListItem Value="1">Percent</asp:ListItem><asp:ListItem Value="0">Amount</asp:ListItem></asp:DropDownList>
+        <asp:DropDownList ID="ddExpenseMarkup" runat="server"><asp:ListItem Value="0">Percent</asp:ListItem><asp:ListItem Value="1">Amount</asp:ListItem></asp:DropDownList>
         <asp:Label ID="Label7" runat="server" />
         <asp:TextBox ID="txtBillingEfficiency" runat="server" />
         <asp:Label ID="Label8" runat="server" />
