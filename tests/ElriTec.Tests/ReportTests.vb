@@ -61,12 +61,17 @@ Public Class ReportTests
 
     ' What Reports.btnRunReport does for a standard report: the report row's sql_query, the report file, the
     ' selection formula and parameters, in the output format asked; gives the export file's path.
-    Private Function fp_RunReport(ByVal pReportID As String, ByVal pFormat As String, ByVal pSelection As String, ByVal pNames() As String, ByVal pValues() As String) As String
+    Private Function fp_RunReport(ByVal pReportID As String, ByVal pFormat As String, ByVal pSelection As String, ByVal pNames() As String, ByVal pValues() As String, Optional ByVal pFoundSet As DataTable = Nothing) As String
         Dim lo_Row As DataRow = gf_GetDataTable2(f_Db.Connection, "SELECT name, sql_query FROM report WHERE report_id = '" & pReportID & "';").Rows(0)
         Dim lo_Data As DataSet = New SQLNative().ExecuteSqlDataSet(lo_Row("sql_query"), "ReportDS")
         Dim ls_File As String = IO.Path.Combine(f_Site, "ReportExport", lo_Row("name") & "_" & CompanyDatabase.AdminID & If(pFormat = "EXPORT", ".csv", "." & pFormat.ToLower))
         If IO.File.Exists(ls_File) Then IO.File.Delete(ls_File)
         Dim lo_Report As New report With {.ReportPath = "../Reports/" & lo_Row("name") & ".rpt", .sViewOption = pFormat, .dsViewReport = New DataView(lo_Data.Tables(0))}
+        If pFoundSet IsNot Nothing Then
+            ' "Use the records found": the found set's ids (its first column) kept in the report data's first column.
+            Dim lo_Ids As New ai With {.sColumnName = pFoundSet.Columns(0).Caption}
+            lo_Report.dsViewReport.RowFilter = lo_Data.Tables(0).Columns(0).Caption & " IN (" & String.Join(",", pFoundSet.AsEnumerable().Select(AddressOf lo_Ids.tPrimaryIDColumn)) & ")"
+        End If
         lo_Report.Load_report(pSelection, If(pNames Is Nothing, 0, pNames.Length), pNames, pValues, True, "")
         Return ls_File
     End Function
@@ -110,6 +115,18 @@ Public Class ReportTests
         Dim ls_Csv As String = IO.File.ReadAllText(ls_File)
         Assert.Contains("R-200,Harbor Bridge", ls_Csv)
         Assert.DoesNotContain("R-100", ls_Csv)
+    End Sub
+
+    ' The time card with the records found by a time search (TimeSearch's list query, the project's slips).
+    <Fact>
+    Public Sub TimeCard_FoundSetOfATimeSearch_ListsTheFoundSlipsOnly()
+        fp_Session(CompanyDatabase.AdminID)
+        Dim lo_Found As DataTable = gf_GetDataTable2(f_Db.Connection, TEList.gs_SQL & "time_expense" & TEList.gs_JoinSQL & " WHERE time_expense.project_id = '" & fc_Project1 & "'")
+
+        Dim ls_Text As String = IO.File.ReadAllText(fp_RunReport("00000095-0000-0000-0000-000000000000", "RTF", "", Nothing, Nothing, lo_Found))
+
+        Assert.Contains("Site survey", ls_Text)
+        Assert.DoesNotContain("Load calculations", ls_Text)
     End Sub
 
     ' The collection report as of today with "Show Outstanding Only": the paid invoice is left out; to PDF.
