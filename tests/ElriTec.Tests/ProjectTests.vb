@@ -88,6 +88,8 @@ Public Class ProjectTests
         ' The company's invoice defaults give the project its billing options (the interest terms are a
         ' value list choice the company file leaves empty).
         Assert.Equal("Hourly Rate", fp_Scalar("SELECT invoice_method FROM project_bill WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
+        ' and the company's invoice template, without which Generate invoices makes no draft.
+        Assert.Equal("00000001-0000-0000-0000-000000000000", fp_Scalar("SELECT invoice_report FROM project_bill WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
     End Sub
 
     <Fact>

@@ -3485,6 +3485,9 @@ GO
 INSERT INTO [pref_document_template] (pref_document_template_id, file_title, file_name, is_invoice, is_system_folder, ol_client_id) VALUES
     ('00000001-0000-0000-0000-000000000000', N'Standard Invoice', N'Invoice', 1, 0, 1)
 GO
+-- the company's default invoice template (Billing > Defaults), which a new project's billing options copy
+UPDATE [invoice_defaults] SET invoice_report = '00000001-0000-0000-0000-000000000000' WHERE ol_client_id = 1
+GO
 INSERT INTO [pref_communication_types] (communication_type_id, description, system_type_id, is_system_type, addflag, sort_order, shuffle, item_image, ol_client_id) VALUES
     ('00000001-0000-0000-0000-000000000000', N'Phone', 1, 1, 1, 1, 0, 0, 1),
     ('00000002-0000-0000-0000-000000000000', N'Mobile', 6, 1, 1, 2, 0, 0, 1),
