@@ -7,6 +7,7 @@ Public Class ReportTests
     Private Const fc_Project1 As String = "0000e100-0000-0000-0000-000000000001"
     Private Const fc_Project2 As String = "0000e100-0000-0000-0000-000000000002"
     Private Const fc_Bea As String = "0000e200-0000-0000-0000-000000000001"
+    Private Const fc_Client As String = "0000e600-0000-0000-0000-000000000001"
     Private ReadOnly f_Db As CompanyDatabase
     Private ReadOnly f_Site As String = AppDomain.CurrentDomain.BaseDirectory
 
@@ -27,6 +28,10 @@ Public Class ReportTests
                             "('0000e300-0000-0000-0000-000000000001', '" & fc_Project1 & "', 'INV-1001', '2026-10-05', 1500, 1500, 0, 1), " & _
                             "('0000e300-0000-0000-0000-000000000002', '" & fc_Project1 & "', 'INV-1002', '2026-11-05', 2400, 400, 2000, 1), " & _
                             "('0000e300-0000-0000-0000-000000000003', '" & fc_Project2 & "', 'INV-2001', '2026-11-20', 980.5, 0, 980.5, 1);")
+            ' A finalized invoice of a client, kept as InvoiceDAL keeps it: the client's contact_id, no clc_contact_name.
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO contact (contact_id, contact_name, company_name, ol_client_id) VALUES ('" & fc_Client & "', 'Harbor Holdings', 'Harbor Holdings', 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO invoice (invoice_id, project_id, contact_id, invoice_number, invoice_date, invoice_amount, invoice_paid, invoice_remaining, flag_finalized, ol_client_id) VALUES " & _
+                            "('0000e300-0000-0000-0000-000000000004', '" & fc_Project1 & "', '" & fc_Client & "', 'INV-3001', '2026-12-01', 700, 0, 700, 1, 1);")
             gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, slip_date, hours, total, slip_type_id, description, ol_client_id) VALUES " & _
                             "('0000e400-0000-0000-0000-000000000001', '" & fc_Project1 & "', '2026-12-01', 6.5, 650, 1, 'Site survey', 1), " & _
                             "('0000e400-0000-0000-0000-000000000002', '" & fc_Project2 & "', '2026-12-03', 3, 300, 1, 'Load calculations', 1);")
@@ -213,6 +218,20 @@ Public Class ReportTests
         Dim ls_Text As String = IO.File.ReadAllText(ls_File)
         Assert.Contains("Harbor Bridge", ls_Text)
         Assert.DoesNotContain("Library Renovation", ls_Text)
+    End Sub
+
+    ' Project_Invoices' "Print client statement": each invoice's client is its contact, as the invoice keeps it.
+    <Fact>
+    Public Sub PrintReport_InvoiceStatementByClient_NamesTheInvoicesClient()
+        Dim lo_Session = fp_Session(CompanyDatabase.AdminID)
+
+        Assert.Equal("", report.PrintReport("Invoice Statement by Client", 0, Nothing, Nothing, Nothing, Nothing, False, "CONID  = '" & fc_Client & "'", ""))
+
+        Dim ls_File As String = IO.Path.Combine(f_Site, "Invoice Statement by Client_print.rtf")
+        CType(lo_Session("ReportDocument_Invoice Statement by Client"), CrystalDecisions.CrystalReports.Engine.ReportDocument).ExportToDisk(CrystalDecisions.Shared.ExportFormatType.RichText, ls_File)
+        Dim ls_Text As String = IO.File.ReadAllText(ls_File)
+        Assert.Contains("INV-3001", ls_Text)
+        Assert.Contains("Harbor Holdings", ls_Text)
     End Sub
 
     ' The report center sorts the list reports by its own keys: "Client" of the project list is CONLAST, CONFIRST,
