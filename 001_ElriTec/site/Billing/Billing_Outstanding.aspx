@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Billing_Outstanding.aspx.vb" Inherits="ElriTec.Billing_Outstanding" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Billing tab "Outstanding": finalized invoices not fully paid, with their age; open, preview, make a payment. --%>
 <!DOCTYPE html>
 <html>
@@ -9,6 +10,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <div>
             <asp:Label ID="Label1" runat="server" Text="Project" /> <asp:DropDownList ID="ddlprojects" runat="server" AutoPostBack="true" />
             <asp:Label ID="Label2" runat="server" Text="Client" /> <asp:DropDownList ID="ddlclients" runat="server" AutoPostBack="true" />

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="InvoiceDetail.aspx.vb" Inherits="ElriTec.InvoiceDetail" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -7,6 +8,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <div>Invoice <b><asp:Label ID="invoicenoLbl" runat="server" /></b></div>
         <div><asp:LinkButton ID="lnkSave" runat="server" Text="Save" /></div>
         <div><asp:LinkButton ID="LnkDel" runat="server" Text="Delete" OnClientClick="if (document.getElementById('hdnDelInvoice').value == '0') { ShowSecurityMessage('delete_invoice', 'Projects'); return false; } return confirm('Delete this invoice?');" /></div>

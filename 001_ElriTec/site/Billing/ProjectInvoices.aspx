@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Project_Invoices.aspx.vb" Inherits="ElriTec.ProjectInvoiceBase" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Project billing sub-tab "Invoices": the project's finalized invoices with totals; open, preview, print statements. --%>
 <!DOCTYPE html>
 <html>
@@ -9,6 +10,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <div>
             <asp:Label ID="lbl" runat="server" Text="Client" /> <asp:TextBox ID="billingclientTxt" runat="server" ReadOnly="true" />
             From <asp:TextBox ID="invoicefromdateTxt" runat="server" AutoPostBack="true" Columns="10" />

@@ -13,6 +13,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:Label ID="lblDocIsUnsaved" runat="server" Text="The document is not saved yet." Visible="false" />
         <div>
             <a href="#" onclick="return fp_NewDocTab('QuickDocks');">Quick documents</a> |
