@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ContactEdit.aspx.vb" Inherits="ElriTec.ContactEdit" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -8,7 +9,7 @@
 </head>
 <body>
     <form id="contact_detail" runat="server">
-        <asp:ScriptManager ID="ScriptManager_Contact" runat="server" />
+        <host:ScriptManager ID="ScriptManager_Contact" runat="server" />
         <div>
             <a href="ContactList.aspx?Page=Contact">Contacts</a> &gt;
             <asp:TextBox ID="txtContactNameFull" runat="server" ReadOnly="true" BorderStyle="None" />

@@ -1,9 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ContactList.aspx.vb" Inherits="ElriTec.ContactList" MasterPageFile="~/Masterpage.master" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
     <style type="text/css">.hid { display: none; }</style>
     <form id="form1" runat="server">
         <%-- Mono's static ScriptManager.Register* calls of the code-behind need a ScriptManager on the page. --%>
-        <asp:ScriptManager ID="ScriptManager1" runat="server" />
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:Panel ID="pnlBottom" runat="server">
             <asp:TextBox ID="txtFinder" runat="server" />
             <asp:ImageButton ID="cmdFind" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Find" />

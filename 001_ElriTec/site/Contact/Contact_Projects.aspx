@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="contact_projects.aspx.vb" Inherits="ElriTec.contact_projects" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -9,7 +10,7 @@
 <body>
     <form id="form1" runat="server">
         <%-- Mono's static ScriptManager.Register* calls of the code-behind need a ScriptManager on the page. --%>
-        <asp:ScriptManager ID="ScriptManager1" runat="server" />
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <div>
             <asp:Label ID="lbl_category" runat="server" Text="Category" /> <asp:DropDownList ID="DDcategory" runat="server" AutoPostBack="true" />
             <asp:Label ID="lbl_projstatus" runat="server" Text="Status" /> <asp:DropDownList ID="DDproj_status" runat="server" AutoPostBack="true" />

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="DocumentList.aspx.vb" Inherits="ElriTec.DocumentList" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Documents found by Search/DocumentsSearch.aspx (requestFromSearch), or a project's/contact's documents. In the assign
      mode (AssignDocument, LogID, PName) the last column links the document to the note/submittal/drawing/RFI/event. --%>
 <!DOCTYPE html>
@@ -10,7 +11,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
-        <asp:ScriptManager ID="ScriptManager1" runat="server" />
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:TextBox ID="txtFind" runat="server" />
         <asp:ImageButton ID="cmdFind" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Find" />
         <a href="../Search/DocumentsSearch.aspx">Find</a> |

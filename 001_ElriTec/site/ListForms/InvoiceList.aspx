@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="InvoiceList.aspx.vb" Inherits="ElriTec.InvoiceList" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Invoices found by Search/BillingSearch.aspx (requestFromSearch), or all invoices; the row button opens the invoice
      (Billing/InvoiceDetail.aspx), "Find" quick-searches the list, "Print list" prints it. --%>
 <!DOCTYPE html>
@@ -10,7 +11,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
-        <asp:ScriptManager ID="ScriptManager1" runat="server" />
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:TextBox ID="txtFind" runat="server" />
         <asp:ImageButton ID="cmdFind" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Find" />
         <asp:LinkButton ID="lnkfind" runat="server" Text="Find" OnClientClick="location.href='../Search/BillingSearch.aspx';return false;" /> |

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="notesList.aspx.vb" Inherits="ElriTec.NotesList" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Notes found by Search/NotesSearch.aspx (requestFromSearch), or a project's (pid) or contact's (Contact_Id) notes;
      the pencil opens the note, "Find" quick-searches the list. --%>
 <!DOCTYPE html>
@@ -10,7 +11,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
-        <asp:ScriptManager ID="ScriptManager1" runat="server" />
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:TextBox ID="txtFind" runat="server" />
         <asp:ImageButton ID="cmdFind" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Find" />
         <a id="notesListFindLink" runat="server" href="../Search/NotesSearch.aspx">Find</a> |

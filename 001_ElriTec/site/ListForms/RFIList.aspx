@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="RfiList.aspx.vb" Inherits="ElriTec.RFIList" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- RFIs found by Search/RFISearch.aspx (requestFromSearch), or a project's (pid) or contact's (Contact_Id); the row button opens the
      detail page, "Find" quick-searches the list, "Print list" prints the listed rows through the report viewer. --%>
 <!DOCTYPE html>
@@ -10,7 +11,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
-        <asp:ScriptManager ID="ScriptManager1" runat="server" />
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:TextBox ID="txtFind" runat="server" />
         <asp:ImageButton ID="cmdFind" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Find" />
         <a id="rfiListFindLink" runat="server" href="../Search/RFISearch.aspx">Find</a> |

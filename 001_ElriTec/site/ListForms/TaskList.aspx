@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Task_List.aspx.vb" Inherits="ElriTec.TaskList" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Checklist tasks found by Search/ChecklistTaskSearch.aspx (requestFromSearch), or all tasks; the row button opens the
      task (Project/ProjectCheckListTaskview.aspx), the cross deletes it, "Find" quick-searches the list. --%>
 <!DOCTYPE html>
@@ -9,7 +10,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
-        <asp:ScriptManager ID="ScriptManager1" runat="server" />
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:TextBox ID="txtFind" runat="server" />
         <asp:ImageButton ID="cmdFind" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Find" />
         <a href="../Search/ChecklistTaskSearch.aspx">Find</a> |

@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="transactionlistf.aspx.vb" Inherits="ElriTec.TransactionListf" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Transactions found by Search/TransactionSearch.aspx (requestFromSearch), or all transactions; the row link opens the
      transaction (Billing/TransactionDetail.aspx) unless hdntransactionEdit holds a missing privilege ("0&name"). --%>
 <!DOCTYPE html>
@@ -9,7 +10,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
-        <asp:ScriptManager ID="ScriptManager1" runat="server" />
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:TextBox ID="txtFind" runat="server" />
         <asp:ImageButton ID="cmdFind" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="Find" />
         <a href="../Search/TransactionSearch.aspx">Find</a> |
