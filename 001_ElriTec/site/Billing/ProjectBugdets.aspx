@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ProjectBugdets.aspx.vb" Inherits="ElriTec.ProjectBugdets" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <%-- Project billing sub-tab "Budget": budgets by phase (percent, hours, rate, hourly and fixed fees) and by job code; save each. --%>
 <!DOCTYPE html>
 <html>
@@ -8,6 +9,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
+        <host:ScriptManager ID="ScriptManager1" runat="server" />
         <span>billingclientTxt: <asp:TextBox ID="billingclientTxt" runat="server" Columns="8" ReadOnly="False" /></span>
         <asp:Label ID="Label6" runat="server" />
         Rows <asp:DropDownList ID="ddlNoOfRows" runat="server"><asp:ListItem>15</asp:ListItem><asp:ListItem>25</asp:ListItem></asp:DropDownList>
@@ -23,7 +25,7 @@
         <h4>Phases</h4>
         <asp:GridView ID="GrdProjectPhase" runat="server" AutoGenerateColumns="False" ShowHeader="True">
             <Columns>
-                <asp:TemplateField HeaderText="Phase"><ItemTemplate><%# Eval("phase_name") %><asp:HiddenField ID="pid" runat="server" Value='<%# Eval("project_phase_id") %>' /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /></ItemTemplate></asp:TemplateField>
+                <asp:TemplateField HeaderText="Phase"><ItemTemplate><%# Eval("phase_name") %> <a href="#" onclick="if (confirm('Delete this phase?')) __doPostBack('deletephase', '<%# Eval("project_phase_id") %>'); return false;">Delete</a><asp:HiddenField ID="pid" runat="server" Value='<%# Eval("project_phase_id") %>' /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField HeaderText="Budget %"><ItemTemplate><input type="text" size="7" value='<%# Eval("budget_percent", "{0:0.##}") %>' onchange="this.nextElementSibling.value = this.value" /><asp:HiddenField ID="hiddenbugdetpercent" runat="server" Value='<%# Eval("budget_percent") %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField HeaderText="Hours"><ItemTemplate><input type="text" size="7" value='<%# Eval("budget_hours", "{0:0.##}") %>' onchange="this.nextElementSibling.value = this.value" /><asp:HiddenField ID="hiddenbugdethours" runat="server" Value='<%# Eval("budget_hours") %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField HeaderText="Rate"><ItemTemplate><input type="text" size="7" value='<%# Eval("budget_rate", "{0:0.##}") %>' onchange="this.nextElementSibling.value = this.value" /><asp:HiddenField ID="hiddenbugdetrate" runat="server" Value='<%# Eval("budget_rate") %>' /></ItemTemplate></asp:TemplateField>
@@ -32,7 +34,7 @@
                 <asp:TemplateField HeaderText="Flags"><ItemTemplate><asp:CheckBox ID="chkhourlyfeeflag" runat="server" Text="Hourly" Checked='<%# Convert.ToString(Eval("flag_hourly_fee")) = "1" %>' /> <asp:CheckBox ID="chkflaghourlycap" runat="server" Text="Cap" Checked='<%# Convert.ToString(Eval("flag_hourly_cap")) = "1" %>' /> <asp:CheckBox ID="chkflag_active" runat="server" Text="Active" Checked='<%# Convert.ToString(Eval("flag_active")) = "1" %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField><ItemTemplate><asp:GridView ID="GrdProjectPhase1" runat="server" AutoGenerateColumns="False" ShowHeader="False" OnRowDataBound="ProjectPhaseGrdN_RowBound">
             <Columns>
-                <asp:TemplateField HeaderText="Phase"><ItemTemplate><%# Eval("phase_name") %><asp:HiddenField ID="pid" runat="server" Value='<%# Eval("project_phase_id") %>' /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /></ItemTemplate></asp:TemplateField>
+                <asp:TemplateField HeaderText="Phase"><ItemTemplate><%# Eval("phase_name") %> <a href="#" onclick="if (confirm('Delete this phase?')) __doPostBack('deletephase', '<%# Eval("project_phase_id") %>'); return false;">Delete</a><asp:HiddenField ID="pid" runat="server" Value='<%# Eval("project_phase_id") %>' /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField HeaderText="Budget %"><ItemTemplate><input type="text" size="7" value='<%# Eval("budget_percent", "{0:0.##}") %>' onchange="this.nextElementSibling.value = this.value" /><asp:HiddenField ID="hiddenbugdetpercent" runat="server" Value='<%# Eval("budget_percent") %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField HeaderText="Hours"><ItemTemplate><input type="text" size="7" value='<%# Eval("budget_hours", "{0:0.##}") %>' onchange="this.nextElementSibling.value = this.value" /><asp:HiddenField ID="hiddenbugdethours" runat="server" Value='<%# Eval("budget_hours") %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField HeaderText="Rate"><ItemTemplate><input type="text" size="7" value='<%# Eval("budget_rate", "{0:0.##}") %>' onchange="this.nextElementSibling.value = this.value" /><asp:HiddenField ID="hiddenbugdetrate" runat="server" Value='<%# Eval("budget_rate") %>' /></ItemTemplate></asp:TemplateField>
@@ -41,7 +43,7 @@
                 <asp:TemplateField HeaderText="Flags"><ItemTemplate><asp:CheckBox ID="chkhourlyfeeflag" runat="server" Text="Hourly" Checked='<%# Convert.ToString(Eval("flag_hourly_fee")) = "1" %>' /> <asp:CheckBox ID="chkflaghourlycap" runat="server" Text="Cap" Checked='<%# Convert.ToString(Eval("flag_hourly_cap")) = "1" %>' /> <asp:CheckBox ID="chkflag_active" runat="server" Text="Active" Checked='<%# Convert.ToString(Eval("flag_active")) = "1" %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField><ItemTemplate><asp:GridView ID="GrdProjectPhase2" runat="server" AutoGenerateColumns="False" ShowHeader="False" OnRowDataBound="ProjectPhaseGrdN_RowBound">
             <Columns>
-                <asp:TemplateField HeaderText="Phase"><ItemTemplate><%# Eval("phase_name") %><asp:HiddenField ID="pid" runat="server" Value='<%# Eval("project_phase_id") %>' /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /></ItemTemplate></asp:TemplateField>
+                <asp:TemplateField HeaderText="Phase"><ItemTemplate><%# Eval("phase_name") %> <a href="#" onclick="if (confirm('Delete this phase?')) __doPostBack('deletephase', '<%# Eval("project_phase_id") %>'); return false;">Delete</a><asp:HiddenField ID="pid" runat="server" Value='<%# Eval("project_phase_id") %>' /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField HeaderText="Budget %"><ItemTemplate><input type="text" size="7" value='<%# Eval("budget_percent", "{0:0.##}") %>' onchange="this.nextElementSibling.value = this.value" /><asp:HiddenField ID="hiddenbugdetpercent" runat="server" Value='<%# Eval("budget_percent") %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField HeaderText="Hours"><ItemTemplate><input type="text" size="7" value='<%# Eval("budget_hours", "{0:0.##}") %>' onchange="this.nextElementSibling.value = this.value" /><asp:HiddenField ID="hiddenbugdethours" runat="server" Value='<%# Eval("budget_hours") %>' /></ItemTemplate></asp:TemplateField>
                 <asp:TemplateField HeaderText="Rate"><ItemTemplate><input type="text" size="7" value='<%# Eval("budget_rate", "{0:0.##}") %>' onchange="this.nextElementSibling.value = this.value" /><asp:HiddenField ID="hiddenbugdetrate" runat="server" Value='<%# Eval("budget_rate") %>' /></ItemTemplate></asp:TemplateField>
