@@ -80,7 +80,7 @@
         <asp:TextBox ID="txtMisc" runat="server" />
         <asp:Panel ID="panelPublication" runat="server"></asp:Panel>
         <asp:Panel ID="Panel5" runat="server"></asp:Panel>
-        <asp:LinkButton ID="lnkbtnNewPublication" runat="server" Text="New Publication" />
+        <asp:LinkButton ID="lnkbtnNewPublication" runat="server" Text="New Publication" OnClientClick="return _Open_Popup_Window('ProjectPublicationDetailView.aspx', undefined, 1080, 600);" />
         <asp:DataGrid ID="gridPublications" runat="server" AutoGenerateColumns="false">
             <Columns>
                 <asp:BoundColumn DataField="project_publication_id" HeaderText="Id" />
@@ -101,7 +101,7 @@
             </Columns>
         </asp:DataGrid>
         <asp:Panel ID="pnlGridAwards" runat="server"></asp:Panel>
-        <asp:LinkButton ID="lnkbtnAwards" runat="server" Text="Awards" />
+        <asp:LinkButton ID="lnkbtnAwards" runat="server" Text="Awards" OnClientClick="return _Open_Popup_Window('ProjectAwardDetailView.aspx', undefined, 1080, 600);" />
         <asp:DataGrid ID="gridAward" runat="server" AutoGenerateColumns="false">
             <Columns>
                 <asp:BoundColumn DataField="project_award_id" HeaderText="Id" />
