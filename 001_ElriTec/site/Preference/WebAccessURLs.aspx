@@ -17,7 +17,7 @@
         <asp:Panel ID="Panel1" runat="server"></asp:Panel>
         <asp:Label ID="Label2" runat="server" />
         <asp:DropDownList ID="ddDefaultWebSite" runat="server" AutoPostBack="true"></asp:DropDownList>
-        <asp:ImageButton ID="btnAdd" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="btnAdd" ToolTip="btnAdd" />
+        <asp:ImageButton ID="btnAdd" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="btnAdd" ToolTip="btnAdd" OnClientClick="fp_ShowPanel('pnlAdd', true);return false;" />
         <asp:ImageButton ID="btnDelete" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="btnDelete" ToolTip="btnDelete" />
         <asp:Label ID="Label3" runat="server" />
         <asp:TextBox ID="txtName" runat="server" />
@@ -28,11 +28,12 @@
         <asp:Label ID="Label6" runat="server" />
         <asp:TextBox ID="txtFlashHelpURL" runat="server" />
         <asp:ImageButton ID="imgGo" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="imgGo" ToolTip="imgGo" />
-        <asp:Panel ID="pnlAdd" runat="server"></asp:Panel>
+        <asp:Panel ID="pnlAdd" runat="server" style="display:none">
         <asp:Label ID="Label7" runat="server" />
         <asp:TextBox ID="txtAdd" runat="server" />
-        <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
-        <asp:Button ID="btnDone" runat="server" Text="btnDone" />
+        <asp:Button ID="btnCancel" runat="server" Text="btnCancel" OnClientClick="fp_ShowPanel('pnlAdd', false);return false;" />
+        <asp:Button ID="btnDone" runat="server" Text="btnDone" OnClientClick="__doPostBack('fp_addNewUrl', document.getElementById('txtAdd').value);return false;" />
+        </asp:Panel>
     </form>
 </body>
 </html>
