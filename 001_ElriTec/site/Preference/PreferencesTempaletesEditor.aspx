@@ -16,8 +16,8 @@
         <asp:TextBox ID="txtHiddenField" runat="server" />
         <asp:Label ID="Label1" runat="server" />
         <asp:LinkButton ID="lnkSaveAllTemplates" runat="server" Text="lnkSaveAllTemplates" />
-        <asp:ImageButton ID="cmdAddRoot" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="cmdAddRoot" ToolTip="cmdAddRoot" />
-        <asp:ImageButton ID="cmdAddChild" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="cmdAddChild" ToolTip="cmdAddChild" />
+        <asp:ImageButton ID="cmdAddRoot" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="cmdAddRoot" ToolTip="cmdAddRoot" OnClientClick="return fp_DocFolderDialog('cmdAddRoot');" />
+        <asp:ImageButton ID="cmdAddChild" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="cmdAddChild" ToolTip="cmdAddChild" OnClientClick="return fp_DocFolderDialog('cmdAddChild');" />
         <asp:TreeView ID="tvTemplate" runat="server"></asp:TreeView>
         <asp:Label ID="lblJobCode" runat="server" />
         <asp:ImageButton ID="cmdSaveAs" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="cmdSaveAs" ToolTip="cmdSaveAs" />
@@ -91,9 +91,11 @@
         <asp:Button ID="btnFileLink" runat="server" Text="btnFileLink" />
         <asp:Button ID="btnLink" runat="server" Text="btnLink" />
         <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
+        <div id="dlgFolder" style="display: none;">
         <asp:TextBox ID="txtFolder" runat="server" />
-        <asp:Button ID="btnOk" runat="server" Text="btnOk" />
-        <asp:Button ID="btnDlgCancel" runat="server" Text="btnDlgCancel" />
+        <asp:Button ID="btnOk" runat="server" Text="btnOk" OnClientClick="return fp_DocFolderOk();" />
+        <asp:Button ID="btnDlgCancel" runat="server" Text="btnDlgCancel" OnClientClick="fp_DocShow('dlgFolder', false); return false;" />
+        </div>
         <asp:FileUpload ID="dlgFileUpload" runat="server" />
         <asp:Button ID="btnUploadCancel" runat="server" Text="btnUploadCancel" />
         <asp:HiddenField ID="hdnPrefDocID" runat="server" />
