@@ -98,6 +98,20 @@ Public Class AOAjaxTests
         Assert.True(ls_Json.IndexOf("Schematic Design") < ls_Json.IndexOf("Construction Docs"))
     End Sub
 
+    ' The slips' job-code picker (Time, Expense, TEDetail, TEFilter, calendar slips) hands the phase as ID:
+    ' the phase's own job codes come back, each as "<id> |. <flag_cap>".
+    <Fact>
+    Public Sub TypeAhead_ListsThePhasesJobCodes()
+        If fp_Scalar("SELECT COUNT(*) FROM project_phase_job_code WHERE project_phase_id = '" & fc_Phase & "';") = "0" Then
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, flag_active, flag_cap, ol_client_id) VALUES ('0000c300-0000-0000-0000-000000000002', '" & fc_Project & "', 'Drafting', 1, 0, 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase_job_code (project_phase_job_code_id, project_job_code_id, project_phase_id, ol_client_id) VALUES " & _
+                            "('0000c400-0000-0000-0000-000000000001', '0000c300-0000-0000-0000-000000000002', '" & fc_Phase & "', 1), ('0000c400-0000-0000-0000-000000000002', '0000c300-0000-0000-0000-000000000001', '0000c200-0000-0000-0000-000000000002', 1);")
+        End If
+        Dim ls_Json As String = fp_Ajax("CustomCall=typeAhead&tableName=ProjectJob_Code_ajax&ID=" & fc_Phase).ToLower
+        Assert.Contains("""text"":""drafting"",""value"":""0000c300-0000-0000-0000-000000000002 |. 0""", ls_Json)
+        Assert.DoesNotContain("design", ls_Json)
+    End Sub
+
     <Fact>
     Public Sub RateLookup_JobCodeGivesItsBillRate()
         Assert.Contains("""billRate"":""140""", fp_Ajax("CustomCall=true&RateType=JOBCODE&userID=" & CompanyDatabase.AdminID & "&job_code_id=0000c300-0000-0000-0000-000000000001"))

@@ -43,7 +43,7 @@
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label13" runat="server" Text="Job code" /></td>
-                            <td><asp:TextBox ID="txtJobCodeName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenJobCodeName', 'ProjectJob_Code_ajax', document.getElementById('HiddenProjectName').value, document.getElementById('HiddenPhaseName').value)" /></td>
+                            <td><asp:TextBox ID="txtJobCodeName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenJobCodeName', 'ProjectJob_Code_ajax', document.getElementById('HiddenPhaseName').value, '')" /></td>
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label5" runat="server" Text="Task" /></td>

@@ -66,7 +66,7 @@
             <asp:TextBox ID="txtPhase" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'newPhaseID', 'Project_Phase_ajax', document.getElementById('hdnProjectID').value, '')" />
             <asp:HiddenField ID="newPhaseID" runat="server" />
             <asp:Label ID="Label7" runat="server" Text="job code" />
-            <asp:TextBox ID="txtjobCode" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'newJobCode', 'ProjectJob_Code_ajax', document.getElementById('hdnProjectID').value, document.getElementById('newPhaseID').value)" />
+            <asp:TextBox ID="txtjobCode" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'newJobCode', 'ProjectJob_Code_ajax', document.getElementById('newPhaseID').value, '')" />
             <asp:HiddenField ID="newJobCode" runat="server" />
             <asp:HiddenField ID="hdnoptionChose" runat="server" />
             <asp:Button ID="btnUpdatePhJb" runat="server" Text="Update" />
