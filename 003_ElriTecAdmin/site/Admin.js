@@ -15,10 +15,11 @@ function DisplayHelp(page, modal, productMode) {
 }
 
 // Once the company file is set up: shows the message, if any, then returns to the application's start page
-// (Default.aspx, one level above /Admin), in the window that opened the admin pages when there is one.
+// (Default.aspx, one level above /Admin; with flag 1, a new company file, Default.aspx?DBMode=NEW), in the window
+// that opened the admin pages when there is one.
 function fp_Redirect(flag, msg) {
     if (msg) alert(msg);
-    var url = window.location.href.replace(/\/Admin\/[^\/]*$/i, '/Default.aspx');
+    var url = window.location.href.replace(/\/Admin\/[^\/]*$/i, '/Default.aspx' + (flag == 1 ? '?DBMode=NEW' : ''));
     if (window.opener && !window.opener.closed) {
         window.opener.location.href = url;
         window.close();
