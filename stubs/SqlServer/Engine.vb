@@ -4,10 +4,10 @@ Imports System.Text
 Imports Microsoft.Data.Sqlite
 Imports Microsoft.SqlServer.TransactSql.ScriptDom
 
-''' <summary>One database: a SQLite file, its connection (shared by all sessions) and a cache of column types.</summary>
+''' <summary>One database: a SQLite file, on which each session opens a connection of its own, and a cache of column types.</summary>
 Public Class SqliteDb
     Shared ReadOnly All As New Dictionary(Of String, SqliteDb)(StringComparer.OrdinalIgnoreCase)
-    Public Name As String, File As String, Conn As SqliteConnection, TranDepth As Integer
+    Public Name As String, File As String
     ReadOnly Cols As New Dictionary(Of String, Dictionary(Of String, String))(StringComparer.OrdinalIgnoreCase)
 
     Shared Function PathOf(name As String) As String
@@ -20,13 +20,22 @@ Public Class SqliteDb
     End Function
 
     Shared Function Open(name As String) As SqliteDb
-        Dim d As SqliteDb = Nothing
-        If All.TryGetValue(name, d) Then Return d
-        d = New SqliteDb With {.Name = name, .File = PathOf(name)}
-        d.Conn = New SqliteConnection("Data Source=" & d.File & ";Pooling=False;Default Timeout=30")
-        d.Conn.Open()
-        Funcs.Register(d.Conn)
-        d.Raw("PRAGMA journal_mode=WAL; PRAGMA synchronous=NORMAL; PRAGMA recursive_triggers=OFF;" &
+        SyncLock All
+            Dim d As SqliteDb = Nothing
+            If All.TryGetValue(name, d) Then Return d
+            d = New SqliteDb With {.Name = name, .File = PathOf(name)}
+            All(name) = d
+            Return d
+        End SyncLock
+    End Function
+
+    ''' <summary>A connection for one session: as in SQL Server, a transaction of one session holds none of another's work.</summary>
+    Function Connect() As SqliteConnection
+        Dim c As New SqliteConnection("Data Source=" & File & ";Pooling=False;Default Timeout=30")
+        c.Open()
+        Funcs.Register(c)
+        Using cmd = c.CreateCommand()
+            cmd.CommandText = "PRAGMA journal_mode=WAL; PRAGMA synchronous=NORMAL; PRAGMA recursive_triggers=OFF;" &
               "CREATE TABLE IF NOT EXISTS __procs (name TEXT PRIMARY KEY COLLATE NOCASE, body TEXT);" &
               "CREATE TEMP VIEW information_schema_columns AS SELECT '" & name & "' AS table_catalog, 'dbo' AS table_schema, '' || m.name COLLATE TCI AS table_name, '' || p.name COLLATE TCI AS column_name, p.cid + 1 AS ordinal_position, '' || p.dflt_value AS column_default, CASE WHEN p.""notnull"" THEN 'NO' ELSE 'YES' END AS is_nullable, lower(trim(replace(CASE WHEN instr(p.type, '(') > 0 THEN substr(p.type, 1, instr(p.type, '(') - 1) ELSE p.type END, 'identity', ''))) AS data_type FROM sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type = 'table' AND m.name NOT LIKE '\_\_%' ESCAPE '\' AND m.name NOT LIKE 'sqlite%';" &
               "CREATE TEMP VIEW information_schema_tables AS SELECT '" & name & "' AS table_catalog, 'dbo' AS table_schema, '' || name COLLATE TCI AS table_name, CASE type WHEN 'view' THEN 'VIEW' ELSE 'BASE TABLE' END AS table_type FROM sqlite_master WHERE type IN ('table', 'view') AND name NOT LIKE '\_\_%' ESCAPE '\' AND name NOT LIKE 'sqlite%';" &
@@ -35,14 +44,24 @@ Public Class SqliteDb
               "CREATE TEMP VIEW sys_objects AS SELECT * FROM sysobjects;" &
               "CREATE TEMP VIEW sys_tables AS SELECT * FROM sysobjects WHERE xtype = 'U';" &
               "CREATE TEMP VIEW sys_procedures AS SELECT * FROM sysobjects WHERE xtype = 'P';" &
-              "CREATE TEMP VIEW sys_indexes AS SELECT * FROM sysindexes;")
-        All(name) = d
-        Return d
+              "CREATE TEMP VIEW sys_indexes AS SELECT * FROM sysindexes;"
+            cmd.ExecuteNonQuery()
+        End Using
+        Return c
     End Function
 
     Shared Sub Drop(name As String)
-        Dim d As SqliteDb = Nothing, f = PathOf(name)
-        If All.TryGetValue(name, d) Then d.Conn.Dispose() : All.Remove(name)
+        Dim f = PathOf(name)
+        SyncLock All
+            All.Remove(name)
+        End SyncLock
+        ' what the sessions that used it wrote goes into the file itself, as their connections may still stand
+        Using c As New SqliteConnection("Data Source=" & f & ";Pooling=False")
+            c.Open()
+            Using cmd = c.CreateCommand()
+                cmd.CommandText = "PRAGMA wal_checkpoint(TRUNCATE)" : cmd.ExecuteNonQuery()
+            End Using
+        End Using
         Dim link = Path.Combine(Engine.DataFolder, name.ToLowerInvariant() & ".link")
         If IO.File.Exists(link) Then IO.File.Delete(link) : Return
         For Each x In {f, f & "-wal", f & "-shm"}
@@ -50,32 +69,30 @@ Public Class SqliteDb
         Next
     End Sub
 
-    Public Sub Raw(sql As String)
-        Using c = Conn.CreateCommand()
-            c.CommandText = sql : c.ExecuteNonQuery()
-        End Using
-    End Sub
-
     Public Sub SchemaChanged()
-        Cols.Clear()
+        SyncLock Cols
+            Cols.Clear()
+        End SyncLock
     End Sub
 
     ''' <summary>Declared type of a table's column (as written in its CREATE TABLE), or Nothing.</summary>
-    Public Function ColumnType(table As String, col As String) As String
+    Public Function ColumnType(conn As SqliteConnection, table As String, col As String) As String
         Dim m As Dictionary(Of String, String) = Nothing
-        If Not Cols.TryGetValue(table, m) Then
-            m = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-            Using c = Conn.CreateCommand()
-                c.CommandText = "SELECT name, type FROM pragma_table_info(@t)"
-                c.Parameters.AddWithValue("@t", table)
-                Using r = c.ExecuteReader()
-                    While r.Read()
-                        m(r.GetString(0)) = r.GetString(1).ToLowerInvariant()
-                    End While
+        SyncLock Cols
+            If Not Cols.TryGetValue(table, m) Then
+                m = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                Using c = conn.CreateCommand()
+                    c.CommandText = "SELECT name, type FROM pragma_table_info(@t)"
+                    c.Parameters.AddWithValue("@t", table)
+                    Using r = c.ExecuteReader()
+                        While r.Read()
+                            m(r.GetString(0)) = r.GetString(1).ToLowerInvariant()
+                        End While
+                    End Using
                 End Using
-            End Using
-            Cols(table) = m
-        End If
+                Cols(table) = m
+            End If
+        End SyncLock
         Dim t As String = Nothing
         m.TryGetValue(col, t)
         Return t
@@ -89,11 +106,10 @@ End Class
 ''' <summary>The state of one client session, and the T-SQL statements it can run.</summary>
 Public Class Engine
     Public Shared DataFolder As String
-    Shared ReadOnly Gate As New Object
     Shared TranSeq As Long
-    Public Db As SqliteDb, LoginDb As String
+    Public Db As SqliteDb, Conn As SqliteConnection, LoginDb As String
     Public Vars As New Dictionary(Of String, Object), VarTypes As New Dictionary(Of String, String)
-    Public FmtOnly, Browse, NoCount As Boolean, DateFirst As Integer = 7, TranCount As Integer
+    Public FmtOnly, Browse, NoCount As Boolean, DateFirst As Integer = 7, TranCount As Integer, TranOpen As Boolean, TranId As Long
     Dim Out As TdsWriter, InProc As Boolean, CurStmt As TSqlStatement, PendingEnv As String
     <ThreadStatic> Public Shared Current As Engine
 
@@ -105,34 +121,42 @@ Public Class Engine
 
     '---------------------------------------------------------------- session
     Public Sub Use(name As String, w As TdsWriter, Optional login As Boolean = False)
-        SyncLock Gate
-            Dim old = If(Db Is Nothing, "master", Db.Name)
-            ' only CREATE DATABASE makes a database; master is always there
-            If Not SqliteDb.Exists(name) AndAlso Not name.Equals("master", StringComparison.OrdinalIgnoreCase) Then Throw New SqlError(911, "Database '" & name & "' does not exist. Make sure that the name is entered correctly.")
-            Db = SqliteDb.Open(name)
-            If login Then LoginDb = name
-            w.EnvChange(1, name, old)
-            w.Message(5701, 0, "Changed database context to '" & name & "'.")
-        End SyncLock
+        Dim old = If(Db Is Nothing, "master", Db.Name)
+        ' only CREATE DATABASE makes a database; master is always there
+        If Not SqliteDb.Exists(name) AndAlso Not name.Equals("master", StringComparison.OrdinalIgnoreCase) Then Throw New SqlError(911, "Database '" & name & "' does not exist. Make sure that the name is entered correctly.")
+        Attach(name)
+        If login Then LoginDb = name
+        w.EnvChange(1, name, old)
+        w.Message(5701, 0, "Changed database context to '" & name & "'.")
+    End Sub
+
+    ''' <summary>Makes database name the session's, on a connection of its own.</summary>
+    Sub Attach(name As String)
+        Dim d = SqliteDb.Open(name), c = d.Connect()
+        If Conn IsNot Nothing Then Conn.Dispose()
+        Db = d : Conn = c : TranOpen = False
     End Sub
 
     Public Sub Reset()
-        SyncLock Gate
-            RollbackAll()
-            FmtOnly = False : Browse = False : NoCount = False : DateFirst = 7
-            If Not String.Equals(Db.Name, LoginDb, StringComparison.OrdinalIgnoreCase) Then PendingEnv = Db.Name : Db = SqliteDb.Open(LoginDb)
-        End SyncLock
+        RollbackAll()
+        FmtOnly = False : Browse = False : NoCount = False : DateFirst = 7
+        If Not String.Equals(Db.Name, LoginDb, StringComparison.OrdinalIgnoreCase) Then PendingEnv = Db.Name : Attach(LoginDb)
     End Sub
 
     Public Sub Close()
-        SyncLock Gate
-            RollbackAll()
-        End SyncLock
+        RollbackAll()
+        If Conn IsNot Nothing Then Conn.Dispose()
     End Sub
 
     Sub RollbackAll()
-        If TranCount > 0 AndAlso Db.TranDepth > 0 Then Db.Raw("ROLLBACK") : Db.TranDepth = 0
-        TranCount = 0
+        If TranOpen Then Raw("ROLLBACK")
+        TranOpen = False : TranCount = 0
+    End Sub
+
+    Sub Raw(sql As String)
+        Using c = Conn.CreateCommand()
+            c.CommandText = sql : c.ExecuteNonQuery()
+        End Using
     End Sub
 
     Function Start() As TdsWriter
@@ -176,14 +200,12 @@ Public Class Engine
             ok = Run(CStr(args(0).Value), w, True)
             FmtOnly = saved.FmtOnly : Browse = saved.Browse : NoCount = saved.NoCount
         Else
-            SyncLock Gate
-                Current = Me : Out = w : InProc = True
-                Try
-                    ret = ExecProc(name, args.Select(Function(a) (a.Name, a.Value)).ToList())
-                Catch e As Exception
-                    ok = False : ReportError(e)
-                End Try
-            End SyncLock
+            Current = Me : Out = w : InProc = True
+            Try
+                ret = ExecProc(name, args.Select(Function(a) (a.Name, a.Value)).ToList())
+            Catch e As Exception
+                ok = False : ReportError(e)
+            End Try
         End If
         w.ReturnStatus(ret)
         w.Done(If(ok, 0, TdsWriter.DONE_ERROR), 0, 0, &HFE)
@@ -192,58 +214,60 @@ Public Class Engine
 
     Public Function TransactionManager(d As Byte(), off As Integer) As Byte()
         Dim r As New TdsReader(d, off), w = Start(), type = r.U16()
-        SyncLock Gate
-            Try
-                Select Case type
-                    Case 5 : BeginTran(w)
-                    Case 7, 8
-                        EndTran(w, type = 7)
-                        r.BVar()
-                        If r.Pos < d.Length AndAlso r.U8() = 1 Then BeginTran(w)
-                End Select
-                w.Done(0, 0, 0)
-            Catch e As Exception
-                Out = w : ReportError(e) : w.Done(TdsWriter.DONE_ERROR, 0, 0)
-            End Try
-        End SyncLock
+        Try
+            Select Case type
+                Case 5 : BeginTran(w)
+                Case 7, 8
+                    EndTran(w, type = 7)
+                    r.BVar()
+                    If r.Pos < d.Length AndAlso r.U8() = 1 Then BeginTran(w)
+            End Select
+            w.Done(0, 0, 0)
+        Catch e As Exception
+            Out = w : ReportError(e) : w.Done(TdsWriter.DONE_ERROR, 0, 0)
+        End Try
         Return w.Ms.ToArray()
     End Function
 
     Sub BeginTran(w As TdsWriter)
-        If Db.TranDepth = 0 Then Db.Raw("BEGIN")
-        Db.TranDepth += 1 : TranCount += 1 : TranSeq += 1
-        w.EnvChangeBytes(8, BitConverter.GetBytes(TranSeq), New Byte() {})
+        TranCount += 1 : TranId = Threading.Interlocked.Increment(TranSeq)
+        w.EnvChangeBytes(8, BitConverter.GetBytes(TranId), New Byte() {})
+    End Sub
+
+    ''' <summary>
+    ''' Before a write in a transaction: the session's SQLite transaction begins at its first write and
+    ''' takes the write lock then, so until then it holds no lock, as reads under READ COMMITTED hold none.
+    ''' </summary>
+    Sub Writing()
+        If TranCount > 0 AndAlso Not TranOpen Then Raw("BEGIN IMMEDIATE") : TranOpen = True
     End Sub
 
     Sub EndTran(w As TdsWriter, commit As Boolean)
         If TranCount = 0 Then Throw New SqlError(3902, "The " & If(commit, "COMMIT", "ROLLBACK") & " TRANSACTION request has no corresponding BEGIN TRANSACTION.")
         If commit Then
-            TranCount -= 1 : Db.TranDepth = Math.Max(0, Db.TranDepth - 1)
-            If Db.TranDepth = 0 Then Db.Raw("COMMIT")
+            TranCount -= 1
+            If TranCount = 0 AndAlso TranOpen Then Raw("COMMIT") : TranOpen = False
         Else
-            If Db.TranDepth > 0 Then Db.Raw("ROLLBACK")
-            Db.TranDepth = 0 : TranCount = 0
+            RollbackAll()
         End If
-        If TranCount = 0 Then w.EnvChangeBytes(CByte(If(commit, 9, 10)), New Byte() {}, BitConverter.GetBytes(TranSeq))
+        If TranCount = 0 Then w.EnvChangeBytes(CByte(If(commit, 9, 10)), New Byte() {}, BitConverter.GetBytes(TranId))
     End Sub
 
     ''' <summary>Parses and runs a batch, writing its results; returns False after an error.</summary>
     Function Run(sql As String, w As TdsWriter, inProc As Boolean) As Boolean
-        SyncLock Gate
-            Current = Me : Out = w : Me.InProc = inProc
-            Try
-                For Each s In Parse(sql)
-                    CurStmt = s
-                    Exec(s)
-                Next
-                Return True
-            Catch r As ReturnSignal
-                Return True
-            Catch e As Exception
-                ReportError(e)
-                Return False
-            End Try
-        End SyncLock
+        Current = Me : Out = w : Me.InProc = inProc
+        Try
+            For Each s In Parse(sql)
+                CurStmt = s
+                Exec(s)
+            Next
+            Return True
+        Catch r As ReturnSignal
+            Return True
+        Catch e As Exception
+            ReportError(e)
+            Return False
+        End Try
     End Function
 
     Sub ReportError(e As Exception)
@@ -422,7 +446,7 @@ Public Class Engine
 
     Function Cmd(sql As String) As SqliteCommand
         If Debug Then Console.Error.WriteLine("sqlite> " & sql)
-        Dim c = Db.Conn.CreateCommand()
+        Dim c = Conn.CreateCommand()
         c.CommandText = sql
         For Each kv In Vars
             If sql.Contains(kv.Key, StringComparison.OrdinalIgnoreCase) Then c.Parameters.AddWithValue(kv.Key, If(kv.Value, DBNull.Value))
@@ -431,6 +455,7 @@ Public Class Engine
     End Function
 
     Function Run1(sql As String, ParamArray ps() As (String, Object)) As Integer
+        Writing()
         Using c = Cmd(sql)
             For Each p In ps
                 c.Parameters.AddWithValue(p.Item1, If(p.Item2, DBNull.Value))
@@ -497,8 +522,8 @@ Public Class Engine
     ''' <summary>Result columns of a query: declared types for table columns, inferred ones for expressions.</summary>
     Function Describe(sql As String, t As Translator, q As QueryExpression) As List(Of Col)
         Dim st As SQLitePCL.sqlite3_stmt = Nothing, cols As New List(Of Col), spec = Translator.FirstSpec(q)
-        Dim rc = SQLitePCL.raw.sqlite3_prepare_v2(Db.Conn.Handle, sql, st)
-        If rc <> 0 Then Throw New SqliteException("SQLite Error " & rc & ": '" & SQLitePCL.raw.sqlite3_errmsg(Db.Conn.Handle).utf8_to_string() & "'.", rc)
+        Dim rc = SQLitePCL.raw.sqlite3_prepare_v2(Conn.Handle, sql, st)
+        If rc <> 0 Then Throw New SqliteException("SQLite Error " & rc & ": '" & SQLitePCL.raw.sqlite3_errmsg(Conn.Handle).utf8_to_string() & "'.", rc)
         Try
             Dim n = SQLitePCL.raw.sqlite3_column_count(st)
             Dim els = If(spec Is Nothing OrElse spec.SelectElements.Any(Function(x) TypeOf x Is SelectStarExpression) OrElse spec.SelectElements.Count <> n, Nothing, spec.SelectElements)
@@ -521,7 +546,7 @@ Public Class Engine
                 If tbl IsNot Nothing Then
                     Dim orig = SQLitePCL.raw.sqlite3_column_origin_name(st, i).utf8_to_string(), dt As String = Nothing, coll As String = Nothing
                     Dim nn, pk, ai As Integer
-                    SQLitePCL.raw.sqlite3_table_column_metadata(Db.Conn.Handle, Nothing, tbl, orig, dt, coll, nn, pk, ai)
+                    SQLitePCL.raw.sqlite3_table_column_metadata(Conn.Handle, Nothing, tbl, orig, dt, coll, nn, pk, ai)
                     c.BaseTable = tbl : c.BaseColumn = orig : c.Nullable = nn = 0 : c.IsKey = pk <> 0 : c.Identity = ai <> 0
                 Else
                     c.IsExpr = True
@@ -548,7 +573,7 @@ Public Class Engine
             If Not IO.File.Exists(file) Then Throw New SqlError(5120, "Unable to open the physical file """ & file & """. Operating system error 2: ""2(The system cannot find the file specified.)"".")
             IO.File.WriteAllText(Path.Combine(DataFolder, name.ToLowerInvariant() & ".link"), Path.GetFullPath(file))
         End If
-        SqliteDb.Open(name)
+        SqliteDb.Open(name).Connect().Dispose()
     End Sub
 
     Function ColumnDef(cd As ColumnDefinition, Optional soleIdentityPk As Boolean = False, Optional pk As Boolean = False) As String
@@ -637,7 +662,7 @@ Public Class Engine
     ''' <summary>Changes one column's line of a table's CREATE TABLE text in the schema (type, nullability, default).</summary>
     Sub EditColumn(table As String, col As String, change As Func(Of String, String))
         Dim sql As String
-        Using c = Db.Conn.CreateCommand()
+        Using c = Conn.CreateCommand()
             c.CommandText = "SELECT sql FROM sqlite_master WHERE type = 'table' AND name = @t COLLATE NOCASE"
             c.Parameters.AddWithValue("@t", table)
             sql = TryCast(c.ExecuteScalar(), String)
@@ -657,17 +682,18 @@ Public Class Engine
             e += 1
         Loop
         sql = sql.Substring(0, a) & change(sql.Substring(a, e - a).Trim()) & If(sql(e) = ")"c, vbLf, "") & sql.Substring(e)
-        Dim v = CLng(New SqliteCommand("PRAGMA schema_version", Db.Conn).ExecuteScalar())
-        Db.Raw("PRAGMA writable_schema=ON")
+        Writing()
+        Dim v = CLng(New SqliteCommand("PRAGMA schema_version", Conn).ExecuteScalar())
+        Raw("PRAGMA writable_schema=ON")
         Try
-            Using c = Db.Conn.CreateCommand()
+            Using c = Conn.CreateCommand()
                 c.CommandText = "UPDATE sqlite_master SET sql = @s WHERE type = 'table' AND name = @t COLLATE NOCASE"
                 c.Parameters.AddWithValue("@s", sql) : c.Parameters.AddWithValue("@t", table)
                 c.ExecuteNonQuery()
             End Using
-            Db.Raw("PRAGMA schema_version=" & (v + 1))
+            Raw("PRAGMA schema_version=" & (v + 1))
         Finally
-            Db.Raw("PRAGMA writable_schema=RESET")
+            Raw("PRAGMA writable_schema=RESET")
         End Try
         Db.SchemaChanged()
     End Sub
@@ -675,7 +701,7 @@ Public Class Engine
     ''' <summary>Recreates a table from a changed CREATE TABLE text, keeping its rows, indexes and triggers.</summary>
     Sub Rebuild(table As String, change As Func(Of String, String))
         Dim sql As String = Nothing, extra As New List(Of String)
-        Using c = Db.Conn.CreateCommand()
+        Using c = Conn.CreateCommand()
             c.CommandText = "SELECT type, sql, name FROM sqlite_master WHERE tbl_name = @t COLLATE NOCASE AND sql IS NOT NULL"
             c.Parameters.AddWithValue("@t", table)
             Using r = c.ExecuteReader()
@@ -696,7 +722,7 @@ Public Class Engine
     Sub StoreProc(s As ProcedureStatementBody)
         Dim name = s.ProcedureReference.Name.BaseIdentifier.Value
         Dim text = Translator.TokensOf(s)
-        If TypeOf s Is CreateProcedureStatement AndAlso CLng(New SqliteCommand("SELECT COUNT(*) FROM __procs WHERE name = '" & name.Replace("'", "''") & "'", Db.Conn).ExecuteScalar()) > 0 Then
+        If TypeOf s Is CreateProcedureStatement AndAlso CLng(New SqliteCommand("SELECT COUNT(*) FROM __procs WHERE name = '" & name.Replace("'", "''") & "'", Conn).ExecuteScalar()) > 0 Then
             Throw New SqlError(2714, "There is already an object named '" & name & "' in the database.")
         End If
         Run1("INSERT OR REPLACE INTO __procs (name, body) VALUES (@n, @b)", ("@n", name), ("@b", text))
@@ -721,7 +747,7 @@ Public Class Engine
 
     Function ExecProc(name As String, args As List(Of (Name As String, Value As Object))) As Integer
         Dim body As String
-        Using c = Db.Conn.CreateCommand()
+        Using c = Conn.CreateCommand()
             c.CommandText = "SELECT body FROM __procs WHERE name = @n"
             c.Parameters.AddWithValue("@n", name)
             body = TryCast(c.ExecuteScalar(), String)

@@ -130,7 +130,7 @@ Public Class Translator
             Dim table = CType(ins.Target, NamedTableReference).SchemaObject.BaseIdentifier.Value
             For Each rv In CType(ins.InsertSource, ValuesInsertSource).RowValues
                 For i = 0 To Math.Min(rv.ColumnValues.Count, ins.Columns.Count) - 1
-                    If IsDate(Base(E.Db.ColumnType(table, ins.Columns(i).MultiPartIdentifier.Identifiers.Last().Value))) AndAlso TypeOf rv.ColumnValues(i) Is Literal Then DateLits.Add(rv.ColumnValues(i))
+                    If IsDate(Base(E.Db.ColumnType(E.Conn, table, ins.Columns(i).MultiPartIdentifier.Identifiers.Last().Value))) AndAlso TypeOf rv.ColumnValues(i) Is Literal Then DateLits.Add(rv.ColumnValues(i))
                 Next
             Next
         End If
@@ -457,7 +457,7 @@ Public Class Translator
                     End If
                     r.AddRange(cols.Select(Function(c) If(c Is Nothing, Nothing, ColumnOf(key, c))).ToList())
                 ElseIf nt IsNot Nothing Then
-                    Using c = E.Db.Conn.CreateCommand()
+                    Using c = E.Conn.CreateCommand()
                         c.CommandText = "SELECT type FROM pragma_table_info(@t)"
                         c.Parameters.AddWithValue("@t", If(Aliases.ContainsKey(name), Aliases(name), key))
                         Using rd = c.ExecuteReader()
@@ -506,7 +506,7 @@ Public Class Translator
             If seen Then Return Nothing
         End If
         Dim table As String = Nothing
-        If Aliases.TryGetValue(source, table) Then Return E.Db.ColumnType(table, col)
+        If Aliases.TryGetValue(source, table) Then Return E.Db.ColumnType(E.Conn, table, col)
         Return Nothing
     End Function
 

@@ -38,4 +38,31 @@ Public Class RemoteEntryTests
         Assert.Equal(Net.HttpStatusCode.Unauthorized, lo_Refused.StatusCode)
     End Sub
 
+    ' A page's request reads under a transaction that its connection's close rolls back (the Time card's
+    ' phase percentage, Time_Expense.gf_GetPhasePercentComplete) while the service saves and approves a slip:
+    ' what the service saved is its own and stays.
+    <Fact>
+    Public Sub TimeEntries_SavedWhileAnotherRequestsTransactionIsOpen_Stay()
+        f_Db.NewSession()
+        Dim ls_Project As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_name, ol_client_id) VALUES ('" & ls_Project & "', 'Annex', 1);" &
+            "INSERT INTO project_member (project_member_id, project_id, user_id, flag_approve_slips, ol_client_id) VALUES (NEWID(), '" & ls_Project & "', '" & CompanyDatabase.AdminID & "', 1, 1);")
+        Dim ls_Token As String = AOEOWebService.AOOService.gf_OpenServiceSession(CompanyDatabase.AdminID, New AOEOWebService.AOEOOHostWebServices.AOEOConnection With {
+            .ServerName = CompanyDatabase.Server, .DatabaseName = f_Db.Name, .UserID = "sa", .Password = "sa"}).TokenID
+
+        Using lo_Cn As New SqlClient.SqlConnection(CompanyDatabase.ConnectionString(f_Db.Name))
+            lo_Cn.Open()
+            Dim lo_Cmd As New SqlClient.SqlCommand("SELECT COUNT(*) FROM time_expense;", lo_Cn, lo_Cn.BeginTransaction)
+            lo_Cmd.ExecuteScalar()
+            Dim lo_Saved = f_Service.SaveTimeEntryData(ls_Token, "", New List(Of AOEOWebService.SaveTimeEntry) From {
+                New AOEOWebService.SaveTimeEntry With {.ProjectID = ls_Project, .SlipDate = "2026-12-03", .Hours = 3, .Description = "Survey"}})
+            Assert.True(f_Service.SaveSubmitalInfo(ls_Token, "", New List(Of AOEOWebService.WorkFlowData) From {
+                New AOEOWebService.WorkFlowData With {.EntryID = lo_Saved(0).ID, .Approved = 1}})(0).Status)
+        End Using
+
+        Dim lo_Read = f_Service.GetTimeEntry(ls_Token, "", "").Where(Function(t) t.ProjectID = ls_Project).ToList
+        Assert.Equal("Survey", lo_Read.Single.Description)
+        Assert.Equal(1, lo_Read.Single.Approved)
+    End Sub
+
 End Class
