@@ -6,7 +6,7 @@ Imports Microsoft.SqlServer.TransactSql.ScriptDom
 
 Public Class Translator
     ReadOnly E As Engine, Toks As IList(Of TSqlParserToken)
-    ReadOnly Rw As New Dictionary(Of Integer, List(Of TSqlFragment)), Active As New HashSet(Of TSqlFragment), DateLits As New HashSet(Of TSqlFragment)
+    ReadOnly Rw As New Dictionary(Of Integer, List(Of TSqlFragment)), Active As New HashSet(Of TSqlFragment), DateLits As New HashSet(Of TSqlFragment), NumLits As New HashSet(Of TSqlFragment)
     ReadOnly Aliases As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     ReadOnly Derived As New Dictionary(Of String, List(Of (Query As QueryExpression, Cols As IList(Of Identifier))))(StringComparer.OrdinalIgnoreCase)
     Public SetVarMode As Boolean
@@ -60,12 +60,13 @@ Public Class Translator
         l.Add(n)
     End Sub
 
-    Sub DateWith(a As ScalarExpression, ParamArray others As ScalarExpression())
-        If IsDate(Base(InferType(a))) Then
-            For Each o In others
-                If TypeOf o Is Literal Then DateLits.Add(o)
-            Next
-        End If
+    ' A literal compared with (or set to) a date or a number is converted to that type, as SQL Server converts it.
+    Sub TypedWith(a As ScalarExpression, ParamArray others As ScalarExpression())
+        Dim t = Base(InferType(a))
+        For Each o In others
+            If IsDate(t) AndAlso TypeOf o Is Literal Then DateLits.Add(o)
+            If IsNum(t) AndAlso TypeOf o Is StringLiteral Then NumLits.Add(o)
+        Next
     End Sub
 
     Sub Scan2(n As TSqlFragment)
@@ -97,7 +98,7 @@ Public Class Translator
                 If If(CType(n, ColumnReferenceExpression).MultiPartIdentifier?.Count, 0) > 2 Then Reg(n)
             Case TypeOf n Is BooleanComparisonExpression
                 Dim b = CType(n, BooleanComparisonExpression), ta = Base(InferType(b.FirstExpression)), tb = Base(InferType(b.SecondExpression))
-                DateWith(b.FirstExpression, b.SecondExpression) : DateWith(b.SecondExpression, b.FirstExpression)
+                TypedWith(b.FirstExpression, b.SecondExpression) : TypedWith(b.SecondExpression, b.FirstExpression)
                 If (IsStr(ta) OrElse IsStr(tb)) AndAlso Not {ta, tb}.Any(Function(t) IsDate(t) OrElse t = "uniqueidentifier") AndAlso
                     TypeOf b.FirstExpression IsNot ColumnReferenceExpression AndAlso TypeOf b.SecondExpression IsNot ColumnReferenceExpression Then Reg(n)
                 For Each x In {b.FirstExpression, b.SecondExpression}
@@ -105,13 +106,13 @@ Public Class Translator
                 Next
             Case TypeOf n Is BooleanTernaryExpression
                 Dim b = CType(n, BooleanTernaryExpression)
-                DateWith(b.FirstExpression, b.SecondExpression, b.ThirdExpression)
+                TypedWith(b.FirstExpression, b.SecondExpression, b.ThirdExpression)
             Case TypeOf n Is InPredicate
                 Dim p = CType(n, InPredicate)
-                DateWith(p.Expression, p.Values.ToArray())
+                TypedWith(p.Expression, p.Values.ToArray())
             Case TypeOf n Is AssignmentSetClause
                 Dim a = CType(n, AssignmentSetClause)
-                If a.Column IsNot Nothing Then DateWith(a.Column, a.NewValue)
+                If a.Column IsNot Nothing Then TypedWith(a.Column, a.NewValue)
             Case TypeOf n Is WhereClause
                 ' an aggregate in a WHERE (not in a query of its own) is one of an outer query, which SQL Server evaluates there;
                 ' SQLite takes it so only from a select list, so it goes out as (SELECT agg(..)).
@@ -195,8 +196,11 @@ Public Class Translator
         Select Case True
             Case TypeOf n Is StringLiteral
                 Dim v = CType(n, StringLiteral).Value
+                Dim x As Double
                 If DateLits.Contains(n) AndAlso Funcs.ToDate(v).HasValue Then
                     v = Engine.Iso(Funcs.ToDate(v).Value)
+                ElseIf NumLits.Contains(n) AndAlso (v.Trim() = "" OrElse Double.TryParse(v, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, x)) Then
+                    Return Funcs.ToStr(x)   ' '' is 0
                 ElseIf GuidRx.IsMatch(v) Then
                     v = v.Trim("{}".ToCharArray()).ToUpperInvariant()
                 End If

@@ -81,6 +81,34 @@ Public Class DocumentTests
         Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM document WHERE parent_id = '" & ls_FolderId & "' AND is_folder IS NULL AND clc_file_type = 'Image'"))
     End Sub
 
+    ' Two files attached to a project as the attach page (NewContactDocument) saves them (is_folder 0, linked to the
+    ' project) are listed on the project's Documents tab with "Show all documents" (Project_Documents.fp_FillGrid).
+    <Fact>
+    Public Sub AttachedFilesAreListedOnTheDocumentsTab()
+        Dim lo_Project As Guid = fp_Project("D-7", "Delft")
+        For Each ls_Name As String In {"survey.pdf", "brief.txt"}
+            Dim lo_Doc As New Document With {.document_id = Guid.NewGuid(), .file_name = ls_Name, .title = ls_Name, .document_status = "Active", .is_folder = 0,
+                                             .ol_client_id = 1, .clc_project_id = lo_Project, .created_by_id = New Guid(CompanyDatabase.AdminID)}
+            lo_Doc.Insert_document()
+            Dim lo_Link As New document_project With {.document_project_id = Guid.NewGuid(), .document_id = lo_Doc.document_id, .project_id = lo_Project, .ol_client_id = 1}
+            lo_Link.Insert_document_project()
+        Next
+        Web.HttpContext.Current.Session("DocSec") = Security.gf_getSecurity(Security.SecModules.Documents)
+
+        Dim lo_Page As New Project_Documents
+        Dim lo_Rows As New Web.UI.WebControls.DropDownList
+        lo_Rows.Items.Add("20")
+        Dim lo_Tree As New Web.UI.WebControls.TreeView
+        lo_Tree.Nodes.Add(New Web.UI.WebControls.TreeNode("Delft"))
+        For Each lo_Control In {("ddrowsel", CObj(lo_Rows)), ("grid", New Web.UI.WebControls.DataGrid), ("tvDocuments", lo_Tree),
+                                ("chkShowAll", New Web.UI.WebControls.CheckBox With {.Checked = True}), ("chkUseFilter", New Web.UI.WebControls.CheckBox)}
+            GetType(Project_Documents).GetProperty(lo_Control.Item1, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, lo_Control.Item2)
+        Next
+        Dim ldt As DataTable = GetType(Project_Documents).GetMethod("fp_FillGrid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, New Object() {""})
+
+        Assert.Equal({"brief.txt", "survey.pdf"}, ldt.AsEnumerable.Select(Function(r) r("Title").ToString).OrderBy(Function(t) t).ToArray)
+    End Sub
+
     ' Unlinking a document from one contact keeps its other contact and its project.
     <Fact>
     Public Sub UnlinkFromOneContactKeepsTheOthers()
