@@ -19,8 +19,8 @@ Public Class Project_member
     Public Property modify_date As Date?
     Public Property ol_client_id As Integer?
     Public Property bill_rate As Double?
-    Public Property flag_active As Integer?
-    Public Property flag_approve_slips As Integer?
+    Public Property flag_active As Object
+    Public Property flag_approve_slips As Object
     Public Property flag_use_for_proposal As Integer?
     Public Property sort_order As Integer?
     Public Property shuffle As Integer?
@@ -71,8 +71,8 @@ Public Class Project_member
         If modify_date.HasValue Then dr("modify_date") = modify_date.Value
         If ol_client_id.HasValue Then dr("ol_client_id") = ol_client_id.Value
         If bill_rate.HasValue Then dr("bill_rate") = bill_rate.Value
-        If flag_active.HasValue Then dr("flag_active") = flag_active.Value
-        If flag_approve_slips.HasValue Then dr("flag_approve_slips") = flag_approve_slips.Value
+        If flag_active IsNot Nothing Then dr("flag_active") = flag_active
+        If flag_approve_slips IsNot Nothing Then dr("flag_approve_slips") = flag_approve_slips
         If flag_use_for_proposal.HasValue Then dr("flag_use_for_proposal") = flag_use_for_proposal.Value
         If sort_order.HasValue Then dr("sort_order") = sort_order.Value
         If shuffle.HasValue Then dr("shuffle") = shuffle.Value

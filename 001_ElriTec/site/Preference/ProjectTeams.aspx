@@ -61,7 +61,7 @@
         <asp:Label ID="lblCaption" runat="server" />
         <asp:DropDownList ID="ddListProject" runat="server"></asp:DropDownList>
         <asp:DropDownList ID="ddListProjectTypes" runat="server"></asp:DropDownList>
-        <asp:Button ID="btnAPOK" runat="server" Text="btnAPOK" />
+        <asp:Button ID="btnAPOK" runat="server" Text="btnAPOK" OnClientClick="var t = document.getElementById('radProjectType').checked; fp_SetVal('hdnType', t ? 'Project Type' : 'Project'); fp_SetVal('hdnprojectLst', fp_Val(t ? 'ddListProjectTypes' : 'ddListProject'));" />
         <asp:Button ID="btnAPCancel" runat="server" Text="btnAPCancel" />
         <asp:HiddenField ID="HiddenDialog" runat="server" />
         <asp:HiddenField ID="hdnprojectLst" runat="server" />
