@@ -486,7 +486,7 @@ Partial Public Class ProjectDrawingDetail
                 If (Me.ddlStatus.Text <> Nothing) Then
                     .status_id = System.Guid.Parse(Me.ddlStatus.SelectedItem.Value)
                 End If
-                .Update_drawing(Me.ViewState("DrawingID"))
+                .Update_drawing(System.Guid.Parse(Me.ViewState("DrawingID").ToString))
             End With
             If procName <> "" Then
                 System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "callProcedures", procName, True)
