@@ -1159,7 +1159,7 @@ function fp_QBSync(poLink) {
 // Slip detail (TEDetail.aspx): the project box shows the slip's project, the employee list follows HiddenEmpName.
 function fp_TEDetailInit() {
     var prj = document.getElementById('txtProjectName'), pname = document.getElementById('pname');
-    if (prj && !prj.value && pname) prj.value = pname.value;
+    if (prj && pname && pname.value) prj.value = pname.value;
     var emp = document.getElementById('ddlteemployee'), id = document.getElementById('HiddenEmpName').value;
     if (emp && id) for (var i = 0; i < emp.options.length; i++) if (emp.options[i].value == id) emp.selectedIndex = i;
 }

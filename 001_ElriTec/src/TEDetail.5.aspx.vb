@@ -263,6 +263,8 @@ Partial Public Class TEDetail
 
         ' Any type other than Expense counts as a time slip.
         isTimeSlip = IIf(_timeexpenseObj.slip_type_id <> SlipType.Expense, True, False)
+        optTime.Checked = isTimeSlip
+        optExpense.Checked = Not isTimeSlip
 
         HiddenEmpName.Value = _timeexpenseObj.user_id.ToString
         HiddenPhaseName.Value = _timeexpenseObj.phase_id.ToString
