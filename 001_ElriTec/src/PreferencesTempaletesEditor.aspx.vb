@@ -1104,7 +1104,7 @@ Partial Public Class DocumentsTemplate
                 If tvTemplate.SelectedNode.Value.Split("^")(0).ToUpper = "FILE" Then
                     Exit Function
                 Else
-                    lsPath = tvTemplate.SelectedNode.Value.Split("^")(2) + "/" + Path.GetFileName(dlgFileUpload.FileName)
+                    lsPath = tvTemplate.SelectedNode.Value.Split("^")(2).TrimEnd("\"c, "/"c) + "/" + Path.GetFileName(dlgFileUpload.FileName)
                 End If
             Else
                 lsPath = ViewState("StoragePathWin") & Path.GetFileName(dlgFileUpload.FileName)
