@@ -169,4 +169,33 @@ Public Class PreferenceTests
         lo_File.Directory.Delete(True)
     End Sub
 
+    ' Projects > Teams, "Assign to project" and OK (ProjectTeams.btnAPOK_Click): the team's members join the
+    ' project with the flags of their team rows, an empty flag as 0.
+    <Fact>
+    Public Sub TeamAssignedToProject_MembersJoinWithTheirFlags()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Team As New pref_project_team With {.pref_project_team_id = Guid.NewGuid, .description = "Structures", .ol_client_id = 1}
+        lo_Team.Insert_pref_project_team()
+        Dim lo_Member As New pref_project_team_member With {.pref_project_team_member_id = Guid.NewGuid, .pref_project_team_id = lo_Team.pref_project_team_id, _
+            .user_id = New Guid(CompanyDatabase.AdminID), .billing_rate = 95, .flag_approve_slips = 1, .ol_client_id = 1}
+        lo_Member.Insert_pref_project_team_member()
+        Dim ls_Project As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, ol_client_id) VALUES ('" & ls_Project & "', 'PT-1', 'Quay Wall', 1);")
+
+        ' The page with its team grid on the team, and the project chosen in the dialog.
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectTeams)), ProjectTeams)
+        Dim lo_Grid As New Web.UI.WebControls.DataGrid With {.DataSource = gf_GetDataTable2(f_Db.Connection, "SELECT pref_project_team_id FROM pref_project_team WHERE pref_project_team_id = '" & lo_Team.pref_project_team_id.ToString & "';")}
+        lo_Grid.DataBind()
+        lo_Grid.SelectedIndex = 0
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each lo_Control In New Dictionary(Of String, Object) From {{"gridTeams", lo_Grid}, {"pnlAll", New Web.UI.HtmlControls.HtmlGenericControl("div")}, _
+                {"hdnType", New Web.UI.WebControls.HiddenField With {.Value = "Project"}}, {"hdnprojectLst", New Web.UI.WebControls.HiddenField With {.Value = ls_Project}}}
+            GetType(ProjectTeams).GetProperty(lo_Control.Key, lo_Flags).SetValue(lo_Page, lo_Control.Value)
+        Next
+        GetType(ProjectTeams).GetMethod("btnAPOK_Click", lo_Flags).Invoke(lo_Page, New Object() {Nothing, EventArgs.Empty})
+
+        Assert.Equal("0|1|95", fp_Scalar("SELECT CAST(flag_active AS varchar(5)) + '|' + CAST(flag_approve_slips AS varchar(5)) + '|' + CAST(CAST(bill_rate AS int) AS varchar(9)) " & _
+                                         "FROM project_member WHERE project_id = '" & ls_Project & "' AND user_id = '" & CompanyDatabase.AdminID & "';"))
+    End Sub
+
 End Class

@@ -221,4 +221,26 @@ Public Class ProjectLogsTests
         Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM event WHERE event_id = " & ls_Id & ";"))
     End Sub
 
+    ' Done on a drawing opened from its link (ProjectDrawingDetail.aspx?drawingID=): Page_Load keeps the query
+    ' string's id as text in ViewState("DrawingID"), and Done writes the form over the drawing's row.
+    <Fact>
+    Public Sub EditDrawing_Done_SavesTheNewTitleRevisionAndComment()
+        fp_Session()
+        Dim lo_Drawing As New Records.drawing With {.drawing_id = Guid.NewGuid, .drawing_nr = "S-201", .title = "Pier section", .latest_revision = "A", _
+                                                   .ol_client_id = 1, .create_date = Now, .date_issued = #2/1/2027#}
+        lo_Drawing.Insert_drawing()
+
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectDrawingDetail)), ProjectDrawingDetail)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each lo_Box In New Dictionary(Of String, String) From {{"txtCreatedDate", ""}, {"txtDateIssued", ""}, {"txtclcprojectnamefull", ""}, _
+                {"txtDrawingNo", "S-201"}, {"txtDrawingTitle", "Pier section at grid 4"}, {"txtLatestRevision", "B"}, {"txtComments", "Revised for permit"}}
+            GetType(ProjectDrawingDetail).GetProperty(lo_Box.Key, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.TextBox With {.Text = lo_Box.Value})
+        Next
+        GetType(ProjectDrawingDetail).GetProperty("ddlStatus", lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.DropDownList)
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("DrawingID") = lo_Drawing.drawing_id.ToString
+        GetType(ProjectDrawingDetail).GetMethod("fp_Update_Existing_Record", lo_Flags).Invoke(lo_Page, New Object() {""})
+
+        Assert.Equal("Pier section at grid 4|B|Revised for permit", fp_Scalar("SELECT title + '|' + latest_revision + '|' + comments FROM drawing WHERE drawing_id = '" & lo_Drawing.drawing_id.ToString & "';"))
+    End Sub
+
 End Class

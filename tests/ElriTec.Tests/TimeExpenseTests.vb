@@ -88,6 +88,30 @@ Public Class TimeExpenseTests
         Assert.Equal(1, CInt(lo_Row("flag_markup")))
     End Sub
 
+    ' TEDetail opened on a saved expense slip (?SlipID=): Page_Load fills the slip from its row and
+    ' fp_InitilizeControl puts it into the form, its type included (a save writes the type checked).
+    <Fact>
+    Public Sub ReopenedExpenseSlip_ShowsTheExpenseType()
+        Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithRate, 1)
+        lo_Slip.slip_type_id = SlipType.Expense
+        lo_Slip.account_code_id = New Guid(TimeExpenseDatabase.Travel) : lo_Slip.ParamList.Add("account_code_id")
+        Assert.Equal(1S, lo_Slip.CreateUpdateTimeExpense(False))
+        Dim lo_Loaded As New Time_Expense
+        TypeHelper.gf_FillObjectProperties(lo_Loaded, fp_Row(lo_Slip.time_expense_id))
+        lo_Loaded.State = BoState.Old
+
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(TEDetail)), TEDetail)
+        Dim lo_Time As New Web.UI.WebControls.RadioButton With {.Checked = True}, lo_Expense As New Web.UI.WebControls.RadioButton
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(TEDetail).GetProperty("optTime", lo_Flags).SetValue(lo_Page, lo_Time)
+        GetType(TEDetail).GetProperty("optExpense", lo_Flags).SetValue(lo_Page, lo_Expense)
+        GetType(TEDetail).GetField("_timeexpenseObj", lo_Flags).SetValue(lo_Page, lo_Loaded)
+        GetType(TEDetail).GetMethod("fp_InitilizeControl", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.True(lo_Expense.Checked)
+        Assert.False(lo_Time.Checked)
+    End Sub
+
     <Fact>
     Public Sub EditSlip_UpdatesOnlyTheListedFields()
         Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithRate, 1)
