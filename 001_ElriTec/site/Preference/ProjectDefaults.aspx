@@ -13,7 +13,7 @@
         <host:ScriptManager ID="ScriptManager1" runat="server" />
         <asp:Panel ID="Panel1" runat="server"></asp:Panel>
         <asp:Panel ID="Panel2" runat="server"></asp:Panel>
-        <asp:DropDownList ID="ddList" runat="server" AutoPostBack="true"><asp:ListItem Value="14">Drawing Status</asp:ListItem><asp:ListItem Value="7">Note Types</asp:ListItem><asp:ListItem Value="3">Project Team Types</asp:ListItem></asp:DropDownList>
+        <asp:DropDownList ID="ddList" runat="server" AutoPostBack="true"><asp:ListItem Value="14">Drawing Status</asp:ListItem><asp:ListItem Value="7">Note Types</asp:ListItem><asp:ListItem Value="3">Project Types</asp:ListItem></asp:DropDownList>
         <asp:ImageButton ID="btnNew" runat="server" ImageUrl="~/AO_Images/btn_ok.svg" AlternateText="btnNew" ToolTip="btnNew" />
         <asp:Panel ID="Panel4" runat="server"></asp:Panel>
         <asp:DataGrid ID="gridDefault" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="15">
