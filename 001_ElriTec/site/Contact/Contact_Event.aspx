@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Contact_Event.aspx.vb" Inherits="ElriTec.Contact_Event" %>
+<%@ Register TagPrefix="host" Namespace="ElriTecHost" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">
@@ -36,7 +37,8 @@
             <asp:HiddenField ID="Hidden_Type" runat="server" />
             <asp:Button ID="bt_add" runat="server" Text="Add event" />
         </div>
-        <asp:GridView ID="grid_event" runat="server" AutoGenerateColumns="False" AllowPaging="True" PageSize="10" AllowSorting="True">
+        <%-- host:GridView: the Delete button carries the event id, which RowCommand reads (App_Code/HostGridView.vb). --%>
+        <host:GridView ID="grid_event" runat="server" AutoGenerateColumns="False" AllowPaging="True" PageSize="10" AllowSorting="True">
             <Columns>
                 <asp:TemplateField>
                     <ItemTemplate>
@@ -56,7 +58,7 @@
                 <asp:BoundField DataField="Type" HeaderText="Type" SortExpression="Type" HeaderStyle-CssClass="gridHeaderNoSort" />
                 <asp:BoundField DataField="status" HeaderText="Status" SortExpression="status" HeaderStyle-CssClass="gridHeaderNoSort" />
             </Columns>
-        </asp:GridView>
+        </host:GridView>
     </form>
 </body>
 </html>
