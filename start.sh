@@ -35,8 +35,13 @@ fi
 
 # Mono's ASP.NET compiles VB markup with "vbnc" from PATH: stubs/vbnc hands it to the SDK's VB compiler.
 # Where ASP.NET runs the dlls from a shadow copy (web.config turns that off), Mono finds the licence stand-in only on the library path.
+# The server runs from a copy in $RUN beside run/fastcgi-mono-server4.exe.config (Mono reads a program's config from
+# beside the file it runs; the package's own is in the GAC): see that file.
+FCGI_EXE=$(sed -n 's/.*"\(.*fastcgi-mono-server4\.exe\)".*/\1/p' "$(command -v fastcgi-mono-server4)")
+cp "${FCGI_EXE:-/usr/lib/mono/4.5/fastcgi-mono-server4.exe}" "$RUN/fastcgi-mono-server4.exe"
+cp run/fastcgi-mono-server4.exe.config "$RUN/"
 LD_LIBRARY_PATH="$ROOT/stubs/Licensing/bin${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}" \
-PATH="$ROOT/stubs/vbnc:$PATH" nohup fastcgi-mono-server4 \
+PATH="$ROOT/stubs/vbnc:$PATH" nohup mono "$RUN/fastcgi-mono-server4.exe" \
   --applications="/:$ROOT/001_ElriTec/site,/Admin:$ROOT/003_ElriTecAdmin/site,/AOEOWebService:$ROOT/004_AOEOWebService/site" \
   --socket=tcp:127.0.0.1:$FCGI > "$RUN/fastcgi.log" 2>&1 &
 echo $! > "$RUN/fastcgi.pid"
