@@ -21,7 +21,23 @@ Public Class Search
             End If
         End Set
     End Property
-    Public Shared currentTable As String = String.Empty
+    Private Shared ls_currentTable As String = String.Empty
+    ''' <summary>
+    ''' The table of the rows in SearchedDataTable. It names the session's result set too, which the list binds only
+    ''' under its own table's name.
+    ''' </summary>
+    Public Shared Property currentTable As String
+        Get
+            Return ls_currentTable
+        End Get
+        Set(ByVal value As String)
+            ls_currentTable = value
+            Dim lo_Page As Page = TryCast(HttpContext.Current?.Handler, Page)
+            If lo_Page IsNot Nothing AndAlso value IsNot Nothing AndAlso HttpContext.Current.Session IsNot Nothing Then
+                SearchedResultSet.GetSearchedResultSet(lo_Page).TableName = value
+            End If
+        End Set
+    End Property
 
     Public Shared CurrentSession_Search As String = String.Empty
     Public Shared gb_RequestFromReportCenter As Boolean = False

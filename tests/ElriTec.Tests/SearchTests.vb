@@ -106,6 +106,22 @@ Public Class SearchTests
     End Sub
 
     <Fact>
+    Public Sub InvoiceList_FromTheDraftsList_ShowsTheDrafts()
+        fp_Execute("IF NOT EXISTS (SELECT 1 FROM invoice WHERE invoice_id = '5e009001-0000-0000-0000-000000000000') " &
+            "INSERT INTO invoice (invoice_id, invoice_number, project_id, flag_draft, invoice_amount, ol_client_id) VALUES ('5e009001-0000-0000-0000-000000000000', N'<1>', '5e00b001-0000-0000-0000-000000000000', 1, 450, 1)")
+        ' Billing_Drafts' List names the rows' table and hands the rows on; the invoice list then binds them.
+        Web.HttpContext.Current.Handler = fp_Form()
+        Search.currentTable = "invoice"
+        Search.SearchedDataTable = gf_GetDataTable2(f_Db.Connection, InvoiceList.gs_SQL + " invoice " + InvoiceList.gs_JoinClaus + " WHERE invoice.flag_draft = 1")
+        Dim lo_Grid As New Web.UI.WebControls.GridView
+
+        Search.gf_BindGrid(fp_Form(), lo_Grid, "Invoice", False, String.Empty, 15)
+
+        Assert.Equal(1, lo_Grid.Rows.Count)
+        Assert.Equal("Harbor Offices", CType(lo_Grid.DataSource, DataTable).Rows(0)("project_name"))
+    End Sub
+
+    <Fact>
     Public Sub QuickFind_OnTheNotesList_KeepsTheRowsWithTheText()
         Dim lo_Rows As DataTable = gf_QuickSearchTable(NotesList.gs_SQL & " Note " & NotesList.gs_JoinClaus, " Note", {"project.project_number", "project.project_name"}, "harbor")
 
