@@ -667,9 +667,10 @@ function fp_TETab(psPage) {
 }
 function fp_TEInit() { fp_TETab(document.getElementById('pagename').value); }
 
-// T&E pickers: the rows of AOAjax typeAhead (tableName; ID = employee or project; Parent_ID = phase) whose name starts
-// with the text typed, under the box; a pick puts the name in the box and the id in the hidden field psHiddenId.
-function fp_TEPick(poInput, psHiddenId, psTable, psId, psParentId) {
+// T&E pickers: the rows of AOAjax typeAhead (tableName; ID = employee, project or phase; Parent_ID = the row opened) whose
+// name starts with the text typed, under the box; a pick puts the name in the box and the id in the hidden field psHiddenId.
+// With pbOpen a row that has children (the task list's task types, a task with sub-tasks) opens them instead.
+function fp_TEPick(poInput, psHiddenId, psTable, psId, psParentId, pbOpen) {
     document.getElementById(psHiddenId).value = '';
     var text = poInput.value.toLowerCase(), xhr = new XMLHttpRequest();
     xhr.open('GET', gs_AOAjaxURL + '?CustomCall=typeAhead&tableName=' + psTable + '&ID=' + encodeURIComponent(psId || '') +
@@ -690,7 +691,11 @@ function fp_TEPick(poInput, psHiddenId, psTable, psId, psParentId) {
             var item = document.createElement('div');
             item.style.cssText = 'padding:1px 4px;cursor:pointer;';
             item.appendChild(document.createTextNode(name));
-            item.onmousedown = function () { poInput.value = name; document.getElementById(psHiddenId).value = id; fp_HideItems(poInput); };
+            item.onmousedown = function () {
+                fp_HideItems(poInput);
+                if (pbOpen && r.haschild == 1) { poInput.value = ''; fp_TEPick(poInput, psHiddenId, psTable, psId, String(r.value), pbOpen); return; }
+                poInput.value = name; document.getElementById(psHiddenId).value = id;
+            };
             list.appendChild(item);
         });
         if (list.childNodes.length) document.body.appendChild(list);

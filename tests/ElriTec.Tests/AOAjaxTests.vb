@@ -112,6 +112,24 @@ Public Class AOAjaxTests
         Assert.DoesNotContain("design", ls_Json)
     End Sub
 
+    ' The slips' task picker (Time, TEDetail) hands the phase as ID: its task types with open tasks come back, and a type
+    ' handed back as Parent_ID gives its open tasks; the other phase has none.
+    <Fact>
+    Public Sub TypeAhead_ListsThePhasesTasksUnderTheirType()
+        If fp_Scalar("SELECT COUNT(*) FROM project_task_type WHERE project_task_type_id = '0000c500-0000-0000-0000-000000000001';") = "0" Then
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task_type (project_task_type_id, description, project_phase_id, ol_client_id) VALUES ('0000c500-0000-0000-0000-000000000001', 'Permits', '" & fc_Phase & "', 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, task, status, phase_id, project_id, project_task_type_id, sort_order, ol_client_id) VALUES " & _
+                            "('0000c600-0000-0000-0000-000000000001', 'File zoning form', 'Pending', '" & fc_Phase & "', '" & fc_Project & "', '0000c500-0000-0000-0000-000000000001', 1, 1), " & _
+                            "('0000c600-0000-0000-0000-000000000002', 'Site survey', 'Completed', '" & fc_Phase & "', '" & fc_Project & "', '0000c500-0000-0000-0000-000000000001', 2, 1);")
+        End If
+
+        Assert.Contains("""text"":""permits"",""value"":""0000c500-0000-0000-0000-000000000001""", fp_Ajax("CustomCall=typeAhead&tableName=ProjectJob_Task&ID=" & fc_Phase).ToLower)
+        Dim ls_Tasks As String = fp_Ajax("CustomCall=typeAhead&tableName=ProjectJob_Task&ID=" & fc_Phase & "&Parent_ID=0000c500-0000-0000-0000-000000000001").ToLower
+        Assert.Contains("""text"":""file zoning form"",""value"":""0000c600-0000-0000-0000-000000000001""", ls_Tasks)
+        Assert.DoesNotContain("site survey", ls_Tasks)
+        Assert.DoesNotContain("""text""", fp_Ajax("CustomCall=typeAhead&tableName=ProjectJob_Task&ID=0000c200-0000-0000-0000-000000000002"))
+    End Sub
+
     <Fact>
     Public Sub RateLookup_JobCodeGivesItsBillRate()
         Assert.Contains("""billRate"":""140""", fp_Ajax("CustomCall=true&RateType=JOBCODE&userID=" & CompanyDatabase.AdminID & "&job_code_id=0000c300-0000-0000-0000-000000000001"))

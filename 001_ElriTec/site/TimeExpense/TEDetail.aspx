@@ -47,7 +47,7 @@
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label5" runat="server" Text="Task" /></td>
-                            <td><asp:TextBox ID="txttask" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'Hiddentask', 'ProjectJob_Task', document.getElementById('HiddenProjectName').value, document.getElementById('HiddenPhaseName').value); document.getElementById('Hiddenusertaskfortask').value = '1';" /></td>
+                            <td><asp:TextBox ID="txttask" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'Hiddentask', 'ProjectJob_Task', document.getElementById('HiddenPhaseName').value, '', true); document.getElementById('Hiddenusertaskfortask').value = '1';" /></td>
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label6" runat="server" Text="Date" /></td>

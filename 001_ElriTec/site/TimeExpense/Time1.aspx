@@ -83,7 +83,7 @@
                 <td><asp:TextBox ID="txtProjectHeader" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'gridTE_HiddenProjectHeader', 'PROJECT_AJAX', document.getElementById('gridTE_HiddenuserID').value, '')" /></td>
                 <td><asp:TextBox ID="txtPhaseHeader" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'gridTE_HiddenPhaseHeader', 'Project_Phase_ajax', document.getElementById('gridTE_HiddenProjectHeader').value, '')" /></td>
                 <td><asp:TextBox ID="txtJobCodeHeader" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'gridTE_HiddenJobCodeHeader', 'ProjectJob_Code_ajax', document.getElementById('gridTE_HiddenPhaseHeader').value, '')" /></td>
-                <td><asp:TextBox ID="txttask" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'Hiddentask', 'ProjectJob_Task', document.getElementById('gridTE_HiddenProjectHeader').value, document.getElementById('gridTE_HiddenPhaseHeader').value); document.getElementById('Hiddenusertaskfortask').value = '1';" /></td>
+                <td><asp:TextBox ID="txttask" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'Hiddentask', 'ProjectJob_Task', document.getElementById('gridTE_HiddenPhaseHeader').value, '', true); document.getElementById('Hiddenusertaskfortask').value = '1';" /></td>
                 <td><asp:TextBox ID="txtDescriptionHeader" runat="server" /></td>
                 <td><asp:CheckBox ID="chkChargeHeader" runat="server" /></td>
                 <td><asp:TextBox ID="txtHoursHeader" runat="server" Columns="5" /></td>
