@@ -159,4 +159,20 @@ Public Class BillingTests
         End Try
     End Sub
 
+    ' The budget page's Delete on a job-code row (deleteJobCode): a code no slip of the project uses goes, one in use stays.
+    <Fact>
+    Public Sub BudgetJobCodeDelete_KeepsACodeTheSlipsUse()
+        fp_Execute("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, ol_client_id) VALUES ('0000f901-0000-0000-0000-000000000000', '" & fc_Harbor & "', 'Renderings', 1);")
+        Web.HttpContext.Current.Session("pid") = fc_Harbor
+        Dim lo_Page As ProjectBugdets = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectBugdets)), ProjectBugdets)
+        GetType(Web.UI.Control).GetConstructor(Type.EmptyTypes).Invoke(lo_Page, Nothing)
+        Dim lo_Delete As Reflection.MethodInfo = GetType(ProjectBugdets).GetMethod("ff_DeleteJobCode", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+
+        lo_Delete.Invoke(lo_Page, {"0000f901-0000-0000-0000-000000000000"})
+        lo_Delete.Invoke(lo_Page, {"0000f001-0000-0000-0000-000000000000"})
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_job_code WHERE project_job_code_id = '0000f901-0000-0000-0000-000000000000';"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project_job_code WHERE project_job_code_id = '0000f001-0000-0000-0000-000000000000';"))
+    End Sub
+
 End Class
