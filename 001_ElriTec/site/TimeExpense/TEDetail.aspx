@@ -58,7 +58,7 @@
                         <tr>
                             <td><asp:Label ID="lblRole_Exp_Type" runat="server" Text="Role / Expense type" /></td>
                             <td><asp:DropDownList ID="ddRole" runat="server" /> <asp:DropDownList ID="ddExpenseType" runat="server" /></td>
-                            <td><asp:CheckBox ID="chkClientNR" runat="server" Text="Client reimbursable" />
+                            <td><asp:CheckBox ID="chkClientNR" runat="server" Text="Client non-reimbursable" />
                                 <asp:CheckBox ID="chkApplymarkup" runat="server" Text="Apply markup" />
                                 <asp:CheckBox ID="chkER" runat="server" Text="Employee reimbursable" />
                                 <asp:CheckBox ID="chkEPO" runat="server" Text="Employee paid out" /></td>
