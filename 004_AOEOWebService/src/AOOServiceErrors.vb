@@ -12,7 +12,7 @@ End Class
 
 ''' <summary>
 ''' Creates the service's host (AOOService.svc names it as its Factory): the host of the
-''' web.config's endpoint, with AOOServiceErrors added. Mono takes no service behaviour from an
+''' web.config's endpoint, with AOOServiceErrors added and no help page. Mono takes no service behaviour from an
 ''' attribute of the service class, nor a behaviour extension type from web.config.
 ''' </summary>
 Public Class AOOServiceHostFactory
@@ -25,6 +25,10 @@ Public Class AOOServiceHostFactory
     Protected Overrides Function CreateServiceHost(serviceType As Type, baseAddresses() As Uri) As ServiceHost
         Dim lo_Host As New ServiceHost(serviceType, baseAddresses)
         lo_Host.Description.Behaviors.Add(New AOOServiceErrors)
+        ' No help page, as WebServiceHost turns it off: Mono's help page listener (WSHttpBinding) leaves an
+        ' uncommitted transaction as the ambient one of the thread that opens the host, and the service's
+        ' saves on that thread would join it.
+        lo_Host.Description.Behaviors.Find(Of ServiceDebugBehavior)().HttpHelpPageEnabled = False
         Return lo_Host
     End Function
 End Class

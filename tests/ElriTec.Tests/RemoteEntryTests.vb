@@ -65,4 +65,25 @@ Public Class RemoteEntryTests
         Assert.Equal(1, lo_Read.Single.Approved)
     End Sub
 
+    ' The host that AOOService.svc's factory makes, opened on this thread as the service's first request opens
+    ' it: a slip the service saves on this thread afterwards is committed, seen from another connection.
+    <Fact>
+    Public Sub TimeEntries_SavedOnTheThreadThatOpenedTheHost_AreCommitted()
+        f_Db.NewSession()
+        Dim ls_Project As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_name, ol_client_id) VALUES ('" & ls_Project & "', 'Depot', 1);")
+        Dim ls_Token As String = AOEOWebService.AOOService.gf_OpenServiceSession(CompanyDatabase.AdminID, New AOEOWebService.AOEOOHostWebServices.AOEOConnection With {
+            .ServerName = CompanyDatabase.Server, .DatabaseName = f_Db.Name, .UserID = "sa", .Password = "sa"}).TokenID
+        Dim lo_Host As ServiceModel.ServiceHostBase = New AOEOWebService.AOOServiceHostFactory().CreateServiceHost("AOEOWebService.AOOService", {New Uri("http://127.0.0.1:18731/AOOService.svc")})
+        lo_Host.AddServiceEndpoint("AOEOWebService.IAOOService", New ServiceModel.WebHttpBinding, "").Behaviors.Add(New ServiceModel.Description.WebHttpBehavior)
+        lo_Host.Open()
+        Try
+            Assert.True(f_Service.SaveTimeEntryData(ls_Token, "", New List(Of AOEOWebService.SaveTimeEntry) From {
+                New AOEOWebService.SaveTimeEntry With {.ProjectID = ls_Project, .SlipDate = "2026-12-04", .Hours = 1, .Description = "Inspection"}})(0).Status)
+            Assert.Equal("1", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM time_expense WHERE project_id = '" & ls_Project & "';", f_Db.Connection))
+        Finally
+            lo_Host.Close()
+        End Try
+    End Sub
+
 End Class
