@@ -28,10 +28,10 @@
             <asp:TextBox ID="txt_Start" runat="server" Columns="8" ToolTip="Start" />
             <asp:TextBox ID="txt_hrs" runat="server" Columns="4" ToolTip="Hours" />
             <asp:TextBox ID="txt_title" runat="server" ToolTip="Title" />
-            <asp:TextBox ID="txt_project" runat="server" Columns="8" ToolTip="Project number" />
-            <asp:TextBox ID="txt_Proj_Name" runat="server" ToolTip="Project name" />
+            <asp:TextBox ID="txt_project" runat="server" Columns="8" ToolTip="Project number" onchange="fp_PickToHidden(this, 'Hidden_project');" />
+            <asp:TextBox ID="txt_Proj_Name" runat="server" ToolTip="Project name" onchange="fp_PickToHidden(this, 'Hidden_project');" />
             <asp:TextBox ID="txt_assignedto" runat="server" ToolTip="Assigned to" />
-            <asp:TextBox ID="txt_Type" runat="server" Columns="10" ToolTip="Type" />
+            <asp:TextBox ID="txt_Type" runat="server" Columns="10" ToolTip="Type" onchange="fp_PickToHidden(this, 'Hidden_Type');" />
             <asp:HiddenField ID="Hidden_project" runat="server" />
             <asp:HiddenField ID="Hidden_Proj_Name" runat="server" />
             <asp:HiddenField ID="Hidden_Type" runat="server" />

@@ -111,7 +111,7 @@
                     <Columns>
                         <asp:BoundColumn DataField="project_member_id" Visible="False" />
                         <asp:BoundColumn DataField="project_name" HeaderText="Project" />
-                        <asp:TemplateColumn HeaderText="Role"><ItemTemplate><asp:TextBox ID="txtRole" runat="server" Text='<%# Eval("member_role") %>' /><asp:HiddenField ID="HiddenRole" runat="server" Value='<%# Eval("role_id") %>' /></ItemTemplate></asp:TemplateColumn>
+                        <asp:TemplateColumn HeaderText="Role"><ItemTemplate><asp:TextBox ID="txtRole" runat="server" Text='<%# Eval("member_role") %>' onchange="fp_PickToHidden(this, 'HiddenRole');" /><asp:HiddenField ID="HiddenRole" runat="server" Value='<%# Eval("role_id") %>' /></ItemTemplate></asp:TemplateColumn>
                         <asp:TemplateColumn HeaderText="Active"><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" Checked='<%# ff_IsNull(Eval("flag_active")) %>' /></ItemTemplate></asp:TemplateColumn>
                         <asp:ButtonColumn CommandName="Delete" Text="Remove" />
                     </Columns>

@@ -47,13 +47,13 @@
         <asp:TextBox ID="txtBillClient" runat="server" />
         <asp:Button ID="btnReassign" runat="server" Text="Reassign" />
         <asp:Label ID="Label10" runat="server" />
-        <asp:TextBox ID="txtOriginator" runat="server" />
+        <asp:TextBox ID="txtOriginator" runat="server" onchange="fp_PickToHidden(this, 'HiddenOriginator');" />
         <asp:ImageButton ID="cmdClearOriginator" runat="server" AlternateText="Clear Originator" />
         <asp:Label ID="Label19" runat="server" />
-        <asp:TextBox ID="txtPrincipal" runat="server" />
+        <asp:TextBox ID="txtPrincipal" runat="server" onchange="fp_PickToHidden(this, 'HiddenPrincipal');" />
         <asp:ImageButton ID="cmdClearPrincipal" runat="server" AlternateText="Clear Principal" />
         <asp:Label ID="Label18" runat="server" />
-        <asp:TextBox ID="txtProjectLeader" runat="server" />
+        <asp:TextBox ID="txtProjectLeader" runat="server" onchange="fp_PickToHidden(this, 'HiddenProjectLeader');" />
         <asp:ImageButton ID="cmdClearLeader" runat="server" AlternateText="Clear Leader" />
         <asp:LinkButton ID="lnkhelp" runat="server" Text="help" />
         <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
