@@ -131,6 +131,17 @@ Public Class AOAjaxTests
     End Sub
 
     <Fact>
+    Public Sub TypeAhead_SessionList_GivesTheRowsStartingWithTheTextAsNameAndId()
+        ' A page's type-ahead box (GetItems) lists the rows of its session table that start with the
+        ' text typed, each "name |. id": ProjectLogs' note types, whose id the page saves as the note's type.
+        Web.HttpContext.Current.Session("Note_Description_ajax") = gf_GetDataTable2(f_Db.Connection, _
+            "SELECT distinct description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))  as ID From value_lists_values where vl_id='7';")
+        Dim ls_Json As String = fp_Ajax("SnName=Note_Description_ajax&ids=Mee&matchbyname=false")
+        Assert.Equal("[{""ID"":""Meeting |. 00000703-0000-0000-0000-000000000000""}]", ls_Json)
+        Assert.Equal("[]", fp_Ajax("SnName=Note_Description_ajax&ids=eet&matchbyname=false"))
+    End Sub
+
+    <Fact>
     Public Sub RateLookup_JobCodeGivesItsBillRate()
         Assert.Contains("""billRate"":""140""", fp_Ajax("CustomCall=true&RateType=JOBCODE&userID=" & CompanyDatabase.AdminID & "&job_code_id=0000c300-0000-0000-0000-000000000001"))
     End Sub
