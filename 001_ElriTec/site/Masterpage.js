@@ -370,6 +370,14 @@ function _Open_Popup_Window(psPage, psId, pnWidth, pnHeight) {
     return false;
 }
 
+// Project logs' Add drawing: the time box psId is empty or holds a time (9:30, 9:30 AM, 14:30).
+function IsValidTime(psId) {
+    var v = document.getElementById(psId).value;
+    if (/^\s*$|^\s*([01]?\d|2[0-3]):[0-5]\d(\s*[AaPp][Mm])?\s*$/.test(v)) return true;
+    alert('Please enter a valid time.');
+    return false;
+}
+
 // ---- Contacts (Contact/ContactList.aspx, ContactEdit.aspx and its tabs, ContactAjax.ashx) ----
 
 // Buttons whose click only opens another page (the code sets onclick "window.location=..."): no post-back after it.
