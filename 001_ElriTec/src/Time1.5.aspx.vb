@@ -7,10 +7,11 @@ Partial Public Class Time1
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Fills the week summary for the selected employee's time slips of the week starting at
-    ''' ViewState("TEWeek"): hours per day and for the week split into charge, no charge (charge
-    ''' status 0, -1 or none) and internal projects, hours entered, and the required hours of user_hr
-    ''' (req_hours1 is Sunday) with the remaining hours and efficiency worked out by fp_FillLabelData.
+    ''' Fills the week summary for the selected employee's time slips (every employee's for the blank
+    ''' item, as the card's grid lists them) of the week starting at ViewState("TEWeek"): hours per
+    ''' day and for the week split into charge, no charge (charge status 0, -1 or none) and internal
+    ''' projects, hours entered, and the required hours of user_hr (req_hours1 is Sunday) with the
+    ''' remaining hours and efficiency worked out by fp_FillLabelData.
     ''' </summary>
     Private Sub fp_FillWeekSummary()
         Try
@@ -22,7 +23,7 @@ Partial Public Class Time1
             nativeSql.AddParameter("@to_date", SqlDbType.DateTime, weekStart.AddDays(7))
             Dim dt As DataTable = nativeSql.ExecuteSqlDatatable("SELECT te.slip_date, ISNULL(te.hours, 0) AS hours, ISNULL(te.charge_status_id, 0) AS charge_status_id, " &
                 "p.project_type_display FROM time_expense te LEFT JOIN project p ON p.project_id = te.project_id " &
-                "WHERE te.slip_type_id = 1 AND te.user_id = @user_id AND te.slip_date >= @from_date AND te.slip_date < @to_date;")
+                "WHERE te.slip_type_id = 1" & If(userId = Guid.Empty, "", " AND te.user_id = @user_id") & " AND te.slip_date >= @from_date AND te.slip_date < @to_date;")
             nativeSql = New SQLNative
             nativeSql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, userId)
             Dim dtReq As DataTable = nativeSql.ExecuteSqlDatatable("SELECT req_hours1, req_hours2, req_hours3, req_hours4, req_hours5, req_hours6, req_hours7 FROM user_hr WHERE user_id = @user_id;")

@@ -156,6 +156,33 @@ Public Class TimeExpenseTests
         Assert.False(TimeAndExpense.gf_setProjectInfo("", New Time_Expense, New Collections.ArrayList))
     End Sub
 
+    ' Time1's week summary (fp_FillWeekSummary) of the week of 2/28/2027 for the employee chosen in ddEmployee: Hrs_Entered_Total's hours.
+    Private Shared Function fp_WeekEntered(ByVal pEmployee As String) As String
+        Dim lo_Page As New Time1
+        For Each lo_Prop In GetType(Time1).GetProperties(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            If lo_Prop.PropertyType Is GetType(Web.UI.WebControls.Label) AndAlso lo_Prop.CanWrite Then lo_Prop.SetValue(lo_Page, New Web.UI.WebControls.Label)
+        Next
+        Dim lo_Employees As New Web.UI.WebControls.DropDownList
+        lo_Employees.Items.Add(pEmployee)
+        GetType(Time1).GetProperty("ddEmployee", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, lo_Employees)
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lo_Page), Web.UI.StateBag)("TEWeek") = #2/28/2027#
+        GetType(Time1).GetMethod("fp_FillWeekSummary", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, Nothing)
+        Dim lo_Total = CType(GetType(Time1).GetProperty("Hrs_Entered_Total", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lo_Page), Web.UI.WebControls.Label)
+        Return Text.RegularExpressions.Regex.Replace(lo_Total.Text, "<[^>]*>", "")
+    End Function
+
+    ' The time card's week summary adds the chosen employee's hours; the blank item (all employees, as the card's grid lists them) everyone's.
+    <Fact>
+    Public Sub TimeCardWeekSummary_OneEmployee_OrEveryoneForTheBlankItem()
+        For Each lo_Slip In {fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithRate, 3.5), fp_TimeSlip(TimeExpenseDatabase.EmployeeB, TimeExpenseDatabase.JobCodeWithRate, 2)}
+            lo_Slip.slip_date = #3/2/2027#
+            Assert.Equal(1S, lo_Slip.CreateUpdateTimeExpense(False))
+        Next
+
+        Assert.Equal("3.5", fp_WeekEntered(TimeExpenseDatabase.EmployeeA))
+        Assert.Equal("5.5", fp_WeekEntered(Guid.Empty.ToString))
+    End Sub
+
     <Fact>
     Public Sub SlipList_ListsTheSlipsWithTheirProjectAndJobCode()
         Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeB, TimeExpenseDatabase.JobCodeWithRate, 1.25)
