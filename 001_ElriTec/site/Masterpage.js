@@ -694,7 +694,7 @@ function fp_TEPick(poInput, psHiddenId, psTable, psId, psParentId, pbOpen) {
         list.style.left = poInput.getBoundingClientRect().left + window.pageXOffset + 'px';
         list.style.top = poInput.getBoundingClientRect().bottom + window.pageYOffset + 'px';
         rows.forEach(function (r) {
-            var name = String(r.text || ''), id = String(r.value || '').split(' |. ')[0];
+            var pair = String(r.ID || '').split(' |. '), name = String(r.text || pair[0]), id = r.value ? String(r.value).split(' |. ')[0] : pair[1] || '';
             if (name.toLowerCase().indexOf(text) != 0) return;
             var item = document.createElement('div');
             item.style.cssText = 'padding:1px 4px;cursor:pointer;';
