@@ -677,8 +677,8 @@ function fp_TEInit() { fp_TETab(document.getElementById('pagename').value); }
 
 // T&E pickers: the rows of AOAjax typeAhead (tableName; ID = employee, project or phase; Parent_ID = the row opened) whose
 // name starts with the text typed, under the box; a pick puts the name in the box and the id in the hidden field psHiddenId.
-// With pbOpen a row that has children (the task list's task types, a task with sub-tasks) opens them instead.
-function fp_TEPick(poInput, psHiddenId, psTable, psId, psParentId, pbOpen) {
+// With pbOpen a row that has children (the task list's task types, a task with sub-tasks) opens them instead; pfPicked runs after a pick.
+function fp_TEPick(poInput, psHiddenId, psTable, psId, psParentId, pbOpen, pfPicked) {
     document.getElementById(psHiddenId).value = '';
     var text = poInput.value.toLowerCase(), xhr = new XMLHttpRequest();
     xhr.open('GET', gs_AOAjaxURL + '?CustomCall=typeAhead&tableName=' + psTable + '&ID=' + encodeURIComponent(psId || '') +
@@ -703,6 +703,7 @@ function fp_TEPick(poInput, psHiddenId, psTable, psId, psParentId, pbOpen) {
                 fp_HideItems(poInput);
                 if (pbOpen && r.haschild == 1) { poInput.value = ''; fp_TEPick(poInput, psHiddenId, psTable, psId, String(r.value), pbOpen); return; }
                 poInput.value = name; document.getElementById(psHiddenId).value = id;
+                if (pfPicked) pfPicked();
             };
             list.appendChild(item);
         });
@@ -1179,6 +1180,20 @@ function fp_TEDetailInit() {
 function fp_TEDetailEmployee(poList) {
     document.getElementById('HiddenEmpName').value = poList.value;
     document.getElementById('txtEmpName').value = poList.value ? poList.options[poList.selectedIndex].text : '';
+}
+// The slip's tax (AOAjax SLIPTAXDETAIL: the project's tax for the job code or project picked, time or expense) in the
+// hidden fields the save reads, rates as percent (the answer's tax1, tax2 are fractions); the tax boxes show them.
+function fp_TEDetailTax() {
+    var job = document.getElementById('HiddenJobCodeName').value, prj = document.getElementById('HiddenProjectName').value;
+    if (!job && !prj) return;
+    fp_AOAjax('CustomCall=true&RateType=SLIPTAXDETAIL&userID=' + document.getElementById('HiddenEmpName').value + (job ? '&job_code_id=' + job : '&ProjetID=' + prj) +
+        '&isTime=' + document.getElementById('optTime').checked, function (text) {
+        var t;
+        try { t = JSON.parse(text); } catch (e) { return; }
+        document.getElementById('hdntax_method').value = t.tax_method || '';
+        document.getElementById('txtapplyPST').value = document.getElementById('hdntax_rate1').value = t.tax1 * 100;
+        document.getElementById('txtapplyGST').value = document.getElementById('hdntax_rate2').value = t.tax2 * 100;
+    });
 }
 // A row of the day's slips opens that slip (the page selects row "rowid" on the postback "selctrowid").
 function fp_TEDetailSelectRow(pnIndex) {

@@ -29,7 +29,7 @@
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label3" runat="server" Text="Project" /></td>
-                            <td><asp:TextBox ID="txtProjectName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenProjectName', 'PROJECT_AJAX', document.getElementById('HiddenEmpName').value, '')" /></td>
+                            <td><asp:TextBox ID="txtProjectName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenProjectName', 'PROJECT_AJAX', document.getElementById('HiddenEmpName').value, '', false, fp_TEDetailTax)" /></td>
                             <td>
                                 <asp:Panel ID="pnlApprovedcontrols" runat="server">
                                     <asp:CheckBox ID="chkrequireApproval" runat="server" Text="Approved" AutoPostBack="true" />
@@ -43,7 +43,7 @@
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label13" runat="server" Text="Job code" /></td>
-                            <td><asp:TextBox ID="txtJobCodeName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenJobCodeName', 'ProjectJob_Code_ajax', document.getElementById('HiddenPhaseName').value, '')" /></td>
+                            <td><asp:TextBox ID="txtJobCodeName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenJobCodeName', 'ProjectJob_Code_ajax', document.getElementById('HiddenPhaseName').value, '', false, fp_TEDetailTax)" /></td>
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label5" runat="server" Text="Task" /></td>
@@ -52,8 +52,8 @@
                         <tr>
                             <td><asp:Label ID="Label6" runat="server" Text="Date" /></td>
                             <td><asp:TextBox ID="txtDate" runat="server" /></td>
-                            <td><asp:RadioButton ID="optTime" runat="server" GroupName="TEType" Text="Time" Checked="true" />
-                                <asp:RadioButton ID="optExpense" runat="server" GroupName="TEType" Text="Expense" /></td>
+                            <td><asp:RadioButton ID="optTime" runat="server" GroupName="TEType" Text="Time" Checked="true" onclick="fp_TEDetailTax()" />
+                                <asp:RadioButton ID="optExpense" runat="server" GroupName="TEType" Text="Expense" onclick="fp_TEDetailTax()" /></td>
                         </tr>
                         <tr>
                             <td><asp:Label ID="lblRole_Exp_Type" runat="server" Text="Role / Expense type" /></td>
