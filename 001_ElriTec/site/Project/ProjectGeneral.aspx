@@ -5,6 +5,9 @@
 <head id="Head1" runat="server">
     <title>Project general</title>
     <script type="text/javascript" src="../Masterpage.js"></script>
+    <%-- The tab's popups (award, publication, team member) call refreshPage on close. The tab's code binds its grids
+         when it is first loaded and has no post-back for them, so the tab is loaded again. --%>
+    <script type="text/javascript">function refreshPage() { window.location.href = window.location.href; }</script>
 </head>
 <body>
     <form id="form1" runat="server">
