@@ -1533,11 +1533,12 @@ Public Class Time_Expense
         If teDataRow("job_code_id").ToString <> Param.NewJobCodeID.ToString Then
             teDataRow("job_code_id") = Param.NewJobCodeID
             teDataRow("clc_display_jobcodename") = Param.NewJobCodeName
-            ' As in the job code case, a job code rate of -1 or 0 leaves the slip's rate as it is.
+            ' As in the job code case, only a time slip (type 1) takes the job code's rate, and a
+            ' job code rate of -1 or 0 leaves the slip's rate as it is.
             Dim nBillRate As Decimal = project_job_code.gf_GetBillRate(Param.NewJobCodeID)
             Dim nJobCodeRate As String = nBillRate.ToString
             Dim slipRaate As Decimal
-            If Decimal.TryParse(nJobCodeRate, slipRaate) = True Then
+            If teDataRow("slip_type_id").ToString = "1" AndAlso Decimal.TryParse(nJobCodeRate, slipRaate) = True Then
                 If nJobCodeRate <> "-1" AndAlso nJobCodeRate <> "0" Then
                     teDataRow("bill_rate") = Decimal.Parse(nJobCodeRate)
                     SetTotals(teDataRow)

@@ -199,6 +199,32 @@ Public Class TimeExpenseTests
         Assert.Equal("Bob Builder", ldt.Rows(0)("clc_user_name").ToString)
     End Sub
 
+    ' TEFilter's "Phase & job code" update (btnUpdatePhJb, option 0) on the listed slips: both move to the job code, and
+    ' only the time slip takes its rate, as in the job code update; the expense keeps its own.
+    <Fact>
+    Public Sub FilterPhaseAndJobCode_RatesTheTimeSlipOnly()
+        Dim lo_Time = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithoutRate, 2)
+        Dim lo_Expense = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithoutRate, 1)
+        lo_Expense.slip_type_id = SlipType.Expense
+        lo_Expense.bill_rate = 42.5
+        lo_Expense.account_code_id = New Guid(TimeExpenseDatabase.Travel) : lo_Expense.ParamList.Add("account_code_id")
+        TEDetail.SetTotals(lo_Expense)
+        Assert.Equal(1S, lo_Time.CreateUpdateTimeExpense(False))
+        Assert.Equal(1S, lo_Expense.CreateUpdateTimeExpense(False))
+        Web.HttpContext.Current.Session("SLISPIDLIST") = "'" & lo_Time.time_expense_id.ToString & "','" & lo_Expense.time_expense_id.ToString & "'"
+        Dim lo_Value As New Time_Expense.UpdateParamValue With {.NewPhaseID = New Guid(TimeExpenseDatabase.Phase), .NewPhaseName = "Design", _
+            .NewJobCodeID = New Guid(TimeExpenseDatabase.JobCodeWithRate), .NewJobCodeName = "Drafting"}
+
+        Time_Expense.gf_Update(CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Web.UI.Page)), Web.UI.Page), _
+            Time_Expense.UpdateType.BOTHPHJB, lo_Value, " (upper(completion_image) not like '%BILLED%' or upper(completion_image) not like '%DRAFT%' ) ")
+
+        Assert.Equal(120.0, CDbl(fp_Row(lo_Time.time_expense_id)("bill_rate")))
+        Dim lo_Row = fp_Row(lo_Expense.time_expense_id)
+        Assert.Equal(TimeExpenseDatabase.JobCodeWithRate, lo_Row("job_code_id").ToString.ToLower)
+        Assert.Equal(42.5, CDbl(lo_Row("bill_rate")))
+        Assert.Equal(42.5, CDbl(lo_Row("total")))
+    End Sub
+
     <Fact>
     Public Sub ExpenseReceipt_FoundInTheProjectFolder_AsTheAdminPagesStoreIt()
         ' The admin pages keep the document root with "\"; the receipt lies in <root>\Storage\Project Docs\<folder>\Expense_Receipts.
