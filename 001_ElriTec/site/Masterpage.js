@@ -1180,6 +1180,32 @@ function fp_TEDetailInit() {
 function fp_TEDetailEmployee(poList) {
     document.getElementById('HiddenEmpName').value = poList.value;
     document.getElementById('txtEmpName').value = poList.value ? poList.options[poList.selectedIndex].text : '';
+    fp_TEDetailRate('PROJECT');
+}
+// The slip's rates in the boxes the save reads (AOAjax RateType), as the page fills them for the preferred project and
+// the time card's gf_SetJobCodeRate works them out: PROJECT, the employee's member rate (kept in hdnempRate) and role;
+// JOBCODE, the job code's rate, or the member rate where it has none (-1 or 0); both rates for time slips only.
+// ACCOUNTCODE, the expense type's amount, quantity, cost rate, markup and employee reimbursable.
+function fp_TEDetailRate(psType) {
+    var el = function (id) { return document.getElementById(id); }, time = el('optTime').checked;
+    var k = { PROJECT: ['HiddenProjectName', 'ProjetID'], JOBCODE: ['HiddenJobCodeName', 'job_code_id'], ACCOUNTCODE: ['ddExpenseType', 'account_id'] }[psType];
+    if (!el(k[0]).value) return;
+    fp_AOAjax('CustomCall=true&RateType=' + psType + '&userID=' + el('HiddenEmpName').value + '&' + k[1] + '=' + el(k[0]).value, function (text) {
+        var r;
+        try { r = JSON.parse(text); } catch (e) { return; }
+        if (psType == 'PROJECT') {
+            el('hdnempRate').value = r.billRate || '';
+            for (var i = 0, o = el('ddRole').options; i < o.length; i++) if (r.role ? o[i].text == r.role : r.roleid && o[i].value == r.roleid) el('ddRole').selectedIndex = i;
+            if (time) el('txtRate').value = r.billRate || '';
+            if (el('HiddenJobCodeName').value) fp_TEDetailRate('JOBCODE');
+        } else if (psType == 'JOBCODE') {
+            if (time) el('txtRate').value = r.billRate > 0 ? r.billRate : el('hdnempRate').value;
+        } else {
+            el('txtRate').value = r.billRate; el('txtHours').value = r.quantity;
+            el('txtusercostrate').value = el('hiddeniscostrate').value = r.costrate;
+            el('chkApplymarkup').checked = r.mark_up; el('chkER').checked = r.emp_reinb;
+        }
+    });
 }
 // The slip's tax (AOAjax SLIPTAXDETAIL: the project's tax for the job code or project picked, time or expense) in the
 // hidden fields the save reads, rates as percent (the answer's tax1, tax2 are fractions); the tax boxes show them.

@@ -29,7 +29,7 @@
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label3" runat="server" Text="Project" /></td>
-                            <td><asp:TextBox ID="txtProjectName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenProjectName', 'PROJECT_AJAX', document.getElementById('HiddenEmpName').value, '', false, fp_TEDetailTax)" /></td>
+                            <td><asp:TextBox ID="txtProjectName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenProjectName', 'PROJECT_AJAX', document.getElementById('HiddenEmpName').value, '', false, function () { fp_TEDetailTax(); fp_TEDetailRate('PROJECT'); })" /></td>
                             <td>
                                 <asp:Panel ID="pnlApprovedcontrols" runat="server">
                                     <asp:CheckBox ID="chkrequireApproval" runat="server" Text="Approved" AutoPostBack="true" />
@@ -43,7 +43,7 @@
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label13" runat="server" Text="Job code" /></td>
-                            <td><asp:TextBox ID="txtJobCodeName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenJobCodeName', 'ProjectJob_Code_ajax', document.getElementById('HiddenPhaseName').value, '', false, fp_TEDetailTax)" /></td>
+                            <td><asp:TextBox ID="txtJobCodeName" runat="server" autocomplete="off" onkeyup="fp_TEPick(this, 'HiddenJobCodeName', 'ProjectJob_Code_ajax', document.getElementById('HiddenPhaseName').value, '', false, function () { fp_TEDetailTax(); fp_TEDetailRate('JOBCODE'); })" /></td>
                         </tr>
                         <tr>
                             <td><asp:Label ID="Label5" runat="server" Text="Task" /></td>
@@ -57,7 +57,7 @@
                         </tr>
                         <tr>
                             <td><asp:Label ID="lblRole_Exp_Type" runat="server" Text="Role / Expense type" /></td>
-                            <td><asp:DropDownList ID="ddRole" runat="server" /> <asp:DropDownList ID="ddExpenseType" runat="server" /></td>
+                            <td><asp:DropDownList ID="ddRole" runat="server" /> <asp:DropDownList ID="ddExpenseType" runat="server" onchange="fp_TEDetailRate('ACCOUNTCODE')" /></td>
                             <td><asp:CheckBox ID="chkClientNR" runat="server" Text="Client non-reimbursable" />
                                 <asp:CheckBox ID="chkApplymarkup" runat="server" Text="Apply markup" />
                                 <asp:CheckBox ID="chkER" runat="server" Text="Employee reimbursable" />
