@@ -1623,7 +1623,7 @@ Partial Public Class Project_Documents
         Try
             If tvDocuments.SelectedNode IsNot Nothing Then
                 If tvDocuments.SelectedNode.Text <> "Project Documents" Then
-                    If CheckNodeIsSaved(tvDocuments.SelectedNode) = False Then
+                    If CheckNodeIsSaved(tvDocuments.SelectedNode, tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\"), dtDocumentIds) = False Then
                         InsertUnsavedNode()
                         With tvDocuments.SelectedNode
                             .Text = tvDocuments.SelectedNode.Text.Replace("<FONT COLOR='green'>", "")

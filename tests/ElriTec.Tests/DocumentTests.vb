@@ -202,4 +202,42 @@ Public Class DocumentTests
         Assert.False(New Document().Delete_document_Template(ls_Path & "Old"))
     End Sub
 
+    ' Documents tab: "New folder" (cmdAddRoot_Click) writes the folder's row, and "Save folder" on it after the post-back
+    ' (Page_Load reads the project's rows again) writes no second row; a folder on disk with no row gets its row.
+    <Fact>
+    Public Sub SaveFolderWritesOnlyAFolderWithNoRow()
+        Dim lo_Project As Guid = fp_Project("D-8", "Doon")
+        Dim ls_Path As String = Document.DocumentPath(lo_Project, 0)
+        Document.gf_Create_Directory(ls_Path & "Survey")
+        Web.HttpContext.Current.Session("DocSec") = Security.gf_getSecurity(Security.SecModules.Documents)
+        Dim lo_Page As New Project_Documents
+        Dim lo_Rows As New Web.UI.WebControls.DropDownList
+        lo_Rows.Items.Add("20")
+        Dim lo_Tree As New Web.UI.WebControls.TreeView
+        lo_Tree.Nodes.Add(New Web.UI.WebControls.TreeNode("Project Documents"))
+        lo_Tree.Nodes(0).ChildNodes.Add(New Web.UI.WebControls.TreeNode("Survey", "folder^^" & ls_Path & "Survey^Survey^" & Now & "^0"))
+        lo_Tree.Nodes(0).Selected = True
+        For Each lo_Control In {("ddrowsel", CObj(lo_Rows)), ("grid", New Web.UI.WebControls.DataGrid), ("tvDocuments", lo_Tree), ("chkShowAll", New Web.UI.WebControls.CheckBox),
+                                ("chkUseFilter", New Web.UI.WebControls.CheckBox), ("lblUnsavedNode", New Web.UI.WebControls.Label), ("hdnNewFolder", New Web.UI.WebControls.HiddenField With {.Value = "Drawings"}),
+                                ("hdnParentID", New Web.UI.WebControls.HiddenField), ("hdnSelectedMoveFolder", New Web.UI.WebControls.HiddenField), ("hdnhasNode", New Web.UI.WebControls.HiddenField)}
+            GetType(Project_Documents).GetProperty(lo_Control.Item1, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, lo_Control.Item2)
+        Next
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lo_Page), Web.UI.StateBag)("StoragePathWin") = ls_Path
+        Dim lo_PostBack As Action(Of String) = Sub(m)
+                                                   GetType(Project_Documents).GetMethod("fp_GetDocumentIds", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, Nothing)
+                                                   GetType(Project_Documents).GetMethod(m, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, New Object() {Nothing, EventArgs.Empty})
+                                               End Sub
+        Dim ls_Count As Func(Of String, String) = Function(n) fp_Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path = '" & (ls_Path & n).Replace("/", "\") & "' AND clc_project_id = '" & lo_Project.ToString & "'")
+
+        lo_PostBack("cmdAddRoot_Click")
+        Assert.Equal("Drawings", lo_Tree.SelectedNode.Text)
+        Assert.Equal("1", ls_Count("Drawings"))
+        lo_PostBack("lnkSaveNode_Click")
+        Assert.Equal("1", ls_Count("Drawings"))
+
+        lo_Tree.Nodes(0).ChildNodes(0).Select()
+        lo_PostBack("lnkSaveNode_Click")
+        Assert.Equal("1", ls_Count("Survey"))
+    End Sub
+
 End Class
