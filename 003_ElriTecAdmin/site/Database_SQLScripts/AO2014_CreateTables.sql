@@ -3449,7 +3449,7 @@ INSERT INTO [pref_bill_label] (pref_bill_label_id, rep_section, display_label, p
     ('0000000F-0b11-0000-0000-000000000000', N'InvoiceMatrix', N'Remaining', N'Remaining', 15, 1)
 GO
 INSERT INTO [tax] (tax_id, ol_client_id, tax_label1, tax_label2, rate1_percent, rate2_percent, flat_rate_percent, tax_method, time_slip_rate_is_default, expense_slip_rate_is_default, time_slip_rate_percent, expense_slip_rate_percent, modify_date) VALUES
-    ('00000001-0000-0000-0000-000000000000', 1, N'Tax 1', N'Tax 2', 0, 0, 0, N'None', 0, 0, 0, 0, GETDATE())
+    ('00000001-0000-0000-0000-000000000000', 1, N'Tax 1', N'Tax 2', 0, 0, 0, N'no_tax', 0, 0, 0, 0, GETDATE())
 GO
 INSERT INTO [preferences_web] (preferences_web_id, ol_client_id, default_preferences_web_map_id) VALUES
     ('00000001-0000-0000-0000-000000000000', 1, '00001601-0000-0000-0000-000000000000')
