@@ -168,8 +168,8 @@ Public Class Translator
             End If
             If best Is Nothing Then
                 Dim t = Toks(i)
-                ' T-SQL lexes "1LEFT" as 1 LEFT; SQLite needs the space.
-                If i > 0 AndAlso (Toks(i - 1).TokenType = TSqlTokenType.Integer OrElse Toks(i - 1).TokenType = TSqlTokenType.Numeric) AndAlso t.Text.Length > 0 AndAlso Char.IsLetter(t.Text(0)) Then sb.Append(" ")
+                ' T-SQL lexes "1LEFT" (and '1'AND, whose literal is written as 1) as 1 LEFT; SQLite needs the space.
+                If sb.Length > 0 AndAlso Char.IsDigit(sb(sb.Length - 1)) AndAlso t.Text.Length > 0 AndAlso Char.IsLetter(t.Text(0)) Then sb.Append(" ")
                 sb.Append(If(t.TokenType = TSqlTokenType.Identifier AndAlso SqliteOnlyKeywords.Contains(t.Text.ToLowerInvariant()), Engine.Q(t.Text), t.Text)) : i += 1
             Else
                 Active.Add(best)

@@ -243,4 +243,23 @@ Public Class ProjectLogsTests
         Assert.Equal("Pier section at grid 4|B|Revised for permit", fp_Scalar("SELECT title + '|' + latest_revision + '|' + comments FROM drawing WHERE drawing_id = '" & lo_Drawing.drawing_id.ToString & "';"))
     End Sub
 
+    ' An RFI's contact list (ProjectRFIDetail's fp_FillddlprojectContact): the project's active contacts that the RFI
+    ' lacks, after the blank row. Its SQL writes ol_client_id = '1'AND, with no space after the quoted number.
+    <Fact>
+    Public Sub RfiContactList_ListsTheProjectsActiveContact()
+        fp_Session()
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_contact (project_contact_id, project_id, contact_id, is_active, ol_client_id) VALUES " & _
+            "('" & Guid.NewGuid.ToString & "', '" & fc_Project & "', '" & CompanyDatabase.AdminID & "', 1, 1);")
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectRFIDetail)), ProjectRFIDetail)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_List As New Web.UI.WebControls.DropDownList
+        GetType(ProjectRFIDetail).GetProperty("ddlprojectContact", lo_Flags).SetValue(lo_Page, lo_List)
+        Dim lo_State = CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)
+        lo_State("Project_ID") = fc_Project
+        lo_State("RFI_ID") = Guid.NewGuid.ToString
+        GetType(ProjectRFIDetail).GetMethod("fp_FillddlprojectContact", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal({"", "Admin"}, lo_List.Items.Cast(Of Web.UI.WebControls.ListItem).Select(Function(i) i.Text).ToArray())
+    End Sub
+
 End Class
