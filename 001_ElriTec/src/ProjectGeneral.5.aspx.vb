@@ -334,8 +334,8 @@ Partial Public Class ProjectGeneral
                 objEvents.Event_Type_ID = Guid.Parse("00000001-0000-0000-0000-000000000000")
                 objEvents.EventType = "Milestone"
                 objEvents.clc_project_name_full = pNameFull
-                objEvents.clc_project_name = Session("pname").ToString
-                objEvents.clc_project_number = Session("pnum").ToString
+                objEvents.ProjectName = Session("pname").ToString
+                objEvents.ProjectNumber = Session("pnum").ToString
                 objEvents.clc_eventstatus = "Pending"
                 objEvents.sort_order = 0
                 objEvents.EventAllDay = False
@@ -446,8 +446,8 @@ Partial Public Class ProjectGeneral
             objEvents.Event_Type_ID = Guid.Parse("00000001-0000-0000-0000-000000000000")
             objEvents.EventType = "Milestone"
             objEvents.clc_project_name_full = pNameFull
-            objEvents.clc_project_name = Session("pname").ToString
-            objEvents.clc_project_number = Session("pnum").ToString
+            objEvents.ProjectName = Session("pname").ToString
+            objEvents.ProjectNumber = Session("pnum").ToString
             objEvents.clc_eventstatus = "Pending"
             objEvents.sort_order = 0
             objEvents.EventAllDay = False

@@ -262,4 +262,19 @@ Public Class ProjectLogsTests
         Assert.Equal({"", "Admin"}, lo_List.Items.Cast(Of Web.UI.WebControls.ListItem).Select(Function(i) i.Text).ToArray())
     End Sub
 
+    ' Project General's "Add milestone" with a typed name: the milestone event carries the project's number and name,
+    ' which the Event List report and the calendar read from the event row.
+    <Fact>
+    Public Sub AddMilestone_EventCarriesTheProjectNumberAndName()
+        fp_Session()
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectGeneral)), ProjectGeneral)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each lo_Field In New Dictionary(Of String, String) From {{"hdntxtMilestoneName", "Topping out"}, {"hdnddlMilestoneName", ""}, {"hdnMilestoneId", ""}}
+            GetType(ProjectGeneral).GetProperty(lo_Field.Key, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.HiddenField With {.Value = lo_Field.Value})
+        Next
+        GetType(ProjectGeneral).GetMethod("btnAddMilestones_Click", lo_Flags).Invoke(lo_Page, New Object() {Nothing, EventArgs.Empty})
+
+        Assert.Equal("L-11|River Bridge", fp_Scalar("SELECT clc_project_number + '|' + clc_project_name FROM event WHERE name = 'Topping out' AND project_id = '" & fc_Project & "';"))
+    End Sub
+
 End Class
