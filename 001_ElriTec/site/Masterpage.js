@@ -805,6 +805,18 @@ function ShowDuplicateMessage(pnEventId) {
     if (confirm('Make a copy of this event?')) __doPostBack('fpDuplicateRecord', String(pnEventId));
 }
 
+// Event details: the hours (read only; the save and the event's slips take them) follow the start and end times.
+function fp_EventHours() {
+    var t = function (id) {
+        var m = /^(\d{1,2}):(\d{2})\s*([AaPp][Mm])?$/.exec(fp_Val(id).replace(/^\s+|\s+$/g, ''));
+        if (!m) return null;
+        var h = +m[1] % (m[3] ? 12 : 24) + (m[3] && m[3].toUpperCase() == 'PM' ? 12 : 0);
+        return h * 60 + +m[2];
+    };
+    var s = t('txtStartTime'), e = t('txtEndTime');
+    if (s != null && e != null) fp_SetVal('txtHrs', Math.round((e - s) / 60 * 100) / 100);
+}
+
 // Event details: opens pages (search/assign) in the container's window.
 function fpRedirect(psURL) { window.parent.location = psURL; }
 

@@ -32,8 +32,8 @@
                             <asp:LinkButton ID="LnkRepeatEvent" runat="server" Text="Repeat..." />
                             <asp:CheckBox ID="chkOutlook" runat="server" Text="Outlook" AutoPostBack="true" /></td></tr>
                     <tr><td><asp:Label ID="lblStart" runat="server" Text="Start" /></td>
-                        <td><asp:TextBox ID="txtStartTime" runat="server" Columns="8" />
-                            <asp:Label ID="lblEnd" runat="server" Text="End" /> <asp:TextBox ID="txtEndTime" runat="server" Columns="8" />
+                        <td><asp:TextBox ID="txtStartTime" runat="server" Columns="8" onchange="fp_EventHours();" />
+                            <asp:Label ID="lblEnd" runat="server" Text="End" /> <asp:TextBox ID="txtEndTime" runat="server" Columns="8" onchange="fp_EventHours();" />
                             <asp:CheckBox ID="ChkAllDay" runat="server" Text="All day" />
                             <asp:Label ID="lblHrs" runat="server" Text="Hours" /> <asp:TextBox ID="txtHrs" runat="server" Columns="5" /></td></tr>
                     <tr><td><asp:Label ID="lblNotes" runat="server" Text="Notes" /></td>
