@@ -1360,8 +1360,6 @@ Partial Public Class DocumentsTemplate
             lsFileName = lsPath.Substring(lsPath.LastIndexOf("/") + 1, lsPath.Length - lsPath.LastIndexOf("/") - 1)
             lsExtension = lsFileName.Substring(lsFileName.LastIndexOf(".") + 1, lsFileName.Length - lsFileName.LastIndexOf(".") - 1)
             lsDocTypeID = pref_document_type.gf_GetDocType(lsExtension, False)
-
-            ff_New(False, lsFileName, lsPath, lsDocTypeID)
         Catch ex As Exception
         End Try
     End Sub

@@ -240,4 +240,31 @@ Public Class DocumentTests
         Assert.Equal("1", ls_Count("Survey"))
     End Sub
 
+    ' Preferences > Documents > Templates: a file uploaded into a template folder (btnUploadDoc_Click) is saved
+    ' there and gets one template row.
+    <Fact>
+    Public Sub UploadedTemplateFileGetsOneRow()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Folder As String = IO.Path.Combine(f_Root, "Templates", "Letters")
+        IO.Directory.CreateDirectory(fp_Local(ls_Folder))
+        Dim lo_Page As New DocumentsTemplate
+        For Each lo_Prop In GetType(DocumentsTemplate).GetProperties(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Prop.PropertyType) AndAlso lo_Prop.CanWrite AndAlso Not lo_Prop.PropertyType.IsAbstract Then lo_Prop.SetValue(lo_Page, Activator.CreateInstance(lo_Prop.PropertyType))
+        Next
+        Dim lo_Tree As Web.UI.WebControls.TreeView = GetType(DocumentsTemplate).GetProperty("tvTemplate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lo_Page)
+        lo_Tree.Nodes.Add(New Web.UI.WebControls.TreeNode("Letters", "folder^^" & ls_Folder & "^Letters^" & Now & "^0"))
+        lo_Tree.Nodes(0).Selected = True
+        Dim lo_Upload As Web.UI.WebControls.FileUpload = GetType(DocumentsTemplate).GetProperty("dlgFileUpload", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lo_Page)
+        lo_Page.Controls.Add(lo_Upload)
+        Dim lo_Data() As Byte = Text.Encoding.ASCII.GetBytes("Dear client")
+        Dim lo_File = GetType(Web.HttpPostedFile).GetConstructors(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)(0).Invoke(New Object() {"Cover.rtf", "text/rtf", New IO.MemoryStream(lo_Data), 0L, CLng(lo_Data.Length)})
+        GetType(Web.HttpFileCollection).GetMethod("AddFile", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Web.HttpContext.Current.Request.Files, New Object() {lo_Upload.UniqueID, lo_File})
+        GetType(Web.UI.Page).GetField("isPostBack", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, True)
+        GetType(Web.UI.Page).GetField("_context", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, Web.HttpContext.Current)
+
+        GetType(DocumentsTemplate).GetMethod("btnUploadDoc_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, New Object() {Nothing, EventArgs.Empty})
+        Assert.True(IO.File.Exists(fp_Local(IO.Path.Combine(ls_Folder, "Cover.rtf"))))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM pref_document_template WHERE file_name = 'Cover.rtf';"))
+    End Sub
+
 End Class
