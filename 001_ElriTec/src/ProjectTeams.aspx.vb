@@ -206,6 +206,7 @@ Partial Class ProjectTeams
 
         If gridTeams.Items.Count > 0 Then
             gridTeams.SelectedIndex = If(IsNumeric(lsAddedRecordTeam), lsAddedRecordTeam, 0)
+            ViewState("SelectedTeamsId") = gridTeams.SelectedIndex
             gridTeams.SelectedItem.FindControl("txtname").Focus()
             fp_Refresh()
         End If

@@ -198,4 +198,54 @@ Public Class PreferenceTests
                                          "FROM project_member WHERE project_id = '" & ls_Project & "' AND user_id = '" & CompanyDatabase.AdminID & "';"))
     End Sub
 
+    ' Projects > Teams, "Add" team (ProjectTeams.btnAddRecordTeam_Click) while another team's members are shown: the new
+    ' team is the selected one that Save (lnkSave_Click) restores from ViewState("SelectedTeamsId"), so members added next join it.
+    <Fact>
+    Public Sub TeamAdded_IsTheTeamSaveKeepsSelected()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        For Each ls_Team In New String() {"Survey", "Drafting"}
+            Dim lo_Team As New pref_project_team With {.pref_project_team_id = Guid.NewGuid, .description = ls_Team, .ol_client_id = 1}
+            lo_Team.Insert_pref_project_team()
+        Next
+        Dim lo_Page As New ProjectTeams
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Grid As New Web.UI.WebControls.DataGrid With {.AutoGenerateColumns = False}
+        lo_Grid.Columns.Add(New Web.UI.WebControls.BoundColumn With {.DataField = "pref_project_team_id"})
+        lo_Grid.Columns.Add(New Web.UI.WebControls.TemplateColumn With {.ItemTemplate = New BoxesTemplate("txtname", "chkis_active", "chkAdd", "hdnRowChanged")})
+        Dim lo_Members As New Web.UI.WebControls.DataGrid With {.AutoGenerateColumns = False}
+        lo_Members.Columns.Add(New Web.UI.WebControls.TemplateColumn With {.FooterTemplate = New BoxesTemplate("txtFooterMember", "txtFooterRole")})
+        For Each lo_Control In New Dictionary(Of String, Object) From {{"gridTeams", lo_Grid}, {"gridMembers", lo_Members}, _
+                {"lnkSave", New Web.UI.WebControls.LinkButton}, {"txtTeam", New Web.UI.WebControls.Label}}
+            GetType(ProjectTeams).GetProperty(lo_Control.Key, lo_Flags).SetValue(lo_Page, lo_Control.Value)
+        Next
+        Dim lo_Form As New Web.UI.HtmlControls.HtmlForm
+        lo_Page.Controls.Add(lo_Form)
+        lo_Form.Controls.Add(lo_Grid)
+        GetType(Web.UI.Page).GetMethod("RegisterForm", lo_Flags).Invoke(lo_Page, New Object() {lo_Form})
+        Dim lo_State = CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)
+        lo_State("SelectedTeamsId") = 1
+
+        GetType(ProjectTeams).GetMethod("btnAddRecordTeam_Click", lo_Flags).Invoke(lo_Page, New Object() {Nothing, Nothing})
+
+        Assert.Equal("", CType(lo_Grid.SelectedItem.FindControl("txtname"), Web.UI.WebControls.TextBox).Text)
+        Assert.Equal(lo_Grid.SelectedIndex, CInt(lo_State("SelectedTeamsId")))
+    End Sub
+
+    ' A grid column's controls by their markup IDs (txt: text box, chk: check box, else hidden field); txtname shows the row's description.
+    Private Class BoxesTemplate
+        Implements Web.UI.ITemplate
+        Private ReadOnly f_IDs() As String
+        Public Sub New(ByVal ParamArray pIDs() As String)
+            f_IDs = pIDs
+        End Sub
+        Public Sub InstantiateIn(ByVal pContainer As Web.UI.Control) Implements Web.UI.ITemplate.InstantiateIn
+            For Each ls_ID In f_IDs
+                Dim lo_Box As Web.UI.Control = If(ls_ID.StartsWith("txt"), New Web.UI.WebControls.TextBox, If(ls_ID.StartsWith("chk"), New Web.UI.WebControls.CheckBox, CType(New Web.UI.WebControls.HiddenField, Web.UI.Control)))
+                lo_Box.ID = ls_ID
+                If ls_ID = "txtname" Then AddHandler lo_Box.DataBinding, Sub(s, e) CType(lo_Box, Web.UI.WebControls.TextBox).Text = CType(lo_Box.NamingContainer, Web.UI.WebControls.DataGridItem).DataItem("description") & ""
+                pContainer.Controls.Add(lo_Box)
+            Next
+        End Sub
+    End Class
+
 End Class
