@@ -39,7 +39,7 @@
         <div>
             <asp:Label ID="Label5" runat="server" Text="Date" /> <asp:TextBox ID="txtCreatedDate" runat="server" />
             <asp:Label ID="Label6" runat="server" Text="Time" /> <asp:TextBox ID="txtCreateTime" runat="server" />
-            <asp:LinkButton ID="lnlkAssingProject" runat="server" Text="Project" /> <asp:LinkButton ID="lnkbtnviewproject" runat="server" Text="View project" />
+            <asp:LinkButton ID="lnlkAssingProject" runat="server" Text="Project" OnClientClick="__doPostBack('fp_AssignProject()',''); return false;" /> <asp:LinkButton ID="lnkbtnviewproject" runat="server" Text="View project" />
             <asp:TextBox ID="txtclcprojectnamefull" runat="server" ReadOnly="true" />
             <asp:Label ID="Label8" runat="server" Text="Type" /> <asp:DropDownList ID="ddlNoteType" runat="server" />
             <asp:Label ID="Label20" runat="server" Text="Note" /> <asp:TextBox ID="txtComments" runat="server" TextMode="MultiLine" />
