@@ -693,10 +693,10 @@ Public Class project_task
             End If
 
         End If
-        sql = "DELETE FROM project_task WHERE project_task_id = '" & p_id.ToString & "';"
+        sql = "DELETE FROM project_task WHERE parent_id = '" & p_id.ToString & "';"
         nt.ExecuteSql(sql, False)
 
-        sql = "DELETE FROM project_task WHERE parent_id = '" & p_id.ToString & "';"
+        sql = "DELETE FROM project_task WHERE project_task_id = '" & p_id.ToString & "';"
         Return nt.ExecuteSql(sql, False)
 
     End Function

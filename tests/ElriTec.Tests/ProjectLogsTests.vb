@@ -185,6 +185,29 @@ Public Class ProjectLogsTests
         Assert.Equal(0.75, CDbl(fp_Scalar("SELECT clc_tasks_percent FROM project_phase WHERE project_phase_id = '" & fc_Phase & "';")), 3)
     End Sub
 
+    ' The task popup's "Delete task" on a sub task: Delete_project_task reports the task deleted
+    ' (the popup then recalculates the phase), and its main task is left with no children.
+    <Fact>
+    Public Sub ChecklistSubTask_Delete_ReportsTheTaskDeleted()
+        fp_Session()
+        Dim lo_Main As New project_task, lo_Sub As New project_task
+        For Each lo_Task In {lo_Main, lo_Sub}
+            lo_Task.project_task_id = Guid.NewGuid
+            lo_Task.project_id = New Guid(fc_Project)
+            lo_Task.phase_id = New Guid(fc_Phase)
+            lo_Task.task = "Edit Description"
+            lo_Task.ol_client_id = 1
+        Next
+        lo_Main.node_has_children = 1
+        lo_Sub.parent_id = lo_Main.project_task_id
+        lo_Main.Insert_project_task()
+        lo_Sub.Insert_project_task()
+
+        Assert.True(New project_task().Delete_project_task(lo_Sub.project_task_id))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_task WHERE project_task_id = '" & lo_Sub.project_task_id.ToString & "';"))
+        Assert.Equal("0", fp_Scalar("SELECT node_has_children FROM project_task WHERE project_task_id = '" & lo_Main.project_task_id.ToString & "';"))
+    End Sub
+
     <Fact>
     Public Sub ProjectToDo_IsSavedOnTheProject_AndDeleted()
         fp_Session()
