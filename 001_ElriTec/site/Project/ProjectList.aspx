@@ -7,6 +7,19 @@
     <script type="text/javascript" src="../Masterpage.js"></script>
 </head>
 <body>
+    <div id="mainMenu">
+        <b id="productName">ElriTec</b> |
+        <a href="../Main/Dashboard.aspx" data-page="Home">Home</a> |
+        <a href="../Contact/ContactList.aspx?Page=Contact" data-page="Contact">Contacts</a> |
+        <a href="ProjectList.aspx?Page=Project" data-page="Project" data-folder="Project">Projects</a> |
+        <a href="../Cal/CalendarDetailView.aspx?Page=Calendar" data-page="Calendar">Calendar</a> |
+        <a href="../TimeExpense/TimeAndExpense.aspx?Page=Time" data-page="Time">Time &amp; Expense</a> |
+        <a href="../Billing/Billing.aspx?Page=Billing" data-page="Billing">Billing</a> |
+        <a href="../ReportCenter/reports.aspx?Page=Report" data-page="Report">Reports</a> |
+        <a href="../Preference/Preference.aspx?Page=Preference" data-page="Preference">Preferences</a> |
+        <a href="../Default.aspx?loginaction=destroy">Log out</a>
+    </div>
+    <hr />
     <form id="form1" runat="server">
         <host:ScriptManager ID="ScriptManager1" runat="server" />
         <div>
