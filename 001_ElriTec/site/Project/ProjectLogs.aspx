@@ -30,7 +30,7 @@
                 <asp:Label ID="Label6" runat="server" Text="Date" /> <asp:TextBox ID="txt_date_Entry" runat="server" />
                 <asp:Label ID="Label7" runat="server" Text="Time" /> <asp:TextBox ID="txt_Start" runat="server" />
                 <asp:Label ID="Label9" runat="server" Text="Type" /> <asp:TextBox ID="txtType" runat="server" onchange="fp_SetVal('HiddenType', this.getAttribute('data-id') || '');" />
-                <asp:Label ID="Label10" runat="server" Text="Contact" /> <asp:TextBox ID="txt_Contact_Name" runat="server" onchange="fp_SetVal('Hidden_Contact_Name', this.getAttribute('data-id') || '');" />
+                <asp:Label ID="Label10" runat="server" Text="Contact" /> <asp:TextBox ID="txt_Contact_Name" runat="server" onchange="if (!this.getAttribute('data-id')) this.value = ''; fp_SetVal('Hidden_Contact_Name', this.getAttribute('data-id') || '');" />
                 <asp:Label ID="Label11" runat="server" Text="Note" /> <asp:TextBox ID="txtDescription" runat="server" TextMode="MultiLine" />
                 <asp:Label ID="Label12" runat="server" Text="By" /> <asp:TextBox ID="txtUserName" runat="server" />
                 <asp:Button ID="bt_add" runat="server" Text="Add note" />
