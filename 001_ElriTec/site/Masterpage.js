@@ -1572,6 +1572,8 @@ function fp_NewDocCreate() {
     if (fp_Val('txt_title').replace(/\s/g, '') == '' && fp_Val('hdnDocType') != 'AttachTab') { alert('Please enter a title.'); return false; }
     // opened from a contact (not Page=Project): the page makes the document in the contact's folder (CreateContactDoc)
     if (fp_Val('hdnDocType') != 'AttachTab' && !/[?&]Page=Project(&|$)/i.test(location.search)) { fp_SetVal('hdnCallFrom', 'Contact Document'); __doPostBack('CreateContactDoc', ''); return false; }
+    // an attached file from a contact, no project folder chosen: saved into the contact's folder (Save_Attach_Document)
+    if (fp_Val('hdnNodePath') == '' && !/[?&]Page=Project(&|$)/i.test(location.search)) { __doPostBack('Save_Attach_Document', ''); return false; }
     return true;
 }
 // A search form opened from the report center ("Search...") reports how many records it found to the report
