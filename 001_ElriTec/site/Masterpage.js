@@ -312,12 +312,12 @@ function gf_DisplayUpdateAddMessage(psMessage, psPosition) {
     setTimeout(function () { el.style.display = 'none'; }, 3000);
 }
 
-// Project photo: remove the link only, or the file as well ("id^path" of the photo).
+// A document or photo of a contact or project: remove the link only, or the file as well ("id^path").
 function BtnCallType(psDocInfo) {
     var hdn = document.getElementById('hdnDocumentId');
     if (hdn) hdn.value = psDocInfo;
-    if (!confirm(hdn ? 'Remove this document from the contact?' : 'Remove this photo from the project?')) return;
-    __doPostBack(confirm('Delete the photo file as well?') ? 'Both' : 'Link', psDocInfo);
+    if (!confirm('Remove this document?')) return;
+    __doPostBack(confirm('Delete its file as well?') ? 'Both' : 'Link', psDocInfo);
 }
 
 function PhotoExists(psMessage) {
