@@ -257,9 +257,9 @@ Public Class WorkGroupReports
                 loUser_Security_Report.is_allowed = If(CType(gridReport.Items(i).FindControl("chkAllowed"), CheckBox).Checked, 1, 0)
                 loUser_Security_Report.is_custom = 0
 
-                ' Applies the group value to the matching user report rights and sets is_custom to
-                ' 0, so user-level custom settings are overwritten for this report.
-                loUser_Security_Report.Update_by_security_report_id(Guid.Parse(gridReport.Items(i).Cells(3).Text), Guid.Parse(gridReport.Items(i).Cells(0).Text))
+                ' Applies the group value to the report rights of the selected group's users and sets
+                ' is_custom to 0, so user-level custom settings are overwritten for this report.
+                loUser_Security_Report.Update_by_security_report_id(Guid.Parse(gridReport.Items(i).Cells(3).Text), Guid.Parse(gridGroup.SelectedItem.Cells(0).Text))
             End If
         Next
 

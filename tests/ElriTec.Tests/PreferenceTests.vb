@@ -231,6 +231,35 @@ Public Class PreferenceTests
         Assert.Equal(lo_Grid.SelectedIndex, CInt(lo_State("SelectedTeamsId")))
     End Sub
 
+    ' Preferences > WorkGroups > Reports, a report cleared and Save (WorkGroupReports.fp_Save_security_report): the
+    ' workgroup's users lose the report too, as the Report Center lists it from their user_security_report rows.
+    <Fact>
+    Public Sub WorkGroupReportCleared_IsClearedForTheGroupsUsers()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Group As String = fp_Scalar("SELECT security_group_id FROM user_table WHERE user_id = '" & CompanyDatabase.AdminID & "';")
+        Dim ls_Report As String = fp_Scalar("SELECT report_id FROM report WHERE name = 'AR Detail Report';")
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(WorkGroupReports)), WorkGroupReports)
+        Dim lo_Groups As New Web.UI.WebControls.DataGrid With {.AutoGenerateColumns = False, .DataSource = gf_GetDataTable2(f_Db.Connection, "SELECT security_group_id FROM security_group WHERE security_group_id = '" & ls_Group & "';")}
+        lo_Groups.Columns.Add(New Web.UI.WebControls.BoundColumn With {.DataField = "security_group_id"})
+        lo_Groups.Columns.Add(New Web.UI.WebControls.TemplateColumn With {.ItemTemplate = New BoxesTemplate("hdnRowChanged")})
+        lo_Groups.DataBind()
+        lo_Groups.SelectedIndex = 0
+        Dim lo_Reports As New Web.UI.WebControls.DataGrid With {.AutoGenerateColumns = False, .DataSource = gf_GetDataTable2(f_Db.Connection, _
+            "SELECT security_group_report_id, is_allowed, report_id FROM security_group_report WHERE security_group_id = '" & ls_Group & "' AND report_id = '" & ls_Report & "';")}
+        For Each ls_Field In New String() {"security_group_report_id", "is_allowed", "report_id", "report_id"}
+            lo_Reports.Columns.Add(New Web.UI.WebControls.BoundColumn With {.DataField = ls_Field})
+        Next
+        lo_Reports.Columns.Add(New Web.UI.WebControls.TemplateColumn With {.ItemTemplate = New BoxesTemplate("chkAllowed")})
+        lo_Reports.DataBind()
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(WorkGroupReports).GetProperty("gridGroup", lo_Flags).SetValue(lo_Page, lo_Groups)
+        GetType(WorkGroupReports).GetProperty("gridReport", lo_Flags).SetValue(lo_Page, lo_Reports)
+
+        GetType(WorkGroupReports).GetMethod("fp_Save_security_report", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal("0", fp_Scalar("SELECT is_allowed FROM user_security_report WHERE user_id = '" & CompanyDatabase.AdminID & "' AND report_id = '" & ls_Report & "';"))
+    End Sub
+
     ' A grid column's controls by their markup IDs (txt: text box, chk: check box, else hidden field); txtname shows the row's description.
     Private Class BoxesTemplate
         Implements Web.UI.ITemplate
