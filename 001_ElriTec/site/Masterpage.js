@@ -895,14 +895,20 @@ function fp_PageMethod(psMethod, poArgs, pfDone) {
 function fp_CalInit() {
     if (!document.getElementById('calendar') || !document.getElementById('HiddenLastView')) return;
     gs_CalView = fp_Val('HiddenLastView') || 'month';
-    var g = fp_Val('txtGotoDate'), d = new Date(g);
+    var d = fp_CalBoxDate();
     gd_CalDate = isNaN(d.getTime()) ? new Date() : d;
     fp_CalLoad();
 }
 if (window.addEventListener) window.addEventListener('load', fp_CalInit, false);
 
+// The Go to date box holds the date in the user's format (AODateFormat, MM/DD/YYYY or DD/MM/YYYY).
+function fp_CalBoxDate() {
+    var p = fp_Val('txtGotoDate').split(/[\/.-]/), dm = (fp_Val('AODateFormat') || 'MM/DD/YYYY').toUpperCase().indexOf('DD') == 0;
+    return p.length < 3 ? new Date(NaN) : new Date(parseInt(p[2], 10), (dm ? p[1] : p[0]) - 1, +(dm ? p[0] : p[1]));
+}
+
 function fp_CalGoto() {
-    var d = new Date(fp_Val('txtGotoDate'));
+    var d = fp_CalBoxDate();
     if (!isNaN(d.getTime())) { gd_CalDate = d; fp_CalLoad(); }
 }
 
