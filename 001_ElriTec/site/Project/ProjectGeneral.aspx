@@ -208,7 +208,7 @@
         <asp:Panel ID="pnlInfo" runat="server"></asp:Panel>
         <asp:Panel ID="pnlInfoprjcontacts" runat="server"></asp:Panel>
         <asp:Panel ID="pncontactsTop" runat="server"></asp:Panel>
-        <asp:LinkButton ID="linkbtnAddContacts" runat="server" Text="btn Add Contacts" />
+        <asp:LinkButton ID="linkbtnAddContacts" runat="server" Text="btn Add Contacts" OnClientClick="fpRedirect('../Contact/ContactList.aspx?AddContact=y&_setTab=ProjectGeneral&Page=Contact'); return false;" />
         <asp:DataGrid ID="gridInfoprjcontacts" runat="server" Width="400px" AutoGenerateColumns="false" AllowPaging="true" PageSize="10">
             <Columns>
                 <asp:BoundColumn DataField="project_contact_id" HeaderText="Id" />
