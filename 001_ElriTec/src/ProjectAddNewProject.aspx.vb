@@ -1340,6 +1340,7 @@ Public Class ProjectAddNewProject
             defaultAreaUnits = gf_ExecuteQueryScalar(defaultAreaUnits, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If defaultAreaUnits <> "" Then
                 With objprojMisc
+                    .project_misc_id = pMiscId
                     .project_id = prjid
                     .ol_client_id = CInt(Session("gs_ol_client").ToString)
                     .construction_unit = defaultAreaUnits

@@ -92,6 +92,18 @@ Public Class ProjectTests
         Assert.Equal("00000001-0000-0000-0000-000000000000", fp_Scalar("SELECT invoice_report FROM project_bill WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
     End Sub
 
+    ' The new-project page's misc row carries the company's area unit (preferences), which the General tab shows.
+    <Fact>
+    Public Sub NewProject_MiscRow_HasTheCompanysAreaUnits()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-150", "Quay Offices")
+        Dim lo_Page As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectAddNewProject))
+        GetType(Web.UI.Control).GetConstructor(Type.EmptyTypes).Invoke(lo_Page, Nothing)
+        GetType(ProjectAddNewProject).GetMethod("Add_Project_Misc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, New Object() {lo_Project.project_id})
+
+        Assert.Equal("SF|SF", fp_Scalar("SELECT construction_unit + '|' + sitework_unit FROM project_misc WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
+    End Sub
+
     <Fact>
     Public Sub EditDetails_NewNameNumberAndAddress_AreStored()
         f_Db.NewSession(CompanyDatabase.AdminID)
