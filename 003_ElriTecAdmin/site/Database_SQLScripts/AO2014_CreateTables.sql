@@ -3423,9 +3423,10 @@ GO
 INSERT INTO [preferences_locale] (preferences_locale_id, ol_client_id, currency_locale, currency_format, date_format, time_format, phone_number_format, phone_number_split_extension, flag_use_no_phone_format, contact_name_display_format, user_name_display_format) VALUES
     ('00000001-0000-0000-0000-000000000000', 1, N'en-US', N'$#,##0.00', N'MM/dd/yyyy', N'hh:mm tt', N'(###) ###-####', 0, 0, N'{firstname} {lastname}', N'{firstname} {lastname}')
 GO
--- preferences: the document paths stay empty until frmOtherSettings saves them
+-- preferences: the document paths stay empty until frmOtherSettings saves them; the RFP number has a separator,
+-- as the new-project page steps only a number's part after one (or a plain number)
 INSERT INTO [preferences] (pref_id, ol_client_id, preferences_locale_id, doc_storage_path_win, doc_link_path_win, doc_filename_sequence_number, project_number, rfp_number, project_folder_prefix, project_document_prefix, contact_document_prefix, flag_csi_format, flag_use_tasks_for_time, use_contact_address, use_contact_address_rfp, default_area_unit_of_measure, department) VALUES
-    ('00000001-0000-0000-0000-000000000000', 1, '00000001-0000-0000-0000-000000000000', N'', N'', 1, N'1000', N'R1000', N'', N'', N'', 0, 0, 0, 0, N'SF', N'Department')
+    ('00000001-0000-0000-0000-000000000000', 1, '00000001-0000-0000-0000-000000000000', N'', N'', 1, N'1000', N'R-1000', N'', N'', N'', 0, 0, 0, 0, N'SF', N'Department')
 GO
 INSERT INTO [invoice_defaults] (invoice_defaults_id, ol_client_id, invoice_number, invoices_path_pc, invoice_output_method, payment_terms_days, interest_terms_days, invoice_balance_due, expense_markup, expense_markup_use_percent, slips_require_approval, start_of_week_day_number, timer_round_to_minutes, flag_inv_incmplt_slips_time, flag_inv_incmplt_slips_expense, flag_show_header_footer, billing_eff_target_prcnt) VALUES
     ('00000001-0000-0000-0000-000000000000', 1, N'1000', N'', N'PDF', '00000602-0000-0000-0000-000000000000', NULL, 0, 0, 1, 0, 1, 15, 0, 0, 1, 0)
