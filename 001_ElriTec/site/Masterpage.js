@@ -12,7 +12,8 @@ var gs_AppRoot = (function () {
 var gs_AOAjaxURL = gs_AppRoot + 'Main/AOAjax.ashx';
 
 // Type-ahead: lists the rows of the session-cached table psSnName whose "name |. id" starts with
-// (pbMatchByName: whose name part starts with) the text typed; picking one puts its name in the box.
+// (pbMatchByName: whose name part starts with) the text typed; picking one puts its name in the box and
+// its id in the box's data-id, which typing in the box again drops.
 function GetItems(poInput, poEvent, psSnName, pbMatchByName) {
     var key = poEvent ? (poEvent.keyCode || poEvent.which) : 0;
     if (key == 27 || key == 9) { fp_HideItems(poInput); return; }
@@ -50,6 +51,7 @@ function fp_ShowItems(poInput, paRows) {
     }
     document.body.appendChild(list);
     poInput.onblur = function () { fp_HideItems(poInput); };
+    poInput.oninput = function () { poInput.removeAttribute('data-id'); };
 }
 
 function fp_HideItems(poInput) {
@@ -357,11 +359,14 @@ function fp_CheckProjectDuplicate(poInput) {
     xhr.send((isNum ? 'pnum=' : 'pname=') + encodeURIComponent(poInput.value));
 }
 
-// Type-ahead pick in a grid row: the picked row's id goes into the row's hidden field psHiddenName.
+// Type-ahead box changed: the picked row's id goes into the hidden field psHiddenName (the page's, or the
+// grid row's); text that was not picked (typed, or edited after a pick) is cleared with the id.
 function fp_PickToHidden(poInput, psHiddenName) {
-    var inp = poInput.parentNode.getElementsByTagName('input');
+    var id = poInput.getAttribute('data-id') || '', inp = poInput.parentNode.getElementsByTagName('input');
+    if (!id) poInput.value = '';
+    fp_SetVal(psHiddenName, id);
     for (var i = 0; i < inp.length; i++)
-        if (inp[i].type == 'hidden' && inp[i].id.slice(-psHiddenName.length) == psHiddenName) inp[i].value = poInput.getAttribute('data-id') || '';
+        if (inp[i].type == 'hidden' && inp[i].id.slice(-psHiddenName.length) == psHiddenName) inp[i].value = id;
 }
 
 // Detail popup of a row (award, publication): the page gets the row's id as pass_id.

@@ -25,9 +25,9 @@
             </div>
             <div>
                 <asp:Label ID="lblDate" runat="server" Text="Date" /> <asp:TextBox ID="date_notes" runat="server" Columns="10" />
-                <asp:Label ID="Label6" runat="server" Text="Type" /> <asp:TextBox ID="txt_type_notes" runat="server" onchange="fp_SetVal('Hidden_type_notes', this.getAttribute('data-id') || '');" />
-                <asp:Label ID="Label7" runat="server" Text="Project" /> <asp:TextBox ID="txt_project_notes" runat="server" Columns="8" onchange="fp_SetVal('Hidden_Proj_Name_notes', this.getAttribute('data-id') || '');" />
-                <asp:TextBox ID="txt_Proj_Name_notes" runat="server" onchange="fp_SetVal('Hidden_Proj_Name_notes', this.getAttribute('data-id') || '');" />
+                <asp:Label ID="Label6" runat="server" Text="Type" /> <asp:TextBox ID="txt_type_notes" runat="server" onchange="fp_PickToHidden(this, 'Hidden_type_notes');" />
+                <asp:Label ID="Label7" runat="server" Text="Project" /> <asp:TextBox ID="txt_project_notes" runat="server" Columns="8" onchange="fp_PickToHidden(this, 'Hidden_Proj_Name_notes');" />
+                <asp:TextBox ID="txt_Proj_Name_notes" runat="server" onchange="fp_PickToHidden(this, 'Hidden_Proj_Name_notes');" />
                 <asp:Label ID="Label9" runat="server" Text="Note" /> <asp:TextBox ID="txt_description_notes" runat="server" Columns="40" />
                 <asp:Button ID="bt_add" runat="server" Text="Add note" />
             </div>

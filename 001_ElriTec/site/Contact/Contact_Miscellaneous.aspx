@@ -28,7 +28,7 @@
                 <tr><td><asp:Label ID="lblAcct" runat="server" Text="Account" /></td><td><asp:TextBox ID="txt_Acct" runat="server" /></td></tr>
                 <tr><td><asp:Label ID="lblAssignedTo" runat="server" Text="Assigned to" /></td>
                     <td><asp:TextBox ID="txt_AssignedTo" runat="server" /></td></tr>
-                <tr><td><asp:Label ID="lblTerms" runat="server" Text="Terms" /></td><td><asp:TextBox ID="txt_Terms" runat="server" onchange="fp_SetVal('Hidden_Terms', this.getAttribute('data-id') || '');" /> <asp:Label ID="lbl_Days" runat="server" Text="days" /></td></tr>
+                <tr><td><asp:Label ID="lblTerms" runat="server" Text="Terms" /></td><td><asp:TextBox ID="txt_Terms" runat="server" onchange="fp_PickToHidden(this, 'Hidden_Terms');" /> <asp:Label ID="lbl_Days" runat="server" Text="days" /></td></tr>
             </table>
         </div>
         <div id="DivTitle" runat="server">

@@ -28,7 +28,7 @@
             <asp:Label ID="Label8" runat="server" Text="Hours" /> <asp:TextBox ID="txt_hrs" runat="server" />
             <asp:Label ID="Label9" runat="server" Text="Type" /> <asp:DropDownList ID="ddlType" runat="server" />
             <asp:Label ID="Label10" runat="server" Text="Title" /> <asp:TextBox ID="txt_title" runat="server" />
-            <asp:Label ID="Label11" runat="server" Text="Contact" /> <asp:TextBox ID="txtcontactname" runat="server" onchange="fp_SetVal('Hiddencontactname', this.getAttribute('data-id') || '');" />
+            <asp:Label ID="Label11" runat="server" Text="Contact" /> <asp:TextBox ID="txtcontactname" runat="server" onchange="fp_PickToHidden(this, 'Hiddencontactname');" />
             <asp:Label ID="Label12" runat="server" Text="Assigned to" /> <asp:TextBox ID="txt_assignedto" runat="server" />
             <asp:Button ID="bt_add" runat="server" Text="Add" />
         </div>

@@ -29,8 +29,8 @@
             <div>
                 <asp:Label ID="Label6" runat="server" Text="Date" /> <asp:TextBox ID="txt_date_Entry" runat="server" />
                 <asp:Label ID="Label7" runat="server" Text="Time" /> <asp:TextBox ID="txt_Start" runat="server" />
-                <asp:Label ID="Label9" runat="server" Text="Type" /> <asp:TextBox ID="txtType" runat="server" onchange="fp_SetVal('HiddenType', this.getAttribute('data-id') || '');" />
-                <asp:Label ID="Label10" runat="server" Text="Contact" /> <asp:TextBox ID="txt_Contact_Name" runat="server" onchange="if (!this.getAttribute('data-id')) this.value = ''; fp_SetVal('Hidden_Contact_Name', this.getAttribute('data-id') || '');" />
+                <asp:Label ID="Label9" runat="server" Text="Type" /> <asp:TextBox ID="txtType" runat="server" onchange="fp_PickToHidden(this, 'HiddenType');" />
+                <asp:Label ID="Label10" runat="server" Text="Contact" /> <asp:TextBox ID="txt_Contact_Name" runat="server" onchange="fp_PickToHidden(this, 'Hidden_Contact_Name');" />
                 <asp:Label ID="Label11" runat="server" Text="Note" /> <asp:TextBox ID="txtDescription" runat="server" TextMode="MultiLine" />
                 <asp:Label ID="Label12" runat="server" Text="By" /> <asp:TextBox ID="txtUserName" runat="server" />
                 <asp:Button ID="bt_add" runat="server" Text="Add note" />
@@ -97,7 +97,7 @@
                 <asp:Label ID="lbldrawingno" runat="server" Text="Drawing no." /> <asp:TextBox ID="txtdrawing_no" runat="server" />
                 <asp:Label ID="lbltitle" runat="server" Text="Title" /> <asp:TextBox ID="txttitle" runat="server" />
                 <asp:Label ID="lbllatestrev" runat="server" Text="Latest rev." /> <asp:TextBox ID="txtlatestrev" runat="server" />
-                <asp:Label ID="lblstatus" runat="server" Text="Status" /> <asp:TextBox ID="txtstatus" runat="server" onchange="fp_SetVal('Hiddenstatus', this.getAttribute('data-id') || '');" />
+                <asp:Label ID="lblstatus" runat="server" Text="Status" /> <asp:TextBox ID="txtstatus" runat="server" onchange="fp_PickToHidden(this, 'Hiddenstatus');" />
                 <asp:Label ID="lbldate_issued" runat="server" Text="Issued" /> <asp:TextBox ID="txtdate_issued" runat="server" />
                 <asp:Button ID="btnAddDrawing" runat="server" Text="Add drawing" />
             </div>
