@@ -134,6 +134,17 @@ Public Class ReportTests
         Assert.DoesNotContain("Load calculations", ls_Text)
     End Sub
 
+    ' The invoice statements and the summary with the records found by a billing search (InvoiceList's list query).
+    <Fact>
+    Public Sub InvoiceStatements_FoundSetOfABillingSearch_ListTheFoundInvoices()
+        fp_Session(CompanyDatabase.AdminID)
+        Dim lo_Found As DataTable = gf_GetDataTable2(f_Db.Connection, InvoiceList.gs_SQL & " invoice " & InvoiceList.gs_JoinClaus & " WHERE invoice.invoice_id = '0000e300-0000-0000-0000-000000000004'")
+
+        For Each ls_Report As String In {"00000D06-0000-0000-0000-000000000000", "00000D02-0000-0000-0000-000000000000", "00000D07-0000-0000-0000-000000000000"}
+            Assert.Contains("INV-3001", IO.File.ReadAllText(fp_RunReport(ls_Report, "RTF", "", Nothing, Nothing, lo_Found)))
+        Next
+    End Sub
+
     ' The collection report as of today with "Show Outstanding Only": the paid invoice is left out; to PDF.
     <Fact>
     Public Sub CollectionReport_OutstandingOnly_ExportsToPdfAndRtf()
