@@ -145,6 +145,21 @@ Public Class ReportTests
         Next
     End Sub
 
+    ' The event list names an event's project and its attendee, as the calendar saves them (project_id and event_attendee).
+    <Fact>
+    Public Sub EventList_NamesTheEventsProjectAndAttendee()
+        fp_Session(CompanyDatabase.AdminID)
+        If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event WHERE name = 'Roof inspection';", f_Db.Connection) = "0" Then
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO event (name, event_type, start_datetime, project_id, ol_client_id) VALUES ('Roof inspection', 'Milestone', '2026-12-16 10:00', '" & fc_Project2 & "', 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO event_attendee (event_attendee_id, event_id, user_id, clc_user_name, ol_client_id) SELECT '0000e700-0000-0000-0000-000000000001', event_id, '" & fc_Bea & "', 'Bea Stone', 1 FROM event WHERE name = 'Roof inspection';")
+        End If
+
+        Dim ls_Text As String = IO.File.ReadAllText(fp_RunReport("00000D04-0000-0000-0000-000000000000", "RTF", "", Nothing, Nothing))
+
+        Assert.Contains("Harbor Bridge", ls_Text)
+        Assert.Contains("Bea Stone", ls_Text)
+    End Sub
+
     ' The collection report as of today with "Show Outstanding Only": the paid invoice is left out; to PDF.
     <Fact>
     Public Sub CollectionReport_OutstandingOnly_ExportsToPdfAndRtf()
