@@ -34,7 +34,7 @@
                     <tr><td><asp:Label ID="lblStart" runat="server" Text="Start" /></td>
                         <td><asp:TextBox ID="txtStartTime" runat="server" Columns="8" onchange="fp_EventHours();" />
                             <asp:Label ID="lblEnd" runat="server" Text="End" /> <asp:TextBox ID="txtEndTime" runat="server" Columns="8" onchange="fp_EventHours();" />
-                            <asp:CheckBox ID="ChkAllDay" runat="server" Text="All day" />
+                            <asp:CheckBox ID="ChkAllDay" runat="server" Text="All day" AutoPostBack="true" />
                             <asp:Label ID="lblHrs" runat="server" Text="Hours" /> <asp:TextBox ID="txtHrs" runat="server" Columns="5" /></td></tr>
                     <tr><td><asp:Label ID="lblNotes" runat="server" Text="Notes" /></td>
                         <td><asp:TextBox ID="txtDescription" runat="server" TextMode="MultiLine" Rows="4" Columns="60" /></td></tr>
