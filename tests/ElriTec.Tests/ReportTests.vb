@@ -231,6 +231,13 @@ Public Class ReportTests
         Assert.Equal("Projects with status and department", gf_ExecuteQueryScalar("SELECT description FROM report WHERE report_id = '00000092-0000-0000-0000-000000000000';", f_Db.Connection))
     End Sub
 
+    ' The text of the document a module page's print left in the session for the viewer (exported as RTF).
+    Private Function fp_PrintedText(ByVal po_Session As Web.SessionState.HttpSessionState, ByVal ps_Report As String) As String
+        Dim ls_File As String = IO.Path.Combine(f_Site, ps_Report & "_print.rtf")
+        CType(po_Session("ReportDocument_" & ps_Report), CrystalDecisions.CrystalReports.Engine.ReportDocument).ExportToDisk(CrystalDecisions.Shared.ExportFormatType.RichText, ls_File)
+        Return IO.File.ReadAllText(ls_File)
+    End Function
+
     ' A module page's print (ProjectList's lnkPrintProject): the report found by its name, its rows kept to the list's
     ' ids, the document left in the session for the viewer.
     <Fact>
@@ -239,9 +246,7 @@ Public Class ReportTests
 
         Assert.Equal("", report.PrintReport("Project List", 0, Nothing, Nothing, Nothing, Nothing, False, "PROJID IN ('" & fc_Project2 & "')", ""))
 
-        Dim ls_File As String = IO.Path.Combine(f_Site, "Project List_print.rtf")
-        CType(lo_Session("ReportDocument_Project List"), CrystalDecisions.CrystalReports.Engine.ReportDocument).ExportToDisk(CrystalDecisions.Shared.ExportFormatType.RichText, ls_File)
-        Dim ls_Text As String = IO.File.ReadAllText(ls_File)
+        Dim ls_Text As String = fp_PrintedText(lo_Session, "Project List")
         Assert.Contains("Harbor Bridge", ls_Text)
         Assert.DoesNotContain("Library Renovation", ls_Text)
     End Sub
@@ -253,9 +258,7 @@ Public Class ReportTests
 
         Assert.Equal("", report.PrintReport("Invoice Statement by Client", 0, Nothing, Nothing, Nothing, Nothing, False, "CONID  = '" & fc_Client & "'", ""))
 
-        Dim ls_File As String = IO.Path.Combine(f_Site, "Invoice Statement by Client_print.rtf")
-        CType(lo_Session("ReportDocument_Invoice Statement by Client"), CrystalDecisions.CrystalReports.Engine.ReportDocument).ExportToDisk(CrystalDecisions.Shared.ExportFormatType.RichText, ls_File)
-        Dim ls_Text As String = IO.File.ReadAllText(ls_File)
+        Dim ls_Text As String = fp_PrintedText(lo_Session, "Invoice Statement by Client")
         Assert.Contains("INV-3001", ls_Text)
         Assert.Contains("Harbor Holdings", ls_Text)
     End Sub
