@@ -28,6 +28,9 @@ Public Partial Class Billing_Outstanding
             If Session("ProjectSec") Is Nothing Then
                 Session("ProjectSec") = gf_getSecurity(SecModules.Projects)
             End If
+            If Session("BillingSec") Is Nothing Then
+                Session("BillingSec") = gf_getSecurity(SecModules.BillingPayments)
+            End If
             userSecurity = Session("ProjectSec")
             ' Index 79 of the project security string governs viewing invoices. hdnViewInv is set
             ' only when it is "0"; otherwise it keeps its markup value.

@@ -175,4 +175,37 @@ Public Class BillingTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project_job_code WHERE project_job_code_id = '0000f001-0000-0000-0000-000000000000';"))
     End Sub
 
+    ' Billing > Outstanding: the page keeps the user's billing rights as it loads, so a row's payment icon opens
+    ' TransactionDetail for the row's project where they include Create Transaction, and shows the message where not.
+    <Fact>
+    Public Sub OutstandingPaymentIcon_OpensTheTransactionOnlyWithCreateTransaction()
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Try
+            For Each li_Allowed In {1, 0}
+                fp_Execute("UPDATE user_security_privilege SET is_allowed = " & li_Allowed & " WHERE user_id = '" & CompanyDatabase.AdminID & "' AND security_privilege_id = '0000004A-0000-0000-0000-000000000000';")
+                f_Db.NewSession(CompanyDatabase.AdminID)
+                Dim lo_Page As New Billing_Outstanding
+                For Each lo_Field In GetType(Billing_Outstanding).GetFields(lo_Flags)
+                    If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+                Next
+                GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
+                Dim lo_Form As New Web.UI.HtmlControls.HtmlForm
+                lo_Page.Controls.Add(lo_Form)
+                GetType(Web.UI.Page).GetField("_form", lo_Flags).SetValue(lo_Page, lo_Form)
+                GetType(Billing_Outstanding).GetMethod("Page_Load", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+
+                Dim lo_Row As New Web.UI.WebControls.GridViewRow(0, 0, Web.UI.WebControls.DataControlRowType.DataRow, Web.UI.WebControls.DataControlRowState.Normal)
+                For li_Cell As Integer = 0 To 6
+                    lo_Row.Cells.Add(New Web.UI.WebControls.TableCell With {.Text = If(li_Cell = 0, fc_Harbor, "")})
+                Next
+                Dim lo_Icon As New Web.UI.WebControls.Image With {.ID = "cmd_MakePayments"}
+                lo_Row.Cells(1).Controls.Add(lo_Icon)
+                GetType(Billing_Outstanding).GetMethod("outstandingGrd_RowDataBound", lo_Flags).Invoke(lo_Page, {Nothing, New Web.UI.WebControls.GridViewRowEventArgs(lo_Row)})
+                Assert.Contains(If(li_Allowed = 1, "TransactionDetail.aspx?ProjectID=" & fc_Harbor & "&TransID=New", "ShowSecurityMessage('Create Transaction'"), lo_Icon.Attributes("onclick"))
+            Next
+        Finally
+            fp_Execute("UPDATE user_security_privilege SET is_allowed = 1 WHERE user_id = '" & CompanyDatabase.AdminID & "' AND security_privilege_id = '0000004A-0000-0000-0000-000000000000';")
+        End Try
+    End Sub
+
 End Class
