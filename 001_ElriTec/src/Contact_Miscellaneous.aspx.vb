@@ -178,7 +178,7 @@ Public Class Contact_Miscellaneous
         If Not (Session("ContactId") Is Nothing) OrElse Session("ContactId") <> "" Then
 
             ' Single quotes are doubled so the id stays inside the SQL string literal.
-            ls_SQL = "SELECT misc_assignedto,misc_comments,misc_keywords,misc_referred,contact_name,misc_image,account_number,vl.description as terms FROM contact LEFT JOIN value_lists_values vl ON contact.terms =  vl.vl_values_id WHERE contact_id = '" & Session("ContactId").ToString().Replace("'", "''") & "' "
+            ls_SQL = "SELECT misc_assignedto,misc_comments,misc_keywords,misc_referred,contact_name,misc_image,account_number,vl.description as terms,contact.terms as terms_id FROM contact LEFT JOIN value_lists_values vl ON contact.terms =  vl.vl_values_id WHERE contact_id = '" & Session("ContactId").ToString().Replace("'", "''") & "' "
             ds = sqlNativeHelper.ExecuteSqlDataSet(ls_SQL)
             If Not ds Is Nothing Then
                 If ds.Tables(0).Rows.Count > 0 Then
@@ -193,6 +193,7 @@ Public Class Contact_Miscellaneous
                     txt_Acct.Text = Convert.ToString(ds.Tables(0).Rows(0)("account_number"))
                     ' Appending "" turns a DBNull from the LEFT JOIN into an empty string.
                     txt_Terms.Text = ds.Tables(0).Rows(0)("terms") & ""
+                    Hidden_Terms.Value = Convert.ToString(ds.Tables(0).Rows(0)("terms_id"))
                     LogoPic.ImageUrl = "..\AOPhotos\ContactMisc\" & Convert.ToString(ds.Tables(0).Rows(0)("misc_image"))
                 End If
             End If

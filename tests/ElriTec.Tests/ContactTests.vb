@@ -148,4 +148,25 @@ Public Class ContactTests
         Assert.Equal("0", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM contact_misc WHERE contact_id = '" & lo_Phone.contact_id.ToString & "';", f_Db.Connection))
     End Sub
 
+    ' Contact > Misc tab: the tab opens with the contact's terms, their id included, so a Save that changes only the
+    ' keywords keeps them.
+    <Fact>
+    Public Sub MiscTabSave_OfOtherFields_KeepsTheTerms()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Contact As Guid = fp_AddContact("Gus", "Moor", "Tulsa", "").contact_id
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE contact SET terms = '00000602-0000-0000-0000-000000000000' WHERE contact_id = '" & lo_Contact.ToString & "';")
+        Web.HttpContext.Current.Session("ContactId") = lo_Contact.ToString
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New Contact_Miscellaneous
+        For Each lo_Field In GetType(Contact_Miscellaneous).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Contact_Miscellaneous).GetMethod("fp_GetContactMiscellaneousInfo", lo_Flags).Invoke(lo_Page, Nothing)
+        Assert.Equal("30", CType(GetType(Contact_Miscellaneous).GetProperty("txt_Terms", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text)
+
+        CType(GetType(Contact_Miscellaneous).GetProperty("txt_Keywords", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "harbour"
+        GetType(Contact_Miscellaneous).GetMethod("fp_SaveMiscellaneousDetails", lo_Flags).Invoke(lo_Page, Nothing)
+        Assert.Equal("00000602-0000-0000-0000-000000000000", gf_ExecuteQueryScalar("SELECT terms FROM contact WHERE contact_id = '" & lo_Contact.ToString & "';", f_Db.Connection).ToString)
+    End Sub
+
 End Class
