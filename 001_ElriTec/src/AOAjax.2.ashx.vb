@@ -18,13 +18,13 @@ Partial Public Class AOAjax
 
         Dim objbillrate As New billrate
         Dim js As New System.Web.Script.Serialization.JavaScriptSerializer
-        If context.Request.QueryString("userID").ToString() = String.Empty Then
+        If String.IsNullOrEmpty(context.Request.QueryString("userID")) Then
             Exit Sub
         Else
 
             Dim userID As New Guid(context.Request.QueryString("userID").ToString())
             context.Response.ContentType = "application/json"
-            Select Case RateType.ToUpper()
+            Select Case If(RateType, String.Empty).ToUpper()
                 Case "MEMBERROLE"
                     Dim dt_member_role_detail As DataTable
                     dt_member_role_detail = TypeHelper.gf_GetDataTable("SELECT top(1) vl_values_id as member_role From project_member pm inner join value_lists_values vlv on pm.member_role=vlv.description   WHERE vl_id=4 and user_id='" & userID.ToString() & "'")
