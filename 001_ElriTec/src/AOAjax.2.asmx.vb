@@ -39,7 +39,12 @@ Partial Public Class AOAjax
                 ReDim arrByteBuffer(nFileLength - 1)
 
                 ' READ .....
-                pInputStr.Read(arrByteBuffer, 0, nFileLength)
+                Dim nBytesRead As Integer = 0
+                Do While nBytesRead < nFileLength
+                    Dim nChunk As Integer = pInputStr.Read(arrByteBuffer, nBytesRead, CInt(nFileLength - nBytesRead))
+                    If nChunk <= 0 Then Exit Do
+                    nBytesRead += nChunk
+                Loop
                 ' The caller's stream is closed here whatever happens later.
                 pInputStr.Close()
                 Dim strTempPath As String = pFileNamePath
@@ -120,7 +125,7 @@ Partial Public Class AOAjax
                     ' The attachment row's filepath is a subfolder under the project or
                     ' contact folder. Empty or missing, the file goes straight into that
                     ' folder.
-                    strTaskFileName = drCheckFound("filepath")
+                    strTaskFileName = drCheckFound("filepath").ToString()
                     If Not String.IsNullOrEmpty(strTaskFileName) Then
 
                         strTaskFileName = strTaskFileName.Replace("/", "\")
@@ -157,6 +162,10 @@ Partial Public Class AOAjax
                     End If
                 End If
 
+                If isContact Then
+                    nDestinationStorageStructure = nDestinationStorageStructure.Replace("[DocTypeNO]", "C" & dtContact.Rows(0)("contact_id").ToString())
+                End If
+
                 nTaskFolder = nDestinationStorageStructure
                 ' This runs even with no attachment row, creating the base folder alone.
                 If Not Directory.Exists(nTaskFolder & strTaskFileName) Then
@@ -172,8 +181,11 @@ Partial Public Class AOAjax
                 End If
                 ' FileMode.Create overwrites an existing file of the same name.
                 nTempFile = New FileStream(TimeLockRegLic.ff_LocalPath(nTaskFolder & strTaskFileName & "\" & strAttachmentName), FileMode.Create)
-                nTempFile.Write(arrByteBuffer, 0, arrByteBuffer.Length)
-                nTempFile.Close()
+                Try
+                    nTempFile.Write(arrByteBuffer, 0, arrByteBuffer.Length)
+                Finally
+                    nTempFile.Close()
+                End Try
 
 
             End If
