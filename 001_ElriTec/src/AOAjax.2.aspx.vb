@@ -33,7 +33,7 @@ Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionStat
             lId = lTable.Rows(0).Item("pref_id")
             fp_GetNewProjectNumber = lProjectNumber
         Catch ex As Exception
-
+            fp_LogSyncError(ex, "fp_GetNewProjectNumber", "", "", "")
         End Try
 
     End Function
@@ -61,7 +61,7 @@ Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionStat
                 fp_DownloadAttachmentsToClient = ""
             End If
         Catch ex As Exception
-
+            fp_LogSyncError(ex, "fp_DownloadAttachmentsToClient", "", "", "")
         End Try
     End Function
     Private Function fp_SaveUploadedFile(ByRef pInputStr As System.IO.Stream, pFileNamePath As String) As String
