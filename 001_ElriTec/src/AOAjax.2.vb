@@ -43,9 +43,10 @@ Partial Public Class AOAjax : Implements System.Web.IHttpHandler, System.Web.Ses
 
             ' Remove trailing or leading commas
             If sContactNameOutput.StartsWith(",") Then
-                sContactNameOutput = sContactNameOutput.Substring(1)
-            ElseIf sContactNameOutput.EndsWith(",") Then
-                sContactNameOutput = sContactNameOutput.Substring(0, sContactNameOutput.Length - 1)
+                sContactNameOutput = sContactNameOutput.Substring(1).Trim
+            End If
+            If sContactNameOutput.EndsWith(",") Then
+                sContactNameOutput = sContactNameOutput.Substring(0, sContactNameOutput.Length - 1).Trim
             End If
 
             ff_FormatContactName = sContactNameOutput
@@ -169,7 +170,7 @@ Partial Public Class AOAjax : Implements System.Web.IHttpHandler, System.Web.Ses
     Private Function fp_UpdateContactTable(ByRef pData As String) As Object
         Try
             Dim cols() As String = pData.Split(",")
-            Dim dr() As DataRow = dsSync.Tables("Contact").Select("ContactID='" & pData & "'")
+            Dim dr() As DataRow = dsSync.Tables("Contact").Select("ContactID='" & cols(dsSync.Tables("Contact").Columns.IndexOf("ContactID")) & "'")
             If dr.Length > 0 Then
                 ' Values are assigned by column position, so pData must list at least as many
                 ' fields as the Contact table has columns, in column order, and a field containing
