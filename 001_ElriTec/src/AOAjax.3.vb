@@ -311,7 +311,7 @@ SetPath:
         Try
 
 
-            If pFilePath.StartsWith("\") = False OrElse pFilePath.StartsWith("\") = True Then
+            If pFilePath.StartsWith("\") = False Then
 
                 pFilePath = "\" & pFilePath
             End If
@@ -441,8 +441,10 @@ SetPath:
             HttpContext.Current.Session("HasErrors") = True
 
         Catch ex As Exception
-            ls_sw.Flush()
-            ls_sw.Close()
+            If ls_sw IsNot Nothing Then
+                ls_sw.Flush()
+                ls_sw.Close()
+            End If
         End Try
 
     End Function
