@@ -218,6 +218,7 @@ Partial Public Class AOAjax
                     obj_email.gf_save()
                     context.Response.Write(New JavaScriptSerializer().Serialize(obj_email.email_id))
                 Catch ex As Exception
+                    context.Response.StatusCode = 500
                 End Try
 
             Case "HandleUploadedEamilAttachment"
@@ -305,6 +306,7 @@ Partial Public Class AOAjax
                         SyncApp = context.Request.Params(3)
                         EmailMessageBodyAppleScriptString = context.Request.Params(4)
                         EmailMessageBodyAppleScriptString = EmailMessageBodyAppleScriptString.Replace("{{{", "<") 'ElriTec Sync doesn't send "<" and ">" characters through Arvixe web server
+                        EmailMessageBodyAppleScriptString = EmailMessageBodyAppleScriptString.Replace("}}}", ">")
                     End If
                     MERFileString = MERFileString.Replace("~~~", "&")
                     MERFileString = MERFileString.Replace("{{{", "<") 'ElriTec Sync doesn't send "<" and ">" characters through Arvixe web server
