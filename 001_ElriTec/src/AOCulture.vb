@@ -165,7 +165,7 @@ Public Class AOCulture
     Private Shared Property _aoCultureInfo() As CultureInfo
         Get
             If System.Web.HttpContext.Current.Session(_AoCultureID) Is Nothing Then
-                System.Web.HttpContext.Current.Session(_AoCultureID) = New AOCulture
+                gf_Reset()
             End If
             Return (CType(System.Web.HttpContext.Current.Session(_AoCultureID), Global.System.Globalization.CultureInfo))
         End Get
@@ -202,7 +202,7 @@ Public Class AOCulture
     ''' </summary>
     ''' <remarks></remarks>
     Public Shared Sub gf_Reset()
-        _MyCulture = New AOCulture
+        System.Web.HttpContext.Current.Session(CultureID) = New AOCulture
 
         Dim _dt As DataTable = pref_User_functions.gf_GetPreferenceLocaleDataTable
         If (Not _dt Is Nothing AndAlso _dt.Rows.Count > 0) Then
@@ -220,7 +220,7 @@ Public Class AOCulture
         ' A locale stored as "en_US" becomes "en-US", the form CultureInfo accepts. The
         ' CultureInfo constructor throws for an unknown name, and the exception reaches the
         ' caller.
-        MyCulture.Cultrue = MyCulture.Cultrue.Replace("_", "-")
+        MyCulture.Cultrue = If(MyCulture.Cultrue, String.Empty).Replace("_", "-")
         _aoCultureInfo = New CultureInfo(MyCulture.Cultrue)
     End Sub
 
@@ -609,7 +609,7 @@ Public Class AOCulture
             lf_addSysCurrencyFields(sender)
         End If
 
-        Dim _cnt As Panel = CType(sender.Form.FindControl("sysInfocontainer"), Panel)
+        Dim _cnt As Panel = CType(If(sender.Form.FindControl("sysInfocontainer"), sender.Form.FindControl("crInfocontainer")), Panel)
 
         Dim _nfFormat = System.Globalization.CultureInfo.CurrentCulture.NumberFormat
 
@@ -624,7 +624,7 @@ Public Class AOCulture
 
         _TmpCtrl = _cnt.FindControl("sysTestValue")
         If (Not _TmpCtrl Is Nothing) Then
-            CType(_TmpCtrl, HiddenField).Value = (123456.256).ToString("c", _aoCultureInfo)
+            CType(_TmpCtrl, HiddenField).Value = (123456.256).ToString("c", System.Globalization.CultureInfo.CurrentCulture)
         End If
 
         _TmpCtrl = _cnt.FindControl("sysDecimalSeperator")
