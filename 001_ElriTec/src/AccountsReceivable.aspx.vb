@@ -205,11 +205,11 @@ Public Class AccountsReceivable
                         ' only ones drawn.
                         AR_Chart.Series.Clear()
                     Else
-                        Me.ViewState("Current") = Me.ViewState("Current").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today) & "' AND '" & Date.Today & "' AND ")
-                        Me.ViewState("31-60") = Me.ViewState("31-60").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today) & "' AND '" & Date.Today & "' AND ")
-                        Me.ViewState("61-90") = Me.ViewState("61-90").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today) & "' AND '" & Date.Today & "' AND ")
-                        Me.ViewState(">90") = Me.ViewState(">90").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today) & "' AND '" & Date.Today & "' AND ")
-                        sqlExtendedFilters = sqlExtendedFilters.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today) & "' AND '" & Date.Today & "' AND ")
+                        Me.ViewState("Current") = Me.ViewState("Current").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today).ToString("yyyyMMdd") & "' AND '" & Date.Today.ToString("yyyyMMdd") & "' AND ")
+                        Me.ViewState("31-60") = Me.ViewState("31-60").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today).ToString("yyyyMMdd") & "' AND '" & Date.Today.ToString("yyyyMMdd") & "' AND ")
+                        Me.ViewState("61-90") = Me.ViewState("61-90").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today).ToString("yyyyMMdd") & "' AND '" & Date.Today.ToString("yyyyMMdd") & "' AND ")
+                        Me.ViewState(">90") = Me.ViewState(">90").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today).ToString("yyyyMMdd") & "' AND '" & Date.Today.ToString("yyyyMMdd") & "' AND ")
+                        sqlExtendedFilters = sqlExtendedFilters.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Date.Today).ToString("yyyyMMdd") & "' AND '" & Date.Today.ToString("yyyyMMdd") & "' AND ")
                     End If
 
                     Dim arraySeries = New System.Collections.ArrayList()
@@ -289,9 +289,10 @@ Public Class AccountsReceivable
                 End If
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         Finally
             ' Readers are closed here too, so one that was open when an exception hit is not left
-            ' holding the connection. The empty Catch leaves the chart as far as it got.
+            ' holding the connection. The Catch logs the error and leaves the chart as far as it got.
             f_dt = Nothing
             If dr IsNot Nothing Then dr.Close()
             If dr_30 IsNot Nothing Then dr_30.Close()
