@@ -21,7 +21,7 @@ Public Class Alert
         message &= "alert('" & pMessage & "');"
 
         Dim page As System.Web.UI.Page
-        page = DirectCast(System.Web.HttpContext.Current.Handler, System.Web.UI.Page)
+        page = TryCast(System.Web.HttpContext.Current.Handler, System.Web.UI.Page)
 
         If page IsNot Nothing AndAlso Not page.ClientScript.IsStartupScriptRegistered(key) Then
 
@@ -70,7 +70,7 @@ Public Class Alert
         StringOptions.Append("function ShowMessage(pMessage){ ")
         ' The message becomes HTML markup of the dialog body, which is why the <br> above shows as
         ' a line break.
-        StringOptions.Append(" $(""<div> <br/>" & pMessage & "</div>"").dialog({" & vbCrLf)
+        StringOptions.Append(" $(""<div> <br/>"" + pMessage + ""</div>"").dialog({" & vbCrLf)
         StringOptions.Append(" title: ""Alert""," & vbCrLf)
         StringOptions.Append(" modal: true," & vbCrLf)
         StringOptions.Append(" width: 450," & vbCrLf)
