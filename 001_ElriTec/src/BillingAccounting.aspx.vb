@@ -302,6 +302,8 @@ Public Class BillingAccounting
                     lo.code = CType(gridExpense.Items(index).FindControl("txtCode"), TextBox).Text
                     If Not String.IsNullOrEmpty(CType(gridExpense.Items(index).FindControl("txtPrice"), TextBox).Text) Then
                         lo.default_amount = Convert.ToDouble(AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(gridExpense.Items(index).FindControl("txtPrice"), TextBox).Text))
+                    Else
+                        lo.default_amount = 0
                     End If
                     If Not String.IsNullOrEmpty(CType(gridExpense.Items(index).FindControl("txtCostRate"), TextBox).Text) Then
                         lo.cost_rate = Convert.ToDouble(AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(gridExpense.Items(index).FindControl("txtCostRate"), TextBox).Text))
@@ -310,6 +312,8 @@ Public Class BillingAccounting
                     End If
                     If IsNumeric(CType(gridExpense.Items(index).FindControl("txtQuantity"), TextBox).Text) Then
                         lo.default_quantity = CType(gridExpense.Items(index).FindControl("txtQuantity"), TextBox).Text
+                    Else
+                        lo.default_quantity = 0
                     End If
                     ' A VB True converts to -1, so Math.Abs stores 1 for checked and 0 for
                     ' unchecked.
