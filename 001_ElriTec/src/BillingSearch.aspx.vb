@@ -38,6 +38,7 @@ Partial Class BillingSearch
             End If
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -188,6 +189,7 @@ Partial Class BillingSearch
                 Server.Transfer(sSQLClause)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
