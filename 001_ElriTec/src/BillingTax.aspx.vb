@@ -99,10 +99,10 @@ Public Class BillingTax
                     If (CType(gridSlip.Items(idx).FindControl("hdnRowChanged"), HiddenField).Value & "") = "RowChanged" Then
                         CType(gridSlip.Items(idx).FindControl("hdnRowChanged"), HiddenField).Value = ""
                         ' Grid rates are stored as whole percents, so "7.5%" becomes 7.5. Header
-                        ' rates are stored as fractions. There is no IsNumeric fallback here, so a
-                        ' non-numeric entry raises an exception and the remaining rows are not
-                        ' saved.
-                        .tax_rate_percent = CDbl(CType(gridSlip.Items(idx).FindControl("txtTaxRate"), TextBox).Text.Replace("%", ""))
+                        ' rates are stored as fractions. A blank or non-numeric entry stores 0,
+                        ' as it does for the header rates.
+                        Dim sSlipRate As String = CType(gridSlip.Items(idx).FindControl("txtTaxRate"), TextBox).Text.Replace("%", "")
+                        .tax_rate_percent = If(IsNumeric(sSlipRate), CDbl(sSlipRate), 0)
                         .Update_pref_job_codes(Guid.Parse(gridSlip.Items(idx).Cells(0).Text))
                     End If
                 Next
