@@ -109,12 +109,12 @@ Public Class Billing_Drafts
                 View.Sort = CType(ViewState("sortBy"), String)
                 draftsGrd.DataSource = View.ToTable
                 draftsGrd.DataBind()
-            End If
-            ''Number of unfinalized invoices
-            lblNo.Text = dt.Rows.Count
+                ''Number of unfinalized invoices
+                lblNo.Text = dt.Rows.Count
 
-            ''Total draft invoices amount
-            lblTotals.Text = dt.Compute("Sum(invoice_amount)", "").ToString
+                ''Total draft invoices amount
+                lblTotals.Text = dt.Compute("Sum(invoice_amount)", "").ToString
+            End If
 
         Catch ex As Exception
 
@@ -383,7 +383,8 @@ Public Class Billing_Drafts
         Dim dt_SearchedInvoices As New DataTable
 
         Dim s_SQL As String = InvoiceList.gs_SQL + " invoice " +
-            InvoiceList.gs_JoinClaus + " WHERE invoice.flag_draft = 1"
+            InvoiceList.gs_JoinClaus + " WHERE invoice.flag_draft = 1" +
+            " AND invoice.ol_client_id = '" & Session("gs_ol_client").ToString().Replace("'", "''") & "'"
 
         dt_SearchedInvoices = gf_GetDataTable2(Context.Session("cnGlobal"), s_SQL)
 
@@ -456,7 +457,10 @@ Public Class Billing_Drafts
                 Call fillGrid()
             End If
         Catch ex As Exception
-
+            If myFlag = True Then
+                Call fillGrid()
+            End If
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "finalizeError", "alert('The selected invoices could not all be processed.');", True)
         End Try
     End Sub
 
