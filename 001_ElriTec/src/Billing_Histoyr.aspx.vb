@@ -177,8 +177,8 @@ Partial Public Class Billing_Histoyr
             lblNo.Text = invoiceTable.Rows.Count
             ' The totals cover every filtered row, not just the current page. With no rows, Sum
             ' returns DBNull and the label shows empty text.
-            lblInvTotals.Text = invoiceTable.Compute("Sum(AMT)", "")
-            lblBalanceDue.Text = invoiceTable.Compute("Sum(INVREM)", "")
+            lblInvTotals.Text = Convert.ToString(invoiceTable.Compute("Sum(AMT)", ""))
+            lblBalanceDue.Text = Convert.ToString(invoiceTable.Compute("Sum(INVREM)", ""))
 
         Catch ex As Exception
             ' Any failure is only traced, so the grid and totals keep their previous values.
@@ -394,7 +394,8 @@ Partial Public Class Billing_Histoyr
         ' in fp_getGridSortOrder.
         gf_WriteSettings("", preferenceName, preferenceValue)
 
-        Dim sourceDV As DataView = TryCast(historyGrd.DataSource, DataView)
+        Dim sourceTable As DataTable = TryCast(historyGrd.DataSource, DataTable)
+        Dim sourceDV As DataView = If(sourceTable Is Nothing, Nothing, New DataView(sourceTable))
         If Not sourceDV Is Nothing Then
             Dim dt As DataTable = sourceDV.ToTable
             If Not dt Is Nothing Then
