@@ -148,13 +148,19 @@ Public Partial Class Billing_Outstanding
                 outstandingGrd.DataBind()
             End If
             lblNo.Text = temptable.Rows.Count
-            lblInvTotals.Text = CStr(temptable.Compute("Sum(AMT)", ""))
-            lblBalanceDue.Text = CStr(temptable.Compute("Sum(REMAINING)", ""))
-            lblTotalPaid.Text = CStr(temptable.Compute("Sum(PAID)", ""))
+            lblInvTotals.Text = fp_SumOrZero(temptable, "Sum(AMT)")
+            lblBalanceDue.Text = fp_SumOrZero(temptable, "Sum(REMAINING)")
+            lblTotalPaid.Text = fp_SumOrZero(temptable, "Sum(PAID)")
         Catch ex As Exception
             Trace.Write(ex.ToString)
         End Try
     End Sub
+
+    Private Function fp_SumOrZero(table As DataTable, expr As String) As String
+        Dim result As Object = table.Compute(expr, "")
+        If IsDBNull(result) Then Return "0"
+        Return CStr(result)
+    End Function
 
     Protected Sub outstandingGrd_PageIndexChanging(sender As Object, e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles outstandingGrd.PageIndexChanging
         outstandingGrd.PageIndex = e.NewPageIndex
