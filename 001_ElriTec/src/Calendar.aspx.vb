@@ -410,6 +410,7 @@ Public Class Calendar
             fp_filldropdown()
         Catch ex As Exception
             Session(sSes) = Nothing
+            Throw
         End Try
 
     End Sub
