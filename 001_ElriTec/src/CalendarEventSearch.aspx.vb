@@ -44,6 +44,7 @@ Partial Class CalendarEventSearch
             Call JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -148,12 +149,14 @@ Partial Class CalendarEventSearch
                     Session("PreviousSearchQueryCal") = lsSQL
                     Dim rowdatatable As DataTable = Nothing
                     ' REDUCE keeps the previous rows that the new criteria do not match. The
-                    ' comparison is on every column value. If every previous row matches, the
-                    ' saved table is cleared and the unreduced previous table is shown.
+                    ' comparison is on every column value. If every previous row matches, an
+                    ' empty table with the same columns is saved and shown.
                     Dim diffDatatableRowCollection = tempprevtable.AsEnumerable().Except(dtSearchedTable.AsEnumerable(), DataRowComparer.Default)
                         If diffDatatableRowCollection IsNot Nothing Then
                             If diffDatatableRowCollection.Count > 0 Then
                                 rowdatatable = diffDatatableRowCollection.CopyToDataTable()
+                            Else
+                                rowdatatable = tempprevtable.Clone()
                             End If
                         End If
 
@@ -188,12 +191,13 @@ Partial Class CalendarEventSearch
                 Search.gb_RequestFromReportCenter = False
                 Exit Sub
             End If
-            ' Server.Transfer ends the request by aborting the thread. The empty Catch does not
+            ' Server.Transfer ends the request by aborting the thread. The Catch does not
             ' stop it, because the abort is re-raised.
             Server.Transfer(redirectURL)
 
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
