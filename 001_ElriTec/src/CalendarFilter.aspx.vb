@@ -63,11 +63,11 @@ Public Class CalendarFilter
             'Get the ASC/DESC sort order from database.
             ' Requirement SortOrder will be stored as "3|GridViewHeaderSortASC", This indicates the column no - 3 is being sorted ascending order.
             fp_getGridSortOrder()
-            ' isLoad is True only on this call, which runs before fp_FillFilters binds the lists.
+            ' isLoad is True only on this call, which runs after fp_FillFilters binds the lists.
             ' It keeps an empty project selection from clearing the stored project, which 559
             ' reapplies after binding.
-            fpFillGrid(True)
             fp_FillFilters()
+            fpFillGrid(True)
         End If
 
         'associate the culture-specific settings with the page
@@ -125,9 +125,9 @@ Public Class CalendarFilter
             fsSelect &= " ON a.event_id = b.event_id)"
             fsSelect &= " ) UC ON E.event_id=UC.event_id"
 
-            ' Here EA.user_id is the largest user_id among the event's attendees, as text,
-            ' repeated on every attendee row. The user filter at 346 compares against that value.
-            fsSelect &= " LEFT JOIN ( SELECT event_attendee_id, event_id, (SELECT MAX(CONVERT(VARCHAR(50), user_id)) from event_attendee EA2 where EA1.event_id=EA2.event_id) as user_id,  "
+            ' Here EA.user_id is each attendee row's own user_id, as text. The user filter at 346
+            ' compares against that value.
+            fsSelect &= " LEFT JOIN ( SELECT event_attendee_id, event_id, CONVERT(VARCHAR(50), user_id) as user_id,  "
             fsSelect &= " contact_id,  description,  clc_user_name, ol_client_id, clc_event_conflict FROM event_attendee EA1) EA ON E.event_id = EA.event_id "
             fsSelect &= " LEFT JOIN project P ON E.project_id = P.project_id "
             ' Every query here is limited to the session's client.
@@ -328,7 +328,11 @@ Public Class CalendarFilter
         ddlType.DataSource = mDataSet
         ddlType.DataTextField = "name"
         ddlType.DataValueField = "event_type_id"
+        ddlType.SelectedValue = Nothing
         ddlType.DataBind()
+        If Not ddlType.Items.FindByValue(Session("CalendarFilter_ddlType")) Is Nothing Then
+            ddlType.SelectedValue = Session("CalendarFilter_ddlType")
+        End If
         mDataSet.Dispose()
 
         '------------- Assigned User/ Contact ------------------------------------------------
@@ -351,7 +355,11 @@ Public Class CalendarFilter
         ddlAssignedUser.DataSource = mDataSet
         ddlAssignedUser.DataTextField = "contact_name"
         ddlAssignedUser.DataValueField = "user_id"
+        ddlAssignedUser.SelectedValue = Nothing
         ddlAssignedUser.DataBind()
+        If Not ddlAssignedUser.Items.FindByValue(Session("CalendarFilter_ddlAssignedUser")) Is Nothing Then
+            ddlAssignedUser.SelectedValue = Session("CalendarFilter_ddlAssignedUser")
+        End If
         mDataSet.Dispose()
 
         lsSQLstring = " SELECT DISTINCT C.contact_name, EA.contact_id"
@@ -371,7 +379,11 @@ Public Class CalendarFilter
         ddlAssignedContact.DataSource = mDataSet
         ddlAssignedContact.DataTextField = "contact_name"
         ddlAssignedContact.DataValueField = "contact_id"
+        ddlAssignedContact.SelectedValue = Nothing
         ddlAssignedContact.DataBind()
+        If Not ddlAssignedContact.Items.FindByValue(Session("CalendarFilter_ddlAssignedContact")) Is Nothing Then
+            ddlAssignedContact.SelectedValue = Session("CalendarFilter_ddlAssignedContact")
+        End If
         mDataSet.Dispose()
 
         '------------- Project No------------------------------------------------
@@ -419,7 +431,11 @@ Public Class CalendarFilter
         ddlStatus.DataSource = mDataSet
         ddlStatus.DataTextField = "clc_eventstatus"
         ddlStatus.DataValueField = "clc_eventstatus"
+        ddlStatus.SelectedValue = Nothing
         ddlStatus.DataBind()
+        If Not ddlStatus.Items.FindByValue(Session("CalendarFilter_ddlStatus")) Is Nothing Then
+            ddlStatus.SelectedValue = Session("CalendarFilter_ddlStatus")
+        End If
         mDataSet.Dispose()
 
     End Sub
