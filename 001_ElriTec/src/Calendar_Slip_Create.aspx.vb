@@ -2,6 +2,7 @@ Imports System.Data.Sqlclient
 Partial Class calenderslip
     Inherits System.Web.UI.Page
     Dim ls_sql As String = ""
+    Private mb_SlipFailed As Boolean = False
 
 #Region "Form Events"
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -84,7 +85,11 @@ Partial Class calenderslip
 
     Private Sub fp_saverecord()
         fp_CreateSlip()
-        fp_Close()
+        If mb_SlipFailed Then
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(calenderslip), "Slip Error", "<script language=Javascript> alert('The time slips could not be created.'); </script>")
+        Else
+            fp_Close()
+        End If
     End Sub
 
 #End Region
@@ -267,6 +272,8 @@ Partial Class calenderslip
                 TEDetail.SetTotals(elementToSave)
                 PropertyToSaveList.Add("total")
                 PropertyToSaveList.Add("total_with_tax")
+                elementToSave.clc_total = elementToSave.total
+                elementToSave.clc_time_total = elementToSave.total
 
                 'Process the completion image.
                 'Default the Image_path to the AO_IMAGES.
@@ -288,6 +295,7 @@ Partial Class calenderslip
 
         Catch ex As Exception
             Trace.Write(ex.ToString)
+            mb_SlipFailed = True
         End Try
 
     End Sub
