@@ -165,7 +165,8 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
             If NameValues <> "" Then
                 txtPrincipal.Text = NameValues.Split(",").Length.ToString() + " Users(s) Selected"
                 For i As Integer = 0 To NameValues.Split(",").Length - 1
-                    chkPrincipal.Items(chkPrincipal.Items.IndexOf(chkPrincipal.Items.FindByValue(NameValues.Split(",")(i)))).Selected = True
+                    Dim liPrincipal As ListItem = chkPrincipal.Items.FindByValue(NameValues.Split(",")(i))
+                    If Not liPrincipal Is Nothing Then liPrincipal.Selected = True
                     Me.ViewState("fb_HasSavedFilters") = True
                     hdn_selectedPrincipalCount.Value = CDbl(hdn_selectedPrincipalCount.Value) + 1
                 Next
@@ -305,25 +306,31 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                     seriesChargeHours.Color = ColorTranslator.FromHtml("#2F9143")
                     seriesChargeHours.BackGradientStyle = DataVisualization.Charting.GradientStyle.TopBottom
                     seriesChargeHours.BackSecondaryColor = ColorTranslator.FromHtml("#96C440")
-                    Do While da.Read()
-                        index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
+                    Try
+                        Do While da.Read()
+                            index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
 
-                        seriesChargeHours.Points(index).SetValueY(da("Hours"))
-                        seriesChargeHours.Points(index).ToolTip = da("Hours")
-                    Loop
+                            seriesChargeHours.Points(index).SetValueY(da("Hours"))
+                            seriesChargeHours.Points(index).ToolTip = da("Hours")
+                        Loop
 
-                    da.Close()
+                    Finally
+                        da.Close()
+                    End Try
                     da = sqlNativeHelper.ExecuteSqlReader(ViewState("NoCharge"))
 
                     seriesNoChargeHours.LegendText = "No Charge"
                     seriesNoChargeHours.Color = ColorTranslator.FromHtml("#3D89C8")
                     seriesNoChargeHours.ChartType = DataVisualization.Charting.SeriesChartType.Column
-                    Do While da.Read()
-                        index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
-                        seriesNoChargeHours.Points(index).SetValueY(da("Hours"))
-                        seriesNoChargeHours.Points(index).ToolTip = da("Hours")
-                    Loop
-                    da.Close()
+                    Try
+                        Do While da.Read()
+                            index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
+                            seriesNoChargeHours.Points(index).SetValueY(da("Hours"))
+                            seriesNoChargeHours.Points(index).ToolTip = da("Hours")
+                        Loop
+                    Finally
+                        da.Close()
+                    End Try
                     preview_chart.Series.Add(seriesChargeHours)
                     preview_chart.Series.Add(seriesNoChargeHours)
                     preview_chart.ChartAreas("chartArea").AxisX.Title = "Month/Year"
@@ -385,19 +392,25 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                         seriesNoCharge.Points.AddXY(dt.Rows(i)("MyMonthName"), New Object() {0})
                     Next
 
-                    Do While da.Read()
-                        index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
-                        seriesCharge.Points(index).SetValueY(da("EFFICIENCY"))
-                        seriesCharge.Points(index).ToolTip = CStr(da("EFFICIENCY").ToString()) + "%"
-                    Loop
-                    da.Close()
+                    Try
+                        Do While da.Read()
+                            index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
+                            seriesCharge.Points(index).SetValueY(da("EFFICIENCY"))
+                            seriesCharge.Points(index).ToolTip = CStr(da("EFFICIENCY").ToString()) + "%"
+                        Loop
+                    Finally
+                        da.Close()
+                    End Try
                     da = sqlNativeHelper.ExecuteSqlReader(ViewState("NoCharge"))
-                    Do While da.Read()
-                        index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
-                        seriesNoCharge.Points(index).SetValueY(da("EFFICIENCY"))
-                        seriesNoCharge.Points(index).ToolTip = CStr(da("EFFICIENCY").ToString()) + "%"
-                    Loop
-                    da.Close()
+                    Try
+                        Do While da.Read()
+                            index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
+                            seriesNoCharge.Points(index).SetValueY(da("EFFICIENCY"))
+                            seriesNoCharge.Points(index).ToolTip = CStr(da("EFFICIENCY").ToString()) + "%"
+                        Loop
+                    Finally
+                        da.Close()
+                    End Try
                     preview_chart.Series.Add(seriesCharge)
                     preview_chart.Series.Add(seriesNoCharge)
 
@@ -486,42 +499,54 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                     Dim da As Global.System.Data.SqlClient.SqlDataReader
                     If rdlCharge.SelectedItem.Text = "Charge" OrElse rdlCharge.SelectedItem.Text = "All" Then
                         da = sqlNativeHelper.ExecuteSqlReader(ViewState("Charge"))
-                        Do While da.Read()
-                            index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
-                            seriesChargeTimeExp.Points(index).SetValueY(da("FEES"))
-                            seriesChargeTimeExp.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("FEES"), 2)
-                        Loop
-                        da.Close()
+                        Try
+                            Do While da.Read()
+                                index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
+                                seriesChargeTimeExp.Points(index).SetValueY(da("FEES"))
+                                seriesChargeTimeExp.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("FEES"), 2)
+                            Loop
+                        Finally
+                            da.Close()
+                        End Try
                     End If
 
                     If rdlCharge.SelectedItem.Text = "No-Charge" OrElse rdlCharge.SelectedItem.Text = "All" Then
                         da = sqlNativeHelper.ExecuteSqlReader(ViewState("NoCharge"))
-                        Do While da.Read()
-                            index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
-                            seriesNoChargeTimeExp.Points(index).SetValueY(da("FEES"))
-                            seriesNoChargeTimeExp.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("FEES"), 2)
-                        Loop
-                        da.Close()
+                        Try
+                            Do While da.Read()
+                                index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
+                                seriesNoChargeTimeExp.Points(index).SetValueY(da("FEES"))
+                                seriesNoChargeTimeExp.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("FEES"), 2)
+                            Loop
+                        Finally
+                            da.Close()
+                        End Try
                     End If
                     If rdlReimbursable.SelectedItem.Text = "Reimb expenses" OrElse rdlReimbursable.SelectedItem.Text = "All" Then
                         da = sqlNativeHelper.ExecuteSqlReader(ViewState("Reimbursable"))
-                        Do While da.Read()
-                            index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
-                            seriesReimbTimeExp.Points(index).SetValueY(da("FEES"))
-                            seriesReimbTimeExp.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("FEES"), 2)
-                        Loop
-                        da.Close()
+                        Try
+                            Do While da.Read()
+                                index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
+                                seriesReimbTimeExp.Points(index).SetValueY(da("FEES"))
+                                seriesReimbTimeExp.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("FEES"), 2)
+                            Loop
+                        Finally
+                            da.Close()
+                        End Try
                     End If
 
                     If rdlReimbursable.SelectedItem.Text = "Non-reimb expenses" OrElse rdlReimbursable.SelectedItem.Text = "All" Then
                         da = sqlNativeHelper.ExecuteSqlReader(ViewState("NonReimbursable"))
-                        Do While da.Read()
-                            index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
+                        Try
+                            Do While da.Read()
+                                index = CInt(dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0)))
 
-                            seriesNonReimbTimeExp.Points(index).SetValueY(da("FEES"))
-                            seriesNonReimbTimeExp.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("FEES"), 2)
-                        Loop
-                        da.Close()
+                                seriesNonReimbTimeExp.Points(index).SetValueY(da("FEES"))
+                                seriesNonReimbTimeExp.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("FEES"), 2)
+                            Loop
+                        Finally
+                            da.Close()
+                        End Try
                     End If
 
 
@@ -588,20 +613,26 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                     Next
 
                     da = sqlNativeHelper.ExecuteSqlReader(ViewState("Gross"))
-                    Do While da.Read()
-                        index = dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0))
-                        seriesGross.Points(index).SetValueY(da("MyRevenue"))
-                        seriesGross.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("MyRevenue"), 2)
-                    Loop
-                    da.Close()
+                    Try
+                        Do While da.Read()
+                            index = dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0))
+                            seriesGross.Points(index).SetValueY(da("MyRevenue"))
+                            seriesGross.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("MyRevenue"), 2)
+                        Loop
+                    Finally
+                        da.Close()
+                    End Try
 
                     da = sqlNativeHelper.ExecuteSqlReader(ViewState("Cost"))
-                    Do While da.Read()
-                        index = dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0))
-                        seriesCost.Points(index).SetValueY(da("TOTALCOST"))
-                        seriesCost.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("TOTALCOST"), 2)
-                    Loop
-                    da.Close()
+                    Try
+                        Do While da.Read()
+                            index = dt.Rows.IndexOf(dt.Select("MyMonthName='" & da("MyMonthName") & "'")(0))
+                            seriesCost.Points(index).SetValueY(da("TOTALCOST"))
+                            seriesCost.Points(index).ToolTip = gf_ApplyCurrencyFormat(da("TOTALCOST"), 2)
+                        Loop
+                    Finally
+                        da.Close()
+                    End Try
 
                     For i = 0 To dt.Rows.Count - 1
                         seriesProfit.Points(i).SetValueY(seriesGross.Points(i).YValues(0) - seriesCost.Points(i).YValues(0))
