@@ -174,11 +174,13 @@ Partial Public Class ChecklistTaskSearch
                     Dim dt As DataTable = Nothing
                     ' Keeps the previous rows that do not appear in the new result, comparing rows
                     ' by column values. With 10 previous rows and a search matching 3 of them, 7
-                    ' remain. If nothing remains, the session table is cleared but the previous
-                    ' rows are still shown.
+                    ' remain. If nothing remains, an empty table with the same columns is kept and
+                    ' shown.
                     Dim rowcollection = dtPrev.AsEnumerable().Except(dtSearch.AsEnumerable(), DataRowComparer.Default)
                     If rowcollection IsNot Nothing AndAlso rowcollection.Count > 0 Then
                         dt = System.Data.DataTableExtensions.CopyToDataTable(rowcollection)
+                    Else
+                        dt = dtPrev.Clone()
                     End If
                     Session("dtPreviousSearchTableTask") = dt
                     If dt IsNot Nothing Then
@@ -205,11 +207,11 @@ Partial Public Class ChecklistTaskSearch
             '9/26/12
             'Ticket 3016
             If bRequestFromReport Then
-                ' The count comes from this search's own result, not from the merged or reduced
-                ' table.
+                ' The count comes from the table stored as the result, which is the merged or
+                ' reduced table for extend and reduce.
                 Dim totalRecords As Integer = 0
-                If Not IsNothing(dtSearch) Then
-                    totalRecords = dtSearch.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    totalRecords = Search.SearchedDataTable.Rows.Count
                 End If
 
                 ClientScript.RegisterStartupScript(Page.GetType(), "close", "<script>fp_SetRecordCount(" & CStr(totalRecords) & ");</script>")
@@ -222,6 +224,7 @@ Partial Public Class ChecklistTaskSearch
             End If
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 #End Region
