@@ -516,9 +516,9 @@ Public Class Contact
 				" WHERE contact_id = '" & pContactID & "'" &
 			  " AND remit_date < '" & AOCulture.gf_ConvertToSystemDate(Date.Today) & "'"
 			' A contact with no matching invoices gives a NULL sum. Appending "" turns that into
-			' an empty string, and Val of an empty string is 0, so the total falls back to 0.
+			' an empty string, and an empty string parses to 0, so the total falls back to 0.
 			' Invoices count only when remit_date is strictly before today.
-			vTotalBilled = Val(gf_ExecuteQueryScalar(vSQL, HttpContext.Current.Session("cnGlobal")) & "")
+			vTotalBilled = ParseScalarDecimal(gf_ExecuteQueryScalar(vSQL, HttpContext.Current.Session("cnGlobal")) & "")
 
 			vSQL = "SELECT SUM(ISNULL(amount, 0)) " &
 			  "  FROM transaction_table" &
@@ -527,7 +527,7 @@ Public Class Contact
 				"transaction_date <= '" & AOCulture.gf_ConvertToSystemDate(Date.Today) & "'"
 			' Payments count up to and including today. Rows flagged as payments to a retainer are
 			' left out, so retainer deposits do not reduce the balance.
-			vTotalPaid = Val(gf_ExecuteQueryScalar(vSQL, HttpContext.Current.Session("cnGlobal")) & "")
+			vTotalPaid = ParseScalarDecimal(gf_ExecuteQueryScalar(vSQL, HttpContext.Current.Session("cnGlobal")) & "")
 
 			' Balance is billed minus paid. For example, 500 billed and 200 paid stores 300 and
 			' shows red. 500 billed and 500 paid stores 0 and shows green. 0 billed and 100 paid
@@ -556,6 +556,12 @@ Public Class Contact
 		Catch ex As Exception
 			Return False
 		End Try
+	End Function
+
+	Friend Shared Function ParseScalarDecimal(value As String) As Decimal
+		Dim result As Decimal
+		If Decimal.TryParse(value, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.CurrentCulture, result) Then Return result
+		Return 0
 	End Function
 	'----------------------------------------------------------------------------------------
 	Public Shared Function fg_UpdateModifyDate(contact_id As Guid, modify_date As System.DateTime) As Integer
@@ -597,7 +603,7 @@ Public Class Contact
 
 				' VB treats Nothing as equal to "" here, so a missing row or a NULL value also
 				' falls back to "Outlook". If any exception is swallowed below, the function
-				' returns Nothing.
+				' also returns "Outlook".
 				If vResult <> "" Then
 					Return vResult
 				Else
@@ -608,6 +614,7 @@ Public Class Contact
 			End If
 
 		Catch ex As Exception
+			Return "Outlook"
 		End Try
 	End Function
 	'----------------------------------------------------------------------------------------
@@ -1057,7 +1064,7 @@ Public Class Contact
 			Return results
 		End If
 		query = "SELECT COUNT(PT.project_task_id) FROM project_task PT WHERE PT.ol_client_id = '" & HttpContext.Current.Session.Item("gs_ol_client") & "'"
-		query = query + " AND PT.project_task_id IN (SELECT PTU.task_id FROM project_task_user PTU WHERE PTU.user_id = '" + contact_id.ToString + "')"
+		query = query + " AND PT.project_task_id IN (SELECT PTU.task_id FROM project_task_user PTU WHERE PTU.user_id = (SELECT C.user_id FROM contact C WHERE C.contact_id = '" + contact_id.ToString + "'))"
 		If Integer.Parse(gf_ExecuteQueryScalar(query, HttpContext.Current.Session.Item("cnGlobal"))) > 0 Then
 			results = "This Contact can not be deleted." & vbCrLf
 			results = results & "This Contact has contributed Tasks to the system." & vbCrLf
