@@ -355,18 +355,22 @@ Public Class ContactAddressdetails
 
     ' Only the COLUMN_DEFAULT value is selected, so each row is matched to a field by its
     ' position, not by column name.
-    dt = sql.ExecuteSqlDatatable("SELECT column_default FROM information_schema.columns WHERE table_name = 'address';")
+    dt = sql.ExecuteSqlDatatable("SELECT column_default FROM information_schema.columns WHERE table_name = 'address' ORDER BY ordinal_position;")
 
     If Not dt Is Nothing Then
 
+      For Each row As DataRow In dt.Rows
+        row.Item("COLUMN_DEFAULT") = DefaultLiteral(row.Item("COLUMN_DEFAULT"))
+      Next
+
       ' Row index is taken as the column's ordinal position in the address table, the same order
       ' LoadFromReader reads. At least 25 rows must come back or this line onward raises an index
-      ' error. A default of DBNull leaves the field at its initial value.
+      ' error. A default that is DBNull or not a plain literal leaves the field at its initial value.
       If dt.Rows(0).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _mailing_flag = CInt(dt.Rows(0).Item("COLUMN_DEFAULT"))
-      If dt.Rows(1).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _contact_id = CType(dt.Rows(1).Item("COLUMN_DEFAULT"), Guid)
+      If dt.Rows(1).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _contact_id = New Guid(CStr(dt.Rows(1).Item("COLUMN_DEFAULT")))
       If dt.Rows(2).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _ol_client_id = CInt(dt.Rows(2).Item("COLUMN_DEFAULT"))
       If dt.Rows(3).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _tab_number = CInt(dt.Rows(3).Item("COLUMN_DEFAULT"))
-      If dt.Rows(4).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _address_id = CType(dt.Rows(4).Item("COLUMN_DEFAULT"), Guid)
+      If dt.Rows(4).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _address_id = New Guid(CStr(dt.Rows(4).Item("COLUMN_DEFAULT")))
       If dt.Rows(5).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _address1 = CStr(dt.Rows(5).Item("COLUMN_DEFAULT"))
       If dt.Rows(6).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _modify_date = CDate(dt.Rows(6).Item("COLUMN_DEFAULT"))
       If dt.Rows(7).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _billing_flag = CInt(dt.Rows(7).Item("COLUMN_DEFAULT"))
@@ -381,8 +385,8 @@ Public Class ContactAddressdetails
       If dt.Rows(16).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _last_name = CStr(dt.Rows(16).Item("COLUMN_DEFAULT"))
       If dt.Rows(17).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _middle_initial = CStr(dt.Rows(17).Item("COLUMN_DEFAULT"))
       If dt.Rows(18).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _company_name = CStr(dt.Rows(18).Item("COLUMN_DEFAULT"))
-      If dt.Rows(19).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _created_by_id = CType(dt.Rows(19).Item("COLUMN_DEFAULT"), Guid)
-      If dt.Rows(20).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _modified_by_id = CType(dt.Rows(20).Item("COLUMN_DEFAULT"), Guid)
+      If dt.Rows(19).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _created_by_id = New Guid(CStr(dt.Rows(19).Item("COLUMN_DEFAULT")))
+      If dt.Rows(20).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _modified_by_id = New Guid(CStr(dt.Rows(20).Item("COLUMN_DEFAULT")))
       If dt.Rows(21).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _salutation = CStr(dt.Rows(21).Item("COLUMN_DEFAULT"))
       If dt.Rows(22).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _country = CStr(dt.Rows(22).Item("COLUMN_DEFAULT"))
       If dt.Rows(23).Item("COLUMN_DEFAULT") IsNot DBNull.Value Then _state = CStr(dt.Rows(23).Item("COLUMN_DEFAULT"))
@@ -393,6 +397,19 @@ Public Class ContactAddressdetails
     End If
 
   End Sub
+
+  Private Shared Function DefaultLiteral(ByVal value As Object) As Object
+    If value Is DBNull.Value Then Return value
+    Dim text As String = CStr(value).Trim()
+    Do While text.Length >= 2 AndAlso text.StartsWith("(") AndAlso text.EndsWith(")")
+      text = text.Substring(1, text.Length - 2).Trim()
+    Loop
+    If text.StartsWith("N'") Then text = text.Substring(1)
+    If text.Length >= 2 AndAlso text.StartsWith("'") AndAlso text.EndsWith("'") Then Return text.Substring(1, text.Length - 2).Replace("''", "'")
+    Dim number As Double
+    If Double.TryParse(text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, number) Then Return text
+    Return DBNull.Value
+  End Function
 
 #End Region
 
