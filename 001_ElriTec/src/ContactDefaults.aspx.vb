@@ -323,7 +323,7 @@ Public Class ContactDefaults
             gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), sql)
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -358,7 +358,7 @@ Public Class ContactDefaults
                     End If
                 Next
             Catch ex As Exception
-
+                Throw
             End Try
         Else
             Dim addressTypes As New value_lists_values
@@ -426,7 +426,7 @@ Public Class ContactDefaults
             Dim sMaxSortOrder As String
             sMaxSortOrder = "select max(isnull(sort_order,0)) from value_lists_values where vl_id=" & DDList.SelectedItem.Value
             sMaxSortOrder = Val(gf_ExecuteQueryScalar(sMaxSortOrder, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)) & "")
-            defaults.sort_order = CInt(sMaxSortOrder)
+            defaults.sort_order = CInt(sMaxSortOrder) + 1
             defaults.description = ""
             defaults.ol_client_id = Session("gs_ol_client")
             defaults.vl_id = CInt(DDList.SelectedItem.Value)
