@@ -101,7 +101,7 @@ Public Class ContactFormats
 
         If Not ldt_Data Is Nothing AndAlso ldt_Data.Rows.Count > 0 Then
 
-            lsb_ClientScript.AppendFormat("st[1] = '{0}';" & vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_Data.Rows(0)("first_name").ToString.Substring(0, 1)))
+            lsb_ClientScript.AppendFormat("st[1] = '{0}';" & vbCrLf, HttpUtility.JavaScriptStringEncode(If(ldt_Data.Rows(0)("first_name").ToString.Length > 0, ldt_Data.Rows(0)("first_name").ToString.Substring(0, 1), "")))
             lsb_ClientScript.AppendFormat("st[2] = '{0}';" & vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_Data.Rows(0)("first_name").ToString))
 
             lsb_ClientScript.AppendFormat("st[3] = '{0}';" & vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_Data.Rows(0)("middle_initial").ToString))
@@ -157,8 +157,10 @@ Public Class ContactFormats
 
         'Get Contacts
         ls_sql = "SELECT contact_id,contact_name, first_name, last_name,middle_initial, clc_contact_name_display FROM contact"
+        ls_sql += " WHERE ol_client_id = @ol_client_id"
 
         da = New SqlDataAdapter(ls_sql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        da.SelectCommand.Parameters.AddWithValue("@ol_client_id", Session("gs_ol_client"))
         da.Fill(ld_ds)
         cb = New SqlCommandBuilder(da)
 
@@ -188,7 +190,7 @@ Public Class ContactFormats
             ls_Display = ls_Display.Replace("{middle-initial}", ls_middleinitial)
             ls_Display = ls_Display.Trim
             If ls_Display.StartsWith(",") Then
-                ls_Display = ls_Display.Substring(1)
+                ls_Display = ls_Display.Substring(1).Trim
             ElseIf ls_Display.EndsWith(",") Then
                 ls_Display = ls_Display.Substring(0, ls_Display.Length - 1)
             End If
