@@ -98,7 +98,7 @@ Public Class ContactList
 
             End If
         Catch ex As Exception
-
+            Alert.Show("The contact list could not be loaded.")
         End Try
 
 
@@ -398,10 +398,10 @@ Public Class ContactList
                 url = " ../DocumentManagement/EmailInfo.aspx?id=" & LogID & ""
             End If
 
-            ScriptManager.RegisterClientScriptBlock(Me, Me.GetType, "_go", "_openAssignedWindows('" & url.Replace("\", "/") & "',1120,702)", True)
+            ScriptManager.RegisterClientScriptBlock(Me, Me.GetType, "_go", "_openAssignedWindows('" & HttpUtility.JavaScriptStringEncode(url.Replace("\", "/")) & "',1120,702)", True)
 
         Catch ex As Exception
-
+            Alert.Show("The contact could not be assigned.")
         End Try
     End Sub
     Private Sub AssignContactToUser(ByVal url As String, ByVal UserId As String, ByVal contactid As String)
@@ -590,7 +590,9 @@ Public Class ContactList
             cm = Nothing
             txtFinder.Text = txtFinder.Text.Replace("''", "'")
         Catch ex As Exception
-
+            If cm IsNot Nothing Then cm.Dispose()
+            txtFinder.Text = txtFinder.Text.Replace("''", "'")
+            Alert.Show("The search could not be completed.")
         End Try
 
     End Sub
@@ -732,10 +734,12 @@ Public Class ContactList
                 End If
 
             End If
-            Response.Redirect("../Project/ProjectDetailView.aspx?pid=" & sprj & "&pnum= " & sprjNUm & "&pname=" & sprjName & "&_setTab=" & setab & "&Page=Project")
+            Response.Redirect("../Project/ProjectDetailView.aspx?pid=" & sprj & "&pnum= " & HttpUtility.UrlEncode(sprjNUm) & "&pname=" & HttpUtility.UrlEncode(sprjName) & "&_setTab=" & setab & "&Page=Project")
 
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
-
+            Alert.Show("The contact could not be assigned to the project.")
         End Try
     End Sub
 
