@@ -238,6 +238,7 @@ Public Class ContactMiscellaneousDetails
         sqlText = String.Format("Update contact_misc Set {0} Where contacts_misc_id = @contacts_misc_id", sUpdate.ToString)
 
         reader = sql.ExecuteSqlReader(sqlText)
+        If Not reader.IsClosed Then reader.Close()
     End Sub
 
     ''' <summary>
