@@ -36,6 +36,7 @@ Public Class ContactSearch
                 pnlmain.Controls.Add(HiddenField)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -208,16 +209,17 @@ Public Class ContactSearch
                     Server.Transfer("../Contact/ContactList.aspx?Page=Contact&_setTab=ProjectDetails&requestFromSearch=true&AssignContact=y&pEventID=" & Request.QueryString("pEventID").Split(",")(0))
                 End If
                 If Request.QueryString("AssignContact") = "y" Then
-                    Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AssignContact=y&LogID=" & Request.QueryString("LogID") & "&PName= " & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
+                    Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AssignContact=y&LogID=" & Request.QueryString("LogID") & "&PName=" & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
                 End If
                 If Request.QueryString("AddContact") = "y" Then
-                    Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AddContact=y&PName= " & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
+                    Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AddContact=y&PName=" & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
                 Else
                     Server.Transfer(gs_RedirectURl)
                 End If
             End If
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class
