@@ -199,7 +199,7 @@ Partial Public Class Contact_Event
                     .Event_Type_ID = Guid.Parse(ls_eventtype_id)
                 ElseIf Not Session("dt_eventtype") Is Nothing Then
                     Dim dt_eventtype As DataTable = CType(Session("dt_eventtype"), DataTable)
-                    .Event_Type_ID = Guid.Parse(dt_eventtype(0)(0).ToString.Split(" ")(2))
+                    .Event_Type_ID = Guid.Parse(dt_eventtype(0)(0).ToString.Split(New String() {" |. "}, StringSplitOptions.None)(1))
                 End If
                 ''---------------------------------------------------------------
 
@@ -216,6 +216,7 @@ Partial Public Class Contact_Event
                 End If
             End With
 
+            If Not Lb_readytoinsert Then Exit Sub
             lo_event_attendees = New clsEvent_Attendees
             If Lb_readytoinsert = True Then
                 ls_sql = "select event_id from event where GUIDevent_id = '" & lo_event.GUIDevent_id.ToString & "';"
@@ -294,7 +295,7 @@ Partial Public Class Contact_Event
                 ld_endDateFilter = DateTime.Now().AddYears(100).Date
             End If
 
-            ls_sql = ls_sql & " AND E.event_date BETWEEN '" & ld_StartDateFilter & "' AND '" & ld_endDateFilter & "'"
+            ls_sql = ls_sql & " AND E.event_date BETWEEN '" & ld_StartDateFilter.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND '" & ld_endDateFilter.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "'"
 
             If dd_Assigned.SelectedItem IsNot Nothing AndAlso Not dd_Assigned.SelectedItem.Value.Trim = "" Then
                 ls_sql = ls_sql & " AND	EA.user_id = '" & dd_Assigned.SelectedItem.Value.Replace("'", "''") & "' "
