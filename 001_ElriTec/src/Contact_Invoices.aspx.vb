@@ -269,6 +269,9 @@ Public Class Contact_Invoice
             Else
                 bl_result = True
             End If
+            If Not bl_result Then
+                ClientScript.RegisterStartupScript(Me.GetType(), "InvoiceNotGenerated", "alert('The invoice could not be generated.');", True)
+            End If
             Session("pid") = Nothing
 
             hdn_project_Id.Value = ""
@@ -279,6 +282,7 @@ Public Class Contact_Invoice
 
         Catch ex As Exception
             Session("pid") = Nothing
+            ClientScript.RegisterStartupScript(Me.GetType(), "InvoiceNotGenerated", "alert('The invoice could not be generated.');", True)
 
         End Try
 
@@ -292,7 +296,7 @@ Public Class Contact_Invoice
             Dim ls_setting_value As String = "ContactInvoiceSortOrder|" + Session("gs_user_Id")
             Dim grid_string As String
             grid_string = gf_GetSettings(ls_setting_filter, ls_setting_value, String.Empty, "String")
-            If grid_string = "" OrElse Not fp_IsGridSortOrder(grid_string.Split("|"c)(2)) Then
+            If grid_string = "" OrElse grid_string.Split("|"c).Length < 3 OrElse Not fp_IsGridSortOrder(grid_string.Split("|"c)(2)) Then
                 ViewState("OrderBy") = "invoice_number"
             Else
                 ViewState("OrderBy") = grid_string.Split("|"c)(2)
@@ -333,6 +337,7 @@ Public Class Contact_Invoice
                 End If
             End If
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterStartupScript(Me.GetType(), "StatementNotPrinted", "alert('The client statement could not be printed.');", True)
 
         End Try
 
