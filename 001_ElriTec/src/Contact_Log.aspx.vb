@@ -452,7 +452,7 @@ Partial Class Contact_Log
                     End If
 
                     grid_Submittals.DataSource = Nothing
-                    grid_Submittals.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_notes.PageIndex, 4, CInt(Session("MaximumRecords")), True)
+                    grid_Submittals.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_Submittals.PageIndex, 4, CInt(Session("MaximumRecords")), True)
 
                     grid_Submittals.DataBind()
                 End If
@@ -502,7 +502,7 @@ Partial Class Contact_Log
                     End If
 
                     grid_Drawings.DataSource = Nothing
-                    grid_Drawings.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_notes.PageIndex, 4, CInt(Session("MaximumRecords")), True)
+                    grid_Drawings.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_Drawings.PageIndex, 4, CInt(Session("MaximumRecords")), True)
 
                     grid_Drawings.DataBind()
                 End If
@@ -526,6 +526,8 @@ Partial Class Contact_Log
                     End If
                     If Not String.IsNullOrEmpty(dateto_filter_RFI.Text) Then
                         ldt_date_to = CDate(dateto_filter_RFI.Text)
+                        ldt_date_to = DateAdd(DateInterval.Day, 1, ldt_date_to)
+                        ldt_date_to = CDate(gf_GetMeDate(ldt_date_to.ToString))
                     Else
                         ldt_date_to = "01/01/2200"
                     End If
@@ -539,7 +541,7 @@ Partial Class Contact_Log
                     End If
 
                     grid_RFI.DataSource = Nothing
-                    grid_RFI.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_notes.PageIndex, 4, CInt(Session("MaximumRecords")), True)
+                    grid_RFI.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_RFI.PageIndex, 4, CInt(Session("MaximumRecords")), True)
 
                     grid_RFI.DataBind()
                 End If
@@ -577,7 +579,7 @@ Partial Class Contact_Log
         note_id = Guid.NewGuid
         noteT.note_id = note_id
         If date_notes.Text.Trim <> "" AndAlso Session("ClientDate") IsNot Nothing Then
-            noteT.create_date = CDate(Session("ClientDate"))
+            noteT.create_date = CDate(date_notes.Text.Trim).Date.Add(CDate(Session("ClientDate")).TimeOfDay)
         Else
             noteT.create_date = Date.Now
         End If
@@ -588,7 +590,7 @@ Partial Class Contact_Log
 
         noteT.note_comment = txt_description_notes.Text.Trim
         noteT.ol_client_id = CInt(Session("gs_ol_client"))
-        noteT.modify_date = CDate(SqlDateTime.Null)
+        noteT.modify_date = Nothing
         noteT.modified_by_id = Nothing
         noteT.clc_project_name = txt_Proj_Name_notes.Text.Trim
         noteT.clc_contact_name = txt_project_notes.Text
@@ -639,6 +641,10 @@ Partial Class Contact_Log
             If e.CommandName = "deleterow" Then
                 If e.CommandArgument <> "" Then
                     nID = Guid.Parse(e.CommandArgument.ToString)
+                End If
+                Dim ls_create_UserId As String = gf_ExecuteQueryScalar("SELECT created_by_id FROM note WHERE note_id = '" & nID.ToString & "'", CType(Session("cnGlobal"), SqlConnection)) & ""
+                If ((Session("SecContact")(8) = "0") And (Session("gs_user_id") = ls_create_UserId)) Or ((Session("SecContact")(9) = "0") And (Not (Session("gs_user_id") = ls_create_UserId))) Then
+                    Exit Sub
                 End If
                 Dim noteT As New note
                 Dim noteC As New note_contact
@@ -951,6 +957,7 @@ Partial Class Contact_Log
         setting_Value = css & "|" & Me.ViewState("sortByDrawing")
         gf_WriteSettings("", cssheader, setting_Value)
 
+        Me.ViewState("sortDrawingsBy") = Me.ViewState("sortByDrawing")
         If grid_Drawings.DataSource Is Nothing Then
             fp_fillgrid(grid_Drawings)
         End If
@@ -1012,6 +1019,10 @@ Partial Class Contact_Log
         cssheader = "ContactNotesSortOrder|" & Session("gs_user_Id").ToString
         setting_Value = css & "|" & Me.ViewState("sortByNotes")
         gf_WriteSettings("", cssheader, setting_Value)
+        Me.ViewState("sortNotesBy") = Me.ViewState("sortByNotes")
+        If grid_notes.DataSource Is Nothing Then
+            fp_fillgrid(grid_notes)
+        End If
         Dim myTable As DataTable
         myTable = TryCast(grid_notes.DataSource, DataTable)
         If myTable IsNot Nothing Then
@@ -1070,6 +1081,10 @@ Partial Class Contact_Log
         setting_Value = css & "|" & Me.ViewState("sortByRfi")
         gf_WriteSettings("", cssheader, setting_Value)
 
+        Me.ViewState("sortRFIBy") = Me.ViewState("sortByRfi")
+        If grid_RFI.DataSource Is Nothing Then
+            fp_fillgrid(grid_RFI)
+        End If
         Dim myTable As DataTable
         myTable = TryCast(grid_RFI.DataSource, DataTable)
 
@@ -1129,6 +1144,10 @@ Partial Class Contact_Log
         setting_Value = css & "|" & Me.ViewState("sortBySubmittal")
         gf_WriteSettings("", cssheader, setting_Value)
 
+        Me.ViewState("sortSubmittalsBy") = Me.ViewState("sortBySubmittal")
+        If grid_Submittals.DataSource Is Nothing Then
+            fp_fillgrid(grid_Submittals)
+        End If
         Dim myTable As DataTable
         myTable = TryCast(grid_Submittals.DataSource, DataTable)
         'sorts the data
