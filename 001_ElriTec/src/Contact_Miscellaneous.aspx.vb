@@ -72,14 +72,14 @@ Public Class Contact_Miscellaneous
                 If fileUploaddocument.FileName.Contains(".") = False Then
                     Exit Sub
                 Else
-                    ' Contains is case-sensitive, so both lower and upper case are listed. Mixed
-                    ' case such as ".Png" is rejected silently.
+                    ' Both lower and upper case are listed, and Contains ignores case, so mixed
+                    ' case such as ".Png" is accepted.
                     Dim ImageArray() As String = {".png", ".jpg", ".jpeg", ".bmp", ".gif", ".tif", ".tiff", ".psd", ".PNG", ".JPG", ".JPEG", ".BMP", ".GIF", ".TIF", ".TIFF", ".PSD"}
 
                     Dim fi As New FileInfo(Me.fileUploaddocument.FileName)
                     Dim FileName As String = Me.fileUploaddocument.FileName
                     extension = fi.Extension
-                    If ImageArray.Contains(extension) = False Then
+                    If ImageArray.Contains(extension, StringComparer.OrdinalIgnoreCase) = False Then
                         Exit Sub
                     Else
                         ' The folder is created on the first upload.
@@ -141,7 +141,7 @@ Public Class Contact_Miscellaneous
                 End If
             End If
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Me.GetType(), "UploadImageError", "alert('The picture could not be updated.');", True)
         End Try
     End Sub
 
@@ -430,7 +430,7 @@ Public Class Contact_Miscellaneous
                 updatedata.UpdateMiscellaneousDetails()
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
