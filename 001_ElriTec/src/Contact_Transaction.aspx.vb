@@ -134,7 +134,7 @@ Partial Public Class Contact_Transaction
                                     " end,0) AS PAYMENT," & _
                                     " COALESCE(CASE WHEN upper( TI.trans_type) = 'CREDIT' THEN TI.amount ELSE 0" & _
                                     " end,0) AS CREDIT," & _
-                                 "  COALESCE(CASE WHEN upper( TI.trans_type) = 'RETAINER' AND T.flag_payment_to_retainer = 1 THEN TI.amount WHEN upper(TI.trans_type) = 'RETAINER' AND T.flag_payment_from_retainer = 1 THEN TI.amount * -1 WHEN upper(TI.trans_type) = 'RETAINER' AND T.flag_payment_from_retainer = 2 OR T.flag_payment_from_retainer = 3 THEN TI.amount " & _
+                                 "  COALESCE(CASE WHEN upper( TI.trans_type) = 'RETAINER' AND T.flag_payment_to_retainer = 1 THEN TI.amount WHEN upper(TI.trans_type) = 'RETAINER' AND T.flag_payment_from_retainer = 1 THEN TI.amount * -1 WHEN upper(TI.trans_type) = 'RETAINER' AND (T.flag_payment_from_retainer = 2 OR T.flag_payment_from_retainer = 3) THEN TI.amount " & _
                                  " ELSE 0 END,0) AS 'Retainer',COALESCE(CASE WHEN upper( TI.trans_type) = 'REFUND' THEN TI.amount ELSE 0 end,0,0) AS REFUND ,  T.project_id " & _
                                   " FROM [transaction_items] TI INNER JOIN [transaction_table] T ON T.trans_id = TI.trans_id INNER JOIN   project P  ON p.project_id =ti.project_id   " & _
                                    " WHERE T.Contact_id='" & Session("ContactID").ToString().Replace("'", "''") & "' AND T.ol_client_id = '" & Session("gs_ol_client").ToString().Replace("'", "''") & "' "
@@ -192,11 +192,11 @@ Partial Public Class Contact_Transaction
             End If
 
             ' Keeps the current page while it is within range. For example, 45 rows at PageSize 10
-            ' gives CInt(4.5) = 4, so indexes 0 to 4 are kept. Otherwise the grid returns to the
+            ' gives (45 - 1) \ 10 = 4, so indexes 0 to 4 are kept. Otherwise the grid returns to the
             ' first page.
             If dt_Tran IsNot Nothing AndAlso dt_Tran.Rows.Count <= grid_Transaction.PageSize Then
                 grid_Transaction.CurrentPageIndex = 0
-            ElseIf dt_Tran IsNot Nothing AndAlso grid_Transaction.CurrentPageIndex <= CInt((dt_Tran.Rows.Count / grid_Transaction.PageSize)) Then
+            ElseIf dt_Tran IsNot Nothing AndAlso grid_Transaction.CurrentPageIndex <= (dt_Tran.Rows.Count - 1) \ grid_Transaction.PageSize Then
                 grid_Transaction.CurrentPageIndex = grid_Transaction.CurrentPageIndex
             Else
                 grid_Transaction.CurrentPageIndex = 0
