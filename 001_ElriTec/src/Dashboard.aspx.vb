@@ -96,7 +96,7 @@ Partial Public Class Dashboard
                                 Array.Sort(ls_ShowPatchUpdateMessageTo)
                                 Dim UserIndex As Integer = Array.BinarySearch(ls_ShowPatchUpdateMessageTo, thisUserId)
                                 If UserIndex >= 0 Then
-                                    If Not Session("PatchUpdateMessage") Is Nothing OrElse Not Session("PathMessageSelectd") Is Nothing Then
+                                    If Session("PatchUpdateMessage") Is Nothing AndAlso Session("PathMessageSelectd") Is Nothing Then
                                         Session("PatchUpdateMessage") = gp_GetUpdates(True)
                                         Session("PathMessageSelectd") = "1"
                                     End If
@@ -112,7 +112,7 @@ Partial Public Class Dashboard
                             End If
                         Else
                             'no user added to config file so showing notification to every one
-                            If Not Session("PatchUpdateMessage") Is Nothing OrElse Not Session("PathMessageSelectd") Is Nothing Then
+                            If Session("PatchUpdateMessage") Is Nothing AndAlso Session("PathMessageSelectd") Is Nothing Then
                                 Session("PatchUpdateMessage") = gp_GetUpdates(True)
                                 Session("PathMessageSelectd") = "1"
                             End If
@@ -445,6 +445,7 @@ Partial Public Class Dashboard
 
             hndGrdSortExp.Value = hndGrdSortExp.Value & ",grid_TimeAndExpense_Dashboard:" & orderBy
         Catch ex As Exception
+            Alert.ShowDialog(ex.Message, "alertDialog")
         End Try
     End Function
 
@@ -702,7 +703,7 @@ getData:
             Session("grid_project_performance_SQL") = f_sql.Replace("Select  * from", "Select  project_id as ID from")
             f_sql = f_sql & "order By " & orderBy
             grid_project_performance.DataSource = Nothing
-            dtp = gf_GetDataTable(Session("cnGlobal"), f_sql, grid_Projects.PageIndex, 4, Session("MaximumRecords"), True)
+            dtp = gf_GetDataTable(Session("cnGlobal"), f_sql, grid_project_performance.PageIndex, 4, Session("MaximumRecords"), True)
             grid_project_performance.DataSource = dtp
             grid_project_performance.DataBind()
             hndGrdSortExp.Value = hndGrdSortExp.Value & ",grid_project_performance:" & orderBy
@@ -906,6 +907,7 @@ getData:
             cf.saveChartFilters(Session("gs_user_id").ToString, hdn_charId.Value.ToString)
 
         Catch ex As Exception
+            Alert.ShowDialog(ex.Message, "alertDialog")
         Finally
             cf = Nothing
         End Try
@@ -1042,7 +1044,7 @@ getData:
             ElseIf sender.ID = "grid_Projects" Then
                 fp_GetProjects(e.SortExpression & " " & sortDir)
             ElseIf sender.ID = "grid_ToDo_Dashboard" Then
-                fp_GetToDoLists(, e.SortExpression & " " & sortDir)
+                fp_GetToDoLists(True, e.SortExpression & " " & sortDir)
             ElseIf sender.ID = "grid_project_performance" Then
                 fp_GetProjectsPerformance(e.SortExpression & " " & sortDir)
             End If
