@@ -217,6 +217,9 @@ Public Class UsersDashBoardsDefault
     End Sub
 
     Private Sub btnDelete_Click(sender As Object, e As EventArgs) Handles btnDelete.Click
+        If gridExisting.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         Dim lHome As New home
         lHome.Delete_home(Guid.Parse(gridExisting.SelectedItem.Cells(0).Text))
         Call New home_elements().Delete_home_elements_by_home_id(Guid.Parse(gridExisting.SelectedItem.Cells(0).Text))
@@ -322,8 +325,9 @@ Public Class UsersDashBoardsDefault
         'lets duplicate the items
     lSQLSel = "SELECT * FROM home_elements WHERE home_id = '" & fp_GuidText(gridExisting.SelectedItem.Cells(0).Text) & "'"
         ldt = gf_GetDataTable2(Session("cnGlobal"), lSQLSel)
-        Dim lhome_element As New home_elements
+        Dim lhome_element As home_elements
         For Each ldr In ldt.Rows
+            lhome_element = New home_elements
             lhome_element.home_element_id = Guid.NewGuid
     If ldr("element_name") IsNot DBNull.Value Then lhome_element.element_name = ldr("element_name")
     If ldr("element_desc") IsNot DBNull.Value Then lhome_element.element_desc = ldr("element_desc")
