@@ -108,7 +108,7 @@ Partial Public Class ProjectAddress
 
                 Dim lsQuery As String = "SELECT max(sort_order) FROM project_phase " _
                     & "WHERE ol_client_id = 1 AND project_id='" & project_phase.project_id.ToString & "' " _
-                    & "AND parent_id='" & project_phase.parent_id.ToString & "';"
+                    & "AND parent_id='" & System.Guid.Parse(lsParentId).ToString & "';"
 
                 ' The new phase goes after its siblings: max 4 gives sort_order 5, and an empty
                 ' scalar (no rows) gives 1.
