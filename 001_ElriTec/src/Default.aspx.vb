@@ -148,7 +148,7 @@ Partial Class _Default
                                 & "User ID=" & Current.Session("gs_saUID") & ";"
 
                         If Not (Current.Session("cnGlobal") Is Nothing) Then
-                            If (CType(Current.Session("cnGlobal"), SqlConnection).ConnectionString = Current.Session("gs_ConnectStringWithoutPassword")) Then
+                            If fp_IsSameConnectString(CType(Current.Session("cnGlobal"), SqlConnection), CStr(Current.Session("gs_ConnectString"))) Then
                                 If CType(Current.Session("cnGlobal"), SqlConnection).State = ConnectionState.Closed Then
 
                                     Try
@@ -170,6 +170,7 @@ Partial Class _Default
 
                                 Try
                                     cn.Open()
+                                    CType(Current.Session("cnGlobal"), SqlConnection).Close()
                                     Current.Session("cnGlobal") = cn
                                     AOCulture.gf_Reset()
                                 Catch ex As System.Data.SqlClient.SqlException
@@ -300,13 +301,13 @@ Partial Class _Default
             Current.Session("constant_DocumentTypeFolder") = New Guid("{00000016-0000-0000-0000-000000000000}")
 
             If Not (Current.Session("cnGlobal") Is Nothing) Then
-                If (CType(Current.Session("cnGlobal"), SqlConnection).ConnectionString = Current.Session("gs_ConnectString")) Then
+                If fp_IsSameConnectString(CType(Current.Session("cnGlobal"), SqlConnection), CStr(Current.Session("gs_ConnectString"))) Then
                     If CType(Current.Session("cnGlobal"), SqlConnection).State = ConnectionState.Closed Then
                         Try
                             CType(Current.Session("cnGlobal"), SqlConnection).Open()
                         Catch ex As Exception
                             ls_strErrorMessage = Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                            ls_strErrorMessage += "Database Connection String : " & Current.Session("gs_ConnectString") & "<BR>"
+                            ls_strErrorMessage += "Database Connection String : " & fp_ConnectStringWithoutPassword(CStr(Current.Session("gs_ConnectString"))) & "<BR>"
                             ls_strErrorMessage += "Error Message:-  " & ex.Message & "<BR>"
                             ls_strErrorMessage += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
                             ls_strErrorMessage += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
@@ -322,12 +323,13 @@ Partial Class _Default
 
                     Try
                         cn.Open()
+                        CType(Current.Session("cnGlobal"), SqlConnection).Close()
                         Current.Session("cnGlobal") = cn
                     Catch ex As System.Data.SqlClient.SqlException
 
 
                         ls_strErrorMessage = Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                        ls_strErrorMessage += "Database Connection String : " & Current.Session("gs_ConnectString") & "<BR>"
+                        ls_strErrorMessage += "Database Connection String : " & fp_ConnectStringWithoutPassword(CStr(Current.Session("gs_ConnectString"))) & "<BR>"
                         ls_strErrorMessage += "Error Message:-  " & ex.Message & "<BR>"
                         ls_strErrorMessage += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
                         ls_strErrorMessage += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
@@ -347,7 +349,7 @@ Partial Class _Default
                     If ex.Message.ToLower.Contains("login failed for user") Then
 
                         ls_strErrorMessage = Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                        ls_strErrorMessage += "Database Connection String : " & Current.Session("gs_ConnectString") & "<BR>"
+                        ls_strErrorMessage += "Database Connection String : " & fp_ConnectStringWithoutPassword(CStr(Current.Session("gs_ConnectString"))) & "<BR>"
                         ls_strErrorMessage += "Your database password is incorrect. "
                         ls_MessageToSupport = "If you are administrator, please click on below link and open your existing data file."""
                         ls_MessageToSupport += "To open database screen, you will be prompted with Windows Authentication Logon Dialog.<BR>"
@@ -356,9 +358,9 @@ Partial Class _Default
                     End If
 
                     ls_strErrorMessage = Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                    ls_strErrorMessage += "Database Connection String : " & Current.Session("gs_ConnectString") & "<BR>"
+                    ls_strErrorMessage += "Database Connection String : " & fp_ConnectStringWithoutPassword(CStr(Current.Session("gs_ConnectString"))) & "<BR>"
                     ls_strErrorMessage += "Error Message:-  " & ex.Message & "<BR>"
-                    ls_strErrorMessage += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
+                    gp_ExceptionHandler(ex)
                     ls_strErrorMessage += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
                     ls_MessageToSupport = "Please contact System administrator and refer to installation guide section - Security Permission.<BR>"
 
@@ -367,7 +369,7 @@ Partial Class _Default
                 Catch ex As Exception
 
                     ls_strErrorMessage = Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                    ls_strErrorMessage += "Database Connection String : " & Current.Session("gs_ConnectString") & "<BR>"
+                    ls_strErrorMessage += "Database Connection String : " & fp_ConnectStringWithoutPassword(CStr(Current.Session("gs_ConnectString"))) & "<BR>"
                     ls_strErrorMessage += "Error Message:-  " & ex.Message & "<BR>"
                     ls_strErrorMessage += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
                     ls_strErrorMessage += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
@@ -576,8 +578,20 @@ Partial Class _Default
             End If
 
         Catch ex As Exception
+            lblStatus.Visible = True
+            lblStatus.Text = "Unable to log in at this time. Please try again later."
         End Try
     End Sub
+
+    Private Function fp_ConnectStringWithoutPassword(ByVal ls_ConnectString As String) As String
+        Dim lo_Builder As New SqlConnectionStringBuilder(ls_ConnectString)
+        lo_Builder.Remove("Password")
+        Return lo_Builder.ConnectionString
+    End Function
+
+    Private Function fp_IsSameConnectString(ByVal cn As SqlConnection, ByVal ls_ConnectString As String) As Boolean
+        Return fp_ConnectStringWithoutPassword(cn.ConnectionString) = fp_ConnectStringWithoutPassword(ls_ConnectString)
+    End Function
 
 
     Private Sub Load_A_Report()
