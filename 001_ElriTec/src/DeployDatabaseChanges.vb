@@ -357,6 +357,7 @@ Public Class DeployDatabaseChanges
                 LoadMasterDBSettings("report")
                 fp_UpdateAppVersion(121)
             End If
+            Return True
 
         Catch ex As Exception
             ' Blocks already stamped stay done. Statements that completed within the failing block
@@ -550,7 +551,7 @@ Public Class DeployDatabaseChanges
         ls += " CREATE INDEX pk_Project_createdate ON Project(create_date);"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls)
         ls = "IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'pk_timeexpense_createdate')"
-        ls += " CREATE INDEX pk_timeexpense_createdate ON Project(create_date);"
+        ls += " CREATE INDEX pk_timeexpense_createdate ON time_expense(create_date);"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls)
 
         ls = "IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'pk_timeExpense_starttime')"
