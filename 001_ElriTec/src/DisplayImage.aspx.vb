@@ -46,6 +46,7 @@ Public Class frmDisplayImage
                     Response.Buffer = True
                     Response.ContentType = "Image/JPEG"
                     Response.BinaryWrite(bytes)
+                    imgResults.Dispose()
                     ms.Close()
 
 
@@ -54,7 +55,8 @@ Public Class frmDisplayImage
 
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex)
+            Response.StatusCode = 500
         End Try
     End Sub
 
