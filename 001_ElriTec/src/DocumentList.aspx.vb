@@ -67,7 +67,7 @@ Public Class DocumentList
         Dim _docId As String
         Dim _file_Unc_Path As String
         Try
-
+            If Session("DocSec")(0) = "0" Then Exit Sub
 
             obj_document = New ElriTec.Document
             obj_document_project = New document_project
@@ -83,9 +83,10 @@ Public Class DocumentList
             If Me.ViewState("FindAll") = True Then  'Show All Document Not just current projects
                 lf_BindGrid(True)
             Else
-                lf_BindGrid(True)
+                lf_BindGrid()
             End If
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "_delErr", "alert('The document could not be deleted completely.');", True)
         End Try
     End Sub
 
@@ -289,8 +290,9 @@ Public Class DocumentList
                 End If
             End If
 
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "_go", "_openAssignedWindows('" + _redirection + "')", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "_go", "_openAssignedWindows('" + System.Web.HttpUtility.JavaScriptStringEncode(_redirection) + "')", True)
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "_assignErr", "alert('The document could not be assigned.');", True)
         End Try
     End Sub
 
@@ -310,7 +312,7 @@ Public Class DocumentList
                 End If
 
                 If Not e.Row.FindControl("lbl_file_type") Is Nothing AndAlso CType(e.Row.FindControl("lbl_file_type"), Label).Text.ToUpper = "EMAIL" Then
-                    CType(e.Row.FindControl("lnkEditDoc"), WebControls.Image).Attributes.Add("onclick", "window.open('../DocumentManagement/EmailInfo.aspx?Id=" + _docId + "&Page=" + Request.QueryString("Page") + "&requestFrom=../ListForms/DocumentList.aspx','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=50');")
+                    CType(e.Row.FindControl("lnkEditDoc"), WebControls.Image).Attributes.Add("onclick", "window.open('../DocumentManagement/EmailInfo.aspx?Id=" + _docId + "&Page=" + System.Web.HttpUtility.UrlEncode(Request.QueryString("Page")) + "&requestFrom=../ListForms/DocumentList.aspx','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=50');")
 
                     hdnDocumentId.Value = CType(e.Row.FindControl("lblDocId"), Label).Text + "^" + CType(e.Row.FindControl("lblFileUncPath"), Label).Text
                     If Session("DocSec")(0) = "0" Then
@@ -319,7 +321,7 @@ Public Class DocumentList
                         CType(e.Row.FindControl("cmd_delete"), WebControls.Image).Attributes.Add("onclick", "javascript:BtnCallType('" & hdnDocumentId.Value & "');return false;")
                     End If
                 Else
-                    CType(e.Row.FindControl("lnkEditDoc"), WebControls.Image).Attributes.Add("onclick", "window.open('../project/ProjectDocumentInfoView.aspx?docId=" + _docId + "&Page=" + Request.QueryString("Page") + "&requestFrom=../ListForms/DocumentList.aspx&docPath=" + _fileUNCPath.Replace("\", "/") + "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50');")
+                    CType(e.Row.FindControl("lnkEditDoc"), WebControls.Image).Attributes.Add("onclick", "window.open('../project/ProjectDocumentInfoView.aspx?docId=" + _docId + "&Page=" + System.Web.HttpUtility.UrlEncode(Request.QueryString("Page")) + "&requestFrom=../ListForms/DocumentList.aspx&docPath=" + _fileUNCPath.Replace("\", "/") + "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50');")
                     hdnDocumentId.Value = CType(e.Row.FindControl("lblDocId"), Label).Text + "^" + CType(e.Row.FindControl("lblFileUncPath"), Label).Text
 
                     If Session("DocSec")(0) = "0" Then
@@ -479,7 +481,7 @@ Public Class DocumentList
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "_printErr", "alert('The document list could not be printed.');", True)
         End Try
     End Sub
 
