@@ -41,7 +41,7 @@ Public Class DocumentsSearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         AOCulture.gf_AddDateFormatInfo(Me)
@@ -112,8 +112,8 @@ Public Class DocumentsSearch
             End If
 
             Dim joinClause As String = ""
-            ' The contact join is only added to NEW searches. EXTEND and REDUCE use the list's own
-            ' join clause.
+            ' The contact join is added to the list's own join clause for NEW, EXTEND and REDUCE
+            ' searches alike.
             If txtcontact_name_ft.Text <> "" Then
                 joinClause = " LEFT JOIN document_contact dc  ON dc.document_id=Document.document_id LEFT JOIN contact  ON dc.contact_id=contact.contact_id "
             End If
@@ -149,7 +149,7 @@ Public Class DocumentsSearch
                 Else
                     dtPrevious = Session("dtPreviousSearchTableDoc")
                 End If
-                dtResultSet = objSearch.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus, DocumentList.gs_WhereClaus, [strSearchQuery], "EXTEND", "")
+                dtResultSet = objSearch.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus + joinClause, DocumentList.gs_WhereClaus, [strSearchQuery], "EXTEND", "")
                 If Not dtResultSet Is Nothing Then
                     Session("PreviousSearchQueryDoc") = [strSearchQuery]
                     dtResultSet.Merge(dtPrevious)
@@ -172,19 +172,19 @@ Public Class DocumentsSearch
                 End If
                 ' REDUCE keeps the previous rows that are not in this result, comparing every
                 ' column value. For example, 5 previous rows minus 2 matched rows leave 3.
-                dtResultSet = objSearch.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus, String.Empty, [strSearchQuery], "", "")
+                dtResultSet = objSearch.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus + joinClause, String.Empty, [strSearchQuery], "", "")
 
                 If Not dtResultSet Is Nothing Then
                     Session("PreviousSearchQueryDoc") = [strSearchQuery]
                     Dim dtResult As DataTable = Nothing
                     Dim onlyBinResults As System.Collections.Generic.IEnumerable(Of DataRow) =
-                              (From b In dtPrevious Select b).Except(From b2 In dtResultSet Select b2, DataRowComparer.Default)
+                              (From b In dtPrevious Select b).Except((From b2 In dtResultSet Select b2), DataRowComparer.Default)
 
                     ' CopyToDataTable throws on an empty sequence, so the count is checked first.
-                    If Not onlyBinResults Is Nothing AndAlso onlyBinResults.Count > 0 Then dtResult = onlyBinResults.CopyToDataTable
+                    If Not onlyBinResults Is Nothing AndAlso onlyBinResults.Count > 0 Then dtResult = onlyBinResults.CopyToDataTable Else dtResult = dtPrevious.Clone()
 
-                    ' When no rows remain, the cached table is cleared and the next widen or
-                    ' narrow rebuilds it from the stored query.
+                    ' When no rows remain, the cached table is an empty table with the same
+                    ' columns.
                     Session("dtPreviousSearchTableDoc") = dtResult
 
 
@@ -208,11 +208,12 @@ Public Class DocumentsSearch
 
             If bRequestFromReport Then
                 Dim intRecordCount As Integer = 0
-                If (Not (IsNothing(dtResultSet))) Then
-                    intRecordCount = dtResultSet.Rows.Count
+                If (Not (IsNothing(Search.SearchedDataTable))) Then
+                    intRecordCount = Search.SearchedDataTable.Rows.Count
                 End If
-                ' The count comes from this query's own rows, not from the merged or reduced
-                ' table.
+                ' The count comes from the resulting table, merged or reduced where the search
+                ' widened or narrowed, and the report center gets that table as its found set.
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
                 ClientScript.RegisterStartupScript(Me.Page.GetType(), "close", "<script>fp_SetRecordCount(" & intRecordCount & ");</script>")
                 ' The flag is reset so later searches go to the document list.
                 Search.gb_RequestFromReportCenter = False
@@ -225,7 +226,7 @@ Public Class DocumentsSearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class
