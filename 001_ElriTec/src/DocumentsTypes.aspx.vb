@@ -67,6 +67,8 @@ Public Class DocumentsTypes
             gf_Create_Directory(Server.MapPath("~\AOPhotos\DocumentTypes"))
             Dim uid As Guid = Guid.NewGuid
             Dim newfilename As String = uid.ToString() & pExtension
+            Dim pDocTypeId As Guid
+            If Not Guid.TryParse(hdnPrefDocTypeId.Value, pDocTypeId) Then Exit Sub
             Dim savedfilename As String = hdnPrefDocTypeId.Value & pExtension
             dlgFileUpload.SaveAs(Server.MapPath("..\AOPhotos\DocumentTypes\" & newfilename))
             dlgFileUpload.FileContent.Dispose()
