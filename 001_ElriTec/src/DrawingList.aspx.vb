@@ -104,7 +104,7 @@ Partial Class DrawingList
 
     Private Sub grddring_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grddring.PageIndexChanging
         grddring.PageIndex = e.NewPageIndex
-        lf_BindGrid(False, False)
+        lf_BindGrid(CBool(Me.ViewState("FindAll") = True), CBool(Me.ViewState("QuickFind") = True))
     End Sub
 
     Private Sub grddring_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grddring.RowDataBound
@@ -114,7 +114,7 @@ Partial Class DrawingList
             ' character 11 other users' drawings. A "0" makes the row button show a message
             ' instead of opening the detail view.
             If (((Session("DrawingSec")(10) = "0") And (Session("gs_user_id") = CType(e.Row.FindControl("hdnuserid"), HiddenField).Value))) Or ((Session("DrawingSec")(11) = "0") And (Not (Session("gs_user_id") = CType(e.Row.FindControl("hdnuserid"), HiddenField).Value))) Then
-                If Session("DrawingSec")(10) = "0" Then
+                If Session("DrawingSec")(10) = "0" And Session("gs_user_id") = CType(e.Row.FindControl("hdnuserid"), HiddenField).Value Then
                     CType(e.Row.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('View Drawings (Personal)','Drawings');return false;")
                 Else
                     CType(e.Row.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('View Drawing (Others)','Drawings');return false;")
@@ -135,7 +135,7 @@ Partial Class DrawingList
         If Me.ViewState("FindAll") = True Then
             lf_BindGrid(True, False)
         Else
-            lf_BindGrid(False, False)
+            lf_BindGrid(False, CBool(Me.ViewState("QuickFind") = True))
         End If
         ' Each sort flips the direction, and the first sort is descending.
         If (IsNothing(Me.ViewState("Sortgrid")) = False) Then
@@ -179,7 +179,7 @@ Partial Class DrawingList
         gf_WriteSettings("", lsName, lsSortOrder)
         Dim dt As DataTable = TryCast(grddring.DataSource, DataTable)
         Dim dv As New DataView(dt)
-        dv.Sort = e.SortExpression + " " + Me.ViewState("Sortgrid").ToString()
+        dv.Sort = e.SortExpression + " " & Me.ViewState("sSortDir")
         grddring.DataSource = dv
         grddring.DataBind()
     End Sub
@@ -188,6 +188,7 @@ Partial Class DrawingList
         lf_BindGrid(True)
         ' FindAll is remembered so that sorting binds the same unfiltered list again.
         Me.ViewState("FindAll") = True
+        Me.ViewState("QuickFind") = False
     End Sub
     Private Sub lnk_return_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnk_return.Click
         If Not Request.QueryString("Contact_id") Is Nothing Then
@@ -248,7 +249,8 @@ Partial Class DrawingList
         ' This is a quick search over user name, project number, project name, drawing number and
         ' title.
         lf_BindGrid(, True)
-        Me.ViewState("FindAll") = True
+        Me.ViewState("FindAll") = False
+        Me.ViewState("QuickFind") = True
 
     End Sub
     Private Sub lnkPrintDrawinglist_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintDrawinglist.Click
@@ -269,10 +271,12 @@ Partial Class DrawingList
                     "ionName=" & Server.UrlEncode(sReportSessionName) & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,reso" &
                     "lizable=1, width=900');</script>")
                 End If
+            Else
+                ScriptManager.RegisterStartupScript(Me, Me.GetType, "PrintErr", "alert('" & HttpUtility.JavaScriptStringEncode(sErrorMessage) & "');", True)
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "PrintErr", "alert('" & HttpUtility.JavaScriptStringEncode(ex.Message) & "');", True)
         End Try
     End Sub
 End Class
