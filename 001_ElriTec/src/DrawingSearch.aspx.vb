@@ -69,7 +69,7 @@ Partial Public Class DrawingSearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -163,10 +163,9 @@ Partial Public Class DrawingSearch
                     ' when a row with identical values came back from this search.
                     Dim drResult As IEnumerable(Of DataRow) = dtPrevSearched.AsEnumerable().Except(dtLastSearch.AsEnumerable(),
                                                                                                    DataRowComparer.Default)
-                    ' If every row was removed, the session table is cleared. The list then still
-                    ' shows the previous rows, and the next EXTEND or REDUCE reloads from the
-                    ' stored query.
-                    If drResult IsNot Nothing AndAlso drResult.Count() > 0 Then dtResult = drResult.CopyToDataTable()
+                    ' If every row was removed, an empty table with the same columns is kept and
+                    ' shown.
+                    If drResult IsNot Nothing AndAlso drResult.Count() > 0 Then dtResult = drResult.CopyToDataTable() Else dtResult = dtPrevSearched.Clone()
                     Session("dtPreviousSearchTableDrawing") = dtResult
                     If dtResult IsNot Nothing Then
                         Search.SearchedDataTable = dtResult
@@ -191,9 +190,9 @@ Partial Public Class DrawingSearch
             Session("DrawingSearchFindControlHidden") = oSearch.PageControlsWithHiddenFields
             If bRequestFromReport Then
                 Dim rowCount As Integer = 0
-                If Not IsNothing(dtLastSearch) Then
+                If Not IsNothing(Search.SearchedDataTable) Then
 
-                    rowCount = dtLastSearch.Rows.Count
+                    rowCount = Search.SearchedDataTable.Rows.Count
                 End If
                 ' Report center callers get only the row count. The flag is reset so the next
                 ' search goes to the list.
@@ -206,7 +205,7 @@ Partial Public Class DrawingSearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
