@@ -9,7 +9,7 @@ Imports Microsoft.VisualBasic
 ''' </summary>
 Public Class EmailAttachmentDAL
     ''' <summary>
-    ''' This field is Shared, so every call from any instance replaces the same command object.
+    ''' This field is Shared; gf_save builds its own local command on each call and does not use it.
     ''' </summary>
     Private Shared _cmd As SqlCommand
 
@@ -21,7 +21,7 @@ Public Class EmailAttachmentDAL
     Public Shared Function gf_save(ByVal _emailAtchmnt As EmailAttactmentBLL, _
                              ByVal _con As SqlConnection, _
                               ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             .CommandText = "insert into email_attachment(  email_attachment_id, email_id, filepath, create_date, created_by_id, modified_by_id, modify_date, ol_client_id, document_id, filename_original, filename_encoded, filename_used ) Values(@email_attachment_id, @email_id, @filepath, @create_date, @created_by_id, @modified_by_id, @modify_date, @ol_client_id, @document_id, @filename_original, @filename_encoded, @filename_used)"
             .CommandType = CommandType.Text
