@@ -116,6 +116,7 @@ Public Class EmailBLL
 
                 ' The document is created only after the subject is final, because the subject
                 ' becomes the document title.
+                modified_by_id = created_by_id
                 document_id = CreateDocument()
                 ' Reply and forward copy the original document's contacts and their default flags.
                 ' The sender is added as a non-default contact only if not already among them.
@@ -161,7 +162,7 @@ Public Class EmailBLL
                         Next
 
                     Else
-                        lf_CreteConatctDoc(contact_id, document_id, 1)
+                        lf_CreteConatctDoc(contact_id.GetValueOrDefault(), document_id, 1)
                         ' FromContactID is filled by gf_GetUserEmailAddress above. It is linked
                         ' only when it differs from contact_id and is not empty.
                         If contact_id <> FromContactID AndAlso FromContactID <> Guid.Empty Then
@@ -614,7 +615,7 @@ Public Class EmailBLL
                 .ol_client_id = 1
                 .clc_file_type_id = Guid.NewGuid
                 .clc_file_type = "EmailAttachment"
-                .clc_file_ext = "eml"
+                .clc_file_ext = ext
                 .created_by_id = Me.modified_by_id
                 .modified_by_id = Me.modified_by_id
                 Dim strselect = "select top(1) ext_type from pref_document_type where upper( ext_pc) like '%" & ext.ToUpper.Replace("'", "''") & "%'"
@@ -644,10 +645,10 @@ Public Class EmailBLL
             Dim dtOptions As DataTable = TypeHelper.gf_GetDataTable("select top(1) ISNULL(email_signature,'') as email_signature, isnull(email_signature_type,'') as email_signature_type from user_sync_options where user_id='" & Email_From_id.Value.ToString & "'")
             For Each row As Object In dtOptions.Rows
 
-                email_text_body = Environment.NewLine.ToString & Environment.NewLine.ToString
-                email_text_body = row("email_signature")
+                email_text_body = email_text_body & Environment.NewLine.ToString & Environment.NewLine.ToString
+                email_text_body = email_text_body & row("email_signature")
 
-                email_html_body = email_text_body
+                email_html_body = _emailHtmlBody & "<br/><br/>" & row("email_signature")
 
 
             Next
