@@ -8,8 +8,8 @@ Imports Microsoft.VisualBasic
 ''' </summary>
 Public Class EmailDAL
     ''' <summary>
-    ''' This field is Shared, so gf_save and gf_Update replace the same command object on every
-    ''' call.
+    ''' This field is Shared; gf_save and gf_Update do not use it and build their own local command
+    ''' on every call.
     ''' </summary>
     Private Shared _cmd As SqlCommand
 
@@ -21,7 +21,7 @@ Public Class EmailDAL
     Public Shared Function gf_save(ByVal _email As EmailBLL, _
                               ByVal _con As SqlConnection, _
                                ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             ' Parameters bind by name, so the order of the Add calls below does not have to follow
             ' this column list.
@@ -66,7 +66,7 @@ Public Class EmailDAL
     Public Shared Function gf_Update(ByVal _email As EmailBLL, _
                               ByVal _con As SqlConnection, _
                               ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
 
         ' This list includes not_in_email, which gf_save does not insert, and email_id, which is
         ' also passed below as the key column.
