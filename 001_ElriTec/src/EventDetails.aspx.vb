@@ -602,6 +602,7 @@ Partial Class EventDetails
         hdnBufferState.Value = CType(0, String)
         Dim objEvents As New clsEvents
         Dim strMaxEventID As String
+        Dim blnNewMode As Boolean = (ViewState("Mode") = "New")
 
         If ViewState("Mode") = "New" Then
 
@@ -610,7 +611,7 @@ Partial Class EventDetails
             If strMaxEventID.Trim() = "" Then
                 strMaxEventID = CType(1, String)
             End If
-            objEvents.Event_id = CShort(CType(strMaxEventID, Integer) + 1)
+            objEvents.Event_id = CInt(CType(strMaxEventID, Integer) + 1)
 
             If Not DDProjectID.SelectedValue = "" Then
                 objEvents.ProjectID = Guid.Parse(DDProjectID.SelectedValue)
@@ -771,7 +772,9 @@ Partial Class EventDetails
 
             objEvents.clc_flag_outlook = If(chkOutlook.Checked = False, 0, 1)
 
-            objEvents.SaveRecord(CType(ViewState("sEventID").ToString(), String), Request.Params("pSelectedDate"))
+            If objEvents.SaveRecord(CType(ViewState("sEventID").ToString(), String), Request.Params("pSelectedDate")) = False Then
+                Exit Sub
+            End If
             hdnSavedEvent_id.Value = ViewState("sEventID").ToString()
 
             chkOutlook_CheckedChanged(Nothing, Nothing)
@@ -783,7 +786,7 @@ Partial Class EventDetails
             objEvents = Nothing
         End If
 #End Region
-        Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & If(ViewState("Mode") <> "New", "Event Updated Successfully.", "Event Saved Successfully.") & "','MID'); </script>")
+        Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & If(Not blnNewMode, "Event Updated Successfully.", "Event Saved Successfully.") & "','MID'); </script>")
     End Sub
 
     Public Function ff_IsNull(ByVal objParam As Object) As Boolean
@@ -842,7 +845,7 @@ Partial Class EventDetails
         Try
 
             Sqlstatmnt = "SELECT Event.*,  Events_Recurrence.Events_Recurrence_id FROM Events "
-            Sqlstatmnt &= "LEFT JOIN  Events_Recurrence ON Events.Recurrence_id=Events_Recurrence.Recurrence_id"
+            Sqlstatmnt &= "LEFT JOIN  Events_Recurrence ON Events.Recurrence_id=Events_Recurrence.Recurrence_id "
             Sqlstatmnt &= "Where Events.start_datetime=" & CStr(CDbl(dDate.ToOADate) - 2) & ""
             MyCommand = New SqlCommand(Sqlstatmnt, clsEvents.Connection)
             rEvents = MyCommand.ExecuteReader()
@@ -911,7 +914,7 @@ Partial Class EventDetails
             DS = Nothing
             rowCalDetail = Nothing
             MyCommand = Nothing
-            rEvents.Close()
+            If rEvents IsNot Nothing Then rEvents.Close()
         End Try
     End Sub
 
@@ -1119,8 +1122,8 @@ Partial Class EventDetails
 
 #End Region
 
-        FirstDate = DateAdd(DateInterval.Day, -(Day(pDate) + 1), pDate)
-        'Finding the First Date of that Month and Moving 1 day back to get the Previous month last date
+        FirstDate = DateAdd(DateInterval.Day, 1 - Day(pDate), pDate)
+        'Finding the First Date of that Month
         'This is done to get the correct WeekDifference
 
         WeekDifference = DateDiff(DateInterval.WeekOfYear, FirstDate, pDate)
@@ -1240,6 +1243,9 @@ Partial Class EventDetails
 
 
     Private Sub gridEventAttendee_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridEventAttendee.DeleteCommand
+        If Session("CalenderSec")(3) = "0" Then
+            Exit Sub
+        End If
         Dim strSql As String = "delete from event_attendee where event_attendee_id='{" + CType(e.Item.Cells(CONST_ATTENDEE_GRID_COLUMN_INDEX).Text, String) + "}'"
         gf_ExecuteQuery(CType(Session("cnGlobal"), SqlConnection), strSql)
         Assign_DatasourcesToAssignGrids()
@@ -1320,7 +1326,7 @@ Partial Class EventDetails
                     txtHrs.Text = "0.5"
                     If Not Session("ClientDate") Is Nothing Then
                         Dim StartTime As DateTime = New DateTime(Session("ClientDate").Year, Session("ClientDate").Month, Session("ClientDate").Day, _
-                                                                 CInt(String.Format("{0:hh}", Session("ClientDate"))), _
+                                                                 CInt(String.Format("{0:HH}", Session("ClientDate"))), _
                                                                  0, 0)
                         txtStartTime.Text = String.Format("{0:t}", StartTime)
                         txtEndTime.Text = String.Format("{0:t}", StartTime.AddMinutes(30))
@@ -1346,7 +1352,7 @@ Partial Class EventDetails
             If (LnkAssignOthersC.Attributes.Count = 0 OrElse LnkAssignOthersC.Attributes.Item("OnClick") Is Nothing) Then
                 If Session("CalenderSec")(0) <> "0" Then
                     'if there are any security restriction then gp_Add_EventDetails_Others
-                    LnkAssignOthersC.Attributes.Add("OnClick", "fpRedirect('../Search/ContactSearch.aspx?Page=Calendar&pEventID=" & Request.Params("pEventID") & "&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & Request.Params("pEventID") & "~Page=Calendar'); return false;")
+                    LnkAssignOthersC.Attributes.Add("OnClick", "fpRedirect('../Search/ContactSearch.aspx?Page=Calendar&pEventID=" & ff_SqlNumber(Request.Params("pEventID")) & "&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & ff_SqlNumber(Request.Params("pEventID")) & "~Page=Calendar'); return false;")
 
                 Else
                     LnkAssignOthersC.Attributes.Add("OnClick", "javascript: ShowSecurityMessage('" & "Assign Users to New Event', 'Calendar" & "');return false;")
@@ -1356,7 +1362,7 @@ Partial Class EventDetails
             lnkAssignDoc.Enabled = True
             If (lnkAssignDoc.Attributes.Count = 0 OrElse lnkAssignDoc.Attributes.Item("OnClick") Is Nothing) Then
                 If Not TimeLockRegLic.gs_ProdFlavorFullName.ToUpper = "BASIC" Then
-                    lnkAssignDoc.Attributes.Add("onclick", "fpRedirect('../Search/DocumentsSearch.aspx?Page=Calendar&LogPage=Events&AssignDocument=y&LogID=" & Request.Params("pEventID") & "&PName=EventDetails.aspx&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & Request.Params("pEventID") & "~Page=Calendar'); return false;")
+                    lnkAssignDoc.Attributes.Add("onclick", "fpRedirect('../Search/DocumentsSearch.aspx?Page=Calendar&LogPage=Events&AssignDocument=y&LogID=" & ff_SqlNumber(Request.Params("pEventID")) & "&PName=EventDetails.aspx&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & ff_SqlNumber(Request.Params("pEventID")) & "~Page=Calendar'); return false;")
                 End If
             End If
         End If
@@ -1409,7 +1415,7 @@ Partial Class EventDetails
                     lnkAssignDoc.Attributes.Remove("OnClick")
 
                     LnkAssignOthersC.Enabled = False
-                    lnkAssignDoc.Attributes.Remove("OnClick")
+                    LnkAssignOthersC.Attributes.Remove("OnClick")
 
                     LnkAssignTeam.Enabled = False
                     LnkAssignTeam.Attributes.Remove("OnClick")
