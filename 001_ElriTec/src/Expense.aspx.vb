@@ -70,13 +70,13 @@ Partial Class Expense
             Else
                 l_TE.State = BoState.Old
             End If
-            l_TE.modified_by_id = l_TE.created_by_id
-            l_Array.Add("modified_by_id")
 
             If l_TE.State = BoState.Old Then
                 l_DT = Time_Expense.gf_GetTimeExpenseDetail(l_TE.time_expense_id)
-                If l_DT IsNot Nothing OrElse l_DT.Rows.Count > 0 Then TypeHelper.gf_FillObjectProperties(l_TE, l_DT(0))
+                If l_DT IsNot Nothing AndAlso l_DT.Rows.Count > 0 Then TypeHelper.gf_FillObjectProperties(l_TE, l_DT(0))
             End If
+            Guid.TryParse(Session("gs_user_id").ToString, l_TE.modified_by_id)
+            l_Array.Add("modified_by_id")
 
             l_TE.ol_client_id = 1
             l_Array.Add("ol_client_id")
@@ -237,7 +237,7 @@ Partial Class Expense
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & If(l_Action = BoState.New, "Expense Slip Saved Successfully.", "Expense Slip Updated Successfully.") & "','MID'); </script>")
             fp_FillELGrid(l_TE.slip_date)
         Catch ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Expense Slip could not be saved.','MID'); </script>")
         End Try
     End Sub
 
@@ -756,7 +756,7 @@ Partial Class Expense
             Case "SAT_DIV"
                 newSelectedDay = CType(Sat_Div1.FindControl("Sat_Date"), Label).Text
             Case "TOTAL_DIV"
-                newSelectedDay = CType(Total_Div1.FindControl("Sat_Date"), Label).Text
+                newSelectedDay = "#12:00:00 AM#"
         End Select
 
         If Not String.IsNullOrEmpty(newSelectedDay) Then
