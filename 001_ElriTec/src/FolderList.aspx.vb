@@ -80,7 +80,7 @@ Public Partial Class FolderList
                 If System.IO.Directory.Exists(strServerPath & "\" & objFolder) Then
                     fp_PopulateDirectories(strServerPath & "\" & objFolder)
                 Else
-                    Exit Sub
+                    Continue For
                 End If
             Next
         Catch ex As Exception
@@ -164,7 +164,7 @@ Public Partial Class FolderList
             strValuePath = strValuePath.Replace("\\", "|.")
             strValuePath = strValuePath.Replace("\", "\\")
             strValuePath = strValuePath.Replace("|.", "\\\\")
-            Page.ClientScript.RegisterClientScriptBlock(GetType(FolderList), "Close Window", "<script language=Javascript> updateWin('" + strValuePath + "','" & Session("srcTextBox") & "','" & strFileName & "');window.close(); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(FolderList), "Close Window", "<script language=Javascript> updateWin('" + strValuePath + "','" & System.Web.HttpUtility.JavaScriptStringEncode(Session("srcTextBox") & "") & "','" & strFileName & "');window.close(); </script>")
 
         Else
             strValuePath = strNode.ValuePath
@@ -172,7 +172,7 @@ Public Partial Class FolderList
             strValuePath = strValuePath.Substring(strValuePath.IndexOf("/") + 1)
             strValuePath = strValuePath.Replace("/", "\")
             strValuePath = strValuePath.Replace("\", "\\")
-            Page.ClientScript.RegisterClientScriptBlock(GetType(FolderList), "Close Window", "<script language=Javascript> updateWin('" + strValuePath + "','" & Session("srcTextBox") & "','" & strFileName & "');window.close(); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(FolderList), "Close Window", "<script language=Javascript> updateWin('" + strValuePath + "','" & System.Web.HttpUtility.JavaScriptStringEncode(Session("srcTextBox") & "") & "','" & strFileName & "');window.close(); </script>")
 
         End If
 
@@ -186,7 +186,10 @@ Public Partial Class FolderList
 
                 Dim CurrentPath As String
                 If Session("pIsAbsolutePath") = False Then
-                    CurrentPath = Session("pRootFolder") & "\" & e.Node.Value
+                    Dim strRelPath As String = e.Node.ValuePath
+                    strRelPath = strRelPath.Substring(strRelPath.LastIndexOf("\") + 1)
+                    strRelPath = strRelPath.Substring(strRelPath.IndexOf("/") + 1)
+                    CurrentPath = Session("pRootFolder") & "\" & strRelPath.Replace("/", "\")
                 Else
                     CurrentPath = e.Node.ValuePath
                     CurrentPath = CurrentPath.Replace("/", "\")
