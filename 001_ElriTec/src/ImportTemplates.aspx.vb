@@ -87,6 +87,7 @@ Public Class ImportTemplates
         Dim obj As New import_source
         Dim objTemp As New import_template
 
+        If ddTemplate.SelectedItem Is Nothing Then Exit Sub
         obj.Delete_import_source_by_import_template_id((Guid.Parse(ddTemplate.SelectedItem.Value())))
         objTemp.Delete_import_template(Guid.Parse(ddTemplate.SelectedItem.Value()))
         Call fp_fillTemplateDropdown()
@@ -99,6 +100,7 @@ Public Class ImportTemplates
         Dim obj As New import_template
         Dim s As String
 
+        If ddTemplate.SelectedItem Is Nothing Then Exit Sub
         s = ddTemplate.SelectedItem.Value
 
         obj.description = txtDescription.Text
@@ -232,6 +234,9 @@ Public Class ImportTemplates
             txtTitle.Text = dt.Rows(0).Item(1).ToString
             txtDescription.Text = dt.Rows(0).Item(2).ToString
 
+        Else
+            txtTitle.Text = ""
+            txtDescription.Text = ""
         End If
 
     End Sub
