@@ -89,19 +89,21 @@ Partial Public Class Invoice
         mCnSQLHub = New SqlConnection(New SQLNative().ConnectionString)
 
         If mCnSQLHub.State <> ConnectionState.Open Then mCnSQLHub.Open()
+        Try
         mCreditSQLQuery = "SELECT * FROM invoice where invoice_id = '" & Replace(pInvID, "'", "''") & "'"
 
         mInvoicesDT = mdlData.gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), SqlConnection), mCreditSQLQuery)
         If mInvoicesDT IsNot Nothing AndAlso mInvoicesDT.Rows.Count > 0 Then
             mInvoiceAmount = mInvoicesDT.Rows(0).Item("invoice_amount")
             For i As Integer = 0 To mCreditsDT.Rows.Count - 1
+                If Not IsDBNull(mCreditsDT.Rows(i).Item("invoice_id")) Then Continue For
                 ' Each credit row gets its own transaction on mCnSQLHub. That transaction is
                 ' committed right after that row's invoice update.
                 mTrans = mCnSQLHub.BeginTransaction()
                 Dim mDataRowInvoice As DataRow = mCreditsDT.Rows.Item(i)
                 mCreditAmount = mDataRowInvoice.Item("amount")
                 'adjust credit amount
-                If mCreditAmount > CDec(mTotalCredits + mTotalCreditsApplied) Then
+                If mCreditAmount > CDec(mTotalCredits - mTotalCreditsApplied) Then
                     mCreditAmount = mTotalCredits - mTotalCreditsApplied
                 End If
 
@@ -132,10 +134,10 @@ Partial Public Class Invoice
                     End If
 
                     mInvoice.invoice_id = Guid.Parse(pInvID)
-                    mInvoice.invoice_paid = mCreditAmount
-                    ' invoice_remaining is taken from the stored invoice_amount minus this one
-                    ' credit, not from the running balance held in mInvoiceAmount.
-                    mInvoice.invoice_remaining = mInvoicesDT.Rows(0).Item("invoice_amount") - mCreditAmount
+                    mInvoice.invoice_paid = mInvoicesDT.Rows(0).Item("invoice_amount") - mInvoiceAmount
+                    ' invoice_remaining is taken from the running balance held in mInvoiceAmount,
+                    ' after every credit applied so far.
+                    mInvoice.invoice_remaining = mInvoiceAmount
 
                     ' The column list limits which invoice fields the update writes.
                     InvoiceDAL.gf_UpdateInvoice(mInvoice, mCnSQLHub, mTrans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id,invoice_id_on")
@@ -183,8 +185,8 @@ Partial Public Class Invoice
                     mInvoice = New Invoice
                     mInvoice.invoice_id = Guid.Parse(pInvID)
                     mInvoice.flag_fully_paid = 1
-                    mInvoice.invoice_paid = mInvoiceAmount
-                    mInvoice.invoice_remaining = mInvoicesDT.Rows(0).Item("invoice_amount") - mCreditAmount
+                    mInvoice.invoice_paid = mInvoicesDT.Rows(0).Item("invoice_amount")
+                    mInvoice.invoice_remaining = 0
 
 
                     InvoiceDAL.gf_UpdateInvoice(mInvoice, mCnSQLHub, mTrans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
@@ -213,6 +215,9 @@ Partial Public Class Invoice
         '5000 Credits have been applied to the invoice but not entirely
 
         Return mResult
+        Finally
+            mCnSQLHub.Close()
+        End Try
 
     End Function
 
@@ -334,7 +339,7 @@ Partial Public Class Invoice
     Public Shared Function getLastInvoiceDate(objinv As Invoice) As DateTime
         Try
             Dim mSQL As String
-            mSQL = "SELECT MAX(invoice_date) FROM invoice WHERE ol_client_id = 1 " & _
+            mSQL = "SELECT MAX(invoice_date) FROM invoice WHERE ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " " & _
                         "AND project_id = '{" & objinv.project_id.ToString & "}' " & _
                         "AND invoice_id <> '{" & objinv.invoice_id.ToString & "}'"
 
@@ -480,7 +485,7 @@ Partial Public Class Invoice
         Dim mDR As DataRow
         mSQLQuery = ""
         mSQLQuery = "SELECT TE.time_expense_id FROM time_expense TE, [user_table] U, contact C WHERE " & _
-                    "TE.ol_client_id = 1 AND TE.project_id = '" & objInv.project_id.ToString & "' " & _
+                    "TE.ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " AND TE.project_id = '" & objInv.project_id.ToString & "' " & _
                     "AND (TE.completion_image LIKE '%slip_complete%' " & _
                     "OR TE.completion_image LIKE '%slip_approved%' " & _
                     "OR TE.completion_image LIKE '%slip_nocharge%') " & _
