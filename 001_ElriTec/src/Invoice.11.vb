@@ -143,6 +143,7 @@ Partial Public Class Invoice
                 strQry = "SELECT invoices_path_pc, invoices_path_mac FROM invoice_defaults"
                 tbl = gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection), strQry)
                 If Not tbl Is Nothing AndAlso tbl.Rows.Count > 0 Then
+                    Dim subFolder As String = fullpathname
                     fullpathname = tbl.Rows(0).Item("invoices_path_pc").ToString & fullpathname & legacyFileName
                     If fullpathname <> "" Then
                         Dim obj As New FileInfo(fullpathname)
@@ -150,7 +151,7 @@ Partial Public Class Invoice
                         If (obj.Exists) Then
                             legacyFileName = fullpathname
                         Else
-                            fullpathname = tbl.Rows(0).Item("invoices_path_mac").ToString.Replace("/", "\") & "\" & legacyFileName
+                            fullpathname = tbl.Rows(0).Item("invoices_path_mac").ToString.Replace("/", "\") & If(String.IsNullOrEmpty(subFolder), "\", subFolder) & legacyFileName
                             obj = New FileInfo(fullpathname)
                             If obj.Exists Then
                                 legacyFileName = fullpathname
@@ -319,6 +320,9 @@ Partial Public Class Invoice
             End If
         Next
 
+        If String.IsNullOrEmpty(sqlWhere) Then
+            Return False
+        End If
         sqlWhere = sqlWhere.Substring(0, sqlWhere.Length - 1)
         strQry = "SELECT DISTINCT invoice_report, file_name, is_invoice, 1 As RowSel from invoice_options PB INNER JOIN pref_document_template PDT ON PB.invoice_report = PDT.pref_document_template_id"
         tbl = gf_GetDataTable2(HttpContext.Current.Session.Item("cnGlobal"), strQry)
