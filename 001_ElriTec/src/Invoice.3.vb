@@ -158,12 +158,14 @@ Partial Public Class Invoice
             End If
             setDraftStatus_time_expense(objInv, "Time", "Time")
         Else
-            objInv.hourlyBasicSvcSQLQuery = "NULL"
-            objInv.hourlyBasicSvcTax1 = 0
-            objInv.hourlyBasicSvcTax2 = 0
-            objInv.hourlyBasicSvcTaxTotal = 0
-            objInv.hourlyBasicSvcTotal = 0
-            objInv.hourlyBasicSvcTotal_withTax = 0
+            If Not (objInv.invoice_method = "Stipulated Sum" Or objInv.invoice_method = "Percent of Construction" Or objInv.invoice_method = "Unit Cost") Then
+                objInv.hourlyBasicSvcSQLQuery = "NULL"
+                objInv.hourlyBasicSvcTax1 = 0
+                objInv.hourlyBasicSvcTax2 = 0
+                objInv.hourlyBasicSvcTaxTotal = 0
+                objInv.hourlyBasicSvcTotal = 0
+                objInv.hourlyBasicSvcTotal_withTax = 0
+            End If
             objInv.timeTax1 = 0
             objInv.timeTax2 = 0
             objInv.timeTaxTotal = 0
