@@ -35,6 +35,7 @@ Partial Public Class Invoice
         Next
         'get bud/Prior percentages and amounts
         dtBud = gf_GetProjBudDetails()
+        If dtBud Is Nothing Then Return False
 
         If dtBud IsNot Nothing AndAlso dtBud.Rows.Count > 0 Then
             objinv.fixedFeeTotalBudgetPer = CType(dtBud.Rows(0).Item("BudPer"), String)
@@ -205,8 +206,8 @@ Partial Public Class Invoice
             objinv.taxLabel1 = "PST"
             objinv.taxLabel2 = "GST"
         Else
-            objinv.taxLabel1 = taxLabels.Split("|.".ToArray())(0)
-            objinv.taxLabel2 = taxLabels.Split("|.".ToArray())(1)
+            objinv.taxLabel1 = taxLabels.Split(New String() {"|."}, StringSplitOptions.None)(0)
+            objinv.taxLabel2 = taxLabels.Split(New String() {"|."}, StringSplitOptions.None)(1)
         End If
         Return True
     End Function
