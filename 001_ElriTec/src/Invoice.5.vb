@@ -31,7 +31,7 @@ Partial Public Class Invoice
 
                     If objinv.showRetainer = "hide" Then
                         'Inverted signal for Transaction==Payment.
-                        objinv.payments += objinv.retainerFromForInvoice
+                        objinv.payments += (dt.Rows(i).Item("amount") * -1)
                     Else
                         objinv.payments += objinv.retainerFrom
                     End If
@@ -271,7 +271,7 @@ Partial Public Class Invoice
 
         If Not dt Is Nothing Then
             For i = 0 To dt.Rows.Count - 1 Step 1
-                dInvoicedAmount += dt.Rows(i).Item("invoiced_amount")
+                If Not IsDBNull(dt.Rows(i).Item("invoiced_amount")) Then dInvoicedAmount += dt.Rows(i).Item("invoiced_amount")
             Next
         End If
 
@@ -328,6 +328,8 @@ Partial Public Class Invoice
                         sSQL &= 0
                     End If
                 End If
+            Else
+                sSQL &= "invoiced_amount"
             End If
 
             sSQL &= " WHERE time_expense_id = '" & dt.Rows(i).Item("time_expense_id").ToString & "'"
@@ -501,7 +503,7 @@ Partial Public Class Invoice
         objinv.timeTax2 = ld_totaltax2
         objinv.timeTaxTotal += (objinv.timeTax1 + objinv.timeTax2)
 
-        Return applyTax_time
+        Return True
     End Function
 
     Private Shared Function calculateHourlyBasicSvcTotal(ByRef objinv As Invoice) As Boolean
