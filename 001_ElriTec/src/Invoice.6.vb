@@ -53,7 +53,7 @@ Partial Public Class Invoice
             'Get Adjustment Amount
             strSQL = "SELECT adjustment_amount " & _
                     "FROM project_bill pb " & _
-                    "WHERE TI.ol_client_id = 1 AND TI.project_id = '{" & Replace(pProjectID, "'", "''") & "}' "
+                    "WHERE pb.ol_client_id = 1 AND pb.project_id = '{" & Replace(pProjectID, "'", "''") & "}' "
             ls_AdjustAmt = CStr(rsSQL.ExecuteScalar(strSQL))
 
             If Not IsNumeric(ls_AdjustAmt) Then
@@ -100,8 +100,8 @@ Partial Public Class Invoice
 
         Try
             'Calc Tax Totals
-            objinv.tax_amount1 = objinv.timeTax1 + objinv.expenseTax1 + CDbl(objinv.fixedFeeTax1) + objinv.timeTaxTotal
-            objinv.tax_amount2 = objinv.timeTax2 + objinv.expenseTax2 + CDbl(objinv.fixedFeeTax2) + objinv.timeTaxTotal
+            objinv.tax_amount1 = objinv.timeTax1 + objinv.expenseTax1 + CDbl(objinv.fixedFeeTax1)
+            objinv.tax_amount2 = objinv.timeTax2 + objinv.expenseTax2 + CDbl(objinv.fixedFeeTax2)
             objinv.taxTotal = objinv.tax_amount1 + objinv.tax_amount2
         Catch ex As Exception
             Return False
@@ -277,7 +277,7 @@ Partial Public Class Invoice
     Public Shared Sub fp_ApplyTax(ByVal ls_ProjectID As String, ByRef objInv As Invoice)
 
         Dim rsSQL As SQLNative
-        Dim oRs As SqlDataReader
+        Dim oRs As SqlDataReader = Nothing
 
         Try
             rsSQL = New sqlnative
@@ -290,11 +290,15 @@ Partial Public Class Invoice
 
             oRs = rsSQL.ExecuteSqlReader(strSQL)
             If oRs.HasRows Then
-                oRs.Read()
-                objInv.timeTax1 = CDbl(oRs("Tax1"))
-                objInv.timeTax2 = CDbl(oRs("Tax2"))
+                objInv.timeTax1 = 0
+                objInv.timeTax2 = 0
+                objInv.hourlyBasicSvcTotal = 0
+                While oRs.Read()
+                    objInv.timeTax1 += CDbl(oRs("Tax1"))
+                    objInv.timeTax2 += CDbl(oRs("Tax2"))
+                    objInv.hourlyBasicSvcTotal += CDbl(oRs("Amt"))
+                End While
                 objInv.timeTaxTotal = objInv.timeTax1 + objInv.timeTax2
-                objInv.hourlyBasicSvcTotal = CDbl(oRs("Amt"))
                 If objInv.hourlyBasicSvcTotal > 0 Then
                     objInv.showTimeAdj = "1"
                     objInv.timeTotal = objInv.timeTotal + objInv.hourlyBasicSvcTotal
@@ -314,7 +318,7 @@ Partial Public Class Invoice
                 oRs.Read()
                 objInv.expenseTax1 = CDbl(oRs("Tax1"))
                 objInv.expenseTax2 = CDbl(oRs("Tax2"))
-                objInv.expense_tax_percent = objInv.timeTax1 + objInv.timeTax2
+                objInv.expense_tax_percent = objInv.expenseTax1 + objInv.expenseTax2
                 objInv.expenseTotal = CDbl(oRs("Amt"))
                 If objInv.expense_amount > 0 Then
                     objInv.expenseTotal = objInv.expenseTotal + objInv.expense_amount
@@ -323,7 +327,9 @@ Partial Public Class Invoice
 
             oRs.Close()
         Catch ex As Exception
-
+            If oRs IsNot Nothing AndAlso Not oRs.IsClosed Then
+                oRs.Close()
+            End If
         End Try
     End Sub
 
