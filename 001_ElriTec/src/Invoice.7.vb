@@ -89,7 +89,7 @@ Partial Public Class Invoice
 
                     ' Zero-amount slips are skipped before the update, so they are not changed and
                     ' add nothing to the running totals.
-                    If dt.Rows(i).Item("invoiced_amount").ToString = "0" Then
+                    If CDec(dt.Rows(i).Item("invoiced_amount")) = 0 Then
                         Continue For
                     End If
                     oTE.invoiced_amount = dt.Rows(i).Item("invoiced_amount") + adjustment
@@ -117,7 +117,7 @@ Partial Public Class Invoice
 
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -176,10 +176,10 @@ Partial Public Class Invoice
 
     Public Shared Function getFixedFees(ByRef objInv As Invoice, ByVal ls_ProjectID As String, ByVal ol_client_id As String) As Boolean
 
+        Dim lo_dr As SqlDataReader = Nothing
         Try
 
             Dim lo_db As New SQLNative
-            Dim lo_dr As SqlDataReader
             Dim lsSQL As String
 
 
@@ -252,8 +252,8 @@ Partial Public Class Invoice
             Else
                 objInv.fixedFeeTax1 = 0
                 objInv.fixedFeeTax2 = 0
-                objInv.fixedFeeTotal_withTax = objInv.fixedFeeTotal + objInv.fixedFeeTax1 + objInv.fixedFeeTax2
             End If
+            objInv.fixedFeeTotal_withTax = objInv.fixedFeeTotal + objInv.fixedFeeTax1 + objInv.fixedFeeTax2
 
 
             lo_dr.Close()
@@ -262,6 +262,7 @@ Partial Public Class Invoice
 
         Catch ex As Exception
 
+            If lo_dr IsNot Nothing AndAlso Not lo_dr.IsClosed Then lo_dr.Close()
             Return False
 
         End Try
