@@ -41,15 +41,18 @@ Partial Public Class Invoice
                 Dim rsData As SqlDataReader
                 ls_sql = "SELECT contact_id, principle_id FROM PROJECT WHERE project_id='{" & Replace(ls_ProjectID, "'", "''") & "}'"
                 rsData = lo_sql.ExecuteSqlReader(ls_sql)
+                Try
                 If rsData.HasRows Then
                     rsData.Read()
 
-                    objInv.contact_id = DirectCast(rsData.Item("contact_id"), System.Nullable(Of System.Guid))
+                    If rsData.Item("contact_id").ToString <> "" Then objInv.contact_id = DirectCast(rsData.Item("contact_id"), System.Nullable(Of System.Guid))
                     ' DirectCast cannot turn a database null into Nullable(Of Guid), so a null
                     ' principle_id is left unset.
                     If rsData.Item("principle_id").ToString <> "" Then objInv.principle_id = DirectCast(rsData.Item("principle_id"), System.Nullable(Of System.Guid))
                 End If
+                Finally
                 rsData.Close()
+                End Try
 
                 objInv.create_date = Date.Now
                 ' The session "gs_user_id" must hold a Guid string; otherwise Parse throws and the
@@ -192,8 +195,8 @@ Partial Public Class Invoice
                 dr("invoice_options_id") = Guid.NewGuid()   'Guid option
                 dr("invoice_id") = pInvId
                 dr("project_id") = pPId
-                ' Always written as 1, not copied from project_bill.
-                dr("ol_client_id") = 1
+                ' The session's client, like the invoice itself.
+                dr("ol_client_id") = HttpContext.Current.Session("gs_ol_client")
 
                 dr("charge_status") = rsData("charge_status")
                 dr("flag_compound_interest") = rsData("flag_compound_interest")
