@@ -124,9 +124,9 @@ Partial Public Class Invoice
             If iSymbolCount > 0 Then
                 iSymbolPosition = sOldNum.IndexOf(item, 0)
             Else
-                iSymbolPosition = 0
+                iSymbolPosition = -1
             End If
-            sOldNumIntAmount = sOldNum.Substring(sOldNum.Length - iSymbolPosition)
+            sOldNumIntAmount = sOldNum.Substring(iSymbolPosition + 1)
             count = sOldNum.Length - iSymbolPosition
 
 
@@ -268,7 +268,7 @@ Partial Public Class Invoice
                 End If
 
                 'Tax 2
-                If ((dt.Rows(iSlipCount)("flag_tax2") & "" <> "") AndAlso (dt.Rows(iSlipCount)("flag_tax2") & "" = "True" And IsNumeric(dt.Rows(iSlipCount)("tax1") & "") And dt.Rows(iSlipCount)("tax_method") & "" = "two_rates")) Then
+                If ((dt.Rows(iSlipCount)("flag_tax2") & "" <> "") AndAlso (dt.Rows(iSlipCount)("flag_tax2") & "" = "True" And IsNumeric(dt.Rows(iSlipCount)("tax2") & "") And dt.Rows(iSlipCount)("tax_method") & "" = "two_rates")) Then
                     timeExpense.total_with_tax += dt.Rows(iSlipCount)("tax2") * timeExpense.total
                 End If
 
@@ -448,9 +448,9 @@ Partial Public Class Invoice
         overPayment = dtOverPayments.Compute("SUM(amount)", "")
         overPayment = Decimal.Subtract(overPayment, totRefundAmount) ' deduct total refund amount first
 
-        ' The overpayment net of refunds is checked again in SQL. Only when that is not positive
-        ' are the refunds added back, which leaves overPayment equal to the plain overpayment sum.
-        ' For example, 100 overpaid and 150 refunded gives -50, which is reset to 100.
+        ' The overpayment net of refunds is checked again in SQL. When that is not positive
+        ' either, nothing is left to apply.
+        ' For example, 100 overpaid and 150 refunded gives -50, so nothing is applied.
         If overPayment <= 0 Then
             'Check if overpayment exists first before doing anything
             strSQL = "SELECT SUM(CASE WHEN T.trans_type = 'Overpayment' THEN T.amount END) - SUM(CASE WHEN T.trans_type = 'Refund' THEN T.amount END) AS REM FROM [transaction_items] T WHERE T.project_id = '" & escapeSqlText(pProjID) & "'"
@@ -459,7 +459,7 @@ Partial Public Class Invoice
                 'overPayment exists
                 Return True
             End If
-            overPayment = Decimal.Add(totRefundAmount, overPayment)
+            Return True
         End If
 
         Dim db As New SQLNative
@@ -467,6 +467,7 @@ Partial Public Class Invoice
         If (conn.State <> ConnectionState.Open) Then
             conn.Open()
         End If
+        Try
         strSQL = "SELECT * FROM invoice where invoice_id = '" & escapeSqlText(pInvID) & "'"
         dtInvoice = gf_GetDataTable2(Current.Session("cnGlobal"), strSQL)
 
@@ -484,7 +485,7 @@ Partial Public Class Invoice
             overPaymentRow = dtOverPayments.Rows(counter)
             newPayment = CDec(overPaymentRow("amount"))
 
-            If newPayment > (overPayment + totPaymentAmount) Then
+            If newPayment > (overPayment - totPaymentAmount) Then
                 newPayment = overPayment - totPaymentAmount
             End If
 
@@ -505,8 +506,8 @@ Partial Public Class Invoice
                     invoiceToUpdate.flag_fully_paid = 1
                 End If
                 invoiceToUpdate.invoice_id = Guid.Parse(pInvID)
-                invoiceToUpdate.invoice_paid = newPayment
-                invoiceToUpdate.invoice_remaining = dtInvoice.Rows(0)("invoice_amount") - newPayment
+                invoiceToUpdate.invoice_paid = totPaymentAmount + newPayment
+                invoiceToUpdate.invoice_remaining = invoiceRemAmount
                 InvoiceDAL.gf_UpdateInvoice(invoiceToUpdate, conn, lTransTemp, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
                 If lTransTemp IsNot Nothing Then
                     lTransTemp.Commit()
@@ -538,8 +539,8 @@ Partial Public Class Invoice
                 invoiceToUpdate = New Invoice
                 invoiceToUpdate.invoice_id = Guid.Parse(pInvID)
                 invoiceToUpdate.flag_fully_paid = 1
-                invoiceToUpdate.invoice_paid = invoiceRemAmount
-                invoiceToUpdate.invoice_remaining = (dtInvoice.Rows(0)("invoice_amount") - newPayment)
+                invoiceToUpdate.invoice_paid = totPaymentAmount + invoiceRemAmount
+                invoiceToUpdate.invoice_remaining = 0
                 InvoiceDAL.gf_UpdateInvoice(invoiceToUpdate, conn, lTransTemp, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
                 If lTransTemp IsNot Nothing Then
                     lTransTemp.Commit()
@@ -558,6 +559,9 @@ Partial Public Class Invoice
         Next
 
         Return isFixed
+        Finally
+            conn.Dispose()
+        End Try
 
     End Function
 
