@@ -143,7 +143,8 @@ Public Class InvoiceDetail
             If dt7 IsNot Nothing AndAlso dt7.Rows.Count > 0 Then
 
                 paymenttoretainerTxt.Text = dt7.Compute("SUM(retainer_payment_to)", "retainer_payment_to IS NOT NULL").ToString()
-                paymentfromretainerTxt.Text = dt7.Compute("SUM(retainer_payment_from)", "retainer_payment_from IS NOT NULL") * -1
+                Dim lo_RetainerFrom As Object = dt7.Compute("SUM(retainer_payment_from)", "retainer_payment_from IS NOT NULL")
+                If lo_RetainerFrom IsNot DBNull.Value Then paymentfromretainerTxt.Text = lo_RetainerFrom * -1
                 retainerrefundTxt.Text = dt7.Compute("SUM(retainer_refund)", "retainer_refund IS NOT NULL").ToString()
             End If
 
@@ -424,7 +425,7 @@ Public Class InvoiceDetail
 
         If Not (Request.QueryString("ReturnPage") Is Nothing) And Not (Request.QueryString("ReturnPage") = String.Empty) Then
             If Navigateurl.IndexOf("ReturnPage") = -1 Then
-                Navigateurl &= "&ReturnPage=" & Request.QueryString("ReturnPage")
+                Navigateurl &= "&ReturnPage=" & HttpUtility.JavaScriptStringEncode(Request.QueryString("ReturnPage"))
             End If
         End If
 
@@ -441,7 +442,7 @@ Public Class InvoiceDetail
 
         If (Request.QueryString("Contact_Id") IsNot Nothing) Then
             If Navigateurl.IndexOf("Contact_Id") = -1 Then
-                Navigateurl &= "&Contact_Id=" & Request.QueryString("Contact_Id")
+                Navigateurl &= "&Contact_Id=" & HttpUtility.JavaScriptStringEncode(Request.QueryString("Contact_Id"))
             End If
         End If
 
@@ -491,7 +492,7 @@ Public Class InvoiceDetail
             End If
 
             If Navigateurl.IndexOf("ReturnPage") = -1 Then
-                Navigateurl &= "&ReturnPage=" & Request.QueryString("ReturnPage")
+                Navigateurl &= "&ReturnPage=" & HttpUtility.JavaScriptStringEncode(Request.QueryString("ReturnPage"))
             End If
         End If
 
@@ -514,6 +515,7 @@ Public Class InvoiceDetail
 
             cmd.ExecuteNonQuery()
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "saveError", "alert('The invoice message and title could not be saved.');", True)
         End Try
 
     End Sub
