@@ -22,6 +22,7 @@ Public Class InvoiceLineItem
     Private _qblinkid As String
     Private _modify_date As Nullable(Of DateTime)
     Private _State As BoState
+    Private _inserted As Boolean
     Private _clc_budget_percent As Nullable(Of Double)
     Private _clc_budget_fees_fixed As Nullable(Of Double)
     Private _clc_actual_percent As Nullable(Of Double)
@@ -129,7 +130,7 @@ Public Class InvoiceLineItem
 
     ''' <summary>
     ''' gf_Save reads this to decide whether to insert. It is not changed after a successful save,
-    ''' so a second call on the same object inserts again.
+    ''' but a second call on the same object does not insert again unless State is set again.
     ''' </summary>
     Public Property State() As BoState
         Get
@@ -137,6 +138,7 @@ Public Class InvoiceLineItem
         End Get
         Set(ByVal value As BoState)
             Me._State = value
+            Me._inserted = False
         End Set
     End Property
 
@@ -255,10 +257,12 @@ Public Class InvoiceLineItem
             Using cn As New SqlConnection(SQLCon.ConnectionString)
                 ' A newly created SqlConnection is always closed, so this always opens it.
                 If cn.State <> ConnectionState.Open Then cn.Open()
-                If Me.State = BoState.New Then
+                If Me.State = BoState.New AndAlso Not Me._inserted Then
                     ' The connection is passed in open. The DAL call runs and returns before the
                     ' Using block disposes the connection.
-                    Return InvoiceLineItemDAL.gf_CreateNewInvoiceLineItem(Me, cn, Nothing)
+                    Dim result As Integer = InvoiceLineItemDAL.gf_CreateNewInvoiceLineItem(Me, cn, Nothing)
+                    Me._inserted = True
+                    Return result
                 End If
 
                 ' Nothing converts to 0 for an Integer return, so callers get 0 when no insert was
