@@ -16,7 +16,7 @@ Public Class InvoiceLineItemDAL
     Public Shared Function gf_CreateNewInvoiceLineItem(ByVal newinvoicelineitem As InvoiceLineItem, ByVal _con As SqlClient.SqlConnection, ByVal _trn As SqlClient.SqlTransaction) As Integer
 
 
-        _cmd = New SqlClient.SqlCommand
+        Dim _cmd As New SqlClient.SqlCommand
         ' ExecuteNonQuery does not open the connection, so the session's cnGlobal connection must
         ' already be open, and _trn must have been started on it. ADO.NET rejects a command whose
         ' transaction belongs to a different connection.
