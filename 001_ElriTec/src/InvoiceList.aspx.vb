@@ -156,7 +156,7 @@ Public Class InvoiceList
 
             dt = gf_GetDataTable2(CType(Session("cnGlobal"), SqlConnection), sSQL1)
 
-            idrow = dt(0)
+            idrow = dt.Rows(0)
             Session("pnum") = idrow("project_number").ToString()
             Session("pnumber") = idrow("project_number").ToString()
             Session("pname") = idrow("project_name").ToString()
@@ -214,7 +214,7 @@ Public Class InvoiceList
     Private Sub grdInvoices_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grdInvoices.PageIndexChanging
         ' The page index must be set before rebinding, so the grid shows the new page.
         grdInvoices.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(True)
     End Sub
     Private Sub grdInvoices_Sorting(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewSortEventArgs) Handles grdInvoices.Sorting
         Try
@@ -353,7 +353,7 @@ Public Class InvoiceList
 #End Region
 
     ''' <summary>
-    ''' An empty setting falls back to sorting by note_comment. Otherwise the header class is
+    ''' An empty setting leaves the rows unsorted. Otherwise the header class is
     ''' restored on the saved column index.
     ''' </summary>
     Private Sub fp_getGridSortOrder()
@@ -366,7 +366,7 @@ Public Class InvoiceList
             ListSortOrder = gf_GetSettings(ListControl, ListSortStr, "", "String")
             'If there is no sort order setting, clear all queries and set it to none. Else, apply the sort order settings
             If ListSortOrder = "" Then
-                Me.ViewState("sortBy") = ("note_comment")
+                Me.ViewState("sortBy") = ("")
             Else
                 Me.ViewState("sortBy") = ListSortOrder.Split("|")(2)
                 ColNum = ListSortOrder.Split("|")(0)
