@@ -106,7 +106,7 @@ Partial Public Class Invoicing
                 Me.Invoicing_Chart.Series.Clear()
 
             Else
-                Me.ViewState("FullQuery") = Me.ViewState("FullQuery").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ")
+                Me.ViewState("FullQuery") = Me.ViewState("FullQuery").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
             End If
 
             If Me.ViewState("FullQuery") IsNot Nothing Then
