@@ -51,7 +51,7 @@ Public Class NotesSearch
 
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -139,10 +139,12 @@ Public Class NotesSearch
                     If difRecord IsNot Nothing Then
                         If difRecord.Count > 0 Then
                             dt = difRecord.CopyToDataTable
+                        Else
+                            dt = OldResult.Clone()
                         End If
                     End If
-                    ' If every old row matched, dt stays Nothing, so the session table is cleared
-                    ' while the old result is still shown.
+                    ' If every old row matched, an empty table with the same columns is kept and
+                    ' shown.
                     Session("dtPreviousSearchTableNotes") = dt
                     If dt IsNot Nothing Then
                         Search.SearchedDataTable = CType(dt, DataTable)
@@ -164,18 +166,20 @@ Public Class NotesSearch
             Session("NotesSearchFindControlHidden") = lobjSearch.PageControlsWithHiddenFields
             If bRequestFromReport = True Then
                 Dim nTotalRecord As Integer = 0
-                If Not IsNothing(ldtSearchResult) Then
-                    nTotalRecord = ldtSearchResult.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    nTotalRecord = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
 
                 ClientScript.RegisterStartupScript(Me.Page.GetType, "close", "<script>fp_SetRecordCount(" & nTotalRecord & ");</script>")
                 Search.gb_RequestFromReportCenter = False
             Else
                 ' Server.Transfer ends the request with a ThreadAbortException, which rethrows
-                ' after the empty Catch.
+                ' after the Catch.
                 Server.Transfer(lsReturnURL)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class
