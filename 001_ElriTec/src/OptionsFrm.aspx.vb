@@ -223,6 +223,7 @@ Public Class OptionsFrm
                 hdnBudFeeType.Value = dt_Budget.Rows(0)("BudByPerc") & ""
             End If
         End If
+        cmd.Close()
     End Sub
 
     ''' <summary>
@@ -449,6 +450,7 @@ Public Class OptionsFrm
 
                             Dim dRow As DataRow = dt_gettimeexpensevales.Rows(cnt)
                             Dim objTimeExp As New Time_Expense
+                            decTotalTaxAmount = 0
 
                             ' A numeric project rate 1 overrides the slip's own tax1. A NULL
                             ' project rate becomes "" and falls back to the slip value, or to 0 if
@@ -481,13 +483,13 @@ Public Class OptionsFrm
                                     Case "slip_specific"
                                         Dim aRowsFound() As DataRow
 
-                                        ' Each slip's job_code_id is expected to match a row in
-                                        ' the project's job codes, because only the first match is
+                                        ' When the slip's job_code_id matches a row in the
+                                        ' project's job codes, only the first match is
                                         ' read.
                                         aRowsFound = dt_getJobCodeDeatil.Select( _
                                             "project_job_code_id = '" & dRow.Item("job_code_id").ToString() & "'")
 
-                                        If IsNumeric(aRowsFound(0).Item("tax_slipspecific_rate") & "") Then
+                                        If aRowsFound.Length = 0 OrElse Not IsNumeric(aRowsFound(0).Item("tax_slipspecific_rate") & "") Then
                                             ' slip_type_id 1 marks a time slip, and every other
                                             ' type is treated as an expense.
                                             If dRow.Item("slip_type_id") & "" = 1 Then 'Time
@@ -504,13 +506,16 @@ Public Class OptionsFrm
                                     Case "two_rates"
                                         ' Under two_rates, a slip without a job code is skipped
                                         ' and not saved.
-                                        If dRow("job_code_id") = Nothing Then
+                                        If IsDBNull(dRow("job_code_id")) Then
                                             Continue For
                                         End If
 
                                         Dim aRowsFound() As DataRow
                                         aRowsFound = dt_getJobCodeDeatil.Select( _
                                             "project_job_code_id = '" & dRow.Item("job_code_id").ToString() & "'")
+                                        If aRowsFound.Length = 0 Then
+                                            Continue For
+                                        End If
                                         If aRowsFound(0).Item("tax_tworates_userate1") = 1 Then
                                             .tax1 = decTax1
                                             .flag_tax1 = 1
@@ -550,17 +555,17 @@ Public Class OptionsFrm
                                 If dRow.Item("flag_tax1") & "" <> "" And dRow.Item("tax1") & "" <> "" _
                                     And (aTaxValues(0) & "" <> "" And aTaxValues(0) & "" <> "no_tax") Then
 
-                                    decTotalTaxAmount = .tax1 * dRow.Item("total")
-                                ElseIf dRow.Item("flag_tax2") & "" <> "" And dRow.Item("tax2") & "" <> "" And aTaxValues(0) & "" <> "" _
+                                    decTotalTaxAmount = .tax1 * .total
+                                End If
+                                If dRow.Item("flag_tax2") & "" <> "" And dRow.Item("tax2") & "" <> "" And aTaxValues(0) & "" <> "" _
                                     AndAlso aTaxValues(0) & "" = "two_rates" Then
 
                                     decTotalTaxAmount = decTotalTaxAmount + (.tax2 * .total)
 
                                 End If
 
-                                ' The tax amount is added to the total stored on the slip row, not
-                                ' to the recomputed .total.
-                                .total_with_tax = dRow.Item("total") + decTotalTaxAmount
+                                ' The tax amount is added to the recomputed .total.
+                                .total_with_tax = .total + decTotalTaxAmount
 
 
                                 .CreateUpdateTimeExpense(True, False)
@@ -575,7 +580,7 @@ Public Class OptionsFrm
     Private Sub lnkSaveInvOpts_ServerClick(sender As Object, e As EventArgs) Handles lnkSaveInvOpts.ServerClick
         ' Only the fields of the selected method are set on project_bill, while expense markup and
         ' the display flags are always set. Any conversion error, such as CDbl on a blank amount,
-        ' goes to the empty Catch, and nothing is saved.
+        ' goes to the Catch, which shows a message, and nothing is saved.
         Dim l_project_bill As project_bill
         Dim budgetsliptext As String
         Try
@@ -614,7 +619,7 @@ Public Class OptionsFrm
                     l_project_bill.adjustment_apply_to = CInt(modApplytoLst.SelectedValue)
                     l_project_bill.adjustment_amount = CDbl(modAmountTxb.Text)
                     l_project_bill.adjustment_description = modAdjDescTxb.Text
-                    l_project_bill.flag_cap = (-CInt(modcapChk.Checked) * -1)
+                    l_project_bill.flag_cap = (CInt(modcapChk.Checked) * -1)
 
 
                     l_project_bill.dsedpe_type = modLst.SelectedValue
@@ -693,14 +698,14 @@ Public Class OptionsFrm
             l_project_bill.flag_include_statement = (CInt(includeStatementChk.Checked) * -1)
             l_project_bill.flag_show_retainer = (CInt(showretainerChk.Checked) * -1)
             l_project_bill.flag_show_fee_calc = (CInt(showfeeCalculationChk.Checked) * -1)
-            l_project_bill.invoice_balance_due = (CInt(showprojectbalanceRdo.Checked) * -1)
+            l_project_bill.invoice_balance_due = (CInt(showinvoicetotalRdo.Checked) * -1)
             ' The row to update is identified by the project_bill_id kept in ViewState on first
             ' load. If no row was read then, ViewState holds no id and the update is never
             ' reached.
             l_project_bill.Update_project_bill(Guid.Parse(Me.ViewState("projBillId").ToString()))
 
         Catch ex As Exception
-
+            Alert.Show("Invoice options could not be saved.")
         End Try
     End Sub
     '-----------------------------------------------------------------------------------------------
@@ -724,6 +729,7 @@ Public Class OptionsFrm
             cmd.Read()
             flag = Invoice.deleteAnyInvoice(cmd.Item(0).ToString(), Session("pid").ToString(), Session("gs_ol_client").ToString(), True)
         End If
+        cmd.Close()
         If flag Then
             ViewDraftBtn.Visible = False
             DeleteDraftBtn.Visible = False
