@@ -7,7 +7,7 @@ Public Class PreferenceBLL
     ''' <summary>
     ''' Loads every task of one task type and rolls sub-task budget hours up into their parents in
     ''' memory. It then writes each task's budget_hours back one row at a time. Any exception ends
-    ''' the run unreported, and rows already written stay written.
+    ''' the run and is passed to the caller, and rows already written stay written.
     ''' </summary>
     Public Shared Sub fp_RecalcTasks(ByVal id As String)
         Dim dtTasks As New DataTable
@@ -44,6 +44,7 @@ Public Class PreferenceBLL
             Next
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     ''' <summary>
