@@ -129,13 +129,13 @@ Public Class Profitability
                 Profitability_Chart.Series.Clear()
                 GoTo FILTERED
 NOFILTERS:
-                Me.ViewState("FullQueryGross") = Me.ViewState("FullQueryGross").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & _
-                                                                        "' AND '" & Today & "' AND ")
-                Me.ViewState("FullQueryCost") = Me.ViewState("FullQueryCost").ToString.Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & _
-                                                                            "' AND '" & Today & "' AND ")
-                Me.ViewState("Unionquery") = Me.ViewState("Unionquery").ToString.Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & _
-                                                                            "' AND '" & Today & "' AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & _
-                                                                            "' AND '" & Today & "' AND ")
+                Me.ViewState("FullQueryGross") = Me.ViewState("FullQueryGross").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & _
+                                                                        "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                Me.ViewState("FullQueryCost") = Me.ViewState("FullQueryCost").ToString.Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & _
+                                                                            "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                Me.ViewState("Unionquery") = Me.ViewState("Unionquery").ToString.Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & _
+                                                                            "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & _
+                                                                            "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
 FILTERED:
 
                 Dim dtmonths As DataTable = gf_GetDataTable2(CType(Session("cnGlobal"), SqlConnection), CStr(Me.ViewState("Unionquery")))
@@ -190,6 +190,7 @@ FILTERED:
             End If
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         Finally
             f_dt = Nothing
             If drExt IsNot Nothing Then drExt.Close()
