@@ -1338,8 +1338,8 @@ Public Class Project
             _ssql = _ssql & ",'" & _new_proj_id & "'"
             _ssql = _ssql & ",ol_client_id"
             _ssql = _ssql & ",color"
-            _ssql = _ssql & ",'" & Date.Now & "'"
-            _ssql = _ssql & ",'" & Date.Now & "'"
+            _ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
+            _ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
 
             _ssql = _ssql & ",flag_internal"
             _ssql = _ssql & ",originator_id"
@@ -1527,8 +1527,8 @@ Public Class Project
 			_ssql = _ssql & ",NULL"
 			_ssql = _ssql & ",NULL"
 			_ssql = _ssql & ",NULL"
-            _ssql = _ssql & ",'" & Date.Now & "'"
-            _ssql = _ssql & ",'" & Date.Now & "'"
+            _ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
+            _ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
 
             _ssql += ",'" & HttpContext.Current.Session("gs_user_id") & "'"
 
@@ -1722,7 +1722,7 @@ Public Class Project
 			_ssql = _ssql & ",parent_id_copy"
             _ssql = _ssql & ",clc_expenses_reimb"
             _ssql = _ssql & ",clc_invoiced_fees_add"
-            _ssql = _ssql & ",'" & Date.Now & "'"
+            _ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
             _ssql = _ssql & ",0 as clc_tasks_percent_estimated, invoice_sort_order, node_level "
 
             _ssql = _ssql & "FROM project_phase WHERE Project_Id='" & projectId & "';"
@@ -1820,7 +1820,7 @@ Public Class Project
             _ssql = _ssql & ",NULL" 'qblinkid
             _ssql = _ssql & ",clc_display_jobcodename"
             _ssql = _ssql & ",parent_id_copy"
-            _ssql = _ssql & ",'" & Date.Now & "'"
+            _ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
             _ssql = _ssql & ",NULL" 'QBAccountId1
             _ssql = _ssql & ",NULL " 'QBAccountId2
 
@@ -1971,9 +1971,9 @@ Public Class Project
 			_ssql = _ssql & ",NULL" 'clc_variance_amount
 			_ssql = _ssql & ",NULL" 'clc_variance_hours
 			_ssql = _ssql & " ,NULL" 'clc_percent_complete_actual
-			_ssql = _ssql & ",'" & Date.Now & "'"
+			_ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
 			_ssql += ",'" & HttpContext.Current.Session("gs_user_id") & "'"
-			_ssql = _ssql & ",'" & Date.Now & "'"
+			_ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
 			_ssql += ",'" & HttpContext.Current.Session("gs_user_id") & "'"
 			_ssql = _ssql & ",node_expanded"
 			_ssql = _ssql & " ,node_has_children"
@@ -2066,8 +2066,8 @@ Public Class Project
 
             _ssql = _ssql & "SELECT "
             _ssql = _ssql & "'" & _new_proj_id & "'"
-            _ssql = _ssql & ",'" & Date.Now & "'"
-            _ssql = _ssql & ",'" & Date.Now & "'"
+            _ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
+            _ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
             _ssql += ",'" & HttpContext.Current.Session("gs_user_id") & "'"
 
             _ssql += ",'" & HttpContext.Current.Session("gs_user_id") & "'"
@@ -2277,9 +2277,9 @@ Public Class Project
 
 			_ssql = _ssql & "SELECT "
 			_ssql = _ssql & "NEWID()  "
-			_ssql = _ssql & ",'" & Date.Now & "'"
-			_ssql = _ssql & ",'" & Date.Now & "'"
-			_ssql = _ssql & ",'" & Date.Now & "'"
+			_ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
+			_ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
+			_ssql = _ssql & ",'" & gf_GetMeDate(Date.Now) & "'"
 			_ssql = _ssql & ",pref_document_type_id"
 			_ssql = _ssql & ",pref_document_template_id"
 			_ssql = _ssql & ",description"
@@ -2497,7 +2497,14 @@ Public Class Project
 
 
                     Else
-                        _sintFromindex = CShort(_newprojectnumber.LastIndexOf(_spasenumber))
+                        If _spasenumber Is Nothing Then
+                            _sintFromindex = CShort(_newprojectnumber.Length - 1)
+                            While _sintFromindex >= 0 AndAlso Char.IsDigit(_newprojectnumber(_sintFromindex))
+                                _sintFromindex -= 1S
+                            End While
+                        Else
+                            _sintFromindex = CShort(_newprojectnumber.LastIndexOf(_spasenumber))
+                        End If
                         _strprojectnumber = Left(_newprojectnumber, _sintFromindex + 1)
                         _sIntervalvalue = Right(_newprojectnumber, _newprojectnumber.Length - 1 - _sintFromindex)
                         Dim _ProNumber As Integer
@@ -2526,6 +2533,7 @@ Public Class Project
                 HttpContext.Current.Session("pagename") = "add_new"
                 HttpContext.Current.Response.Redirect("../Project/ProjectDetailView.aspx?page=Project", False)
             End If
+            Return True
         Catch ex As Exception
 
         End Try
@@ -2676,6 +2684,7 @@ Public Class Project
 			If Not _qblinkid Is Nothing Then objRow.Item("qblinkid") = _qblinkid
 			If _clc_phase_t_inv_prcnt_fix.HasValue Then objRow.Item("clc_phase_t_inv_prcnt_fix") = _clc_phase_t_inv_prcnt_fix
 			If _invoice_output.HasValue Then objRow.Item("invoice_output") = _invoice_output
+			If _flag_use_estimated_progress.HasValue Then objRow.Item("flag_use_estimated_progress") = _flag_use_estimated_progress
 			objRow.EndEdit()
 			_ds_project.Tables(0).Rows.Add(objRow)
 			_da_project.Update(_ds_project)
