@@ -287,6 +287,7 @@ Public Class ProjectAddNewProject
                 ScriptManager.RegisterStartupScript(Me, Me.GetType(), "cls", " window.opener.location = '../Project/ProjectDetailView.aspx?page=Project'; window.close();", True)
             End If
         Catch ex As Exception
+            Alert.Show("The project could not be created completely.")
         End Try
     End Sub
 
@@ -400,6 +401,7 @@ Public Class ProjectAddNewProject
         obj.originator_id = Guid.Parse(Session("gs_user_id"))
         obj.flag_billable = 1
         obj.ol_client_id = 1
+        obj.clc_category = ""
         If radBillable.Checked = True Then
             obj.project_type_display = "Billable"
             obj.clc_category = "Billable"
@@ -410,7 +412,6 @@ Public Class ProjectAddNewProject
             obj.project_type_display = "Internal"
             obj.clc_category = "Internal"
         End If
-        obj.clc_category = ""
         Dim flagsChecked As String = ""
         If radBillable.Checked = True Then
             obj.flag_billable = 1
@@ -498,7 +499,10 @@ Public Class ProjectAddNewProject
             ' Must be loaded before CopyDirectory, whose row lookups read this table.
             _dtPrefDocs = gf_GetDataTable2(DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection), sSql)
 
-            CopyDirectory(strSourcePath, sSearch, False)
+            If Not CopyDirectory(strSourcePath, sSearch, False) Then
+                hdnDocErr.Value = "true"
+                Return False
+            End If
             Return True
         Catch ex As Exception
             hdnDocErr.Value = "true"
@@ -514,6 +518,7 @@ Public Class ProjectAddNewProject
     ''' </summary>
     Private Function CopyDirectory(SourcePath As String, DestinationPath As String, ByVal overwriteexisting As Boolean) As Boolean
         Dim SourceDir As IO.DirectoryInfo
+        CopyDirectory = True
         Try
             If IO.Directory.Exists(TimeLockRegLic.ff_LocalPath(SourcePath)) Then
                 Document.gf_Create_Directory(DestinationPath)
@@ -538,7 +543,7 @@ Public Class ProjectAddNewProject
                     End If
                 Next
             End If
-            Return True
+            Return CopyDirectory
         Catch ex As Exception
             Return False
         End Try
@@ -579,7 +584,7 @@ Public Class ProjectAddNewProject
                     .title = drprefdocs(0)("file_title").ToString
                     Dim strprefTemplateID, strparentDocId, strsql As String
                     strsql = ""
-                    strsql = "SELECT pref_document_template_id from pref_document_template  WHERE parent_id= '" _
+                    strsql = "SELECT pref_document_template_id from pref_document_template  WHERE pref_document_template_id= '" _
                         & drprefdocs(0)("parent_id").ToString & "'"
                     strprefTemplateID = gf_ExecuteQueryScalar(strsql, _
                        DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
@@ -588,7 +593,8 @@ Public Class ProjectAddNewProject
                     If strprefTemplateID <> "" Then
                         strsql = ""
                         strsql = "SELECT document_id from document  WHERE pref_document_template_id= '" _
-                            & strprefTemplateID & "'"
+                            & strprefTemplateID & "' AND document_id IN (SELECT document_id FROM document_project WHERE project_id= '" _
+                            & prjid.ToString & "')"
                         strparentDocId = gf_ExecuteQueryScalar(strsql,
                            DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         If strparentDocId <> "" Then
@@ -630,7 +636,7 @@ Public Class ProjectAddNewProject
             End If
             Return True
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -1274,6 +1280,8 @@ Public Class ProjectAddNewProject
                             If IsNumeric(dt.Rows(i)("tax_rate_percent").ToString) Then
                                 ' A percent of 6 is stored as 0.06.
                                 .tax_slipspecific_rate = CDbl(dt.Rows(i)("tax_rate_percent").ToString) / 100
+                            Else
+                                .tax_slipspecific_rate = Nothing
                             End If
                             .tax_tworates_userate1 = dt.Rows(i)("use_tax_rate_1").ToString
                             .tax_tworates_userate2 = dt.Rows(i)("use_tax_rate_2").ToString
