@@ -38,7 +38,7 @@ Partial Public Class ProjectAddress
 
                 'Get the customer data from the database and fill up Employee Drop Downs.
                 fp_fill_Employee_Dropdown()
-                ' Must run before BindData, which writes into ddPrjType.SelectedItem.
+                ' Must run before BindData, which selects an item in ddPrjType.
                 fp_fillDropDown()
 
                 BindData()
@@ -166,11 +166,11 @@ Partial Public Class ProjectAddress
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
 
-        ' Runs on every request after the Try block, whether or not the block completed.
+        ' Runs on every request after the Try block completes.
         gf_AddDateFormatAndCurrencyInfo(Me)
     End Sub
 #End Region
@@ -210,10 +210,13 @@ Partial Public Class ProjectAddress
             hdnUpdateProjectNo.Value = ldtProject.Rows(0)("project_Number").ToString().Trim()
             hdnUpdateProjectName.Value = ldtProject.Rows(0)("project_Name").ToString().Trim()
             txtPrjName.Text = ldtProject.Rows(0)("project_Name").ToString()
-            ' This renames whichever item is already selected; it does not change the selection.
-            ' The drop-down must be filled first, or SelectedItem has nothing to rename.
-            ddPrjType.SelectedItem.Text = ldtProject.Rows(0)("clc_project_type_name").ToString()
-            ddPrjType.SelectedItem.Text = ldtProject.Rows(0)("clc_project_type_name").ToString()
+            ' Selects the item whose text matches the project type; the selection stays as it is
+            ' when no item matches. The drop-down must be filled first.
+            Dim liPrjType As ListItem = ddPrjType.Items.FindByText(ldtProject.Rows(0)("clc_project_type_name").ToString())
+            If liPrjType IsNot Nothing Then
+                ddPrjType.ClearSelection()
+                liPrjType.Selected = True
+            End If
 
             txtBillClient.Text = ldtProject.Rows(0)("contact_name").ToString()
             Session("clientname") = txtBillClient.Text 'ajax
@@ -238,7 +241,7 @@ Partial Public Class ProjectAddress
             'Assign the Client's contact ID (not billing contact) to the ViewState("contactId").
             Me.ViewState("contactId") = ldtProject.Rows(0)("contact_id").ToString()
             ' Determine the project type (Billable, RFP, Internal)
-            If ((ldtProject.Rows(0)("flag_billable").ToString() <> "0" And ldtProject.Rows(0)("project_type_display") = "Billable")) Then
+            If ((ldtProject.Rows(0)("flag_billable").ToString() <> "0" And ldtProject.Rows(0)("project_type_display").ToString() = "Billable")) Then
                 radBillable.Checked = True
                 radRFP.Checked = False
                 radInternal.Checked = False
@@ -246,7 +249,7 @@ Partial Public Class ProjectAddress
                 hdnProjectTypeId.Value = Project.gfgetProjectType("Billable")
             End If
 
-            If ((ldtProject.Rows(0)("flag_rfp").ToString() <> "0" And ldtProject.Rows(0)("project_type_display") = "RFP")) Then
+            If ((ldtProject.Rows(0)("flag_rfp").ToString() <> "0" And ldtProject.Rows(0)("project_type_display").ToString() = "RFP")) Then
                 radBillable.Checked = False
                 radRFP.Checked = True
                 radInternal.Checked = False
@@ -255,7 +258,7 @@ Partial Public Class ProjectAddress
                 hdnProjectTypeId.Value = Project.gfgetProjectType("RFP")
             End If
 
-            If ((ldtProject.Rows(0)("flag_internal").ToString() <> "0" And ldtProject.Rows(0)("project_type_display") = "Internal")) Then
+            If ((ldtProject.Rows(0)("flag_internal").ToString() <> "0" And ldtProject.Rows(0)("project_type_display").ToString() = "Internal")) Then
                 radBillable.Checked = False
                 radRFP.Checked = False
                 radInternal.Checked = True
@@ -293,6 +296,7 @@ Partial Public Class ProjectAddress
             HiddenProjectLeader.Value = ldtProject.Rows(0)("project_leader_id").ToString()
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 #End Region
@@ -337,9 +341,9 @@ Partial Public Class ProjectAddress
             ' no Project_address row, that id is an empty string.
             prjAddress.Update_project_address(Guid.Parse(ViewState("prj_address_id")))
             'refresh project info
-            strProjectType = ddPrjType.SelectedItem.Text
+            strProjectType = ddPrjType.SelectedValue
             BindData()
-            ddPrjType.SelectedItem.Text = strProjectType
+            ddPrjType.SelectedValue = strProjectType
 
 
         Catch ex As Exception
@@ -401,9 +405,11 @@ Partial Public Class ProjectAddress
 
         Catch ex As Exception
 
-            ' On failure, steps back one page and binds again with whatever data source grid still
-            ' holds.
-            grid.CurrentPageIndex = grid.CurrentPageIndex - 1
+            ' On failure, steps back one page when not on the first, and binds again with whatever
+            ' data source grid still holds.
+            If grid.CurrentPageIndex > 0 Then
+                grid.CurrentPageIndex = grid.CurrentPageIndex - 1
+            End If
             grid.DataBind()
 
         End Try
