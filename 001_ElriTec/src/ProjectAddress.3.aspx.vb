@@ -182,7 +182,7 @@ Partial Public Class ProjectAddress
             fp_ValidateProjectNumber()
 
         Catch ex As Exception
-
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "folderUpdateError", "alert('The project folder and details could not be updated.');", True)
         End Try
 
     End Sub
@@ -206,6 +206,7 @@ Partial Public Class ProjectAddress
         Dim strSQL As String
         Try
             strSQL = "UPDATE document SET file_unc_path=REPLACE(file_unc_path," + "'" + Replace(OldpNum, "'", "''") + "'" + "," + "'" + Replace(NewpNum, "'", "''") + "'" + ")"
+            strSQL = strSQL + " WHERE clc_project_id='" + Replace(CStr(Session("pid")), "'", "''") + "'"
             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
 
         Catch ex As Exception
@@ -426,7 +427,7 @@ Partial Public Class ProjectAddress
                 bindGrid()
             End If
         Catch ex As Exception
-
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "memberUpdateError", "alert('The team member could not be updated.');", True)
         End Try
     End Sub
 
