@@ -210,7 +210,7 @@ Partial Public Class ProjectAddress
                     project_phase_job_code.project_phase_job_code_id = Guid.NewGuid
                     project_phase_job_code.project_phase_id = Guid.Parse(lsPhaseId)
                     project_phase_job_code.project_job_code_id = Guid.Parse(pValue)
-                    project_phase_job_code.Insert_project_phase_job_code()
+                    If Not fp_GetCheckState(pValue) Then project_phase_job_code.Insert_project_phase_job_code()
 
                 End If
 
@@ -293,7 +293,7 @@ Partial Public Class ProjectAddress
                     ReadValue = treeviewJobCodes.SelectedNode.Value
                     Dim value As String = "SELECT flag_cap FROM project_job_code where project_job_code_id='" & fp_SqlText(ReadValue) & "';"
                     value = gf_ExecuteQueryScalar(value, HttpContext.Current.Session("cnGlobal"))
-                    project_job_code.flag_cap = CInt(value)
+                    project_job_code.flag_cap = If(value = "", 0, CInt(value))
                 Else
                     project_job_code.flag_cap = 1
                 End If
@@ -356,14 +356,14 @@ Partial Public Class ProjectAddress
             project_job_code.Delete_project_job_code(Guid.Parse(treeviewJobCodes.SelectedNode.Value), "")
 
             Dim project_phase_job_code As New project_phase_job_code
-            project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(treeviewJobCodes.SelectedNode.Value), True)
+            If treeviewPhases.SelectedNode IsNot Nothing Then project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(treeviewJobCodes.SelectedNode.Value), True)
             Dim JobCodeTreeNode As TreeNode = treeviewJobCodes.SelectedNode
 
             For Each childNode As TreeNode In treeviewJobCodes.SelectedNode.ChildNodes
                 childNode.Selected = True
                 childNode.Expanded = True
                 fp_DeleteJobCode(childNode.Value)
-                project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(childNode.Value), True)
+                If treeviewPhases.SelectedNode IsNot Nothing Then project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(childNode.Value), True)
                 fp_FindJobcodeChildren()
             Next
             JobCodeTreeNode.Selected = True
@@ -450,6 +450,7 @@ Partial Public Class ProjectAddress
             Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Project job code updated successfully.','MID'); </script>")
             Exit Sub
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "jobcodeSaveError", "alert('Project job code could not be updated.');", True)
 
         End Try
     End Sub
