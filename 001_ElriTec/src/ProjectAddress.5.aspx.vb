@@ -73,7 +73,7 @@ Partial Public Class ProjectAddress
                 End If
 
                 ' Active flag
-                If objDR.Rows(0)("flag_active") <> "0" And objDR.Rows(0)("flag_active").ToString <> "" Then
+                If objDR.Rows(0)("flag_active").ToString <> "0" And objDR.Rows(0)("flag_active").ToString <> "" Then
                     chkActive.Checked = True
                 Else
                     chkActive.Checked = False
@@ -138,7 +138,13 @@ Partial Public Class ProjectAddress
             End If
 
         Catch Exp As Exception
-
+            If (Session("ProjectSec")(20) = "0") Then
+                txtPhaseDetails.Enabled = False
+                txtBudgetHrs.Enabled = False
+                chkCap.Enabled = False
+                chkActive.Enabled = False
+                chkHourly.Enabled = False
+            End If
         End Try
     End Sub
 
@@ -209,12 +215,12 @@ Partial Public Class ProjectAddress
             sSql = ""
             ' Every lookup row is one column of the form "text |. id", so the text and the id
             ' travel together in session.
-            sSql = "SELECT description + ' |. ' +  CAST(vl_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='" & "24" & "';"
+            sSql = "SELECT description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='" & "24" & "';"
             Session("Project_Department_ajax") = gf_GetDataTable(Session("cnGlobal"), sSql, 0, 4, Session("MaximumRecords"), True)
 
             ' Country
             sSql = ""
-            sSql = "SELECT description + ' |. ' +  CAST(vl_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='" & "11" & "';"
+            sSql = "SELECT description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='" & "11" & "';"
             Session("Project_Country_ajax") = gf_GetDataTable(Session("cnGlobal"), sSql, 0, 4, Session("MaximumRecords"), True)
 
             'Originator
@@ -323,9 +329,11 @@ Partial Public Class ProjectAddress
                             sql = sql & " AND PTM.pref_project_team_id = '" & dt.Rows(count).Item("pref_project_team_id").ToString & "'"
                             sql = sql & " AND PTM.user_id = '" & dt.Rows(count).Item("user_id").ToString & "'"
                             rate = gf_ExecuteQueryScalar(sql, HttpContext.Current.Session("cnGlobal"))
-                            projectMember.project_member_id = Guid.Parse(dt.Rows(count).Item("project_member_id").ToString)
-                            projectMember.bill_rate = CDbl(rate)
-                            projectMember.Update_project_member(dt.Rows(count).Item("project_member_id"))
+                            If rate <> "" Then
+                                projectMember.project_member_id = Guid.Parse(dt.Rows(count).Item("project_member_id").ToString)
+                                projectMember.bill_rate = CDbl(rate)
+                                projectMember.Update_project_member(dt.Rows(count).Item("project_member_id"))
+                            End If
                         Else
                             'Gets rate from Employee
                             sql = "SELECT isnull(UH.bill_rate,0) as bill_rate FROM user_hr UH"
@@ -334,9 +342,11 @@ Partial Public Class ProjectAddress
                             sql = sql & " WHERE UH.ol_client_id = 1" & _
                            " AND U.user_id = '" & dt.Rows(count).Item("user_id").ToString & "'"
                             rate = gf_ExecuteQueryScalar(sql, HttpContext.Current.Session("cnGlobal"))
-                            projectMember.project_member_id = Guid.Parse(dt.Rows(count).Item("project_member_id").ToString)
-                            projectMember.bill_rate = CDbl(rate)
-                            projectMember.Update_project_member(dt.Rows(count).Item("project_member_id"))
+                            If rate <> "" Then
+                                projectMember.project_member_id = Guid.Parse(dt.Rows(count).Item("project_member_id").ToString)
+                                projectMember.bill_rate = CDbl(rate)
+                                projectMember.Update_project_member(dt.Rows(count).Item("project_member_id"))
+                            End If
                         End If
                     Next
                     bindGrid()
@@ -594,7 +604,7 @@ Partial Public Class ProjectAddress
 
             For Each aDataRow As DataRow In aDataRows
                 lsTemp = lsTemp & fp_InsertPhase(aDataRow)
-                lsTemp = lsTemp & fp_FindPrefPhaseChildren(dtTemp, aDataRow("pref_phase_id").ToString, lsTemp)
+                lsTemp = fp_FindPrefPhaseChildren(dtTemp, aDataRow("pref_phase_id").ToString, lsTemp)
             Next
             Return lsTemp
         Catch ex As Exception
