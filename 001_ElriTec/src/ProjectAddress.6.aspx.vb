@@ -33,6 +33,7 @@ Partial Public Class ProjectAddress
                 If dt IsNot Nothing Then
                     If dt.Rows.Count > 0 Then
                         For i = 0 To dt.Rows.Count - 1
+                            oprojjobcode = New project_job_code
                             oprojjobcode.project_job_code_id = System.Guid.NewGuid
                             oprojjobcode.pref_job_code_id = DirectCast(dt.Rows(i)("pref_job_code_id"), System.Guid)
                             oprojjobcode.ol_client_id = CShort(Session("gs_ol_client").ToString())
@@ -99,7 +100,7 @@ Partial Public Class ProjectAddress
             PopulateJobCodeRootLevel()
             LoadTemplateJobcodes()
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.[GetType](), "jobcodeError", "javascript: alert('Unable to add all job codes. Please refresh the page and try again.');", True)
         End Try
     End Sub
 
@@ -146,11 +147,12 @@ Partial Public Class ProjectAddress
 
                         sqlString = "UPDATE project_job_code SET node_has_children=1 WHERE project_job_code_id = '" & parentid & "';"
                         gf_ExecuteQuery(DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection), sqlString)
+                        osubprojjobcode = New project_job_code
                     Next
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -197,11 +199,12 @@ Partial Public Class ProjectAddress
 
                         sqlString = "UPDATE project_job_code SET node_has_children=1 WHERE project_job_code_id = '" & parentid & "';"
                         gf_ExecuteQuery(DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection), sqlString)
+                        osubprojjobcode = New project_job_code
                     Next
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -234,7 +237,7 @@ Partial Public Class ProjectAddress
             treeviewPhases_SelectedNodeChanged(Nothing, Nothing)
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.[GetType](), "phaseError", "javascript: alert('Unable to add the phase. Please refresh the page and try again.');", True)
         End Try
     End Sub
 
@@ -283,7 +286,7 @@ Partial Public Class ProjectAddress
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.[GetType](), "childPhaseError", "javascript: alert('Unable to add the sub phase. Please select a phase and try again.');", True)
         End Try
     End Sub
 
