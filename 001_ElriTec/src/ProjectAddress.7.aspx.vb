@@ -130,7 +130,7 @@ Partial Public Class ProjectAddress
             treeviewPhases_SelectedNodeChanged(Nothing, Nothing)
 
         Catch ex As Exception
-
+            fp_ShowError("The sub-phase could not be added: " & ex.Message)
         End Try
     End Sub
 
@@ -196,7 +196,7 @@ Partial Public Class ProjectAddress
             txtJobcodeParent.Text = ""
 
         Catch ex As Exception
-
+            fp_ShowError("The job code parent could not be cleared: " & ex.Message)
         End Try
     End Sub
 
@@ -238,9 +238,13 @@ Partial Public Class ProjectAddress
             treeviewJobCodes_SelectedNodeChanged(Nothing, Nothing)
 
         Catch ex As Exception
-
+            fp_ShowError("The job code could not be added: " & ex.Message)
         End Try
 
+    End Sub
+
+    Private Sub fp_ShowError(ByVal sMessage As String)
+        ClientScript.RegisterStartupScript(Me.GetType(), "fp_ShowError", "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(sMessage) & "');", True)
     End Sub
 #End Region
 
