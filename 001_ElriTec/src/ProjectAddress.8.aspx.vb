@@ -62,7 +62,8 @@ Partial Public Class ProjectAddress
                 End If
             Else
                 If _node.ChildNodes.Count > 0 Then
-                    strMaxSort = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id IS NULL;"
+                    strMaxSort = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & parentVal & "';"
+                    strMaxSort = gf_ExecuteQueryScalar(strMaxSort, HttpContext.Current.Session("cnGlobal"))
                 Else
                     strMaxSort = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & parentVal & "';"
                     strMaxSort = gf_ExecuteQueryScalar(strMaxSort, HttpContext.Current.Session("cnGlobal"))
@@ -73,6 +74,7 @@ Partial Public Class ProjectAddress
 
                     strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & CInt(strCurValue) - 1 & "' AND parent_id='" & parentVal & "';"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
+                    If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                     strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) - 1 & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
@@ -82,6 +84,7 @@ Partial Public Class ProjectAddress
 
                     strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & CInt(strCurValue) + 1 & "' AND parent_id='" & parentVal & "';"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
+                    If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                     strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) + 1 & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
@@ -117,7 +120,8 @@ Partial Public Class ProjectAddress
                 End If
             Else
                 If _node.ChildNodes.Count > 0 Then
-                    strMaxSort = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id IS NULL;"
+                    strMaxSort = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id = '" & prjId & "' AND parent_id = '" & parentVal & "';"
+                    strMaxSort = gf_ExecuteQueryScalar(strMaxSort, HttpContext.Current.Session("cnGlobal"))
                 Else
                     strMaxSort = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id = '" & prjId & "' AND parent_id = '" & parentVal & "';"
                     strMaxSort = gf_ExecuteQueryScalar(strMaxSort, HttpContext.Current.Session("cnGlobal"))
@@ -127,6 +131,7 @@ Partial Public Class ProjectAddress
                     If strCurValue = "" Or strCurValue = "1" Then Exit Sub
                     strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order = '" & CInt(strCurValue) - 1 & "' AND parent_id = '" & parentVal & "';"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
+                    If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                     strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) - 1 & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
@@ -135,6 +140,7 @@ Partial Public Class ProjectAddress
                     If strCurValue = "" Or strCurValue = strMaxSort Then Exit Sub
                     strsql = "SELECT project_phase_id FROM project_phase WHERE project_id = '" & prjId & "' AND invoice_sort_order = '" & CInt(strCurValue) + 1 & "' AND parent_id = '" & parentVal & "';"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
+                    If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                     strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) + 1 & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
@@ -143,20 +149,12 @@ Partial Public Class ProjectAddress
             End If
 
 
+            ' The value path is taken before the tree is cleared; fp_SelectNode expands each level down to it.
+            Dim lsNodePath As String = _node.ValuePath
             treeviewPhases.Nodes.Clear()
             fp_PopulateRootLevel()
             If _node.Parent IsNot Nothing Then
-                fp_PopulateSubLevel(_node.Parent.Value, _node.Parent)
-                Dim nodeChild As TreeNode = treeviewPhases.FindNode(_node.Parent.Value)
-                If Not IsNothing(nodeChild) Then
-                    nodeChild.Expand()
-                End If
-                For Each childNode As TreeNode In nodeChild.ChildNodes
-                    If childNode.Value = _node.Value Then
-                        childNode.Selected = True
-                        Exit For
-                    End If
-                Next
+                fp_SelectNode(lsNodePath, False)
             Else
                 Dim node As TreeNode = treeviewPhases.FindNode(_node.Value)
                 node.Selected = True
