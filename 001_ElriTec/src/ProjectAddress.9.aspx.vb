@@ -38,6 +38,8 @@ Partial Public Class ProjectAddress
             ' Captured before the tree is cleared, because clearing discards the selected node; it
             ' is used to reselect the node after the rebuild.
             ID = treeviewJobCodes.SelectedNode.ValuePath
+            Dim parentPath As String = ""
+            If _node.Parent IsNot Nothing Then parentPath = _node.Parent.ValuePath
             ' CInt throws when no sort order was found, and the Catch then ends the method before
             ' any update.
             selectNodeSelected = CInt(sSortOrder)
@@ -107,7 +109,8 @@ Partial Public Class ProjectAddress
             Else
                 Dim tempNextVa As String
                 If _node.ChildNodes.Count > 0 Then
-                    nextValue = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & fp_SqlText(prjId) & "' AND parent_id IS NULL;"
+                    tempNextVa = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & fp_SqlText(prjId) & "' AND parent_id='" & fp_SqlText(_node.Parent.Value) & "';"
+                    nextValue = mdlData.gf_ExecuteQueryScalar(tempNextVa, Web.HttpContext.Current.Session("cnGlobal"))
                 Else
                     ' The highest sort_order among siblings under the same parent marks the last
                     ' position at this level.
@@ -124,9 +127,9 @@ Partial Public Class ProjectAddress
                            " AND sort_order <" & CType(sSortOrder, Integer) & " AND parent_id='" & fp_SqlText(_node.Parent.Value) & "';"
                     sSortOrder = mdlData.gf_ExecuteQueryScalar(sSql, Web.HttpContext.Current.Session("cnGlobal"))
 
+                    If sSortOrder = "" Then fp_ManageSortOrder(prjId, selectNodeSelected, _node.Parent.Value) : Exit Sub
                     sSql = "SELECT project_job_code_id FROM project_job_code " & _
                       "WHERE project_id='" & fp_SqlText(prjId) & "' AND sort_order=" & CType(sSortOrder, Integer) & " AND parent_id='" & fp_SqlText(_node.Parent.Value) & "';"
-                    If sSortOrder = "" Then fp_ManageSortOrder(prjId, selectNodeSelected, _node.Parent.Value)
                     sAnotherId = mdlData.gf_ExecuteQueryScalar(sSql, Web.HttpContext.Current.Session("cnGlobal"))
 
                     sOutput = "UPDATE project_job_code SET sort_order=" & selectNodeSelected & " WHERE project_id='" & fp_SqlText(prjId) & "'" & _
@@ -144,9 +147,9 @@ Partial Public Class ProjectAddress
                            " AND sort_order >" & CType(sSortOrder, Integer) & " AND parent_id='" & fp_SqlText(_node.Parent.Value) & "';"
                     sSortOrder = mdlData.gf_ExecuteQueryScalar(sSql, Web.HttpContext.Current.Session("cnGlobal"))
 
+                    If sSortOrder = "" Then fp_ManageSortOrder(prjId, selectNodeSelected, _node.Parent.Value) : Exit Sub
                     sSql = "SELECT project_job_code_id FROM project_job_code " & _
                       "WHERE project_id='" & fp_SqlText(prjId) & "' AND sort_order=" & CType(sSortOrder, Integer) & " AND parent_id='" & fp_SqlText(_node.Parent.Value) & "';"
-                    If sSortOrder = "" Then fp_ManageSortOrder(prjId, selectNodeSelected, _node.Parent.Value)
                     sAnotherId = mdlData.gf_ExecuteQueryScalar(sSql, Web.HttpContext.Current.Session("cnGlobal"))
 
                     sOutput = "UPDATE project_job_code SET sort_order=" & selectNodeSelected & " WHERE project_id='" & fp_SqlText(prjId) & "'" & _
@@ -177,18 +180,19 @@ Partial Public Class ProjectAddress
                 ' the moved child can be found and selected.
                 PopulateJobCodeSubLevel(_node.Parent.Value, _node.Parent)
 
-                ' The parent's bare value serves as the value path here, which holds when the
-                ' parent sits at root level.
-                Dim tempN As TreeNode = treeviewJobCodes.FindNode(_node.Parent.Value)
-                If Not IsNothing(tempN) Then tempN.Expand()
+                ' The parent's value path was captured before the tree was cleared.
+                Dim tempN As TreeNode = treeviewJobCodes.FindNode(parentPath)
+                If Not IsNothing(tempN) Then
+                    tempN.Expand()
 
-                For Each _n1 As TreeNode In tempN.ChildNodes
+                    For Each _n1 As TreeNode In tempN.ChildNodes
 
-                    If _n1.Value = _node.Value Then
-                        _n1.Selected = True
-                        Exit For
-                    End If
-                Next
+                        If _n1.Value = _node.Value Then
+                            _n1.Selected = True
+                            Exit For
+                        End If
+                    Next
+                End If
             End If
 
             fp_SelectJobCodeNode(ID, False)
@@ -285,11 +289,10 @@ Partial Public Class ProjectAddress
             If Not dt_sOrder Is Nothing AndAlso dt_sOrder.Rows.Count > 1 Then
 
                 If parentId <> "" Then
-                    ' The maximum counts only rows with ol_client_id 1, while the lookup above has
-                    ' no client filter.
-                    sSql = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & fp_SqlText(prjId) & "'  AND parent_id ='" & fp_SqlText(parentId) & "';"
+                    ' The maximum counts the same rows as the lookup above, with no client filter.
+                    sSql = "SELECT max(sort_order) FROM project_job_code WHERE project_id='" & fp_SqlText(prjId) & "'  AND parent_id ='" & fp_SqlText(parentId) & "';"
                 Else
-                    sSql = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & fp_SqlText(prjId) & "' AND parent_id IS NULL;"
+                    sSql = "SELECT max(sort_order) FROM project_job_code WHERE project_id='" & fp_SqlText(prjId) & "' AND parent_id IS NULL;"
                 End If
 
                 nextValue = mdlData.gf_ExecuteQueryScalar(sSql, Web.HttpContext.Current.Session("cnGlobal"))
