@@ -170,6 +170,7 @@ Partial Public Class ProjectAwardDetailView
 
             If dt.Rows.Count > 0 Then
                 Me.ViewState("ProjectAwardID") = dt.Rows(0).Item("project_award_id").ToString
+                hdn_ProjectAwardId.Value = Me.ViewState("ProjectAwardID")
                 fp_FillProjectAwardData()
             Else
                 clear_ctrls()
@@ -241,8 +242,12 @@ Partial Public Class ProjectAwardDetailView
 
 #Region "Save click event"
     Protected Sub lnkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSave.Click
-        fp_SaveData()
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "closeme", "window.close();window.opener.window.refreshPage('Award');", True)
+        Try
+            fp_SaveData()
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "closeme", "window.close();window.opener.window.refreshPage('Award');", True)
+        Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "savefailed", "alert('The award could not be saved.');", True)
+        End Try
     End Sub
 
 #End Region
@@ -285,7 +290,7 @@ Partial Public Class ProjectAwardDetailView
             End With
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -332,7 +337,7 @@ Partial Public Class ProjectAwardDetailView
             Dim strExt As String = fileInfo.Extension
             FileName = fileUploaddocument.FileName
 
-            If collAllowedExtensions.Contains(strExt) = False Then
+            If collAllowedExtensions.Contains(strExt.ToLower()) = False Then
                 Exit Sub
             End If
 
@@ -354,7 +359,7 @@ Partial Public Class ProjectAwardDetailView
             fp_FillGridProjectAward()
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "uploadfailed", "alert('The image could not be uploaded.');", True)
         End Try
 
     End Sub
@@ -379,6 +384,7 @@ Partial Public Class ProjectAwardDetailView
             End If
 
             ImgAward.ImageUrl = ""
+            hdn_imgpath.Value = ""
 
             fp_FillGridProjectAward()
 
