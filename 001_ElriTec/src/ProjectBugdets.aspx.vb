@@ -48,7 +48,9 @@ Public Class ProjectBugdets
                 dollarActhrs.Text = dollarhours.Text
             Else
                 If Request.Form(postEventSourceID).Trim() = "deleteJobCode" Then
-                    ff_DeleteJobCode(Request.Form(postEventArgumentID).Trim())
+                    If Not ff_DeleteJobCode(Request.Form(postEventArgumentID).Trim()) Then
+                        Alert.Show("This Job code could not be deleted.")
+                    End If
                     lf_fillControl()
                 ElseIf Request.Form(postEventSourceID).Trim() = "deletephase" Then
                     Dim phaseid As Guid
@@ -137,6 +139,7 @@ Public Class ProjectBugdets
             End If
 
         End If
+        sReader.Close()
     End Sub
 
     Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
@@ -229,6 +232,7 @@ Public Class ProjectBugdets
 
             lc_Project_bill.Update_project_bill(sReader.Item("project_bill_id"))
         End If
+        sReader.Close()
 
     End Sub
 
