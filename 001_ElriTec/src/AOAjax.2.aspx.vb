@@ -70,7 +70,12 @@ Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionStat
             Dim i As Integer
             If lLen > 0 Then
                 Dim lBytes(lLen - 1) As Byte
-                pInputStr.Read(lBytes, 0, lLen)
+                Dim lRead As Integer = 0
+                Do While lRead < lLen
+                    Dim lChunk As Integer = pInputStr.Read(lBytes, lRead, CInt(lLen - lRead))
+                    If lChunk <= 0 Then Exit Do
+                    lRead += lChunk
+                Loop
                 pInputStr.Close()
                 Dim lFileStream As IO.FileStream
                 pFileNamePath = pFileNamePath.Replace("/", "\")
@@ -91,8 +96,11 @@ Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionStat
                     End If
                 Next
                 lFileStream = New IO.FileStream(TimeLockRegLic.ff_LocalPath(pFileNamePath), IO.FileMode.Create)
-                lFileStream.Write(lBytes, 0, lBytes.Length)
-                lFileStream.Close()
+                Try
+                    lFileStream.Write(lBytes, 0, lBytes.Length)
+                Finally
+                    lFileStream.Close()
+                End Try
             End If
         Catch ex As Exception
             fp_LogSyncError(ex, "fp_SaveUploadedFile", "", "", "")
