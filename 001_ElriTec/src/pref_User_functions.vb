@@ -661,9 +661,10 @@ Public Class pref_User_functions
                 strnamedisplayformat = strnamedisplayformat.Replace("{middle-initial}", strmiddleinitial)
                 strnamedisplayformat = strnamedisplayformat.Trim()
                 If strnamedisplayformat.StartsWith(",") = True Then
-                    strnamedisplayformat = strnamedisplayformat.Substring(1)
-                ElseIf strnamedisplayformat.EndsWith(",") Then
-                    strnamedisplayformat = strnamedisplayformat.Substring(0, strnamedisplayformat.Length - 1)
+                    strnamedisplayformat = strnamedisplayformat.Substring(1).Trim
+                End If
+                If strnamedisplayformat.EndsWith(",") Then
+                    strnamedisplayformat = strnamedisplayformat.Substring(0, strnamedisplayformat.Length - 1).Trim
 
                 End If
                 If dr("is_deleted").ToString() = "1" Then
