@@ -217,12 +217,13 @@ Partial Public Class UsersFormats
       user_name_display = user_name_display.Replace("{middle-initial}", middleInitial)
 
       user_name_display = user_name_display.Trim
-      ' Removes at most one comma, leading or trailing but not both. Because Trim runs before
-      ' this, ", John" becomes " John" with its space kept.
+      ' Removes a leading and a trailing comma with the space next to it, so ", John" becomes
+      ' "John".
       If user_name_display.StartsWith(",") Then
-        user_name_display = user_name_display.Substring(1)
-      ElseIf user_name_display.EndsWith(",") Then
-        user_name_display = user_name_display.Substring(0, user_name_display.Length - 1)
+        user_name_display = user_name_display.Substring(1).Trim
+      End If
+      If user_name_display.EndsWith(",") Then
+        user_name_display = user_name_display.Substring(0, user_name_display.Length - 1).Trim
       End If
 
 
