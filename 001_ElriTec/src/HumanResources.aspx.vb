@@ -146,7 +146,7 @@ Partial Public Class HumanResources
                 chart_Hrs.Series.Clear()
             Else
                 ' set default last year
-                sFilter2 = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND "
+                sFilter2 = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd") & "' AND '" & Today.ToString("yyyyMMdd") & "' AND "
                 s_QueryCmd = s_QueryCmd.Replace("WHERE", sFilter2)
                 s_QueryCmdDollar = s_QueryCmdDollar.Replace("WHERE", sFilter2)
                 s_QueryCmdNoCharge = s_QueryCmdNoCharge.Replace("WHERE", sFilter2)
