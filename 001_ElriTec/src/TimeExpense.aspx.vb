@@ -171,7 +171,7 @@ Public Class TimeExpense
                 GoTo ApplyCommonFilters
 SetDefaultRequirements:         '// default object requirements
 
-                sql_where = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND "
+                sql_where = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd") & "' AND '" & Today.ToString("yyyyMMdd") & "' AND "
 
                 sql_select_Union = sql_select_Union.Replace("WHERE", sql_where)
                 sql_select_charge = sql_select_charge.Replace("WHERE", sql_where)
