@@ -211,6 +211,20 @@ Public Class AOAjaxTests
         IO.Directory.Delete(ls_Root, True)
     End Sub
 
+    ' A Mac contact with a first name only, under the company's "{lastname}, {firstname}" format: the
+    ' comma left in front goes with its space. The contact leaves the sync list after, as the other sync tests count it.
+    <Fact>
+    Public Sub ContactSync_FirstNameOnly_DisplayNameHasNoLeadingCommaOrSpace()
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE preferences_locale SET contact_name_display_format = '{lastname}, {firstname}';")
+        Try
+            fp_Ajax("CustomCall=FinalizeAOSync&Type=Contacts&SyncApp=Apple&MERFileString=" & fp_Mer(35, New Dictionary(Of Integer, String) From {{0, "0"}, {1, "MAC-30"}, {10, "Cher"}, {12, "Cher"}, {17, "Salem"}, {28, "cher@example.com"}}))
+            Assert.Equal("Cher", fp_Scalar("SELECT C.clc_contact_name_display FROM contact C INNER JOIN user_sync_contact U ON U.contact_id = C.contact_id WHERE U.sync_id_apple = 'MAC-30';"))
+        Finally
+            gf_ExecuteQuery(f_Db.Connection, "UPDATE preferences_locale SET contact_name_display_format = '{firstname} {lastname}';")
+            gf_ExecuteQuery(f_Db.Connection, "DELETE FROM user_sync_contact WHERE sync_id_apple = 'MAC-30';")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ContactSync_MacContactsAreCreatedThenOnlyChangesAreFound()
         gf_ExecuteQuery(f_Db.Connection, "UPDATE user_sync_options SET use_sync_flag = 1, sync_contacts_flag = 1 WHERE user_id = '" & CompanyDatabase.AdminID & "';")
