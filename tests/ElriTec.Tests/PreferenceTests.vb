@@ -59,6 +59,23 @@ Public Class PreferenceTests
         End Try
     End Sub
 
+    ' "Unformatted" phone numbers saved (SystemFormats), then turned off again: the company's phone format is back.
+    <Fact>
+    Public Sub NoPhoneFormat_TurnedOffAgain_PagesUseThePhoneFormat()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_LocaleID As String = pref_User_functions.gf_GetPreferenceLocaleValue("preferences_locale_id")
+        Dim lo_Locale As New preferences_locale
+        lo_Locale.flag_use_no_phone_format = 1
+        lo_Locale.Update_preferences_locale(Guid.Parse(ls_LocaleID))
+        AOCulture.gf_Reset()
+        Assert.Equal("", AOCulture.gf_GetAoCulture().PhoneFormat)
+
+        lo_Locale.flag_use_no_phone_format = 0
+        lo_Locale.Update_preferences_locale(Guid.Parse(ls_LocaleID))
+        AOCulture.gf_Reset()
+        Assert.Equal("(###) ###-####", AOCulture.gf_GetAoCulture().PhoneFormat)
+    End Sub
+
     <Fact>
     Public Sub BillingDefaults_Saved_AreTheCompanysInvoiceDefaults()
         f_Db.NewSession(CompanyDatabase.AdminID)
