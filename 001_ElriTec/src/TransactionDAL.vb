@@ -215,7 +215,7 @@ Public Class TransactionDAL
                     " CASE " + _
                     "WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_to_retainer = 1 THEN T.amount " + _
                     "WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_from_retainer = 1 THEN T.amount * -1 " + _
-                    "WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_from_retainer = 2 OR t1.flag_payment_from_retainer = 3 " + _
+                    "WHEN upper(T.trans_type) = 'RETAINER' AND (t1.flag_payment_from_retainer = 2 OR t1.flag_payment_from_retainer = 3) " + _
                     "THEN T.amount  ELSE 0 END AS 'Retainer', " + _
                     "CASE WHEN upper(T.trans_type) = 'REFUND' THEN T.amount " + _
                     "WHEN upper(T.trans_type) = 'RETAINER' AND T.flag_retainer_refund = 1 THEN T.amount ELSE 0 END AS 'Refund', " + _
