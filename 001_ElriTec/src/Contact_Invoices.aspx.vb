@@ -90,11 +90,11 @@ Public Class Contact_Invoice
             End If
             Dim entido As Guid = New Guid(Session("ContactId").ToString())
             Dim decPaid As Decimal
-            decPaid = Val(Contact.gf_ContactTotalPaid(entido, 1) & "")
+            decPaid = Contact.ParseScalarDecimal(Contact.gf_ContactTotalPaid(entido, 1) & "")
             Dim decInvoiceValue As Double
             Dim ls_Invoice_str As String = "SELECT  SUM(ROUND(isnull( I.invoice_amount,0),2))   FROM " & vbTab & "invoice I " & _
             " WHERE  I.contact_id ='" & Session("ContactId").ToString() & "' AND I.flag_finalized =1"
-            decInvoiceValue = Val(gf_ExecuteQueryScalar(ls_Invoice_str, Session("cnGlobal")) & "")
+            decInvoiceValue = Contact.ParseScalarDecimal(gf_ExecuteQueryScalar(ls_Invoice_str, Session("cnGlobal")) & "")
             fd_acct_Balance = CDec(decInvoiceValue - decPaid)
 
             wc_string = "SELECT SUM (CASE WHEN T.trans_type = 'Retainer' AND t1.flag_payment_to_retainer = 1 THEN T.amount " & _
@@ -102,7 +102,7 @@ Public Class Contact_Invoice
             wc_string += "T.amount * -1 WHEN T.trans_type = 'Retainer' AND T1.flag_payment_from_retainer = 2 THEN T.amount  "
             wc_string += " ELSE NULL END) AS 'Retainer' FROM [transaction_items] T INNER JOIN [transaction_table] t1 ON t.trans_id = t1.trans_id WHERE "
             wc_string = wc_string & "T.ol_client_id = '" & Session("gs_ol_client").ToString() & "' AND T1.Contact_id='" & Session("ContactId").ToString() & "';"
-            fd_Ret_Balance = CDec(Val(gf_ExecuteQueryScalar(wc_string, Session("cnGlobal")) & ""))
+            fd_Ret_Balance = Contact.ParseScalarDecimal(gf_ExecuteQueryScalar(wc_string, Session("cnGlobal")) & "")
             grid_invoice.DataSource = ldt_Table
             grid_invoice.DataBind()
         End If
