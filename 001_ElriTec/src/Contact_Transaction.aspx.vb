@@ -46,9 +46,9 @@ Partial Public Class Contact_Transaction
                                 " FROM 	invoice I  " & _
                                 " WHERE  I.contact_id ='" & Session("ContactId").ToString() & "' AND I.flag_finalized =1"
 
-            Dim fd_billings As Double = Val(gf_ExecuteQueryScalar(ls_sql_, Session("cnGlobal")) & "")
+            Dim fd_billings As Double = Contact.ParseScalarDecimal(gf_ExecuteQueryScalar(ls_sql_, Session("cnGlobal")) & "")
             ' Balance is finalized billings minus total paid. For example, 1500.00 billed and
-            ' 1200.00 paid leaves 300.00. A NULL sum becomes "" and Val gives 0.
+            ' 1200.00 paid leaves 300.00. A NULL sum becomes "", which parses to 0.
             fd_Acct_Balance = fd_billings - fd_Acct_Balance
 
         End If
