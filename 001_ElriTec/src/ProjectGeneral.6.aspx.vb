@@ -96,7 +96,7 @@ Partial Public Class ProjectGeneral
 
         ' Net To Date + Markup
         vl_strSql = "SELECT  SUM(ISNULL(tax_amount1, 0))+ SUM(ISNULL(tax_amount2, 0)) As NetAccurued from invoice WHERE project_id = '" & Session("pid") & "'"
-        vl_RetainerTaxAmount = Val(gf_ExecuteQueryScalar(vl_strSql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)) & "")
+        vl_RetainerTaxAmount = Contact.ParseScalarDecimal(gf_ExecuteQueryScalar(vl_strSql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)) & "")
         If (vl_dt.Rows.Count > 0) AndAlso (vl_dt.Rows(0)(0) IsNot DBNull.Value) Then
             vl_dblNetAccured = vl_dt.Rows(0)(0)
         Else
