@@ -109,6 +109,46 @@ Public Class ContactTests
     End Sub
 
     <Fact>
+    Public Sub DeleteContact_WhoseUserIsOnATask_IsRefusedWithTheMessage()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Phone = fp_AddContact("Gus", "Hale", "Provo", "")
+        Dim ls_User As String = Guid.NewGuid().ToString
+        Dim ls_Task As String = Guid.NewGuid().ToString
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE contact SET user_id = '" & ls_User & "' WHERE contact_id = '" & lo_Phone.contact_id.ToString & "';")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, ol_client_id) VALUES ('" & ls_Task & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task_user (project_task_user_id, ol_client_id, task_id, user_id) VALUES (NEWID(), 1, '" & ls_Task & "', '" & ls_User & "');")
+
+        Assert.Contains("This Contact has contributed Tasks to the system.", Contact.Delete(lo_Phone.contact_id))
+        Assert.Equal("1", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM contact WHERE contact_id = '" & lo_Phone.contact_id.ToString & "';", f_Db.Connection))
+    End Sub
+
+    ' Add on the contact's Log tab (Contact_Log's bt_add): the note is saved on the contact with the date typed in.
+    <Fact>
+    Public Sub LogTab_AddNote_IsSavedWithTheEnteredDate()
+        Dim lo_Session = f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Phone = fp_AddContact("Hana", "Ito", "Salem", "")
+        lo_Session("ContactId") = lo_Phone.contact_id.ToString
+        lo_Session("ClientDate") = Now
+        lo_Session("SecContact") = Enumerable.Repeat("1", 40).ToArray()
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Contact_Log)), Contact_Log)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each lo_Box In New Dictionary(Of String, String) From {{"date_notes", "11/20/2026"}, {"txt_description_notes", "Called about the site visit"}, {"txt_type_notes", ""}, _
+                {"txt_Proj_Name_notes", ""}, {"txt_project_notes", ""}, {"datefrom_notesflter", ""}, {"dateTo_Notesfilter", ""}}
+            GetType(Contact_Log).GetProperty(lo_Box.Key, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.TextBox With {.Text = lo_Box.Value})
+        Next
+        For Each ls_Name In {"Hidden_type_notes", "Hidden_Proj_Name_notes"}
+            GetType(Contact_Log).GetProperty(ls_Name, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.HiddenField)
+        Next
+        For Each ls_Name In {"dd_byfilter_notes", "dd_projectfilter_notes", "dd_typefilter_notes"}
+            GetType(Contact_Log).GetProperty(ls_Name, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.DropDownList)
+        Next
+        GetType(Contact_Log).GetField("_grid_notes", lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.GridView With {.ID = "grid_notes"}) ' the list's row buttons are left out
+        GetType(Contact_Log).GetMethod("bt_add_Click", lo_Flags).Invoke(lo_Page, New Object() {Nothing, EventArgs.Empty})
+
+        Assert.Equal("2026-11-20|Called about the site visit", gf_ExecuteQueryScalar("SELECT CONVERT(VARCHAR(10), N.create_date, 120) + '|' + CAST(N.note_comment AS NVARCHAR(MAX)) FROM note N INNER JOIN note_contact NC ON N.note_id = NC.note_id WHERE NC.contact_id = '" & lo_Phone.contact_id.ToString & "';", f_Db.Connection))
+    End Sub
+
+    <Fact>
     Public Sub ContactCheckBox_InsertThenUpdate_KeepsTheSelection()
         f_Db.NewSession(CompanyDatabase.AdminID)
         Dim lo_Phone = fp_AddContact("Eli", "Park", "Tulsa", "")
