@@ -166,7 +166,7 @@ Partial Public Class Contact_Transaction
                 ld_ToDate = DateTime.Now.AddYears(100).Date
             End If
 
-            ls_GridSQL = ls_GridSQL & " AND T.transaction_date BETWEEN '" & ld_FromDate & "' AND '" & ld_ToDate & "'"
+            ls_GridSQL = ls_GridSQL & " AND T.transaction_date BETWEEN '" & ld_FromDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & ld_ToDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
             ' Index 0 is the blank "all projects" item inserted in fp_FillTransactionFilters.
             If dd_Transaction_projectfilter.SelectedIndex > 0 Then
