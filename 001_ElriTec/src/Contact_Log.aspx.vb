@@ -378,7 +378,7 @@ Partial Class Contact_Log
                     Else
                         ldt_date_to = "01/01/2200"
                     End If
-                    ls_sql += " AND N.create_date BETWEEN '" & ls_date_from & "' AND '" & ldt_date_to & "'"
+                    ls_sql += " AND N.create_date BETWEEN '" & ls_date_from & "' AND '" & ldt_date_to.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "'"
 
 
                     If dd_byfilter_notes.SelectedItem IsNot Nothing AndAlso dd_byfilter_notes.SelectedItem.Text <> "" Then
@@ -442,7 +442,7 @@ Partial Class Contact_Log
                     End If
 
                     If ldt_date_to.ToString() <> "" And ls_date_from <> "" Then
-                        ls_sql += "	AND	E.event_date BETWEEN '" & ls_date_from & "' AND '" & ldt_date_to & "'"
+                        ls_sql += "	AND	E.event_date BETWEEN '" & ls_date_from & "' AND '" & ldt_date_to.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "'"
                     End If
                     If Session("SecContact")(22).ToString() <> "1" Then
                         ls_sql += " AND S.created_by_id = '" & Session("gs_user_id").ToString & "'"
@@ -492,7 +492,7 @@ Partial Class Contact_Log
                     Else
                         ldt_date_to = "01/01/2200"
                     End If
-                    ls_sql += " AND D.date_issued BETWEEN '" & ls_date_from & "' AND '" & ldt_date_to & "'"
+                    ls_sql += " AND D.date_issued BETWEEN '" & ls_date_from & "' AND '" & ldt_date_to.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "'"
 
                     If Session("SecContact")(16).ToString() <> "1" Then
                         ls_sql += " AND D.created_by_id = '" & Session("gs_user_id").ToString & "'"
@@ -531,7 +531,7 @@ Partial Class Contact_Log
                     Else
                         ldt_date_to = "01/01/2200"
                     End If
-                    ls_sql += " AND E.event_date BETWEEN '" & ls_date_from & "' AND '" & ldt_date_to & "'"
+                    ls_sql += " AND E.event_date BETWEEN '" & ls_date_from & "' AND '" & ldt_date_to.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "'"
 
                     If Session("SecContact")(28).ToString() <> "1" Then
                         ls_sql += " AND R.created_by_id = '" & Session("gs_user_id").ToString & "'"
