@@ -100,6 +100,18 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub Draft_ForAProjectWithoutAContact_IsMade()
+        fp_Execute("UPDATE project SET contact_id = NULL WHERE project_id = '" & fc_Harbor & "';")
+        Dim ls_Invoice As String = fp_Generate(fc_Harbor)
+        Try
+            Assert.Equal(975.0, CDbl(fp_Scalar("SELECT invoice_amount FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
+        Finally
+            Invoice.deleteAnyInvoice(ls_Invoice, fc_Harbor, "1", True)
+            fp_Execute("UPDATE project SET contact_id = '0000c101-0000-0000-0000-000000000000' WHERE project_id = '" & fc_Harbor & "';")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DeletedDraft_GivesItsSlipsBackToBilling()
         Dim ls_Invoice As String = fp_Generate(fc_Lakeside)
         Invoice.deleteAnyInvoice(ls_Invoice, fc_Lakeside, "1", True)
