@@ -157,6 +157,23 @@ Public Class BillingTests
         End Try
     End Sub
 
+    ' Two credits (100 and 200) both pay the finalized invoice.
+    <Fact>
+    Public Sub FinalizedInvoice_IsPaidByAllTheProjectsCredits()
+        fp_Execute("INSERT INTO transaction_items (transaction_item_id, project_id, trans_type, flag_credit, amount, ol_client_id) VALUES " & _
+                   "('0000d103-0000-0000-0000-000000000000', '" & fc_Lakeside & "', 'Credit', 1, 100, 1), ('0000d104-0000-0000-0000-000000000000', '" & fc_Lakeside & "', 'Credit', 1, 200, 1);")
+        Dim ls_Invoice As String = fp_Generate(fc_Lakeside)
+        Invoice.finalizeInvoice(fc_Lakeside)
+        Try
+            Dim ld_Amount As Double = CDbl(fp_Scalar("SELECT invoice_amount FROM invoice WHERE invoice_id = '" & ls_Invoice & "';"))
+            Assert.Equal(300.0, CDbl(fp_Scalar("SELECT invoice_paid FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
+            Assert.Equal(ld_Amount - 300, CDbl(fp_Scalar("SELECT invoice_remaining FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
+        Finally
+            Invoice.deleteAnyInvoice(ls_Invoice, fc_Lakeside, "1", False)
+            fp_Execute("DELETE FROM transaction_items WHERE project_id = '" & fc_Lakeside & "';")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub Draft_MarksUpMarkedExpensesByTheProjectsPercent()
         ' The options page keeps a 10 % markup as expense_markup_by 0 with 0.1; the slip's expense code is marked up.
