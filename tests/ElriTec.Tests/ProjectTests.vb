@@ -125,6 +125,44 @@ Public Class ProjectTests
         Assert.Equal("1 Main Street|Shelbyville", fp_Scalar("SELECT project_address1 + '|' + project_city FROM project_address WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
     End Sub
 
+    ' Project > Details opens with the project's type chosen in the type list, which a Save writes back.
+    <Fact>
+    Public Sub DetailsTab_OpensWithTheProjectsTypeChosen()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-250", "Pier")
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE project SET clc_project_type_name = 'RFP' WHERE project_id = '" & lo_Project.project_id.ToString & "';")
+        Web.HttpContext.Current.Session("pid") = lo_Project.project_id.ToString
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectAddress
+        For Each lo_Field In GetType(ProjectAddress).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(ProjectAddress).GetMethod("fp_fillDropDown", lo_Flags).Invoke(lo_Page, Nothing)
+        GetType(ProjectAddress).GetMethod("BindData", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Dim lo_Types = CType(GetType(ProjectAddress).GetProperty("ddPrjType", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DropDownList)
+        Assert.Equal(fp_Scalar("SELECT vl_values_id FROM value_lists_values WHERE vl_id = 3 AND description = 'RFP';"), lo_Types.SelectedValue)
+        Assert.Equal("RFP", lo_Types.SelectedItem.Text)
+    End Sub
+
+    ' A new project number renames the project's document folder and rewrites the stored paths of its documents;
+    ' another project's documents, whose folder name holds the old number, keep theirs.
+    <Fact>
+    Public Sub NewProjectNumber_RewritesOnlyThatProjectsDocumentPaths()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Renamed = fp_NewProject("P-260", "Mill")
+        Dim lo_Other = fp_NewProject("P-2601", "Kiln")
+        For Each lo_Doc In {(lo_Renamed, "D:\Docs\P-260\plan.pdf"), (lo_Other, "D:\Docs\P-2601\plan.pdf")}
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, clc_project_id, file_unc_path, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & lo_Doc.Item1.project_id.ToString & "', '" & lo_Doc.Item2 & "', 1);")
+        Next
+        Web.HttpContext.Current.Session("pid") = lo_Renamed.project_id.ToString
+
+        GetType(ProjectAddress).GetMethod("UpdateFileUncPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(New ProjectAddress, {"P-260", "P-270"})
+
+        Assert.Equal("D:\Docs\P-270\plan.pdf", fp_Scalar("SELECT file_unc_path FROM document WHERE clc_project_id = '" & lo_Renamed.project_id.ToString & "';"))
+        Assert.Equal("D:\Docs\P-2601\plan.pdf", fp_Scalar("SELECT file_unc_path FROM document WHERE clc_project_id = '" & lo_Other.project_id.ToString & "';"))
+    End Sub
+
     <Fact>
     Public Sub TeamMember_RateAndRole_AreWhatSlipsRead_AndListHisProjects()
         f_Db.NewSession(CompanyDatabase.AdminID)
