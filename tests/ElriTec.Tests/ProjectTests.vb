@@ -145,6 +145,31 @@ Public Class ProjectTests
         Assert.Equal("RFP", lo_Types.SelectedItem.Text)
     End Sub
 
+    ' Project > Details, Add job codes: each template job code comes with its own bill rate; one without a rate does
+    ' not take the rate of the code added before it.
+    <Fact>
+    Public Sub AddJobCodes_FromTheTemplate_KeepEachCodesOwnRate()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-255", "Wharf")
+        Const lc_Type As String = "00000009-0000-0000-0000-000000000000"
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_job_codes (pref_job_code_id, pref_project_types_id, description, bill_rate, cap_flag, active_flag, sort_order, ol_client_id) VALUES " & _
+            "('00000901-0000-0000-0000-000000000000', '" & lc_Type & "', 'Surveyor', 80, 0, 1, 1, 1), ('00000902-0000-0000-0000-000000000000', '" & lc_Type & "', 'Drafter', NULL, 0, 1, 2, 1);")
+        Web.HttpContext.Current.Session("pid") = lo_Project.project_id.ToString
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectAddress
+        For Each lo_Field In GetType(ProjectAddress).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        CType(GetType(ProjectAddress).GetProperty("hdnProjectTypeId", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = lc_Type
+        CType(GetType(ProjectAddress).GetProperty("hdn_jobcode", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = Guid.Empty.ToString
+
+        GetType(ProjectAddress).GetMethod("btnjobcodeOk_Click", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+
+        Dim ls_Codes As String = "SELECT bill_rate FROM project_job_code WHERE project_id = '" & lo_Project.project_id.ToString & "' AND job_code_name = "
+        Assert.Equal(80.0, CDbl(fp_Scalar(ls_Codes & "'Surveyor';")))
+        Assert.Equal("", fp_Scalar(ls_Codes & "'Drafter';"))
+    End Sub
+
     ' A new project number renames the project's document folder and rewrites the stored paths of its documents;
     ' another project's documents, whose folder name holds the old number, keep theirs.
     <Fact>
