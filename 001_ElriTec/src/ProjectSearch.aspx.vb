@@ -146,10 +146,9 @@ Public Class ProjectSearch
                     If drows IsNot Nothing Then
                         ' CopyToDataTable throws on an empty sequence, so a table is built only
                         ' when rows remain.
-                        If drows.Count > 0 Then dt1 = drows.CopyToDataTable()
+                        If drows.Count > 0 Then dt1 = drows.CopyToDataTable() Else dt1 = dtPrevious.Clone()
                     End If
-                    ' When nothing remains, the cache is cleared. The next widen or narrow then
-                    ' rebuilds from the stored query.
+                    ' When nothing remains, the cache is an empty table with the same columns.
                     Session("dtPreviousSearchTableProject") = dt1
                     If dt1 IsNot Nothing Then
                         Search.SearchedDataTable = dt1
@@ -176,9 +175,10 @@ Public Class ProjectSearch
 
             If bRequestFromReport = True Then
                 Dim recordAvail As Integer = 0
-                If Not IsNothing(dt) Then
-                    recordAvail = dt.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    recordAvail = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
                 ' The report centre receives only the row count and no transfer happens. The flag
                 ' is reset so the next search goes to the project list.
                 ClientScript.RegisterStartupScript(Me.Page.GetType(), "close", "<script>fp_SetRecordCount(" & recordAvail & ");</script>")
