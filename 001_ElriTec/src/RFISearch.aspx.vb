@@ -150,10 +150,11 @@ Partial Public Class RFISearch
                     result = odtTable.AsEnumerable().Except(dtResultData.AsEnumerable(), System.Data.DataRowComparer.Default)
                     If (result IsNot Nothing) AndAlso (result.Count > 0) Then
                         resultTable = (result.CopyToDataTable)
+                    Else
+                        resultTable = odtTable.Clone()
                     End If
 
-                    ' If nothing is left, the cache becomes Nothing, so the next EXTEND or REDUCE
-                    ' runs the saved query again.
+                    ' If nothing is left, the cache is an empty table with the same columns.
                     Session("dtPreviousSearchTableRFI") = resultTable
                     If (resultTable IsNot Nothing) Then
                         Search.SearchedDataTable = resultTable
@@ -178,10 +179,11 @@ Partial Public Class RFISearch
             'Changes done for ava23648 start
             If (bRequestFromReport) Then
                 Dim iRecordCount As Integer = 0
-                If Not IsNothing(dtResultData) Then
-                    ' This counts only the rows of this query, not the merged or reduced table.
-                    iRecordCount = dtResultData.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    ' This counts the merged or reduced table, the one the report center gets.
+                    iRecordCount = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
                 Me.ClientScript.RegisterStartupScript(Me.Page.GetType(), "close", "<script>fp_SetRecordCount(" & iRecordCount & ");</script>")
                 ' Clearing the flag makes later searches go to the result list.
                 Search.gb_RequestFromReportCenter = False
