@@ -222,10 +222,12 @@ Partial Class SubmittalsSearch
 
                     If enumerable IsNot Nothing AndAlso enumerable.Count > 0 Then
                         ldtTypedTable = enumerable.CopyToDataTable
+                    Else
+                        ldtTypedTable = ldtPrevQueryTable.Clone()
                     End If
 
-                    ' When every previous row matched, this stores Nothing, so the next extend or
-                    ' reduce rebuilds the previous set from the stored where clause.
+                    ' When every previous row matched, this stores an empty table with the same
+                    ' columns.
                     Session("dtPreviousSearchTableSubmittal") = ldtTypedTable
                     If ldtTypedTable IsNot Nothing Then
                         Search.SearchedDataTable = ldtTypedTable
@@ -253,10 +255,11 @@ Partial Class SubmittalsSearch
             'Pre-2012R2 (PAF-5872 - Part III)
             If bRequestFromReport = True Then
                 Dim recCount As Integer = 0
-                If IsNothing(ldtSearch) = False Then
-                    recCount = ldtSearch.Rows.Count
+                If IsNothing(Search.SearchedDataTable) = False Then
+                    recCount = Search.SearchedDataTable.Rows.Count
                 End If
-                ' Reports the row count of this search alone to the report screen instead of
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
+                ' Reports the row count of the resulting set to the report screen instead of
                 ' opening the list.
                 ClientScript.RegisterStartupScript(Me.Page.GetType, "close", "<script>fp_SetRecordCount(" & recCount & ");</script>")
                 ' Cleared so the next search goes to the list page.
