@@ -139,9 +139,11 @@ Partial Public Class TimeSearch
                     Dim except As IEnumerable(Of DataRow) = PreviousdrtTime.AsEnumerable().Except(drt.AsEnumerable(), DataRowComparer.Default)
                     If except IsNot Nothing AndAlso except.Count() > 0 Then
                         result = except.CopyToDataTable()
+                    Else
+                        result = PreviousdrtTime.Clone()
                     End If
-                    ' When every earlier row matched, the cached table is cleared and the list
-                    ' keeps the earlier rows.
+                    ' When every earlier row matched, the cached table is an empty table with the
+                    ' same columns.
                     Session("dtPreviousSearchTableTime") = result
                     If result IsNot Nothing Then
                         Search.SearchedDataTable = result
@@ -164,9 +166,10 @@ Partial Public Class TimeSearch
             Session("TimeSearchFindControl") = SearchOBJ.PageControlsWithValues
             If bRequestFromReport Then
                 Dim RecordCount As Integer = 0
-                If Not IsNothing(drt) Then
-                    RecordCount = drt.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    RecordCount = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
                 ' A report center request gets only the row count through client script and no
                 ' redirect. The flag is reset so later searches go to the list page.
                 ClientScript.RegisterStartupScript(Page.GetType(), "close", "<script>fp_SetRecordCount(" & RecordCount & ");</script>")
