@@ -100,6 +100,8 @@ Partial Public Class TransactionSearch
                     Dim query = dtPreviousResultTable.AsEnumerable().Except(dtSearchedTable.AsEnumerable(), DataRowComparer.Default)
                     If query IsNot Nothing AndAlso query.Count > 0 Then
                         DttReduce = query.CopyToDataTable
+                    Else
+                        DttReduce = dtPreviousResultTable.Clone()
                     End If
                     Session("dtPreviousSearchTableTransaction") = DttReduce
                     If DttReduce IsNot Nothing Then
@@ -125,9 +127,10 @@ Partial Public Class TransactionSearch
             If bRequestFromReport Then
 
                 Dim iCount As Integer = 0
-                If Not IsNothing(dtSearchedTable) Then
-                    iCount = dtSearchedTable.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    iCount = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
 
                 ClientScript.RegisterStartupScript(Me.Page.GetType(), "close", "<script>fp_SetRecordCount(" & iCount & ");</script>")
                 Search.gb_RequestFromReportCenter = False
