@@ -156,6 +156,27 @@ Public Class PreferenceTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project_bill WHERE project_id = '" & ls_Project & "';"))
     End Sub
 
+    ' The same removal: the phase, job code and task of a project that is gone go too, while an e-mail's attachment
+    ' (a document whose parent is the e-mail) stays.
+    <Fact>
+    Public Sub Maintenance_RemovesThePhasesJobCodesAndTasksOfAProjectThatIsGone()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Gone As String = Guid.NewGuid.ToString, ls_Phase As String = Guid.NewGuid.ToString
+        Dim ls_Email As String = Guid.NewGuid.ToString, ls_Attachment As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id) VALUES ('" & ls_Phase & "', '" & ls_Gone & "', 'Design', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Gone & "', 'Drafter', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, phase_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Gone & "', '" & ls_Phase & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO email (email_id, ol_client_id) VALUES ('" & ls_Email & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, parent_id, is_email, is_attachment, ol_client_id) VALUES ('" & ls_Attachment & "', 'plan.pdf', '" & ls_Email & "', 1, 1, 1);")
+
+        Assert.True(DataRepaireUtility.gf_RemoveOrphanedRecords(False))
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_phase WHERE project_id = '" & ls_Gone & "';"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_job_code WHERE project_id = '" & ls_Gone & "';"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_task WHERE project_id = '" & ls_Gone & "';"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document WHERE document_id = '" & ls_Attachment & "';"))
+    End Sub
+
     ' Templates editor: a template registered from the path its tree node holds (this machine's full name of the
     ' file) is stored with "\", is found by that stored form, and the stored form still reaches the file on disk.
     <Fact>
