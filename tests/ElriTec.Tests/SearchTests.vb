@@ -25,6 +25,14 @@ Public Class SearchTests
 
     ' A search form: pnlmain with one panel of fields; each pair is (field ID, typed value), "table:" before the ID
     ' gives the field its tablename attribute as the forms' PreRender does.
+    ' A search page ends by transferring to its list, which needs a hosted application: the search is done by then.
+    Private Sub fp_SearchThenTransfer(ByVal pSearch As Reflection.MethodInfo, ByVal pPage As Web.UI.Page, ByVal pSearchType As String)
+        Try
+            pSearch.Invoke(pPage, {pSearchType})
+        Catch ex As Reflection.TargetInvocationException When ex.InnerException.StackTrace.Contains("HttpServerUtility.Transfer")
+        End Try
+    End Sub
+
     Private Function fp_Form(ByVal ParamArray pFields() As String) As Web.UI.Page
         ' Mono's Page constructor reads the web configuration, which needs a hosted application: the form runs the
         ' control part of it only, and finds the request (and its session) through HttpContext.Current as a page does.
@@ -77,6 +85,27 @@ Public Class SearchTests
 
         Assert.NotNull(lo_Hits)
         Assert.Equal(0, lo_Hits.Rows.Count)
+    End Sub
+
+    ' Documents search: narrowing (Reduce) by what every found document matches leaves an empty list.
+    <Fact>
+    Public Sub DocumentsSearch_ReducedByWhatEveryRowMatches_ListsNothing()
+        fp_Execute("INSERT INTO document (document_id, title, created_by_id, document_status, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', N'Ridge vent A', '" & CompanyDatabase.AdminID & "', 'active', 1), ('" & Guid.NewGuid.ToString & "', N'Ridge vent B', '" & CompanyDatabase.AdminID & "', 'active', 1);")
+        Dim lo_Page As DocumentsSearch = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(DocumentsSearch)), DocumentsSearch)
+        GetType(Web.UI.Control).GetConstructor(Type.EmptyTypes).Invoke(lo_Page, Nothing)
+        GetType(Web.UI.Page).GetField("_request", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, Web.HttpContext.Current.Request)
+        Dim lo_Form As Web.UI.Page = fp_Form("txttitle", "ridge vent", "txtcreate_date", "", "txtmodify_date", "", "txtcontact_name_ft", "")
+        For Each ls_Id As String In {"txtcreate_date", "txtmodify_date", "txtcontact_name_ft"}
+            GetType(DocumentsSearch).GetProperty(ls_Id, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, lo_Form.FindControl("pnlmain").FindControl(ls_Id))
+        Next
+        lo_Page.Controls.Add(lo_Form.FindControl("pnlmain"))
+        Dim lo_Search As Reflection.MethodInfo = GetType(DocumentsSearch).GetMethod("fp_SearchDocuments", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+
+        fp_SearchThenTransfer(lo_Search, lo_Page, "NEW")
+        Assert.Equal(2, Search.SearchedDataTable.Rows.Count)
+        fp_SearchThenTransfer(lo_Search, lo_Page, "REDUCE")
+
+        Assert.Equal(0, Search.SearchedDataTable.Rows.Count)
     End Sub
 
     <Fact>
