@@ -151,11 +151,13 @@ Partial Class BillingSearch
                         If Not liQuery Is Nothing Then
                             If liQuery.Count > 0 Then
                                 dt_CommonData = liQuery.CopyToDataTable
+                            Else
+                                dt_CommonData = dt_PreviousSearchedDataTable.Clone()
                             End If
                         End If
 
-                        ' When every row is removed, the cache is cleared and the previous set is
-                        ' shown instead.
+                        ' When every row is removed, an empty table with the same columns is kept
+                        ' and shown.
                         Session("dtPreviousSearchTableBill") = dt_CommonData
                         If Not dt_CommonData Is Nothing Then
                             Search.SearchedDataTable = dt_CommonData
