@@ -179,10 +179,10 @@ Partial Class BillingSearch
             Session("BillingSearchControl") = oSearch.PageControlsWithValues
             If bRequestFromReport Then
                 total = 0
-                If Not IsNothing(dt_SearchedDataTable) Then
-                    ' The count is taken from this run's result only, not from the merged or
-                    ' reduced set.
-                    total = dt_SearchedDataTable.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    ' The count is taken from the stored result, which is the merged or
+                    ' reduced set for extend and reduce.
+                    total = Search.SearchedDataTable.Rows.Count
                 End If
                 ClientScript.RegisterStartupScript(Me.Page.GetType(), "close", "<script>fp_SetRecordCount(" & total & ");</script>")
                 ' The flag is cleared so that later searches go to the invoice list.
