@@ -183,8 +183,8 @@ Partial Class CalendarEventSearch
             ' redirects normally, and Exit Sub skips the transfer.
             If bRequestFromReport Then
                 Dim rCount As Integer = 0
-                If Not IsNothing(dtSearchedTable) Then
-                    rCount = dtSearchedTable.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    rCount = Search.SearchedDataTable.Rows.Count
                 End If
 
                 ClientScript.RegisterStartupScript(Page.GetType(), "close", "<script>fp_SetRecordCount(" & rCount & ");</script>")
