@@ -149,4 +149,35 @@ Public Class CalendarTests
         Assert.Equal("1", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = " & ls_Id & ";", f_Db.Connection))
     End Sub
 
+    ' The event's "Create slips" window (Cal/CalendarSlips.aspx): one time slip for each attending user, on the phase and
+    ' code picked, rated by the code. The slip's calculated totals are its total (1.5 hours at 120).
+    <Fact>
+    Public Sub CreateSlips_FromAnEvent_StoreTheSlipsTotalAsItsCalculatedTotals()
+        fp_Session()
+        gf_ExecuteQuery(f_Db.Connection, "IF NOT EXISTS (SELECT 1 FROM project_job_code WHERE project_job_code_id = '0000c503-0000-0000-0000-000000000000') BEGIN " &
+            "INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id) VALUES ('0000c502-0000-0000-0000-000000000000', '" & fc_Project & "', 'Design', 1); " &
+            "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, bill_rate, flag_cap, ol_client_id) VALUES ('0000c503-0000-0000-0000-000000000000', '" & fc_Project & "', 'Drafting', 120, 0, 1) END")
+        Dim li_Id = fp_Add("Design review", "24-03-2027 09:00:00 AM", "24-03-2027 10:30:00 AM")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New calenderslip
+        For Each lo_Field In GetType(calenderslip).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
+        Dim lf_Control = Function(pName As String) GetType(calenderslip).GetProperty(pName, lo_Flags).GetValue(lo_Page)
+        CType(lf_Control("ddTeamMembers"), Web.UI.WebControls.DropDownList).Style("display") = "none"
+        CType(lf_Control("txt_projectphase"), Web.UI.WebControls.TextBox).Text = "Design"
+        CType(lf_Control("Hidden_projectphase"), Web.UI.WebControls.HiddenField).Value = "0000c502-0000-0000-0000-000000000000"
+        CType(lf_Control("txt_jobcode"), Web.UI.WebControls.TextBox).Text = "Drafting"
+        CType(lf_Control("Hidden_jobcode"), Web.UI.WebControls.HiddenField).Value = "0000c503-0000-0000-0000-000000000000"
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("event_id") = li_Id.ToString
+
+        lo_Page.fp_CreateSlip()
+
+        Dim lo_Slip As DataRow = gf_GetDataTable2(f_Db.Connection, "SELECT total, clc_total, clc_time_total FROM time_expense WHERE job_code_id = '0000c503-0000-0000-0000-000000000000';").Rows(0)
+        Assert.Equal(180.0, CDbl(lo_Slip("total")))
+        Assert.Equal(180.0, CDbl(lo_Slip("clc_total")))
+        Assert.Equal(180.0, CDbl(lo_Slip("clc_time_total")))
+    End Sub
+
 End Class
