@@ -336,6 +336,8 @@ Partial Public Class Time1
             TEDetail.SetTotals(lrecTEDet)
             lArrList.Add(TimeAndExpense.TEType.total.ToString)
             lArrList.Add(TimeAndExpense.TEType.total_with_tax.ToString)
+            lrecTEDet.clc_total = lrecTEDet.total
+            lrecTEDet.clc_time_total = lrecTEDet.total
             If lrecTEDet.total <= 0 Then
                 lPhaseRateChnaged = True
             End If
