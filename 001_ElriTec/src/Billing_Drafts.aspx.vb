@@ -262,7 +262,8 @@ Public Class Billing_Drafts
         ''Then the datatable holding the grid table cannot be retrieved and cannot be used to sort grid elements
         ''Below is the solution;
         ''Convert the grid view to a dataview
-        Dim dv As DataView = TryCast(draftsGrd.DataSource, DataView)
+        Dim sourceTable As DataTable = TryCast(draftsGrd.DataSource, DataTable)
+        Dim dv As DataView = If(sourceTable Is Nothing, Nothing, New DataView(sourceTable))
         If dv Is Nothing Then
             Exit Sub
         End If
