@@ -252,9 +252,9 @@ Partial Public Class Billing_Projects
         Dim sVal As String = actsort & "|" & Me.ViewState("sortBy")
         gf_WriteSettings("", stVar, sVal)
 
-        ' The grid is re-sorted only when its source is a DataView. Otherwise the sort setting is
-        ' still saved, but the rows are not rebound here.
-        Dim dataView As DataView = TryCast(projectsGrd.DataSource, DataView)
+        ' The grid's source is the table fillGrid bound; it is re-sorted by the sort saved above.
+        Dim sourceTable As DataTable = TryCast(projectsGrd.DataSource, DataTable)
+        Dim dataView As DataView = If(sourceTable Is Nothing, Nothing, New DataView(sourceTable))
         If dataView Is Nothing Then Return
 
         Dim dt As DataTable = dataView.ToTable
