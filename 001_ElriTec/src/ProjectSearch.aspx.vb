@@ -39,6 +39,7 @@ Public Class ProjectSearch
 
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -194,7 +195,7 @@ Public Class ProjectSearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
