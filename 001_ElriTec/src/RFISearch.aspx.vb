@@ -53,7 +53,7 @@ Partial Public Class RFISearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -193,7 +193,7 @@ Partial Public Class RFISearch
 
             Server.Transfer(sTransferUrl)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
