@@ -80,6 +80,7 @@ Partial Class SubmittalsSearch
             End If
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -268,6 +269,7 @@ Partial Class SubmittalsSearch
                 Server.Transfer(strUrlList)
             End If
         Catch ex As Exception
+            Throw
         End Try
 
 
