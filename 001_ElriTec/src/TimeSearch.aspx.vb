@@ -36,7 +36,7 @@ Partial Public Class TimeSearch
                 Me.pnlmain.Controls.Add(HiddenField)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -182,7 +182,7 @@ Partial Public Class TimeSearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class
