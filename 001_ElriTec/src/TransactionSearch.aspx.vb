@@ -37,6 +37,7 @@ Partial Public Class TransactionSearch
 
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Protected Sub btnsearch_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnsearch.Click, btnreduce.Click, btnextend.Click
@@ -138,7 +139,7 @@ Partial Public Class TransactionSearch
                 Server.Transfer(gs_URL2)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class
