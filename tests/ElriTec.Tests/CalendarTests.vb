@@ -38,6 +38,21 @@ Public Class CalendarTests
         Return lo_Events
     End Function
 
+    ' A page as it stands in its post-back: its controls made, the request's context; fp_Control gets one by its ID.
+    Private Const fc_Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+    Private Shared Function fp_Page(Of T As {Web.UI.Page, New})() As T
+        Dim lo_Page As New T
+        For Each lo_Field In GetType(T).GetFields(fc_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Web.UI.Page).GetField("_context", fc_Flags).SetValue(lo_Page, Web.HttpContext.Current)
+        Return lo_Page
+    End Function
+
+    Private Shared Function fp_Control(ByVal pPage As Web.UI.Page, ByVal pID As String) As Object
+        Return pPage.GetType().GetProperty(pID, fc_Flags).GetValue(pPage)
+    End Function
+
     <Fact>
     Public Sub AddEvent_IsInTheFeedWithItsProjectAndTheUserAsAttendee()
         fp_Session()
@@ -108,6 +123,25 @@ Public Class CalendarTests
         Assert.Equal("0", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = '" & ls_Series & "';", f_Db.Connection))
     End Sub
 
+    ' Calendar > Filter (Cal/CalendarFilter.aspx): the user list keeps every event the chosen user attends, also one where a
+    ' colleague attends with them.
+    <Fact>
+    Public Sub FilterList_ByUser_ListsEveryEventTheUserAttends()
+        fp_Session()
+        Dim li_Alone = fp_Add("Crit alone", "05-04-2027 09:00:00 AM", "05-04-2027 10:00:00 AM")
+        Dim li_Shared = fp_Add("Crit shared", "06-04-2027 09:00:00 AM", "06-04-2027 10:00:00 AM")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO event_attendee (event_attendee_id, event_id, user_id, clc_user_name, ol_client_id) VALUES (NEWID(), " & li_Shared & ", 'fff00001-0000-0000-0000-000000000000', 'Colleague', 1);")
+        Dim lo_Page As CalendarFilter = fp_Page(Of CalendarFilter)()
+        CType(fp_Control(lo_Page, "ddlrowsno"), Web.UI.WebControls.DropDownList).Items.Add("25")
+        CType(fp_Control(lo_Page, "ddlAssignedUser"), Web.UI.WebControls.DropDownList).Items.Add(CompanyDatabase.AdminID)
+        CType(fp_Control(lo_Page, "txtevent"), Web.UI.WebControls.TextBox).Text = "Crit"
+
+        GetType(CalendarFilter).GetMethod("fpFillGrid", fc_Flags).Invoke(lo_Page, {False})
+
+        Dim lo_Rows = CType(CType(fp_Control(lo_Page, "grdCalendar"), Web.UI.WebControls.GridView).DataSource, DataTable)
+        Assert.Equal({"Crit alone", "Crit shared"}, lo_Rows.AsEnumerable().Select(Function(r) r("name").ToString()).OrderBy(Function(n) n).ToArray())
+    End Sub
+
     <Fact>
     Public Sub Filters_LimitTheFeedToTheChosenUsersAndTypes()
         Dim lo_Session = fp_Session()
@@ -158,19 +192,13 @@ Public Class CalendarTests
             "INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id) VALUES ('0000c502-0000-0000-0000-000000000000', '" & fc_Project & "', 'Design', 1); " &
             "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, bill_rate, flag_cap, ol_client_id) VALUES ('0000c503-0000-0000-0000-000000000000', '" & fc_Project & "', 'Drafting', 120, 0, 1) END")
         Dim li_Id = fp_Add("Design review", "24-03-2027 09:00:00 AM", "24-03-2027 10:30:00 AM")
-        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New calenderslip
-        For Each lo_Field In GetType(calenderslip).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
-        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
-        Dim lf_Control = Function(pName As String) GetType(calenderslip).GetProperty(pName, lo_Flags).GetValue(lo_Page)
-        CType(lf_Control("ddTeamMembers"), Web.UI.WebControls.DropDownList).Style("display") = "none"
-        CType(lf_Control("txt_projectphase"), Web.UI.WebControls.TextBox).Text = "Design"
-        CType(lf_Control("Hidden_projectphase"), Web.UI.WebControls.HiddenField).Value = "0000c502-0000-0000-0000-000000000000"
-        CType(lf_Control("txt_jobcode"), Web.UI.WebControls.TextBox).Text = "Drafting"
-        CType(lf_Control("Hidden_jobcode"), Web.UI.WebControls.HiddenField).Value = "0000c503-0000-0000-0000-000000000000"
-        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("event_id") = li_Id.ToString
+        Dim lo_Page As calenderslip = fp_Page(Of calenderslip)()
+        CType(fp_Control(lo_Page, "ddTeamMembers"), Web.UI.WebControls.DropDownList).Style("display") = "none"
+        CType(fp_Control(lo_Page, "txt_projectphase"), Web.UI.WebControls.TextBox).Text = "Design"
+        CType(fp_Control(lo_Page, "Hidden_projectphase"), Web.UI.WebControls.HiddenField).Value = "0000c502-0000-0000-0000-000000000000"
+        CType(fp_Control(lo_Page, "txt_jobcode"), Web.UI.WebControls.TextBox).Text = "Drafting"
+        CType(fp_Control(lo_Page, "Hidden_jobcode"), Web.UI.WebControls.HiddenField).Value = "0000c503-0000-0000-0000-000000000000"
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", fc_Flags).GetValue(lo_Page), Web.UI.StateBag)("event_id") = li_Id.ToString
 
         lo_Page.fp_CreateSlip()
 
