@@ -416,7 +416,8 @@ Partial Public Class Billing_Histoyr
         Dim dt As New DataTable
         Dim sqlCmd As String
 
-        sqlCmd = InvoiceList.gs_SQL & " invoice " + InvoiceList.gs_JoinClaus + " WHERE invoice.flag_finalized = 1"
+        sqlCmd = InvoiceList.gs_SQL & " invoice " + InvoiceList.gs_JoinClaus + " WHERE invoice.flag_finalized = 1" &
+            " AND invoice.ol_client_id = '" & Session("gs_ol_client").ToString.Replace("'", "''") & "'"
 
         dt = gf_GetDataTable2(CType(Context.Session("cnGlobal"), SqlConnection), sqlCmd)
 
