@@ -400,7 +400,7 @@ Partial Public Class Time1
             Case "SAT_DIV"
                 strDateText = CType(Sat_Div1.FindControl("Sat_Date"), Label).Text
             Case "TOTAL_DIV"
-                strDateText = CType(Total_Div1.FindControl("Sat_Date"), Label).Text
+                strDateText = "#12:00:00 AM#"
 
         End Select
         If Not String.IsNullOrEmpty(strDateText) Then
