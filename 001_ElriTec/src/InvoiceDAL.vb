@@ -4,7 +4,7 @@ Imports System.Text
 Imports System.Web
 
 Public Class InvoiceDAL
-    Private Shared _cmd As SqlCommand
+    <ThreadStatic()> Private Shared _cmd As SqlCommand
 
     ''' <summary>
     ''' All members are Shared, and the private constructor stops instances from being created.
