@@ -5,7 +5,7 @@ Public Class TransactionDAL
     ''' Every method overwrites this one shared field. A command must finish running before another
     ''' method of this class is called.
     ''' </summary>
-    Private Shared _cmd As SqlCommand
+    <ThreadStatic()> Private Shared _cmd As SqlCommand
     Public Shared gs_newtransactionSQL = "INSERT INTO transaction_table" & _
             "(trans_id,trans_no, project_id, contact_id, ol_client_id, create_date, modify_date, account_code, account_name, amount, " & _
             "flag_credit, flag_exported_to_accounting, project_number, notes, " & _
