@@ -4,7 +4,7 @@ Public Class TransactionItemDALC
     ''' Shared by every call, and each method assigns a new command to it first, so it only holds
     ''' the command of the most recent call.
     ''' </summary>
-    Private Shared _cmd As SqlCommand
+    <ThreadStatic()> Private Shared _cmd As SqlCommand
     Private Sub New()
     End Sub
     ''' <summary>
