@@ -185,6 +185,21 @@ Public Class DocumentTests
         Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM email_attachment WHERE email_id = '" & lo_Mail.email_id.ToString & "' AND document_id = '" & ls_Doc & "'"))
     End Sub
 
+    ' An e-mail recorded with no contact is saved all the same, and keeps the text typed above the sender's signature.
+    <Fact>
+    Public Sub RecordedEmailWithoutAContactKeepsItsText()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Mail As New EmailBLL
+        lo_Mail.Email_From_id = New Guid(CompanyDatabase.AdminID)
+        lo_Mail.modified_by_id = lo_Mail.Email_From_id
+        lo_Mail.email_to = "site@example.com"
+        lo_Mail.email_subject = "Access"
+        lo_Mail.email_text_body = "Gate code 4711."
+        lo_Mail.gf_save()
+
+        Assert.StartsWith("Gate code 4711.", fp_Scalar("SELECT email_text_body FROM email WHERE email_id = '" & lo_Mail.email_id.ToString & "'"))
+    End Sub
+
     ' Deleting a folder's documents by its path removes its rows and project links, and no other document's.
     <Fact>
     Public Sub DeleteByPathRemovesOnlyThatDocument()
