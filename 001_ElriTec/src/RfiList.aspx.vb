@@ -97,7 +97,7 @@ Public Class RFIList
 
     Private Sub grid_RFIList_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grid_RFIList.PageIndexChanging
         grid_RFIList.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(CBool(ViewState("FindAll") = True), CBool(ViewState("QuickFind") = True))
     End Sub
 
     Private Sub grid_RFIList_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grid_RFIList.RowDataBound
@@ -121,6 +121,7 @@ Public Class RFIList
     Private Sub lnkbtnFindAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkbtnFindAll.Click
         lf_BindGrid(True)
         ViewState("FindAll") = True   'set sort state to true
+        ViewState("QuickFind") = False
     End Sub
 
     Private Sub lnk_return_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnk_return.Click
@@ -141,7 +142,7 @@ Public Class RFIList
         If ViewState("FindAll") = True Then
             lf_BindGrid(True)
         Else
-            lf_BindGrid(False)
+            lf_BindGrid(False, CBool(ViewState("QuickFind") = True))
         End If
 
         If Not ViewState("sSortDir") Is Nothing Then
@@ -249,7 +250,8 @@ Public Class RFIList
 
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         lf_BindGrid(False, True)
-        ViewState("FindAll") = True
+        ViewState("FindAll") = False
+        ViewState("QuickFind") = True
     End Sub
 
 
