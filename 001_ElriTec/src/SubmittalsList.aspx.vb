@@ -108,7 +108,7 @@ Partial Public Class SubmittalsList
 
     Private Sub GridSubmittalsList_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles GridSubmittalsList.PageIndexChanging
         GridSubmittalsList.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(CBool(Me.ViewState("FindAll") = True), CBool(Me.ViewState("QuickFind") = True))
     End Sub
 
 
@@ -138,7 +138,7 @@ Partial Public Class SubmittalsList
             'if clicked findAll then don't put back in default find grid
             lf_BindGrid(True)
         Else
-            lf_BindGrid()
+            lf_BindGrid(False, CBool(Me.ViewState("QuickFind") = True))
         End If
 
         If Not Me.ViewState("sSortDir") Is Nothing Then
@@ -197,6 +197,7 @@ Partial Public Class SubmittalsList
         'Find All clicked, load all records as if from the standard shortcut link.
         lf_BindGrid(True)
         Me.ViewState("FindAll") = True
+        Me.ViewState("QuickFind") = False
     End Sub 'lnkbtnFindAll_Click
 
     Private Sub lnk_return_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnk_return.Click
@@ -268,7 +269,8 @@ Partial Public Class SubmittalsList
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         'When find command button is clicked, search according to user input
         lf_BindGrid(0, 1)
-        Me.ViewState("FindAll") = True
+        Me.ViewState("FindAll") = False
+        Me.ViewState("QuickFind") = True
     End Sub
 
 
