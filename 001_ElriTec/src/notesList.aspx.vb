@@ -72,7 +72,7 @@ Public Class NotesList
 
     Private Sub GrdNotesList_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles GrdNotesList.PageIndexChanging
         GrdNotesList.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(CBool(ViewState("FindAll") = True), CBool(ViewState("QuickFind") = True))
     End Sub
 
     Private Sub GrdNotesList_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GrdNotesList.RowDataBound
@@ -96,7 +96,7 @@ Public Class NotesList
         If ViewState("FindAll") = True Then
             lf_BindGrid(True)
         Else
-            lf_BindGrid()
+            lf_BindGrid(False, CBool(ViewState("QuickFind") = True))
         End If
 
         If ViewState("sSortDir") IsNot Nothing AndAlso ViewState("sSortDir").ToString = "Asc" Then
@@ -149,6 +149,7 @@ Public Class NotesList
     Private Sub lnkbtnFindAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkbtnFindAll.Click
         lf_BindGrid(True)
         ViewState("FindAll") = True
+        ViewState("QuickFind") = False
     End Sub
 
     Private Sub lnk_return_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnk_return.Click
@@ -213,7 +214,8 @@ Public Class NotesList
 
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         lf_BindGrid(False, True)
-        ViewState("FindAll") = True
+        ViewState("FindAll") = False
+        ViewState("QuickFind") = True
     End Sub
 
     Private Sub lnkPrintNotelist_Click(sender As Object, e As EventArgs) Handles lnkPrintNotelist.Click
