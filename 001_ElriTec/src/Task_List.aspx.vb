@@ -94,7 +94,7 @@ Partial Class TaskList
 
     Protected Sub grddTaskList_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grddTaskList.PageIndexChanging
         grddTaskList.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(CBool(ViewState("FindAll") = True), CBool(ViewState("QuickFind") = True))
     End Sub
 
     Private Sub grddTaskList_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grddTaskList.RowDataBound
@@ -132,12 +132,14 @@ Partial Class TaskList
 
     Private Sub lnkbtnFindAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkbtnFindAll.Click
         lf_BindGrid(True)
+        ViewState("FindAll") = True
+        ViewState("QuickFind") = False
     End Sub
 
     Private Sub grddTaskList_Sorting(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewSortEventArgs) Handles grddTaskList.Sorting
         ' The grid is rebound first so that DataSource holds a fresh DataTable for the DataView
         ' below.
-        lf_BindGrid()
+        lf_BindGrid(CBool(ViewState("FindAll") = True), CBool(ViewState("QuickFind") = True))
 
         If ViewState("sSortDir") IsNot Nothing AndAlso ViewState("sSortDir").ToString = "Asc" Then
             ViewState("sSortDir") = "Desc"
@@ -209,6 +211,8 @@ Partial Class TaskList
 
     Private Sub cmdFind_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         lf_BindGrid(, True)
+        ViewState("FindAll") = False
+        ViewState("QuickFind") = True
     End Sub
 
 #End Region
