@@ -154,10 +154,11 @@ Public Class ContactSearch
                     Dim query = dtPreviousSearchTable.AsEnumerable.[Except](dtResult.AsEnumerable(), DataRowComparer.Default)
                     If Not query Is Nothing AndAlso query.Count > 0 Then
                         dtReduce = query.CopyToDataTable()
+                    Else
+                        dtReduce = dtPreviousSearchTable.Clone()
                     End If
-                    ' If every row was removed, the cached table becomes Nothing. The next widen
-                    ' or narrow then reloads rows from the stored query text, while this request
-                    ' still shows the previous table.
+                    ' If every row was removed, an empty table with the same columns is kept and
+                    ' shown.
                     Session("dtPreviousSearchTableContact") = dtReduce
                     If dtReduce IsNot Nothing Then
                         Search.SearchedDataTable = dtReduce
@@ -188,12 +189,14 @@ Public Class ContactSearch
             ' Saved under the same key that the first load passes to gf_InitilizeControlsValues,
             ' which refills the form.
             Session("ContactSearchFindControl") = objSearch.PageControlsWithValues
-            ' The count comes from this query alone, not from the merged or reduced table.
+            ' The count comes from the stored result, the merged or reduced table for extend and
+            ' reduce, and the report center gets that table as its found set.
             If bRequestFromReport Then
                 Dim resultCount As Integer = 0
-                If Not IsNothing(dtResult) Then
-                    resultCount = dtResult.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    resultCount = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
                 ClientScript.RegisterStartupScript(Page.GetType(), "close", "<script>fp_SetRecordCount(" & resultCount & ");</script>")
                 ' Cleared so later searches take the redirect path.
                 Search.gb_RequestFromReportCenter = False
