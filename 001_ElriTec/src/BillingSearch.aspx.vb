@@ -184,6 +184,7 @@ Partial Class BillingSearch
                     ' reduced set for extend and reduce.
                     total = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
                 ClientScript.RegisterStartupScript(Me.Page.GetType(), "close", "<script>fp_SetRecordCount(" & total & ");</script>")
                 ' The flag is cleared so that later searches go to the invoice list.
                 Search.gb_RequestFromReportCenter = False
