@@ -186,6 +186,7 @@ Partial Class CalendarEventSearch
                 If Not IsNothing(Search.SearchedDataTable) Then
                     rCount = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
 
                 ClientScript.RegisterStartupScript(Page.GetType(), "close", "<script>fp_SetRecordCount(" & rCount & ");</script>")
                 Search.gb_RequestFromReportCenter = False
