@@ -213,6 +213,7 @@ Partial Public Class ChecklistTaskSearch
                 If Not IsNothing(Search.SearchedDataTable) Then
                     totalRecords = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
 
                 ClientScript.RegisterStartupScript(Page.GetType(), "close", "<script>fp_SetRecordCount(" & CStr(totalRecords) & ");</script>")
                 ' Resetting the flag makes later searches go to the task list instead of the
