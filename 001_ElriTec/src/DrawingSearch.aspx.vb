@@ -194,6 +194,7 @@ Partial Public Class DrawingSearch
 
                     rowCount = Search.SearchedDataTable.Rows.Count
                 End If
+                If Session("CurrentReportCenterSession") IsNot Nothing Then CType(Session("CurrentReportCenterSession"), ArrayList)(1) = Search.SearchedDataTable
                 ' Report center callers get only the row count. The flag is reset so the next
                 ' search goes to the list.
                 ClientScript.RegisterStartupScript(Me.Page.GetType, "close", "<script>fp_SetRecordCount(" & rowCount & ");</script>")
