@@ -114,6 +114,7 @@ Partial Public Class ProjectOptions
                         For j = 0 To dt.Rows.Count - 1
                             taxrow = dt.Rows(j)
                             time_exp = New Time_Expense
+                            taxtotal = 0
                             If IsNumeric(taxValues(1)) Then
                                 taxrate1 = CDec(taxValues(1))
                             Else
@@ -215,12 +216,12 @@ Partial Public Class ProjectOptions
 
                             'set total_with_tax
                             If taxrow("flag_tax1") & "" <> "" And taxrow("tax1") & "" <> "" And (taxValues(0) & "" <> "" And taxValues(0) & "" <> "no_tax") Then
-                                taxtotal = time_exp.tax1 * taxrow("total")
+                                taxtotal = time_exp.tax1 * time_exp.total
                             End If
                             If taxrow("flag_tax2") & "" <> "" And taxrow("tax2") & "" <> "" And taxValues(0) & "" <> "" AndAlso taxValues(0) & "" <> "no_tax" Then
                                 taxtotal += time_exp.tax2 * time_exp.total
                             End If
-                            time_exp.total_with_tax = taxrow("total") + taxtotal
+                            time_exp.total_with_tax = time_exp.total + taxtotal
                             aList.Add("total_with_tax")
                             'set tax_method
                             time_exp.tax_method = taxValues(0)
