@@ -92,6 +92,28 @@ Public Class ProjectTests
         Assert.Equal("00000001-0000-0000-0000-000000000000", fp_Scalar("SELECT invoice_report FROM project_bill WHERE project_id = '" & lo_Project.project_id.ToString & "';"))
     End Sub
 
+    ' The new-project page's Add_New_Project stores the chosen type (here Billable) as the project's category.
+    <Fact>
+    Public Sub NewProject_Billable_IsStoredInTheBillableCategory()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Client = fp_NewProject("P-160", "Pier Lofts")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectAddNewProject))
+        GetType(Web.UI.Control).GetConstructor(Type.EmptyTypes).Invoke(lo_Page, Nothing)
+        GetType(ProjectAddNewProject).GetField("obj", lo_Flags).SetValue(lo_Page, New Project)
+        For Each lo_Control As Web.UI.Control In New Web.UI.Control() {New Web.UI.WebControls.TextBox With {.ID = "txtprjNo", .Text = "P-161"}, _
+                New Web.UI.WebControls.TextBox With {.ID = "txtprjName", .Text = "Pier Lofts Annex"}, _
+                New Web.UI.HtmlControls.HtmlInputHidden With {.ID = "Hidden_Contact_Id", .Value = lo_Client.contact_id.ToString}, _
+                New Web.UI.WebControls.RadioButton With {.ID = "radBillable", .Checked = True}, _
+                New Web.UI.WebControls.RadioButton With {.ID = "radRFP"}, New Web.UI.WebControls.RadioButton With {.ID = "radInternal"}}
+            GetType(ProjectAddNewProject).GetProperty(lo_Control.ID, lo_Flags).SetValue(lo_Page, lo_Control)
+        Next
+
+        GetType(ProjectAddNewProject).GetMethod("Add_New_Project", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal("Billable", fp_Scalar("SELECT clc_category FROM project WHERE project_number = 'P-161';"))
+    End Sub
+
     ' The new-project page's misc row carries the company's area unit (preferences), which the General tab shows.
     <Fact>
     Public Sub NewProject_MiscRow_HasTheCompanysAreaUnits()
