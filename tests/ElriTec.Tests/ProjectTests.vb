@@ -242,6 +242,22 @@ Public Class ProjectTests
         Assert.Equal(lo_Project.contact_id.ToString, fp_Scalar("SELECT contact_id FROM project WHERE project_id = '" & ls_Copy & "';"))
     End Sub
 
+    ' A copy under the company's next number advances that number; letters then digits count on too.
+    <Fact>
+    Public Sub DuplicateProject_UnderTheNextLettersAndDigitsNumber_AdvancesIt()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-410", "Kiosk")
+        Dim ls_Next As String = fp_Scalar("SELECT project_number FROM preferences WHERE ol_client_id = '1';")
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE preferences SET project_number = 'PRJ0411';")
+        Try
+            Project.gf_DuplicateProject(lo_Project.project_id.ToString, "PRJ0411", False)
+
+            Assert.Equal("PRJ0412", fp_Scalar("SELECT project_number FROM preferences WHERE ol_client_id = '1';"))
+        Finally
+            gf_ExecuteQuery(f_Db.Connection, "UPDATE preferences SET project_number = '" & ls_Next & "';")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub DeleteProject_WithSlips_IsRefused_WithoutIsRemoved()
         f_Db.NewSession(CompanyDatabase.AdminID)
