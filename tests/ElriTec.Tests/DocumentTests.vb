@@ -217,6 +217,34 @@ Public Class DocumentTests
         Assert.False(New Document().Delete_document_Template(ls_Path & "Old"))
     End Sub
 
+    ' A new project gets the company's folder templates (ProjectAddNewProject.Add_Project_Documents): a template
+    ' subfolder's row hangs under its parent template's folder of the same project, also for the second project.
+    <Fact>
+    Public Sub NewProjectsFolderTemplates_SubfolderHangsUnderItsOwnProjectsFolder()
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each ls_Number In {"D-20", "D-21"}
+            Dim lo_Project As New Project With {.project_id = fp_Project(ls_Number, "Pier " & ls_Number), .project_number = ls_Number, .project_name = "Pier " & ls_Number}
+            If ls_Number = "D-20" Then
+                IO.Directory.CreateDirectory(fp_Local(f_Root & "\Templates\Plans\Sheets"))
+                For Each la_Row In {({"0000d101-0000-0000-0000-000000000000", "NULL", "Plans"}), ({"0000d102-0000-0000-0000-000000000000", "'0000d101-0000-0000-0000-000000000000'", "Plans\Sheets"})}
+                    gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_document_template (pref_document_template_id, parent_id, file_unc_path, file_path_pc, add_to_projects, clc_file_type_id, is_system_folder, create_date, modify_date, sort_order, ol_client_id) VALUES ('" & _
+                        la_Row(0) & "', " & la_Row(1) & ", '" & (f_Root & "\Templates\" & la_Row(2)).Replace("/", "\") & "', '', 1, '00000016-0000-0000-0000-000000000000', 0, '2026-01-05', '2026-01-05', 1, 1);")
+                Next
+            End If
+            Dim lo_Page As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectAddNewProject))
+            GetType(Web.UI.Control).GetConstructor(Type.EmptyTypes).Invoke(lo_Page, Nothing)
+            GetType(ProjectAddNewProject).GetField("obj", lo_Flags).SetValue(lo_Page, lo_Project)
+            GetType(ProjectAddNewProject).GetProperty("hdnDocErr", lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.HiddenField)
+
+            Assert.True(CBool(GetType(ProjectAddNewProject).GetMethod("Add_Project_Documents", lo_Flags).Invoke(lo_Page, New Object() {lo_Project.project_id, ls_Number})))
+
+            Dim ls_Of As String = " FROM document D INNER JOIN document_project DP ON DP.document_id = D.document_id WHERE DP.project_id = '" & lo_Project.project_id.ToString & "' AND D.pref_document_template_id = "
+            Dim ls_Plans As String = fp_Scalar("SELECT D.document_id" & ls_Of & "'0000d101-0000-0000-0000-000000000000'")
+            Assert.NotEqual("", ls_Plans)
+            Assert.Equal(ls_Plans, fp_Scalar("SELECT D.parent_id" & ls_Of & "'0000d102-0000-0000-0000-000000000000'"))
+        Next
+    End Sub
+
     ' Documents tab: "New folder" (cmdAddRoot_Click) writes the folder's row, and "Save folder" on it after the post-back
     ' (Page_Load reads the project's rows again) writes no second row; a folder on disk with no row gets its row.
     <Fact>
