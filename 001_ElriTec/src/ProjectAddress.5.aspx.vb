@@ -128,24 +128,18 @@ Partial Public Class ProjectAddress
             Else
                 treeviewJobCodes.Visible = True
             End If
-            ' E3-115 
-            If (Session("ProjectSec")(20) = "0") Then
-                txtPhaseDetails.Enabled = False
-                txtBudgetHrs.Enabled = False
-                chkCap.Enabled = False
-                chkActive.Enabled = False
-                chkHourly.Enabled = False
-            End If
 
         Catch Exp As Exception
-            If (Session("ProjectSec")(20) = "0") Then
-                txtPhaseDetails.Enabled = False
-                txtBudgetHrs.Enabled = False
-                chkCap.Enabled = False
-                chkActive.Enabled = False
-                chkHourly.Enabled = False
-            End If
+
         End Try
+        ' E3-115 
+        If (Session("ProjectSec")(20) = "0") Then
+            txtPhaseDetails.Enabled = False
+            txtBudgetHrs.Enabled = False
+            chkCap.Enabled = False
+            chkActive.Enabled = False
+            chkHourly.Enabled = False
+        End If
     End Sub
 
     Protected Sub btnOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.Click
