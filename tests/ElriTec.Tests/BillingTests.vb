@@ -140,28 +140,13 @@ Public Class BillingTests
         End Try
     End Sub
 
-    ' Two overpayments on account (100 and 200) both pay the finalized invoice.
-    <Fact>
-    Public Sub FinalizedInvoice_IsPaidByAllTheProjectsOverpayments()
-        fp_Execute("INSERT INTO transaction_items (transaction_item_id, project_id, trans_type, amount, ol_client_id) VALUES " & _
-                   "('0000d101-0000-0000-0000-000000000000', '" & fc_Lakeside & "', 'Overpayment', 100, 1), ('0000d102-0000-0000-0000-000000000000', '" & fc_Lakeside & "', 'Overpayment', 200, 1);")
-        Dim ls_Invoice As String = fp_Generate(fc_Lakeside)
-        Invoice.finalizeInvoice(fc_Lakeside)
-        Try
-            Dim ld_Amount As Double = CDbl(fp_Scalar("SELECT invoice_amount FROM invoice WHERE invoice_id = '" & ls_Invoice & "';"))
-            Assert.Equal(300.0, CDbl(fp_Scalar("SELECT invoice_paid FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
-            Assert.Equal(ld_Amount - 300, CDbl(fp_Scalar("SELECT invoice_remaining FROM invoice WHERE invoice_id = '" & ls_Invoice & "';")))
-        Finally
-            Invoice.deleteAnyInvoice(ls_Invoice, fc_Lakeside, "1", False)
-            fp_Execute("DELETE FROM transaction_items WHERE project_id = '" & fc_Lakeside & "';")
-        End Try
-    End Sub
-
-    ' Two credits (100 and 200) both pay the finalized invoice.
-    <Fact>
-    Public Sub FinalizedInvoice_IsPaidByAllTheProjectsCredits()
+    ' Two overpayments on account, or two credits (100 and 200), both pay the finalized invoice.
+    <Theory>
+    <InlineData("Overpayment", 0)>
+    <InlineData("Credit", 1)>
+    Public Sub FinalizedInvoice_IsPaidByAllTheProjectsOverpaymentsOrCredits(ByVal pType As String, ByVal pCredit As Integer)
         fp_Execute("INSERT INTO transaction_items (transaction_item_id, project_id, trans_type, flag_credit, amount, ol_client_id) VALUES " & _
-                   "('0000d103-0000-0000-0000-000000000000', '" & fc_Lakeside & "', 'Credit', 1, 100, 1), ('0000d104-0000-0000-0000-000000000000', '" & fc_Lakeside & "', 'Credit', 1, 200, 1);")
+                   "('0000d101-0000-0000-0000-000000000000', '" & fc_Lakeside & "', '" & pType & "', " & pCredit & ", 100, 1), ('0000d102-0000-0000-0000-000000000000', '" & fc_Lakeside & "', '" & pType & "', " & pCredit & ", 200, 1);")
         Dim ls_Invoice As String = fp_Generate(fc_Lakeside)
         Invoice.finalizeInvoice(fc_Lakeside)
         Try

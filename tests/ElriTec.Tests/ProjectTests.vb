@@ -62,6 +62,15 @@ Public Class ProjectTests
         Return lo_Project
     End Function
 
+    ' The Project > Details page with each of its controls made, as its markup would.
+    Private Function fp_DetailsPage() As ProjectAddress
+        Dim lo_Page As New ProjectAddress
+        For Each lo_Field In GetType(ProjectAddress).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        Return lo_Page
+    End Function
+
     Private Sub fp_AddMember(ByVal pProjectId As Guid, ByVal pUserId As String, ByVal pRate As Double, ByVal pRole As String)
         Dim lo_Member As New Project_member
         lo_Member.project_member_id = Guid.NewGuid
@@ -155,10 +164,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "UPDATE project SET clc_project_type_name = 'RFP' WHERE project_id = '" & lo_Project.project_id.ToString & "';")
         Web.HttpContext.Current.Session("pid") = lo_Project.project_id.ToString
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectAddress
-        For Each lo_Field In GetType(ProjectAddress).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As ProjectAddress = fp_DetailsPage()
         GetType(ProjectAddress).GetMethod("fp_fillDropDown", lo_Flags).Invoke(lo_Page, Nothing)
         GetType(ProjectAddress).GetMethod("BindData", lo_Flags).Invoke(lo_Page, Nothing)
 
@@ -178,10 +184,7 @@ Public Class ProjectTests
             "('00000901-0000-0000-0000-000000000000', '" & lc_Type & "', 'Surveyor', 80, 0, 1, 1, 1), ('00000902-0000-0000-0000-000000000000', '" & lc_Type & "', 'Drafter', NULL, 0, 1, 2, 1);")
         Web.HttpContext.Current.Session("pid") = lo_Project.project_id.ToString
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectAddress
-        For Each lo_Field In GetType(ProjectAddress).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As ProjectAddress = fp_DetailsPage()
         CType(GetType(ProjectAddress).GetProperty("hdnProjectTypeId", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = lc_Type
         CType(GetType(ProjectAddress).GetProperty("hdn_jobcode", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = Guid.Empty.ToString
 
