@@ -219,6 +219,7 @@ Public Class ProjectCheckListTaskView
             End If
             txtdescription.Text = odr("task_comment").ToString
         End If
+        odr.Close()
 
     End Sub
     Protected Sub btdone_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btdone.Click
@@ -369,9 +370,12 @@ Public Class ProjectCheckListTaskView
                 End With
             Next
 
+            hdnEventTODOID.Value = CStr(Events.Event_id)
             fp_MakeVisibleTODO(Events.Event_id)
 
         Catch ex As Exception
+            chkbox.Checked = False
+            Alert.Show("The To Do could not be saved.")
         End Try
     End Sub
     Function fp_MakeVisibleTODO(ByVal todo_id As Integer)
@@ -454,7 +458,7 @@ Public Class ProjectCheckListTaskView
         'To save Data for all assigned users/contacts from here.
         If chkbox.Checked = True And IsProjectTeamAssigned() = True Then
             fp_SaveToDo()
-        Else
+        ElseIf chkbox.Checked = True Then
             chkbox.Checked = False
             Alert.Show("You need to make someone responsible for this task before a To Do can be created.")
         End If
