@@ -28,13 +28,14 @@ Public Class ProjectCheckLists
       ' load.
       If Not Page.IsPostBack Or Request.Form(postEventArgumentID) = "Refresh" Then
 
+        fp_FillControls()
+
         ' In the Basic flavor, tasks-for-time is always off and cannot be changed.
         If TimeLockRegLic.gs_ProdFlavorFullName.ToUpper = "BASIC" Then
           chkUseTFT.Checked = False
           chkUseTFT.Enabled = False
         End If
 
-        fp_FillControls()
         fp_FillGridChecklistTop()
 
         ' A PhaseId in the query string preselects that phase and asks the client script to open
@@ -72,8 +73,8 @@ Public Class ProjectCheckLists
       ' query turns a null flag into 0, which means unchecked.
       chkUseTFT.Checked = oDR(0) * -1
       chkUseCompProg.Checked = oDR(1) * -1
-      oDR.Close()
     End If
+    oDR.Close()
   End Sub
   Private Sub fp_FillGridChecklistTop()
 
@@ -110,7 +111,7 @@ Public Class ProjectCheckLists
         gridCheckListTop.DataBind()
       End If
     Catch er As Exception
-
+      Throw
     End Try
   End Sub
 
@@ -231,7 +232,7 @@ Public Class ProjectCheckLists
 
     If CType(ViewState("PhaseTable"), DataTable).Rows.Count > 0 Then
 
-      If CType(ViewState("PhaseTable"), DataTable).Select("project_phase_id = '" + hdnSelectedPhaseId.Value.ToString + "'")(0).ToString = "" Then
+      If CType(ViewState("PhaseTable"), DataTable).Select("project_phase_id = '" + hdnSelectedPhaseId.Value.ToString + "'").Length = 0 Then
 
         Return
       End If
@@ -423,14 +424,13 @@ Public Class ProjectCheckLists
 
       'now, update Parent ID from PROJECT_TASK records so they update correctly
       sSQLCmd = "SELECT project_task_id, pref_task_id, parent_id FROM project_task WHERE project_id = '" _
-      + Session("pid").ToString + "'"
+      + Session("pid").ToString + "' AND phase_id = '" + hdnSelectedPhaseId.Value.ToString + "'"
       dtPrefProjectTasks = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), sSQLCmd)
 
       ' Each collected pref parent id is swapped for the project task created from that pref. Rows
       ' whose parent pref task has no project task keep the pref id as parent.
       For Each sPref_Task_ID As String In sPrefTaskIDs
-        ' The lookup covers the whole project, but the update below only touches tasks in the
-        ' selected phase.
+        ' The lookup and the update below both cover only tasks in the selected phase.
         Dim foundRows As DataRow() = dtPrefProjectTasks.Select("pref_task_id = '" _
             + sPref_Task_ID + "'")
         Dim row As DataRow = If(foundRows.Length > 0, foundRows(0), Nothing)
