@@ -67,6 +67,7 @@ Public Class ProjectDefaults
 
         End If
 
+        gridDefault.CurrentPageIndex = 0
         Call bindGrid()
 
 
