@@ -250,6 +250,11 @@ Partial Public Class ProjectDetails
                         Session("pnum") = lsdt2.Rows(0)("project_number").ToString()
                         Session("pname") = lsdt2.Rows(0)("project_name").ToString()
                         ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "window.location='../Project/ProjectDetailView.aspx?Page=Project'", True)
+                    Else
+                        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "window.location='../Project/ProjectList.aspx?Page=Project'", True)
+                        Session("pid") = Nothing
+                        Session("pnum") = Nothing
+                        Session("pname") = Nothing
                     End If
                 End If
             End If
@@ -270,10 +275,13 @@ Partial Public Class ProjectDetails
             lspid = gf_ExecuteQueryScalar(lscmd2, Web.HttpContext.Current.Session("cnGlobal"))
 
             Dim fo_isSuccess As Boolean = False
-            Project.gf_DuplicateProject(lspid, Page.Request.Params.Get(postEventArgumentID), fo_isSuccess)
+            fo_isSuccess = Project.gf_DuplicateProject(lspid, Page.Request.Params.Get(postEventArgumentID))
+            If Not fo_isSuccess Then
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "msg", "alert('The project could not be duplicated.');", True)
+            End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "msg", "alert('The project could not be duplicated.');", True)
         End Try
 
 
