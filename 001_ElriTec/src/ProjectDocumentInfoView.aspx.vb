@@ -79,7 +79,7 @@ Public Class ProjectDocumentInfoView
         End If
         If Page.IsPostBack Then
             If Not IsNothing(Request.Form(postEventSourceID)) Then
-                If Request.Form(postEventSourceID).Trim = "Link" Or Request.Form(postEventSourceID).Trim = "Both" Then
+                If (Request.Form(postEventSourceID).Trim = "Link" Or Request.Form(postEventSourceID).Trim = "Both") AndAlso Security.gf_getSecurity(Security.SecModules.Documents)(0) <> 0 Then
                     fp_DeleteDocument(Request.Form(postEventSourceID).Trim)
                 End If
             End If
@@ -225,7 +225,7 @@ Public Class ProjectDocumentInfoView
                 .Update_document(Guid.Parse(ViewState("docId")))
             End With
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Protected Sub btnDone_Click(sender As Object, e As EventArgs) Handles btnDone.Click
@@ -348,23 +348,24 @@ Public Class ProjectDocumentInfoView
                 If fp_DocPath().Trim <> "" Then
                     Document.gf_Create_Directory(Server.MapPath("~\AOPhotos\Thumbnails"))
                     Dim ext As String = System.IO.Path.GetExtension(fp_DocPath().Trim)
-                    If System.IO.File.Exists(Server.MapPath("~\AOPhotos\Thumbnails") + "\thumbnail" + ext) = True Then
-                        System.IO.File.Delete(Server.MapPath("~\AOPhotos\Thumbnails") + "\thumbnail" + ext)
+                    Dim thumbName As String = "thumbnail_" + Guid.Parse(ViewState("docId").ToString).ToString("N") + ext
+                    If System.IO.File.Exists(Server.MapPath("~\AOPhotos\Thumbnails") + "\" + thumbName) = True Then
+                        System.IO.File.Delete(Server.MapPath("~\AOPhotos\Thumbnails") + "\" + thumbName)
                     End If
-                    Dim img As System.Drawing.Image = System.Drawing.Image.FromFile(fp_DocPath().Trim)
+                    Using img As System.Drawing.Image = System.Drawing.Image.FromFile(fp_DocPath().Trim)
                     If flipval = "Left" Then
-                        img.RotateFlip(Drawing.RotateFlipType.Rotate270FlipX)
+                        img.RotateFlip(Drawing.RotateFlipType.Rotate270FlipNone)
                     ElseIf flipval = "Right" Then
-                        img.RotateFlip(Drawing.RotateFlipType.Rotate90FlipX)
+                        img.RotateFlip(Drawing.RotateFlipType.Rotate90FlipNone)
                     ElseIf flipval = "Vertical" Then
                         img.RotateFlip(Drawing.RotateFlipType.Rotate180FlipX)
                     ElseIf flipval = "Horizontal" Then
                         img.RotateFlip(Drawing.RotateFlipType.RotateNoneFlipX)
                     End If
-                    img.Save(Server.MapPath("~\AOPhotos\Thumbnails") + "\thumbnail" + ext)
+                    img.Save(Server.MapPath("~\AOPhotos\Thumbnails") + "\" + thumbName)
                     fp_SetProportion(img.Width, img.Height)
-                    img.Dispose()
-                    imgLoadDoc.ImageUrl = "..\AOPhotos\Thumbnails\thumbnail" + ext
+                    End Using
+                    imgLoadDoc.ImageUrl = "..\AOPhotos\Thumbnails\" + thumbName
                 End If
 
             End If
