@@ -72,7 +72,7 @@ Public Class ProjectEvents
             ''------------------------------------------------------------------
 
         Catch ex As Exception
-
+            Call Alert.Show("The page could not be fully loaded.")
         End Try
         ''-[gf_AddDateFormatInfo]-------------------------------------------
         AOCulture.gf_AddDateFormatInfo(Me)
@@ -162,9 +162,13 @@ Public Class ProjectEvents
             grid_event.DataBind()
         Catch ex As Exception
 
-            grid_event.CurrentPageIndex = grid_event.CurrentPageIndex - 1
-            grid_event.DataBind()
-            Throw ex
+            Dim dtGrid As DataTable = TryCast(grid_event.DataSource, DataTable)
+            If dtGrid IsNot Nothing AndAlso grid_event.CurrentPageIndex > 0 Then
+                grid_event.CurrentPageIndex = Math.Max(0, (dtGrid.Rows.Count - 1) \ grid_event.PageSize)
+                grid_event.DataBind()
+            Else
+                Throw
+            End If
         End Try
     End Sub
 
@@ -220,9 +224,13 @@ Public Class ProjectEvents
         Try
             Dim pid As String = Session("pid").ToString
 
-            Dim sql As String = "SELECT DISTINCT clc_eventstatus  from event WHERE clc_eventstatus IS NOT null OR clc_eventstatus <>' ';"
+            Dim sql As String = "SELECT DISTINCT clc_eventstatus  from event WHERE clc_eventstatus IS NOT null AND clc_eventstatus <>' '" & _
+                                " AND project_id = @project_id AND ol_client_id = @ol_client_id;"
+            Dim lo_SqlNative As New SQLNative
+            lo_SqlNative.AddParameter("@project_id", SqlDbType.VarChar, pid)
+            lo_SqlNative.AddParameter("@ol_client_id", SqlDbType.Int, Session("gs_ol_client"))
             Dim dt As New DataTable
-            dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), sql)
+            dt = lo_SqlNative.ExecuteSqlDatatable(sql)
 
             Me.dd_Statusfilter.DataSource = dt
             Me.dd_Statusfilter.DataTextField = "clc_eventstatus"
@@ -245,7 +253,7 @@ Public Class ProjectEvents
             ' refresh/load dropdown when deleting
             Fill_dropdownFilterAssignedContacts()
         Catch ex As Exception
-
+            Call Alert.Show("The event could not be deleted.")
         End Try
     End Sub
     ''' ***************************************************************************
@@ -428,7 +436,7 @@ Public Class ProjectEvents
             'load filter assigned contact dropdown once the contact is assigned to project event attendee 
             Fill_dropdownFilterAssignedContacts()
         Catch ex As Exception
-
+            Call Alert.Show("The event could not be saved.")
         End Try
     End Sub
     Private Sub clearCtrls()
@@ -626,7 +634,7 @@ Public Class ProjectEvents
                 sqlStr = ""
                 sqlStr = "SELECT event_id  FROM event where GUIDevent_id='" & .GUIDevent_id.ToString & "'"
                 objEventAttendees.Event_id_Attendee = gf_ExecuteQueryScalar(sqlStr, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
-                .ol_client_id = Session("gs_ol_client")
+                objEventAttendees.ol_client_id_Attendee = .ol_client_id
                 objEventAttendees.user_id_Attendee = Session("gs_user_id")
                 objEventAttendees.clc_user_name_Attendee = txt_assignedto.Text
                 objEventAttendees.Insert_AssignProjectContactstoAsAttendee("Team")
@@ -637,7 +645,7 @@ Public Class ProjectEvents
             strNewRecordID = CStr(Session("pid"))
 
         Catch ex As Exception
-
+            Call Alert.Show("The new event could not be created.")
         End Try
 
     End Sub
