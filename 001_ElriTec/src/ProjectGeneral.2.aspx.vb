@@ -108,7 +108,7 @@ Partial Public Class ProjectGeneral
                                 strMsg = String.Empty
 
                                 While System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(strSubFolder & "/" & FileName))
-                                    FileName = Left(uploadPhoto.PostedFile.FileName, uploadPhoto.PostedFile.FileName.Length - 5) & ifound.ToString() & "." & FileExten
+                                    FileName = System.IO.Path.GetFileNameWithoutExtension(uploadPhoto.FileName) & ifound.ToString() & "." & FileExten
                                     strMsg = "project photo with the same name already exists for this Project \n The photo has been renamed to:[" & HttpUtility.JavaScriptStringEncode(FileName) & "]"
                                     ifound = ifound + 1
                                 End While
@@ -119,6 +119,7 @@ Partial Public Class ProjectGeneral
                                     ScriptManager.RegisterStartupScript(Me, Me.GetType(), "msg", "PhotoExists('" & strMsg & "');", True)
                                 End If
                             Catch ex As Exception
+                                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "photoError", "alert('The photo could not be saved.');", True)
                             End Try
                         End If
                     End If
@@ -128,6 +129,7 @@ Partial Public Class ProjectGeneral
             AOCulture.gf_RemoveFormat(AOCulture.Format.DATE, txtComplete, txtDateStarted)
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "loadError", "alert('An error occurred while loading the page.');", True)
         Finally
             If Session("pid") IsNot Nothing Then
                 hdnproject_id.Value = Session("pid").ToString
@@ -165,7 +167,7 @@ Partial Public Class ProjectGeneral
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "deleteError", "alert('The document could not be deleted.');", True)
         End Try
     End Sub
 
