@@ -96,8 +96,8 @@ Partial Public Class ProjectGeneral
             ' Each FindParent row keeps the starting phase in pid while the recursive step climbs
             ' one parent per row, so filtering on an ancestor's id as parent_id picks up
             ' descendants at every depth, not only direct children.
-            arrViewFilter(iRow)("clc_qv_cost") = Val(dt2.Compute("SUM(clc_qv_cost)", "parent_id='" & arrViewFilter(iRow)("project_phase_id").ToString & "'") & "")
-            arrViewFilter(iRow)("clc_qv_billed") = Val(dt2.Compute("SUM(clc_qv_billed)", "parent_id='" & arrViewFilter(iRow)("project_phase_id").ToString & "'") & "")
+            arrViewFilter(iRow)("clc_qv_cost") = Val(dt2.Compute("SUM(clc_qv_cost)", "parent_id='" & arrViewFilter(iRow)("project_phase_id").ToString & "' AND node_has_children=0") & "")
+            arrViewFilter(iRow)("clc_qv_billed") = Val(dt2.Compute("SUM(clc_qv_billed)", "parent_id='" & arrViewFilter(iRow)("project_phase_id").ToString & "' AND node_has_children=0") & "")
             arrViewFilter(iRow)("clc_qv_remaining") = Val(dt2.Compute("SUM(clc_qv_remaining)", "parent_id='" & arrViewFilter(iRow)("project_phase_id").ToString & "' AND node_has_children=0") & "")
             ' Hours and budget add only leaf descendants (node_has_children=0), so an intermediate
             ' parent is not counted on top of its own children.
@@ -180,13 +180,13 @@ Partial Public Class ProjectGeneral
               " CASE WHEN ISnull(SUM([Hours]),0) -ISNULL(MAX(P.budget_hours),0) <0 THEN 0 ELSE ISnull(SUM([Hours]),0) -ISNULL(MAX(P.budget_hours),0)  END END,0) AS OverBudgetedHours, "
 
         vlstrSQL += "SUM([Hours]*Cost_Rate) AS clc_qv_cost,ISNULL(MAX(I.Amount),0) AS clc_qv_billed, CASE WHEN ISNULL(MAX(budget_fees),0)=0 THEN 0 Else ISNULL(MAX(budget_fees),0)-ISNULL(MAX(I.Amount),0) END AS clc_qv_remaining  "
-        vlstrSQL += "FROM Project_Job_Code P LEFT JOIN  Time_Expense TE ON TE.Job_Code_ID = P.Project_Job_Code_ID LEFT JOIN "
+        vlstrSQL += "FROM Project_Job_Code P LEFT JOIN  Time_Expense TE ON TE.Job_Code_ID = P.Project_Job_Code_ID AND TE.Slip_type_ID=1 LEFT JOIN "
 
         vlstrSQL += "(Select Project_JobCode_ID,SUM(Amount) as Amount FROM Invoice_lineitems  Group By Project_jobcode_id) I "
         vlstrSQL += " ON I.Project_JobCode_ID=P.Project_Job_Code_ID "
-        ' The "time_Expense_id is null" branch keeps job codes that have no time at all, which the
-        ' slip type test alone would remove after the LEFT JOIN.
-        vlstrSQL += " WHERE P.Flag_Cap = 0 AND P.project_id = '" & lf_SqlText(Session("pid")) & "'  AND (TE.Slip_type_ID=1  or TE.time_Expense_id is null) GROUP BY P.Project_ID, P.Project_Job_Code_ID "
+        ' The slip type test sits in the join condition, so job codes with no slip type 1 time
+        ' still keep their row after the LEFT JOIN.
+        vlstrSQL += " WHERE P.Flag_Cap = 0 AND P.project_id = '" & lf_SqlText(Session("pid")) & "' GROUP BY P.Project_ID, P.Project_Job_Code_ID "
 
         dtAddl = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), vlstrSQL)
         Call lf_fillBasicServices(dtAddl, False)
