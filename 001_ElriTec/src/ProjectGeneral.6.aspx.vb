@@ -53,7 +53,7 @@ Partial Public Class ProjectGeneral
         Else
             If vl_blankProfit = False Then
                 vl_dblProfitability = 1 - (vl_dblCostToDate / vl_dblNetAccured)
-                If Not vl_dblProfitability Then
+                If Not Double.IsNaN(vl_dblProfitability) AndAlso Not Double.IsInfinity(vl_dblProfitability) Then
                     vl_Numerom = 1
                 Else
                     vl_dblProfitability = 0
@@ -113,7 +113,7 @@ Partial Public Class ProjectGeneral
 
 
         vl_dblTotalAccuredProfit = vl_dblNetAccured - vl_dblCostToDate - CDbl(vl_RetainerTaxAmount)
-        If vl_dblNetAccured = 0 Then
+        If vl_dblNetAccured = 0 OrElse vl_dblNetAccured - CDbl(vl_RetainerTaxAmount) = 0 Then
             vl_dblProfitability = 1
             vl_blankProfit = True
         Else
@@ -273,6 +273,9 @@ Partial Public Class ProjectGeneral
 
             Else
 
+                Dim lo_SqlNative As New SQLNative
+                lo_SqlNative.AddParameter("@file_unc_path", SqlDbType.VarChar, vl_documentPath.Replace("''", "'"))
+                vl_documentPath = lo_SqlNative.ExecuteScalar("SELECT document_id FROM document WHERE file_unc_path = @file_unc_path") & ""
                 Dim vl_ProjMiscId As Guid = Guid.NewGuid
                 Dim objProjectInvoice1 As New project_misc(vl_ProjMiscId.ToString)
                 objProjectInvoice1.project_id = Guid.Parse(vl_project_id)
@@ -346,7 +349,7 @@ Partial Public Class ProjectGeneral
 
             Try
                 If Session("Mode") = "HOST" Then
-                    DirectCast(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "javascript: __doPostBack('" & "downloadphoto" & "', '" & Server.UrlDecode(e.Item.Cells(2).Text.Replace("\", "/")) & "')")
+                    DirectCast(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "javascript: __doPostBack('" & "downloadphoto" & "', '" & HttpUtility.JavaScriptStringEncode(Server.UrlDecode(e.Item.Cells(2).Text.Replace("\", "/"))) & "')")
                     DirectCast(e.Item.FindControl("lnkEditDoc"), Image).ToolTip = "download photo"
                     DirectCast(e.Item.FindControl("cmd_deleteDoc"), Image).Attributes.Add("onclick", "javascript:BtnCallType('" & hdnDocumentId.Value & "');return false;")
                 Else
