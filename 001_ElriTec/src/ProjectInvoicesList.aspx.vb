@@ -12,6 +12,7 @@ Partial Public Class projectInvoicesList
     Public fdate As Date = DateTime.MinValue.AddYears(10)
     Public tdate As Date = DateTime.MaxValue.AddYears(-10)
     Dim projectId As Guid?
+    Dim fromdate, todate As Date?
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' A new session has no stored "ID", so a mismatch means the session expired. Response.End
@@ -38,9 +39,7 @@ Partial Public Class projectInvoicesList
 
     Private Sub lf_FillInvoiceGrid()
         Dim result As DataTable
-        Dim fromdate As Date?
         Dim sSQLInvoiceGrid As String
-        Dim todate As Date?
         Try
             ' A "Pid" that is not a GUID throws here. The Catch below only traces it, so the grid
             ' stays empty.
@@ -56,7 +55,7 @@ Partial Public Class projectInvoicesList
                 If (Page.Request.QueryString.Count > 1) AndAlso (Date.TryParse(Page.Request.QueryString(1), tdate)) Then
                     todate = tdate
                 ElseIf (Not (Session("invoicetodate") Is Nothing) AndAlso Date.TryParse(Session("invoicetodate").ToString(), tdate)) Then
-                    todate = todate
+                    todate = tdate
                 End If
                 ' Drafts (flag_draft NULL or 0) and other ol_client_id values are excluded. NULL
                 ' amounts read as 0. 'Lock Icon' is '1' only for exported invoices and NULL
@@ -82,9 +81,18 @@ Partial Public Class projectInvoicesList
                                 " I.ol_client_id = 1" & _
                                 " AND " & _
                                 " (I.flag_draft IS NULL OR I.flag_draft = 0) "
+                Dim lo_SqlNative As New SQLNative
+                If fromdate.HasValue Then
+                    sSQLInvoiceGrid &= " AND I.invoice_date >= @fromdate"
+                    lo_SqlNative.AddParameter("@fromdate", SqlDbType.DateTime, fromdate.Value.Date)
+                End If
+                If todate.HasValue Then
+                    sSQLInvoiceGrid &= " AND I.invoice_date < @todate"
+                    lo_SqlNative.AddParameter("@todate", SqlDbType.DateTime, todate.Value.Date.AddDays(1))
+                End If
 
                 result = New DataTable
-                result = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), sSQLInvoiceGrid)
+                result = lo_SqlNative.ExecuteSqlDatatable(sSQLInvoiceGrid)
                 projectinvoicesGrd.DataSource = result
                 projectinvoicesGrd.DataBind()
 
@@ -104,7 +112,7 @@ Partial Public Class projectInvoicesList
             projectId = New Guid(Session("Pid").ToString())
             If (projectId.HasValue) Then
                 result = Invoice.gf_GetProjectInvoicesTotalDetail(projectId.Value, _
-                                                                     1)
+                                                                     1, If(fromdate, Date.MinValue).Date, If(todate.HasValue, todate.Value.Date.AddDays(1).AddSeconds(-1), Date.MaxValue))
                 If Not result Is Nothing AndAlso result.Rows.Count > 0 Then
                     ' "C" formats with the current culture's currency. A DBNull value throws, and
                     ' the remaining cells stay unset.
