@@ -337,7 +337,7 @@ Public Class ProjectList
     ''' </summary>
     Private Sub gridProject_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridProject.PageIndexChanged
         gridProject.CurrentPageIndex = e.NewPageIndex
-        BindGrid(CType(ViewState("ListType"), String))
+        BindGrid(CType(ViewState("ListType"), String), , True)
     End Sub
 
     ''' <summary>
@@ -517,6 +517,7 @@ Public Class ProjectList
             ClientScript.RegisterClientScriptBlock(Page.GetType(), "_go", "<script language='javascript'>_openAssignedWindowsURL('" + sCallback + "')</script>")
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "assignErr", "alert('The record could not be assigned to the project.');", True)
         End Try
 
     End Sub
@@ -568,6 +569,7 @@ Public Class ProjectList
                 gridProject.Columns(iIndex).HeaderStyle.CssClass = strOrder.Split("|")(1)
             End If
         Catch ex As Exception
+            ViewState("OrderBy") = "project_number ASC"
         End Try
 
     End Sub
@@ -585,6 +587,7 @@ Public Class ProjectList
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Reports), "MyWin", "<script language=Javascript>window.open('../ReportCenter/ReportView.aspx?SessionName=" & Server.UrlEncode(sessionReportName) & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
             End If
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "printErr", "alert('The project list report could not be generated.');", True)
         End Try
     End Sub
 End Class
