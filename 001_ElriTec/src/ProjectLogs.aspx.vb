@@ -476,6 +476,13 @@ Public Class ProjectLogs
 
             pid = Guid.Parse(CStr(Session("pid")))
             blNoteid = Guid.Parse(e.Item.Cells(0).Text)
+            Dim lo_SqlNative As New SQLNative
+            lo_SqlNative.AddParameter("@note_id", SqlDbType.UniqueIdentifier, blNoteid)
+            Dim creatorId As String = lo_SqlNative.ExecuteScalar("SELECT created_by_id FROM note WHERE note_id=@note_id;") & ""
+            Dim isOwn As Boolean = String.Equals(creatorId, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+            If isOwn And Session("ProjectSec")(36) = "0" Or Not isOwn And Session("ProjectSec")(37) = "0" Then
+                Exit Sub
+            End If
             blNote = New note
             blNotecontact = New note_contact
             blnoteproject = New note_project
@@ -552,6 +559,7 @@ Public Class ProjectLogs
             clear_ctrls_notes()
             fp_fillCombo("Notes")
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "noteAddError", "alert('The note could not be saved.');", True)
         End Try
     End Sub
 #End Region
@@ -604,8 +612,10 @@ Public Class ProjectLogs
             gridsubmitals.DataBind()
 
         Catch ex As Exception
-            gridsubmitals.CurrentPageIndex = gridsubmitals.CurrentPageIndex - 1
-            gridsubmitals.DataBind()
+            If gridsubmitals.CurrentPageIndex > 0 Then
+                gridsubmitals.CurrentPageIndex = gridsubmitals.CurrentPageIndex - 1
+                gridsubmitals.DataBind()
+            End If
         End Try
     End Sub
 #End Region
@@ -742,8 +752,10 @@ Public Class ProjectLogs
             gridDrawing.DataBind()
 
         Catch ex As Exception
-            gridDrawing.CurrentPageIndex = gridDrawing.CurrentPageIndex - 1
-            gridDrawing.DataBind()
+            If gridDrawing.CurrentPageIndex > 0 Then
+                gridDrawing.CurrentPageIndex = gridDrawing.CurrentPageIndex - 1
+                gridDrawing.DataBind()
+            End If
         End Try
     End Sub
     Private Sub gridDrawing_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridDrawing.DeleteCommand
@@ -762,7 +774,7 @@ Public Class ProjectLogs
             blDrawing = New Records.drawing
             blDrawingproj = New drawing_project
             blDrawing.Delete_drawing(drawingid)
-            strsql = "SELECT drawing_project_id FROM drawing_project WHERE drawing_id='" & blDrawing.drawing_id.ToString & "' "
+            strsql = "SELECT drawing_project_id FROM drawing_project WHERE drawing_id='" & drawingid.ToString & "' "
             DrawingProjID = gf_ExecuteQueryScalar(strsql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If DrawingProjID <> "" Then
                 blDrawingproj.Delete_drawing_project(Guid.Parse(DrawingProjID), "")
@@ -860,8 +872,10 @@ Public Class ProjectLogs
             gridRFI.DataBind()
             _dt.Dispose()
         Catch ex As Exception
-            gridRFI.CurrentPageIndex = gridRFI.CurrentPageIndex - 1
-            gridRFI.DataBind()
+            If gridRFI.CurrentPageIndex > 0 Then
+                gridRFI.CurrentPageIndex = gridRFI.CurrentPageIndex - 1
+                gridRFI.DataBind()
+            End If
         End Try
     End Sub
 #End Region
@@ -921,6 +935,7 @@ Public Class ProjectLogs
 
             Call fp_fillCombo("Drawings")
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "drawingAddError", "alert('The drawing could not be saved.');", True)
         End Try
     End Sub
 
@@ -1057,6 +1072,7 @@ Public Class ProjectLogs
         errsettings = "ProjectSubmittalsSortOrder" & "|" & Session("gs_user_Id").ToString
         errCssClass = errButton & "|" & CStr(Me.ViewState("sortBySubmittal"))
         gf_WriteSettings("", errsettings, errCssClass)
+        Me.ViewState("sortSubmittalsBy") = Me.ViewState("sortBySubmittal")
 
 
         Dim objDataTable As DataTable
@@ -1122,6 +1138,7 @@ Public Class ProjectLogs
         errsettings = "ProjectRFISortOrder" & "|" & Session("gs_user_Id").ToString
         errCssClass = errButton & "|" & CStr(Me.ViewState("sortByRfi"))
         gf_WriteSettings("", errsettings, errCssClass)
+        Me.ViewState("sortRFIBy") = Me.ViewState("sortByRfi")
 
 
         Dim objDataTable As DataTable
@@ -1184,6 +1201,7 @@ Public Class ProjectLogs
         errsettings = "ProjectDrawingsSortOrder" & "|" & Session("gs_user_Id").ToString
         errCssClass = errButton & "|" & CStr(Me.ViewState("sortByDrawing"))
         gf_WriteSettings("", errsettings, errCssClass)
+        Me.ViewState("sortDrawingsBy") = Me.ViewState("sortByDrawing")
 
 
         Dim objDataTable As DataTable
