@@ -29,7 +29,7 @@ Partial Public Class ProjectOptions
         ' skipped.
         For iCounter = 1 To 4 'Only 4 level
             If iCounter > 1 Then
-                sGridViewName = sGridViewName & iCounter
+                sGridViewName = "gridDetails" & iCounter
             End If
             If FindControl(sGridViewName) IsNot Nothing Then
                 gdProjTaskDetails = FindControl(sGridViewName)
