@@ -136,8 +136,11 @@ Partial Public Class ProjectMilestones
         'Delete existing records
         Dim sSQL As String
         Dim dtws As New preferences
-        sSQL = "DELETE FROM pref_milestones WHERE pref_project_types_id='" & ViewState("ID").ToString & "'"
-        Call gf_ExecuteQuery(Session("cnGlobal"), sSQL)
+        sSQL = "DELETE FROM pref_milestones WHERE pref_project_types_id='" & ViewState("ID").ToString &
+                "' AND ol_client_id = @ol_client_id"
+        Dim lo_SqlNative As New SQLNative
+        lo_SqlNative.AddParameter("@ol_client_id", SqlDbType.Int, Session("gs_ol_client"))
+        Call lo_SqlNative.ExecuteSql(sSQL)
         dtws.gp_LoadSystemDefaults("pref_milestones", "WHERE pref_project_types_id={" & ViewState("ID").ToString & "}")
         bindGrid()
     End Sub
