@@ -173,8 +173,10 @@ Public Class ProjectMiscellaneous
 		lr_proj = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), lsSQL)
 
 		' Get the list of the custom field
-		lsSQL = "SELECT * FROM pref_project_custom_field;"
-		lr_pcf = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), lsSQL)
+		lsSQL = "SELECT * FROM pref_project_custom_field WHERE ol_client_id = @ol_client_id;"
+		Dim lo_SqlNative As New SQLNative
+		lo_SqlNative.AddParameter("@ol_client_id", SqlDbType.Int, Session("gs_ol_client"))
+		lr_pcf = lo_SqlNative.ExecuteSqlDatatable(lsSQL)
 
 		' If there are no fields or no projects, nothing is changed.
 		If lr_pcf.Rows.Count > 0 AndAlso lr_proj.Rows.Count > 0 Then
