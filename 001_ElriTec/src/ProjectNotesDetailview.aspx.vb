@@ -91,19 +91,26 @@ Public Class ProjectNotesDetailview_aspx
                     hdnAssignNotesDocument.Value = "true"
                 End If
 
-                If Session("NotesSec")(3) = 0 And Session("gs_user_id") = Request.QueryString("createUserID") Then
+                Dim blnIsCreator As Boolean
+                If Request.QueryString("noteID") & "" = "" Then
+                    blnIsCreator = Session("gs_user_id") = Request.QueryString("createUserID")
+                Else
+                    blnIsCreator = fp_isNoteCreator(Request.QueryString("noteID"))
+                End If
+
+                If Session("NotesSec")(3) = 0 And blnIsCreator Then
                     hdnDelNotes.Value = "false"
                 Else
                     hdnDelNotes.Value = "true"
                 End If
 
-                If Session("NotesSec")(4) = 0 And Not Session("gs_user_id") = Request.QueryString("createUserID") Then
+                If Session("NotesSec")(4) = 0 And Not blnIsCreator Then
                     hdnDelNotesall.Value = "false"
                 Else
                     hdnDelNotesall.Value = "true"
                 End If
 
-                If Session("NotesSec")(7) = 0 And Session("gs_user_id") = Request.QueryString("createUserID") Then
+                If Session("NotesSec")(7) = 0 And blnIsCreator Then
                     hdnEditSecurity.Value = "true"
                     txtComments.Enabled = False
                     txtCreatedDate.Enabled = False
@@ -171,7 +178,7 @@ Public Class ProjectNotesDetailview_aspx
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
         AOCulture.gf_AddDateFormatInfo(Me)
 
@@ -470,7 +477,7 @@ Public Class ProjectNotesDetailview_aspx
             txtCreateTime.Text = dt.Rows(0)("create_Time") & ""
             txtclcprojectnamefull.Text = dt.Rows(0)("project_fullname") & ""
             txtComments.Text = dt.Rows(0)("note_comment") & ""
-            ddlNoteType.SelectedItem.Text = dt.Rows(0)("clc_note_type") & ""
+            ddlNoteType.SelectedIndex = ddlNoteType.Items.IndexOf(ddlNoteType.Items.FindByText(dt.Rows(0)("clc_note_type") & ""))
 
 
         Catch ex As Exception
@@ -519,7 +526,10 @@ Public Class ProjectNotesDetailview_aspx
                 End If
                 Dim dat = txtCreatedDate.Text.Trim & " " & txtCreateTime.Text
 
-                Date.TryParse(dat, create_date)
+                Dim parsedDate As Date
+                If Date.TryParse(dat, parsedDate) Then
+                    create_date = parsedDate
+                End If
                 note.create_date = CDate(create_date)
             End If
             note.pref_note_type_id = Guid.Parse(ddlNoteType.SelectedItem.Value)
@@ -546,6 +556,8 @@ Public Class ProjectNotesDetailview_aspx
 
             If Not Me.ViewState("noteID") Is Nothing Then
                 note_contact.note_id = Guid.Parse(Me.ViewState("noteID").ToString)
+            Else
+                note_contact.note_id = note.note_id
             End If
 
             note_contact.ol_client_id = CType(Session("gs_ol_client"), Int16)
@@ -581,7 +593,7 @@ Public Class ProjectNotesDetailview_aspx
                 ScriptManager.RegisterStartupScript(Me, Me.GetType(), "callProcedures", procName, True)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -626,10 +638,14 @@ Public Class ProjectNotesDetailview_aspx
                     strProjectId = Session("pid").ToString
                 End If
 
-                note.clc_project_id = Guid.Parse(strProjectId)
+                If strProjectId & "" <> "" Then
+                    note.clc_project_id = Guid.Parse(strProjectId)
+                End If
                 note.clc_project_name = strProjectName
                 note.clc_project_number = strProjectNumber
-                note.clc_project_id = Guid.Parse(strProjectId)
+                If strProjectId & "" <> "" Then
+                    note.clc_project_id = Guid.Parse(strProjectId)
+                End If
                 note.clc_project_name_full = strProjectNumber & " " & strProjectName
             End If
 
@@ -648,7 +664,7 @@ Public Class ProjectNotesDetailview_aspx
                     .contact_id = Guid.Parse(Session("ContactId"))
                     strSQL = "SELECT contact_name FROM contact WHERE contact_id='" & .contact_id.ToString & "'"
                     note.clc_contact_name = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
-                Else
+                ElseIf strProjectId & "" <> "" Then
                     strSQL = "SELECT contact_id FROM project WHERE project_id='" & Replace(strProjectId, "'", "''") & "'"
                     strSQL = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                     If Not strSQL = "" Then
@@ -765,7 +781,7 @@ Public Class ProjectNotesDetailview_aspx
                     strCount = gf_ExecuteQueryScalar(strCount, System.Web.HttpContext.Current.Session("cnGlobal"))
 
 
-                    If strCount = "" OrElse CType(strCount, Integer) <= 0 Then
+                    If Not dt.Rows(i)("contactid").ToString = "" AndAlso (strCount = "" OrElse CType(strCount, Integer) <= 0) Then
                         note_contact.note_contact_id = Guid.NewGuid
 
                         If Not dt.Rows(i)("contactid").ToString = "" Then
@@ -784,8 +800,9 @@ Public Class ProjectNotesDetailview_aspx
             strSQL = "SELECT " & vbTab & "COUNT(n.note_id) FROM  note_contact n WHERE n.ol_client_id = 1 AND n.note_id = '" & Replace(Me.ViewState("noteID").ToString, "'", "''") & "'"
             strSQL = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
             If CType(strSQL, Integer) > 1 Then
+                note.note_id = Guid.Parse(Me.ViewState("noteID").ToString)
                 note.clc_contact_name = "Multiple"
-                note.Update_note(note_contact.note_id)
+                note.Update_note(note.note_id)
             End If
         Catch ex As Exception
 
@@ -875,7 +892,11 @@ Public Class ProjectNotesDetailview_aspx
             Dim note_project As New note_project
             Dim note_contact As New note_contact
             Dim e1 As New EventArgs()
-            Note_ID = Guid.Parse(Me.ViewState("noteID"))
+            Note_ID = Guid.Parse(Me.ViewState("noteID").ToString)
+            Dim blnIsCreator As Boolean = fp_isNoteCreator(Note_ID.ToString)
+            If (blnIsCreator And Session("NotesSec")(3) = 0) Or (Not blnIsCreator And Session("NotesSec")(4) = 0) Then
+                Exit Sub
+            End If
             'Delete the note once the user has confirmed
 
             note.Delete_note(Note_ID)
@@ -888,6 +909,16 @@ Public Class ProjectNotesDetailview_aspx
         End Try
 
     End Sub
+
+    Private Function fp_isNoteCreator(ByVal strNoteID As String) As Boolean
+        Dim strCreator As String
+        Dim lo_NoteId As Guid
+        If Not Guid.TryParse(strNoteID, lo_NoteId) Then Return False
+        Dim lo_SqlNative As New SQLNative
+        lo_SqlNative.AddParameter("@note_id", SqlDbType.UniqueIdentifier, lo_NoteId)
+        strCreator = lo_SqlNative.ExecuteScalar("SELECT created_by_id FROM note WHERE note_id=@note_id") & ""
+        Return String.Equals(strCreator, Session("gs_user_id") & "", StringComparison.OrdinalIgnoreCase)
+    End Function
 
     Private Sub clear_ctrls()
 
@@ -912,7 +943,7 @@ Public Class ProjectNotesDetailview_aspx
         End If
         If Me.ViewState("Project_ID") Is Nothing = False AndAlso Not Me.ViewState("Project_ID").ToString.Trim = "" Then
             PageUrl = "window.close(); window.opener.parent.location = '../Project/ProjectDetailView.aspx?"
-            PageUrl = PageUrl & "pid=" & Me.ViewState("Project_ID").ToString & "&Page=Project';"
+            PageUrl = PageUrl & "pid=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(Me.ViewState("Project_ID").ToString)) & "&Page=Project';"
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "cls", PageUrl, True)
         End If
 
@@ -988,7 +1019,7 @@ Public Class ProjectNotesDetailview_aspx
         Dim strSessionName As String
         Try
             strReportName = "Note Detail"
-            strReportFilter = " {Report_DataTable.NOTEID} = """ & Request.QueryString("noteID") & """"
+            strReportFilter = " {Report_DataTable.NOTEID} = """ & Replace(Request.QueryString("noteID") & "", """", """""") & """"
             strSessionName = "ReportDocument_" & strReportName
             If report.PrintReport(strReportName, 0, strReportFilter, Nothing, Nothing, Nothing, False, "", "") = String.Empty Then
                 If Not Session(strSessionName) Is Nothing Then
