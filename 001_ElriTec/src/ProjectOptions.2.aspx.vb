@@ -23,6 +23,7 @@ Partial Public Class ProjectOptions
         dtrPro = objSql.ExecuteSqlReader(sSQL)
         ' With no billing row, every control keeps its default, but the retainer controls, draft
         ' invoice lookup and dates below still run.
+        Try
         If dtrPro.HasRows Then
             dtrPro.Read()
             ViewState.Add("projBillId", dtrPro("project_bill_id"))
@@ -171,7 +172,7 @@ Partial Public Class ProjectOptions
             If dtrPro("flag_invoice_exp") & "" = "1" Then invoiceexpenceChk.Checked = True Else invoiceexpenceChk.Checked = False
             hdnInvTimeLst.Value = dtrPro("invoice_time_method") & ""
             hdnInvExpLst.Value = dtrPro("invoice_exp_method") & ""
-            hdnBudFeeType.Value = dtTbl.Rows(0).Item("BudByPerc") & ""
+            If Not dtTbl Is Nothing AndAlso dtTbl.Rows.Count > 0 Then hdnBudFeeType.Value = dtTbl.Rows(0).Item("BudByPerc") & ""
             If dtrPro("flag_invoice_time_showhrs") & "" = "1" Then showhoursChk.Checked = True Else showhoursChk.Checked = False
             If dtrPro("flag_invoice_time_showrate") & "" = "1" Then showrateChk.Checked = True Else showrateChk.Checked = False
             If dtrPro("flag_invoice_exp_qtyrate") & "" = "1" Then showquntyrateChk.Checked = True Else showquntyrateChk.Checked = False
@@ -230,6 +231,9 @@ Partial Public Class ProjectOptions
             If dtrPro("flag_compound_interest") & "" = "1" Then chkompoundintrest.Checked = True Else chkompoundintrest.Checked = False
             If Not IsDBNull(dtrPro("Flag_Show_Task")) AndAlso dtrPro("Flag_Show_Task") & "" = "1" Then showTaskForTime.Checked = True Else showTaskForTime.Checked = False
         End If
+        Finally
+            dtrPro.Close()
+        End Try
         fp_setRetainerCtrls()
 
         'fetch unposted draft inv no
@@ -269,6 +273,7 @@ Partial Public Class ProjectOptions
                 dblTaxRate = CDbl(txtapplyPST.Text.Trim) / 100
             End If
             obj.tax_rate1 = dblTaxRate
+            dblTaxRate = 0
             If IsNumeric(txtapplyGST.Text.Trim) Then
                 dblTaxRate = CDbl(txtapplyGST.Text.Trim) / 100
             End If
@@ -283,6 +288,7 @@ Partial Public Class ProjectOptions
             End If
             dblTaxRate = dblTaxRate / 100
             obj.tax_rate_time = dblTaxRate
+            dblTaxRate = 0
             If IsNumeric(txtExpTxt.Text.Trim) Then
                 dblTaxRate = (txtExpTxt.Text.Trim)
             End If
