@@ -150,6 +150,7 @@ Partial Public Class ProjectOptions
             lnkDelDraft.Visible = False
             lnkFinDraft.Visible = False
             lnkFinRetDraft.Visible = False
+            fp_FinalizeDraft = True
 
         Else
             lnkViewDraft.Visible = True
@@ -237,7 +238,9 @@ Partial Public Class ProjectOptions
         strInvoiceID = gf_ExecuteQueryScalar("SELECT invoice_id FROM invoice WHERE project_id = '" & fp_SqlText(Session("pid").ToString) & "' AND flag_draft=1", CType(Context.Session("cnGlobal"), SqlClient.SqlConnection))
 
         '*******Finalize Draft*******'
-        fp_FinalizeDraft()
+        If Not fp_FinalizeDraft() Then
+            Exit Sub
+        End If
 
         ' PreRender added display formatting, so it is stripped here before IsNumeric, TryParse
         ' and Val read these boxes.
