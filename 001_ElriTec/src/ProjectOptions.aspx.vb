@@ -43,7 +43,9 @@ Partial Public Class ProjectOptions
             'Save the BillingID in the ViewState object to prevent the injection attack.
             ViewState("pbID") = CStr(gf_ExecuteQueryScalar("SELECT project_bill_id from project_bill WHERE project_id = '" & Replace(Context.Session("pid") & "", "'", "''") & "'", Context.Session("cnGlobal")))
             ' Guid.Parse throws when pid is not a GUID, and Page_Load has no handler around it.
-            hdnDraftExists.Value = Invoice.HasDraftInvoice(Guid.Parse(CStr(Session("pid"))).ToString(), "1")
+            If Session("pid") & "" <> "" Then
+                hdnDraftExists.Value = Invoice.HasDraftInvoice(Guid.Parse(CStr(Session("pid"))).ToString(), "1")
+            End If
             hdnHelper.Value = CStr(gf_ExecuteQueryScalar("SELECT project_type_display from project WHERE project_id = '" & Replace(Context.Session("pid") & "", "'", "''") & "'", Context.Session("cnGlobal")))
 
             'there is no draft 
@@ -123,10 +125,11 @@ Partial Public Class ProjectOptions
 
             If Not dtTables Is Nothing Then
 
-                For Each dr As DataRow In dtTables.Rows
+                For i As Integer = dtTables.Rows.Count - 1 To 0 Step -1
+                    Dim dr As DataRow = dtTables.Rows(i)
                     ' Parents are rebuilt only from their direct children. Rows are visited in
-                    ' sort order, so a child that is itself a parent adds its rolled-up total only
-                    ' if it was visited before this row.
+                    ' reverse sort order, so a child that is itself a parent has already added up
+                    ' its own children before this row.
                     If dr("node_has_children") & "" <> "" And dr("node_has_children") & "" <> "0" Then
                         ' Compute returns DBNull when no child has a value, and IsNumeric(DBNull)
                         ' is False, so the percentage steps below are skipped for that parent.
@@ -174,6 +177,7 @@ Partial Public Class ProjectOptions
             End If
 
         Catch myExcept As Exception
+            Throw
         End Try
 
     End Sub
@@ -192,6 +196,7 @@ Partial Public Class ProjectOptions
             gridDetails.DataBind()
             fp_SetCtrlVals()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class
