@@ -63,7 +63,7 @@ Public Class ProjectPhaseTable
                 Me.ProjectPhaseGrd.DataBind()
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
