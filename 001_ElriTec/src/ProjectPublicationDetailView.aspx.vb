@@ -69,7 +69,7 @@ Partial Public Class ProjectPublicationDetailView
             Me.txt_Year.Text = dt.Rows(0).Item("publication_year").ToString()
             Me.txt_Page.Text = dt.Rows(0).Item("page_number").ToString()
         Catch ex As Exception
-
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "loaderror", "alert('Unable to load the publication data.');", True)
         End Try
 
     End Sub
@@ -121,7 +121,7 @@ Partial Public Class ProjectPublicationDetailView
                 End If
             End With
         Catch ex As Exception
-
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "saveerror", "alert('Unable to save the publication data.');", True)
         End Try
 
     End Sub
@@ -140,14 +140,15 @@ Partial Public Class ProjectPublicationDetailView
             dt = gridPublications.DataSource
             If dt.Rows.Count > 0 Then
                 Me.ViewState("ProjectPublicationID") = dt.Rows(0).Item("project_publication_id").ToString()
+                Me.hdn_ProjectPublicationID.Value = Me.ViewState("ProjectPublicationID").ToString()
 
                 fp_FillProjectPublicationData()
             Else
-                Call clear_ctrls()
+                Call fp_CreateNewPublication()
             End If
 
         Catch ex As Exception
-
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "deleteerror", "alert('Unable to delete the publication.');", True)
         End Try
     End Sub
 
@@ -168,6 +169,7 @@ Partial Public Class ProjectPublicationDetailView
                 End If
                 objpublication.Update_project_publication(System.Guid.Parse(e.Item.Cells.Item(0).Text))
                 Me.ViewState("ProjectPublicationID") = System.Guid.Parse(e.Item.Cells.Item(0).Text)
+                Me.hdn_ProjectPublicationID.Value = Me.ViewState("ProjectPublicationID").ToString()
                 fp_FillGridProjectPublication()
                 fp_FillProjectPublicationData()
             End If
@@ -226,6 +228,7 @@ Partial Public Class ProjectPublicationDetailView
             objpublication.Delete_project_publication(id)
             Call clear_ctrls()
             Call fp_FillGridProjectPublication()
+            Call fp_CreateNewPublication()
         Catch ex As Exception
 
         End Try
