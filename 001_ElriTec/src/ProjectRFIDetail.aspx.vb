@@ -133,6 +133,7 @@ Public Class ProjectRFIDetail
             End If
 
         Catch ex As Exception
+            Throw
         End Try
         AOCulture.gf_AddDateFormatInfo(Me)
     End Sub
@@ -184,7 +185,7 @@ Public Class ProjectRFIDetail
         Me.txtDueDate.Enabled = True
         Me.txtDateReturned.Enabled = True
         Me.lnkbtnAssignDocs.Enabled = True
-        ScriptManager.RegisterStartupScript(Me, Me.GetType, "RestoreNew", "javascript:fp_RestoreNewState(); return false;", True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType, "RestoreNew", "javascript:fp_RestoreNewState();", True)
 
 
     End Sub
@@ -287,7 +288,7 @@ Public Class ProjectRFIDetail
                 .ol_client_id = 1
                 If Me.ViewState("Project_ID").ToString <> "" Then
                     .project_id = System.Guid.Parse(sPid)
-                    Me.txtclcprojectnamefull.Text = pNumber & " " & pName
+                    Me.txtclcprojectnamefull.Text = pNumber & ":" & pName
                 Else
                     Me.ViewState("Project_ID") = ""
                 End If
@@ -313,7 +314,7 @@ Public Class ProjectRFIDetail
 
                 .Insert_rfi_contact()
             End With
-            Me.ViewState("RFI_ID") = rfi.rfi_id
+            Me.ViewState("RFI_ID") = rfi.rfi_id.ToString
 
             Me.ViewState("eventID") = rfi.event_id
 
@@ -440,13 +441,13 @@ Public Class ProjectRFIDetail
                 .modified_by_id = System.Guid.Parse(Session("gs_user_id"))
 
                 If Session("pnum") <> Nothing AndAlso Session("pname") <> Nothing Then
-                    .clc_project_name = Session("pnum")
-                    .clc_project_number = Session("pname")
+                    .clc_project_name = Session("pname")
+                    .clc_project_number = Session("pnum")
                 Else
                     If Me.txtclcprojectnamefull.Text.Trim <> "" Then
                         Dim str As String() = txtclcprojectnamefull.Text.Split(":")
-                        .clc_project_name = str(0)
-                        .clc_project_number = str(1)
+                        .clc_project_name = str(1)
+                        .clc_project_number = str(0)
                     End If
                 End If
 
@@ -499,6 +500,7 @@ Public Class ProjectRFIDetail
             End If
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -656,7 +658,7 @@ Public Class ProjectRFIDetail
         'change to Project detail view page
         If Me.ViewState("Project_ID").ToString <> "" Then
             Dim sCode As String = "window.parent.close(); window.parent.opener.parent.parent.location = '../Project/ProjectDetailView.aspx?"
-            sCode += "pid=" & Me.ViewState("Project_ID").ToString & "&Page=Project';"
+            sCode += "pid=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(Me.ViewState("Project_ID").ToString)) & "&Page=Project';"
             ScriptManager.RegisterStartupScript(Me, Me.GetType, "cls", sCode, True)
         End If
     End Sub
