@@ -29,12 +29,13 @@ Partial Class ProjectRFIDetailView
                     Session("pname") = Nothing
                 End If
                 Session("RFISec") = gf_getSecurity(SecModules.RFIs)
-            If ((Session("RFISec")(3) = 0) And (Session("gs_user_id") = Request.QueryString("createUserID"))) Then
+            Dim v_isCreator As Boolean = fp_IsRFICreator(Request.QueryString("RFI_ID"))
+            If ((Session("RFISec")(3) = 0) And v_isCreator) Then
                 hdnDelRfi.Value = "false"
             Else
                 hdnDelRfi.Value = "true"
             End If
-            If ((Session("RFISec")(4) = 0) And (Not (Session("gs_user_id") = Request.QueryString("createUserID")))) Then
+            If ((Session("RFISec")(4) = 0) And (Not v_isCreator)) Then
                 hdnDelRfiall.Value = "false"
             Else
                 hdnDelRfiall.Value = "true"
@@ -78,6 +79,7 @@ Partial Class ProjectRFIDetailView
             AOCulture.gf_AddDateFormatInfo(Me)
 
         Catch ex As Exception
+            Throw
 
 
         End Try
@@ -96,6 +98,13 @@ Partial Class ProjectRFIDetailView
         Dim clsRfiCont As New rfi_contact
 
         Dim v_rfi_id As String = hdn_RFIID.Value
+
+        Dim v_rfiSec As Object = gf_getSecurity(SecModules.RFIs)
+        If fp_IsRFICreator(v_rfi_id) Then
+            If v_rfiSec(3) = 0 Then Exit Sub
+        ElseIf v_rfiSec(4) = 0 Then
+            Exit Sub
+        End If
 
         clse_Event.DeleteEntry(Session("event_ID"))
 
@@ -151,9 +160,21 @@ Partial Class ProjectRFIDetailView
             dt.Dispose()
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "_fillErr", "alert('Unable to load RFIs. Please check the filter dates.');", True)
         End Try
     End Sub
+
+    Private Function fp_IsRFICreator(ByVal rfiId As String) As Boolean
+        Dim v_guid As Guid
+        If Not Guid.TryParse(rfiId, v_guid) Then Return False
+        Dim lo_SqlNative As New SQLNative
+        lo_SqlNative.AddParameter("@rfi_id", SqlDbType.UniqueIdentifier, v_guid)
+        Dim dt As DataTable = lo_SqlNative.ExecuteSqlDatatable("SELECT created_by_id FROM rfi WHERE rfi_id=@rfi_id")
+        Dim v_creator As String = ""
+        If dt.Rows.Count > 0 Then v_creator = Convert.ToString(dt.Rows(0)("created_by_id"))
+        dt.Dispose()
+        Return v_creator <> "" AndAlso String.Equals(Convert.ToString(Session("gs_user_id")), v_creator, StringComparison.OrdinalIgnoreCase)
+    End Function
     Private Sub txtfilterRFITo_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtfilterRFITo.TextChanged, txtfilterRFIFrom.TextChanged
         fp_FillGridRFI()
         ScriptManager.RegisterStartupScript(Me, Me.GetType, "_func2", "RefreshbottomGrid('" + HttpUtility.JavaScriptStringEncode(Me.ViewState("Project_ID").ToString) + "','" + HttpUtility.JavaScriptStringEncode(hdn_RFIID.Value) + "')", True)
