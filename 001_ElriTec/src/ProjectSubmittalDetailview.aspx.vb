@@ -210,7 +210,7 @@ Public Class ProjectSubmittalDetailview
 
                 If Session("Submittal")(2) = "0" Then
 
-                    index = ddlStatus.SelectedIndex
+                    Me.ViewState("StatusIndex") = ddlStatus.SelectedIndex
                     hdnsecurity.Value = hdnsecurity.Value & "&0"
                 Else
                     hdnsecurity.Value = hdnsecurity.Value & "&1"
@@ -627,8 +627,8 @@ Public Class ProjectSubmittalDetailview
             Session("ActionMode") = "Insert"
             If Session("Submittal")(9) = "0" Then
                 Call fp_EnableCtrls()
-                Me.ViewState("SubmittalID") = Nothing
             End If
+            Me.ViewState("SubmittalID") = Nothing
             If Not Me.ViewState("SubmittalID") Is Nothing AndAlso Me.ViewState("SubmittalID").ToString.Trim <> "" Then
                 Exit Sub
             End If
@@ -656,6 +656,13 @@ Public Class ProjectSubmittalDetailview
                     .EventDate = Session("ClientDate").Date
                 Else
                     .EventDate = DateTime.Now()
+                End If
+                If txtCreatedDate.Text = "" Then
+                    If Not Session("ClientDate") Is Nothing Then
+                        txtCreatedDate.Text = Session("ClientDate").Date
+                    Else
+                        txtCreatedDate.Text = Date.Now.ToString("MM/dd/yyyy")
+                    End If
                 End If
                 Dim somedate As String = txtCreatedDate.Text
                 Dim outDate As DateTime = .EventDate
@@ -716,10 +723,13 @@ Public Class ProjectSubmittalDetailview
                 If Not (sProjID = "") AndAlso (dtTDProject.Rows.Count > 0) Then
                     .clc_project_name = dtTDProject.Rows(0).Item("project_name").ToString
                     .clc_project_number = dtTDProject.Rows(0).Item("project_number").ToString
-                    .clc_project_name_full = .clc_project_number & " " & .clc_project_name
+                    .clc_project_name_full = .clc_project_number & ":" & .clc_project_name
                     txtclcprojectnamefull.Text = .clc_project_name_full
                 End If
-                ddlStatus.SelectedItem.Text = "Pending"
+                Dim pendingItem As ListItem = ddlStatus.Items.FindByValue(.status_id.ToString())
+                If pendingItem IsNot Nothing Then
+                    ddlStatus.SelectedValue = pendingItem.Value
+                End If
                 .Insert_submittal()
             End With
 
@@ -913,6 +923,7 @@ Public Class ProjectSubmittalDetailview
             AOCulture.gf_RemoveFormat(AOCulture.Format.Date, txtCreatedDate, txtReceived)
         Catch ex As Exception
             AOCulture.gf_RemoveFormat(AOCulture.Format.Date, txtCreatedDate, txtReceived)
+            Throw
         End Try
     End Sub
     Private Sub ProjectSubmittalDetailview_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
@@ -1081,7 +1092,7 @@ Public Class ProjectSubmittalDetailview
         If Session("Submittal")(2) = 0 And (Session("ActionMode") Is Nothing Or Session("ActionMode") = "") Then
 
             System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "SecurityCheck", "javascript:SecurityStatus();", True)
-            ddlStatus.SelectedIndex = index
+            ddlStatus.SelectedIndex = CInt(Me.ViewState("StatusIndex"))
         Else
             Dim objSubmittalstatus As submittal_status_history = New submittal_status_history
             With objSubmittalstatus
@@ -1153,6 +1164,9 @@ Public Class ProjectSubmittalDetailview
         End If
     End Sub
     Private Sub LnkDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LnkDel.Click
+        If (Session("Submittal")(4) = "0" And Session("gs_user_id") = Me.ViewState("created_by_id")) Or (Session("Submittal")(5) = "0" And Not Session("gs_user_id") = Me.ViewState("created_by_id")) Then
+            Exit Sub
+        End If
         Dim dtEventIds As DataTable
         Dim objSub As submittal = New submittal
         Dim objSubCon As submittal_contact = New submittal_contact
@@ -1313,7 +1327,7 @@ Public Class ProjectSubmittalDetailview
         ddlResponsibleuser.Enabled = True
         txtReferredto.Enabled = True
         txtComments.Enabled = True
-        System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RestoreLinks", "javascript:fp_restorelinks(); return false;", True)
+        System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RestoreLinks", "javascript:fp_restorelinks();", True)
     End Sub
     Private Sub Gridhistory_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles Gridhistory.ItemDataBound
         If Not (e.Item.ItemType = ListItemType.Header Or e.Item.ItemType = ListItemType.Footer) Then
@@ -1354,14 +1368,14 @@ Public Class ProjectSubmittalDetailview
             If e.Item.Cells(7).Text.ToUpper = "EMAIL" Then
                 CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick",
                                                                                                         "window.location='../DocumentManagement/EmailInfo.aspx?Id=" & docId & _
-                                                                                                        "&Page=" & Request.QueryString("LogPage") & _
-                                                                                                        "&cancel=" & Request.QueryString("cancel") & _
+                                                                                                        "&Page=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & _
+                                                                                                        "&cancel=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(Request.QueryString("cancel"))) & _
                                                                                                         "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=550,width=820,left=80,top=109.5';")
             Else
                 CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick",
                                                                                                         "window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & docId & _
-                                                                                                        "&Page=" & Request.QueryString("LogPage") & _
-                                                                                                        "&cancel=" & Request.QueryString("cancel") & _
+                                                                                                        "&Page=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & _
+                                                                                                        "&cancel=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(Request.QueryString("cancel"))) & _
                                                                                                         "&docPath=" & System.Web.HttpUtility.UrlEncode(docPath) & _
                                                                                                         "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
             End If
