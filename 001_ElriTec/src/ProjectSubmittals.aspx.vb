@@ -229,6 +229,7 @@ Public Class ProjectSubmittals
         lsCount = "DELETE FROM value_lists_values WHERE vl_id = '" & lId & "'"
         gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), lsCount)
         lObjPrefs.gp_LoadSystemDefaults("value_lists_values", "WHERE vl_id=" & lId & "")
+        bindGrid()
     End Sub
     Private Sub lnkSave_Click(sender As Object, e As System.EventArgs, Optional pFromCode As Boolean = False) Handles lnkSave.Click
         Dim lObjItem As preferences
