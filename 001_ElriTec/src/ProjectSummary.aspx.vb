@@ -156,7 +156,7 @@ Partial Public Class ProjectSummary
         ' Job codes with flag_cap = 1 are left out here; the phase query above counts capped slips
         ' instead. A slip counts as invoiced (InvFee) only when completion_image equals this exact
         ' path, so a different image path drops it from InvFee, InvPct and InvRem.
-        _sb = "SELECT PJC.*, ISNULL(FeeExp, 0) As FeeExp, AddHours, CASE WHEN ISNULL(budget_fees,0) > 0 THEN ISNULL(te.FeeExp,0)/budget_fees ELSE 0 END As ActPerc, ISNULL(te.FeeExp,0)/AddHours As ActRate, InvFee, CASE WHEN ISNULL(budget_fees,0) > 0 THEN ISNULL(InvFee, 0)/budget_fees ELSE 0 END As InvPct, ISNULL(budget_fees, 0) - ISNULL(InvFee, 0) As InvRem " & _
+        _sb = "SELECT PJC.*, ISNULL(FeeExp, 0) As FeeExp, AddHours, CASE WHEN ISNULL(budget_fees,0) > 0 THEN ISNULL(te.FeeExp,0)/budget_fees ELSE 0 END As ActPerc, CASE WHEN ISNULL(AddHours, 0) > 0 THEN ISNULL(te.FeeExp,0)/AddHours ELSE 0 END As ActRate, InvFee, CASE WHEN ISNULL(budget_fees,0) > 0 THEN ISNULL(InvFee, 0)/budget_fees ELSE 0 END As InvPct, ISNULL(budget_fees, 0) - ISNULL(InvFee, 0) As InvRem " & _
         "FROM project_job_code PJC " & _
         "LEFT JOIN (SELECT job_code_id, SUM(ISNULL(total, 0)) As FeeExp, SUM(hours) As AddHours " & _
         "FROM time_expense WHERE slip_type_id = 1 OR (slip_type_id = 2 AND flag_reimbursable = 1) " & _
@@ -252,12 +252,12 @@ Partial Public Class ProjectSummary
         jb_brate = (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("budget_rate"))).Sum()
         jb_feeExp = (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("clc_budget_fees"))).Sum()
 
-        ja_Percent = (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("ActPerc"))).Sum()
+        ja_Percent = If(jb_feeExp > Decimal.Zero, (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("FeeExp"))).Sum() / jb_feeExp, Decimal.Zero)
         ja_Hours = (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("AddHours"))).Sum()
         ja_brate = (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("ActRate"))).Sum()
         ja_feeExp = (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("FeeExp"))).Sum()
 
-        ji_Percent = (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("InvPct"))).Sum()
+        ji_Percent = If(jb_feeExp > Decimal.Zero, (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("InvFee"))).Sum() / jb_feeExp, Decimal.Zero)
         ji_Fee = (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("InvFee"))).Sum()
         ji_remain = (From t In tbl Where IsDBNull(t("parent_id")) Select lf_convertoDecimal(t("InvRem"))).Sum()
 
@@ -522,11 +522,10 @@ Partial Public Class ProjectSummary
             ' Added to Set the actual percentage value for phase Parent...
             For Each trow As DataRow In _tbl.Rows
                 If trow("node_has_children").ToString() = "1" Then
-                    If IsNumeric(trow("BudFeeExp").ToString) And IsNumeric(trow("ActFeeExp").ToString) Then
-                        If trow("BudFeeExp").ToString() <> 0 Then
-                            trow("ActPerc") = trow("ActFeeExp") / trow("BudFeeExp")
-                        End If
-                    End If
+                    Dim dActBudget As Decimal = lf_convertoDecimal(If(trow("flag_hourly_fee").ToString() = "1", trow("BudHourlyFee"), trow("BudFeeExp")))
+                    trow("ActPerc") = If(dActBudget > Decimal.Zero, lf_convertoDecimal(trow("ActFeeExp")) / dActBudget, Decimal.Zero)
+                    trow("ActRate") = If(lf_convertoDecimal(trow("BasicHours")) > Decimal.Zero, lf_convertoDecimal(trow("ActFeeExp")) / lf_convertoDecimal(trow("BasicHours")), Decimal.Zero)
+                    trow("InvPerc") = Decimal.Zero
                 End If
 
                 If trow("flag_hourly_fee").ToString() = "1" Then ' it means it is a hourly Fixed
@@ -610,7 +609,7 @@ Partial Public Class ProjectSummary
                         ' Update the SUM value in the ParentRow
                         tmpParentSum = _tbl.Compute("SUM(" + sColName + ")", "parent_id='" + childRow("parent_id").ToString + "'").ToString
 
-                        If IsNumeric(tmpParentSum) Then
+                        If IsNumeric(tmpParentSum) AndAlso _tbl.Select(If(isAdditional, "project_job_code_id='", "project_phase_id='") + childRow("parent_id").ToString + "'").Length > 0 Then
 
                             If isAdditional Then
                                 _tbl.Select("project_job_code_id='" + childRow("parent_id").ToString + "'")(0)(sColName) = tmpParentSum
@@ -664,7 +663,7 @@ Partial Public Class ProjectSummary
                     parentRow = _tbl.Select("parent_id = '" + childRow(0)("parent_id").ToString + "'")
                 End If
 
-                If parentRow.Length > 0 Then
+                If childRow.Length > 0 AndAlso parentRow.Length > 0 Then
                     ' we have 1 value to work on ParentRow(i)
                     With parentRow(0)
                         If Not uniqueList.Contains(.Item("parent_id").ToString) Then
@@ -674,7 +673,7 @@ Partial Public Class ProjectSummary
                             tmpParentSum = _tbl.Compute("SUM(" + sColName + ")", "parent_id='" + .Item("parent_id").ToString + "'").ToString
 
 
-                            If IsNumeric(tmpParentSum) Then
+                            If IsNumeric(tmpParentSum) AndAlso _tbl.Select(If(isAdditional, "project_job_code_id='", "project_phase_id='") + .Item("parent_id").ToString + "'").Length > 0 Then
 
 
                                 If isAdditional Then
