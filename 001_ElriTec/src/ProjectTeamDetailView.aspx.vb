@@ -115,12 +115,12 @@ Partial Public Class ProjectTeamDetailView
         Try
 
             fp_SaveData()
-            ' This runs even when the save failed, because fp_SaveData catches its own errors. The
+            ' This runs only when the save succeeded, because fp_SaveData passes its errors on. The
             ' opener call sits in try/catch because the opener may be closed or may have no
             ' refreshPage.
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "closeme", "window.close();try{window.opener.window.refreshPage('Team');}catch(e){}", True)
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "savefailed", "alert('The changes could not be saved.');", True)
         End Try
     End Sub
     Private Sub fp_SaveData()
@@ -151,7 +151,7 @@ Partial Public Class ProjectTeamDetailView
             End With
             Session("_currwindowGeneral") = "pnlData"
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -163,6 +163,10 @@ Partial Public Class ProjectTeamDetailView
             Dim newFileName As String
             Dim ext As String
             If fileUploaddocument.FileName.Contains(".") = False Then
+                Exit Sub
+            End If
+            Dim memberGuid As Guid
+            If Not Guid.TryParse(hdn_MemberId.Value, memberGuid) Then
                 Exit Sub
             End If
             ' Contains is case-sensitive, so both cases are listed. A mixed-case extension such as
@@ -229,9 +233,8 @@ Partial Public Class ProjectTeamDetailView
 
 
             Dim Project_member = New Project_member
-            ' This call does more than read. When the HR record has a picture, it also sets
-            ' hdn_imgpath, saves the member and refills the page.
-            Dim reloadpath As String = fp_GetReloadMasterPath()
+            ' This call only reads the HR picture path; it does not change the page.
+            Dim reloadpath As String = fp_GetReloadMasterPath(True)
             ' A photo that matches the HR picture is only blanked on the member; its file is not
             ' deleted.
             If reloadpath = hdn_imgpath.Value Then
@@ -302,7 +305,7 @@ Partial Public Class ProjectTeamDetailView
     ''' Returns Nothing when the HR picture is empty, when hdn_UserId is not a GUID, or on any
     ''' error.
     ''' </summary>
-    Private Function fp_GetReloadMasterPath() As String
+    Private Function fp_GetReloadMasterPath(Optional ByVal pReadOnly As Boolean = False) As String
         Try
 
             Dim imagepath As String = ""
@@ -310,6 +313,7 @@ Partial Public Class ProjectTeamDetailView
             imagepath = gf_ExecuteQueryScalar(imagepath, HttpContext.Current.Session("cnGlobal"))
             If imagepath <> "" Then
 
+                If pReadOnly Then Return imagepath
                 ImgMember.ImageUrl = ""
                 ImgMember.ImageUrl = imagepath
                 Dim mimagepath As String
