@@ -125,6 +125,8 @@ Partial Public Class ProjectInvoiceBase
             End If
 
         Catch ex As Exception
+            Trace.Warn(ex.Message)
+            ScriptManager.RegisterStartupScript(Me, Me.[GetType](), "printStatementError", "alert('The report could not be generated.');", True)
         End Try
     End Sub
 
@@ -158,10 +160,10 @@ Partial Public Class ProjectInvoiceBase
 
 
                 If from.HasValue Then
-                    query &= "AND I.invoice_date >= '" & from.ToString() & "' "
+                    query &= "AND I.invoice_date >= '" & from.Value.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
                 End If
                 If [to].HasValue Then
-                    query &= "AND I.invoice_date <= '" & [to].ToString() & "' "
+                    query &= "AND I.invoice_date <= '" & [to].Value.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
                 End If
 
                 If ViewState("sortBy") IsNot Nothing Then
@@ -472,6 +474,8 @@ Partial Public Class ProjectInvoiceBase
                 End If
             End If
         Catch ex As Exception
+            Trace.Warn(ex.Message)
+            ScriptManager.RegisterStartupScript(Me, Me.[GetType](), "printClientStatementError", "alert('The report could not be generated.');", True)
         End Try
     End Sub
 End Class
