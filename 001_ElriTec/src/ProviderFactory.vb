@@ -37,7 +37,7 @@ Public Class ProviderFactory
             Case EnumProviders.SQLClient
                 Return New SqlConnection()
             Case EnumProviders.OLEDB
-                Return New SqlConnection()
+                Return New OleDbConnection()
             Case Else
                 Return Nothing
         End Select
