@@ -162,6 +162,7 @@ ContinueChart:
 
 
         Catch ex As Exception
+            Throw
         Finally
             f_dt = Nothing
             If dr IsNot Nothing Then dr.Close()
