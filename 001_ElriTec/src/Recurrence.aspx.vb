@@ -815,6 +815,7 @@ Public Class Recurrence
                             End If
                         End If
                         If strstartDate <> "" Then
+                            If startDate1.AddDays(pDaillyDayFrequency).Date > CDate(pEvent_EndDateTime).Date AndAlso pRangeType <> 2 Then Exit For
                             dr("start_datetime") = (startDate1.AddDays(pDaillyDayFrequency).ToShortDateString() & " ") + txtStartTime.Text
                             dr("end_datetime") = (startDate1.AddDays(pDaillyDayFrequency).ToShortDateString() & " ") + txtEndTime.Text
                             dr("event_date") = startDate1.AddDays(pDaillyDayFrequency)
@@ -884,6 +885,7 @@ Public Class Recurrence
                         'Generating next week 
 
                         If strstartDate = "" Then
+                            If (ls_SelectedWeekDay & "").Trim() = "" OrElse (pRangeType = 3 AndAlso CurrentDateWeek > CDate(pEvent_EndDateTime)) Then Exit For
                             n -= 1
                         End If
                         ViewState("DayOfWeekNow_asper_recurrence") = StartDateWeek.AddDays(7 * CInt(txtWeekly.Text))
@@ -911,6 +913,7 @@ Public Class Recurrence
                                 strstartDate = MonthlyStartDate
                             End If
                             MonthlyStartDate = MonthlyStartDate.AddMonths(CInt(pDaillyDayFrequency))
+                            MonthlyStartDate = MonthlyStartDate.AddDays(Math.Min(CInt(pQualifier), DateTime.DaysInMonth(MonthlyStartDate.Year, MonthlyStartDate.Month)) - MonthlyStartDate.Day)
                         ElseIf pDaillyPatterntype = "2" Then
                             Dim firstDay_2ndDay_3rd As Integer
                             Dim fdate As Date
@@ -1043,6 +1046,7 @@ Public Class Recurrence
             End If
 
         Catch ex As Exception
+            Throw
         Finally
             Me.ViewState("DayOfWeekNow_asper_recurrence") = Nothing
         End Try
@@ -1128,9 +1132,10 @@ Public Class Recurrence
             If sDate.DayOfWeek = pDayName Then
                 fDate = fDate.AddDays(IIf(iDay >= 14, 7, iDay))
                 iCount += 1
-                If iCount = pOptionFirst2ndLast Then Exit For
+                If iCount = pOptionFirst2ndLast + 1 Then Exit For
             End If
         Next
+        If fDate.Month <> pDate.Month Then fDate = fDate.AddDays(-7)
         ff_Get_Ist2ndthirdndLast_SunMonTueWedThuFriSat_DateTime = fDate
     End Function
     Private Sub fp_RetreiveEventsRespectiveRecurrenceAttached()
@@ -1223,12 +1228,14 @@ Public Class Recurrence
                 Dim weekDay As Boolean = (pDate.DayOfWeek = pType)
 
                 While (Not weekDay) Or iDays < pstart
+                    If weekDay Then iDays += 1
                     pDate = DateAdd(DateInterval.Day, 1, pDate)
                     weekDay = (pDate.DayOfWeek = pType)
-                    iDays += 1
                 End While
+                If pstart = Start.Last AndAlso pDate.Day <= 7 Then pDate = DateAdd(DateInterval.Day, -7, pDate)
 
             Case Type.Day
+                If pstart = Start.Last Then Return System.DateTime.DaysInMonth(pDate.Year, pDate.Month)
                 While iDays < pstart
                     pDate = DateAdd(DateInterval.Day, 1, pDate)
                     iDays += 1
