@@ -226,6 +226,7 @@ Partial Public Class Reports
             ddOne.Visible = False
             lblDropDownOne.Visible = False
         End If
+        If readerCR IsNot Nothing Then readerCR.Close()
 
     End Sub
 
@@ -272,6 +273,7 @@ Partial Public Class Reports
             ddTwo.Visible = False
             lblDropDownTwo.Visible = False
         End If
+        If readerCR IsNot Nothing Then readerCR.Close()
 
     End Sub
 
@@ -310,6 +312,7 @@ Partial Public Class Reports
             firstSortDD.Visible = False
             lblSortddOne.Visible = False
         End If
+        If readerCR IsNot Nothing Then readerCR.Close()
 
     End Sub
 
