@@ -220,6 +220,8 @@ Partial Public Class Reports
             ' Errors are shown to the user and not rethrown, so the page keeps whatever state it
             ' had reached.
             Alert.Show(ex.Message)
+        Finally
+            If SQLReader IsNot Nothing Then SQLReader.Close()
         End Try
     End Sub
 
@@ -280,6 +282,7 @@ Partial Public Class Reports
             chkAddressToUse.Visible = False
 
         End If
+        If SqlReader IsNot Nothing Then SqlReader.Close()
     End Sub
 
 #End Region
@@ -288,7 +291,7 @@ Partial Public Class Reports
     Private Sub tvStandardReports_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tvStandardReports.SelectedNodeChanged
         Dim strSelectedNode As String
         Try
-            ' The node value is the report id. Any failure here is swallowed silently.
+            ' The node value is the report id. Any failure here is shown to the user.
             strSelectedNode = tvStandardReports.SelectedNode.Value
             fp_fillControls(strSelectedNode)
             fp_BindCustomReports()
@@ -296,6 +299,7 @@ Partial Public Class Reports
             gf_SaveUserPageView(Me, Security.SecModules.Reports, tvStandardReports.SelectedNode.ValuePath, "")
 
         Catch ex As Exception
+            Alert.Show(ex.Message)
         End Try
     End Sub
 
@@ -560,12 +564,13 @@ Partial Public Class Reports
 
         End If
 
-        If custReport.Insert_report Then
+        If SQLReader.HasRows AndAlso custReport.Insert_report Then
             Page.ClientScript.RegisterClientScriptBlock( _
                     GetType(Reports), _
                     "Alert Message", _
                     "<script language=Javascript> gf_DisplayUpdateAddMessage('Saved successfully.'); </script>")
         End If
+        SQLReader.Close()
 
         ' The grid is rebound whether or not the insert succeeded, using the query kept in
         ' ViewState.
