@@ -47,7 +47,7 @@ Partial Public Class Reports
                         SortBy = "PROJNAME"
                     Case "PROJTYPE"
                         SortBy = "PROJTYPE, PROJNAME"
-                    Case "PRINCFIRST"
+                    Case "PRINCLAST"
                         SortBy = "PRINCLAST, PRINCFIRST, PROJNAME"
                     Case "CONLAST"
                         SortBy = "CONLAST, CONFIRST, PROJNAME"
@@ -91,7 +91,7 @@ Partial Public Class Reports
                 End Select
             Case "Budget Hours", "Budget vs Actual", "Budgeted vs Invoiced"
                 Select Case selectedSort
-                    Case "PRINCFIRST"
+                    Case "PRINCLAST"
                         SortBy = "PRINCLAST, PRINCFIRST, PROJNAME, PHASESORT"
                     Case "PROJTYPE"
                         SortBy = "PROJTYPE, PROJNAME, PHASESORT"
@@ -100,7 +100,7 @@ Partial Public Class Reports
                 End Select
             Case "Profitability - Accrued", "Profitability - Cash", "Profitability - Accrued With Expenses", "Profitability - Cash With Expenses"
                 Select Case selectedSort
-                    Case "PRINCFIRST"
+                    Case "PRINCLAST"
                         SortBy = "PRINCLAST, PRINCFIRST, PROJNO"
                     Case "PROJTYPE"
                         SortBy = "PROJTYPE, PROJNO"
@@ -128,8 +128,8 @@ Partial Public Class Reports
                         SortBy = "PROJNAME"
                     Case "PROJTYPE"
                         SortBy = "PROJTYPE, PROJNO"
-                    Case "PRINCFIRST"
-                        SortBy = "PRINCLAST, PRINCFIRST, PROJNO"
+                    Case "PRINCLAST"
+                        SortBy = "PRINCLAST, PROJNO"
                     Case "LEADERFIRST"
                         SortBy = "LEADERLAST, LEADERFIRST, PROJNO"
                     Case "CONLAST"
@@ -196,13 +196,13 @@ Partial Public Class Reports
                 Select Case selectedSort
                     Case "COMPANY"
                         SortBy = "Company, CONLAST, CONFIRST, ADDRNO"
-                    Case "CONNAME"
+                    Case "CONNAME", "CONLAST"
                         SortBy = "CONLAST, CONFIRST, COMPANY, ADDRNO"
                     Case "CONCITY"
                         SortBy = "CONCITY, CONLAST, CONFIRST, Company, ADDRNO"
                     Case "CONSTATE"
                         SortBy = "CONSTATE, CONLAST, CONFIRST, COMPANY, ADDRNO"
-                    Case "CONLAST"
+                    Case "CONZIP"
                         SortBy = "CONZIP,  CONLAST, CONFIRST, COMPANY,  ADDRNO"
                 End Select
             Case "Document Thumbnails (3 column)", "Document Thumbnails (2 column)", "Document Thumbnails (1 column)", "Document List", "Document List"
