@@ -49,7 +49,7 @@ Partial Public Class Reports
                     ' With no From date chosen, this fixed range is substituted so the date
                     ' parameters are never empty.
                     sdate = "2004-01-01"
-                    eDate = "2024-01-01"
+                    eDate = DateTime.MaxValue.ToString("yyyy-MM-dd")
                 End If
                 Dim gsParameters(4) As String
                 gsParameters(0) = ""
@@ -71,8 +71,9 @@ Partial Public Class Reports
             dsFoundset.Dispose()
 
         Catch ex As Exception
-            ' After a failure, Session("ReportDS") keeps whatever an earlier run stored. The next
-            ' block only checks that it is not Nothing.
+            ' After a failure, Session("ReportDS") is cleared so the next block, which only
+            ' checks that it is not Nothing, does not run.
+            Session("ReportDS") = Nothing
             Alert.Show(ex.Message)
 
         End Try
@@ -218,7 +219,7 @@ Partial Public Class Reports
                             Dim searchpageinfo As New ArrayList()
                             searchpageinfo = Session("CurrentReportCenterSession")
                             ' The base table name is the third element of the search-page info.
-                            If searchpageinfo.Count > 1 Then sBaseTable = searchpageinfo(2)
+                            If searchpageinfo.Count > 2 Then sBaseTable = searchpageinfo(2)
                         Else
                             Dim sBaseTableSQL As String = "SELECT base_table_name FROM report WHERE report_id = '" & Replace(CStr(Session("Reports_report_id")), "'", "''") & "'"
                             sBaseTable = gf_ExecuteQueryScalar(sBaseTableSQL, Session("cnGlobal"))
@@ -337,7 +338,9 @@ Partial Public Class Reports
                             dsFoundset.Dispose()
 
                         Catch ex As Exception
+                            Session("ReportDS") = Nothing
                             Alert.Show(ex.Message)
+                            Exit Sub
 
                         End Try
 
@@ -397,7 +400,7 @@ Partial Public Class Reports
                         If Session("CurrentReportCenterSession") IsNot Nothing Then
                             Dim searchpageinfo As New ArrayList()
                             searchpageinfo = Session("CurrentReportCenterSession")
-                            If searchpageinfo.Count > 1 Then sProjectFoundset = searchpageinfo(2)
+                            If searchpageinfo.Count > 2 Then sProjectFoundset = searchpageinfo(2)
                         End If
                     End If
 
