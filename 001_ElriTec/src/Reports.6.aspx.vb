@@ -224,7 +224,7 @@ Partial Public Class Reports
             End If
         End If
 
-        ldt.Dispose()
+        If Not ldt Is Nothing Then ldt.Dispose()
         ldr = Nothing
     End Sub
 
@@ -273,6 +273,10 @@ Partial Public Class Reports
                 txtASOFDate.Visible = False
                 lblAsOf.Visible = False
         End Select
+
+        If Me.ViewState("CustomReportSelected") = True Then
+            ldrSQL.Close()
+        End If
     End Sub
 
     ''' <summary>
