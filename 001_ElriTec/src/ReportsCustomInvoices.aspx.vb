@@ -140,9 +140,9 @@ Partial Class ReportsCustomInvoices
             pTmp.Delete_pref_document_template(Guid.Parse(e.Item.Cells(0).Text))
         End If
 
-        ' Only the first row whose title equals the row's name text is removed from the cached
+        ' Only the first row whose file name equals the row's name text is removed from the cached
         ' table.
-        Dim ds() As DataRow = CType(Session("dtCustomInvoices"), DataTable).Select("file_title = '" & CType(e.Item.FindControl("txtname"), TextBox).Text.Replace("'", "''") & "'")
+        Dim ds() As DataRow = CType(Session("dtCustomInvoices"), DataTable).Select("file_name = '" & CType(e.Item.FindControl("txtname"), TextBox).Text.Replace("'", "''") & "'")
         If Not (ds Is Nothing OrElse ds.Length = 0) Then
             ds(0).Delete()
         End If
@@ -302,8 +302,7 @@ Partial Class ReportsCustomInvoices
         Next
 
 
-        ' Errors here are swallowed, and because fp_Refresh sits inside the Try, the grid is then
-        ' not rebound.
+        ' Errors here are reported to the user, and the grid is still rebound.
         Try
             If Not (gridInvoices.SelectedItem.Cells(0).Text = "") And Not (gridInvoices.SelectedItem.Cells(0).Text = "&nbsp;") Then
 
@@ -327,7 +326,8 @@ Partial Class ReportsCustomInvoices
             fp_Refresh()
 
         Catch ex As Exception
-
+            Alert.Show("The template title or description could not be saved.")
+            fp_Refresh()
         End Try
 
 

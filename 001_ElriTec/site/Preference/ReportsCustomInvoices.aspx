@@ -26,7 +26,7 @@
                 <asp:BoundColumn DataField="ol_client_id" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" FooterStyle-CssClass="hid" />
                 <asp:TemplateColumn HeaderText="Added"><ItemTemplate><asp:CheckBox ID="chkIsAdded" runat="server" Checked='<%# Not IsDBNull(Eval("IsAdded")) AndAlso CBool(Eval("IsAdded")) %>' /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn HeaderText="Invoice">
-                    <ItemTemplate><asp:TextBox ID="txtname" runat="server" Text='<%# Eval("file_title") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate>
+                    <ItemTemplate><asp:TextBox ID="txtname" runat="server" Text='<%# Eval("file_name") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate>
                 </asp:TemplateColumn>
                 <asp:ButtonColumn CommandName="Select" Text="Select" />
                 <asp:BoundColumn DataField="IsInFolder" ItemStyle-CssClass="hid" HeaderStyle-CssClass="hid" FooterStyle-CssClass="hid" />
