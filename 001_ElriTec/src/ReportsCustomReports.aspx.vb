@@ -86,7 +86,7 @@ Public Class ReportsCustomReports
 
             For i = 0 To s_Files.Length - 1
                 s_Files(i) = s_Files(i).Substring(s_Files(i).LastIndexOf(Path.DirectorySeparatorChar) + 1, s_Files(i).Length - s_Files(i).LastIndexOf(Path.DirectorySeparatorChar) - 5)
-                dr_Rows = dt.Select("name = '" + s_Files(i) + "'")
+                dr_Rows = dt.Select("name = '" + s_Files(i).Replace("'", "''") + "'")
                 If Not dr_Rows Is Nothing AndAlso dr_Rows.Length > 0 Then
                     dr_Rows(0)("IsAdded") = 1
                     dr_Rows(0)("IsInFolder") = 1
@@ -127,7 +127,7 @@ Public Class ReportsCustomReports
         End If
 
         Dim drFound As DataRow()
-        drFound = Session("dtCustomReports").Select("name = '" + CType(e.Item.FindControl("txtname"), TextBox).Text + "'")
+        drFound = Session("dtCustomReports").Select("name = '" + CType(e.Item.FindControl("txtname"), TextBox).Text.Replace("'", "''") + "'")
 
         If Not drFound Is Nothing AndAlso drFound.Length > 0 Then
             drFound(0).Delete()
@@ -206,15 +206,15 @@ Public Class ReportsCustomReports
                 Else
                     txtMainSQL.Text = gridReports.SelectedItem.Cells(3).Text
                 End If
-                If gridReports.SelectedItem.Cells(4).Text = "&nbsp;" Then
+                If gridReports.SelectedItem.Cells(4).Text = "&nbsp;" OrElse ddbase_table_name.Items.FindByValue(gridReports.SelectedItem.Cells(4).Text) Is Nothing Then
                     ddbase_table_name.SelectedIndex = 0
                 Else
                     ddbase_table_name.SelectedValue = gridReports.SelectedItem.Cells(4).Text
                 End If
-                If gridReports.SelectedItem.Cells(5).Text = "&nbsp;" Then
+                If gridReports.SelectedItem.Cells(5).Text = "&nbsp;" OrElse ddCategory.Items.FindByValue(gridReports.SelectedItem.Cells(5).Text.ToUpper) Is Nothing Then
                     ddCategory.SelectedIndex = 0
                 Else
-                    ddCategory.SelectedValue = gridReports.SelectedItem.Cells(5).Text
+                    ddCategory.SelectedValue = gridReports.SelectedItem.Cells(5).Text.ToUpper
                 End If
             End If
         Catch ex As Exception
@@ -304,7 +304,7 @@ Public Class ReportsCustomReports
 
                     'update memory table
                     Dim drFound As DataRow()
-                    drFound = Session("dtCustomReports").Select("name = '" + clsReporttoAdd.name + "'")
+                    drFound = Session("dtCustomReports").Select("name = '" + clsReporttoAdd.name.Replace("'", "''") + "'")
 
                     If Not drFound Is Nothing AndAlso drFound.Length > 0 Then
                         drFound(0).Item("title") = clsReporttoAdd.title
@@ -366,6 +366,8 @@ Public Class ReportsCustomReports
             fp_Refresh()
 
         Catch ex As Exception
+            fp_Refresh()
+            Alert.Show("Report details could not be saved.")
         End Try
 
     End Sub
