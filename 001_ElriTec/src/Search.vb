@@ -128,24 +128,27 @@ Public Class Search
 
             pFinalQueryString = strQueryText
             If gb_RequestFromReportCenter = False Then
-                SearchedDataTable = gf_GetDataTable(strQueryText)
+                Dim dtSearched As DataTable = gf_GetDataTable(strQueryText)
+                SearchedDataTable = dtSearched
                 currentTable = tablename
-                SearchedResultSet.FillSearchedResultSet(searchform, tablename, SearchedDataTable)
-                Return SearchedDataTable
+                SearchedResultSet.FillSearchedResultSet(searchform, tablename, dtSearched)
+                Return dtSearched
             Else
                 CurrentSession_Search = HttpContext.Current.Session.SessionID
-                SearchedDataTable = gf_GetDataTable(strQueryText)
+                Dim dtSearched As DataTable = gf_GetDataTable(strQueryText)
+                SearchedDataTable = dtSearched
                 currentTable = tablename
                 Dim ar As New ArrayList()
                 ar.Add(CurrentSession_Search)
-                ar.Add(SearchedDataTable)
+                ar.Add(dtSearched)
                 ar.Add(tablename)
                 HttpContext.Current.Session("CurrentReportCenterSession") = ar
-                SearchedResultSet.FillSearchedResultSet(searchform, tablename, SearchedDataTable)
-                Return SearchedDataTable
+                SearchedResultSet.FillSearchedResultSet(searchform, tablename, dtSearched)
+                Return dtSearched
             End If
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
             Return Nothing
         End Try
     End Function
@@ -195,19 +198,21 @@ Public Class Search
                 Return Nothing
             End If
             If gb_RequestFromReportCenter = False Then
-                SearchedDataTable = gf_GetDataTable(strQueryText)
+                Dim dtSearched As DataTable = gf_GetDataTable(strQueryText)
+                SearchedDataTable = dtSearched
                 currentTable = tablename
-                Return SearchedDataTable
+                Return dtSearched
             Else
                 CurrentSession_Search = HttpContext.Current.Session.SessionID
-                SearchedDataTable = gf_GetDataTable(strQueryText)
+                Dim dtSearched As DataTable = gf_GetDataTable(strQueryText)
+                SearchedDataTable = dtSearched
                 currentTable = tablename
                 Dim ar As New ArrayList()
                 ar.Add(CurrentSession_Search)
-                ar.Add(SearchedDataTable)
+                ar.Add(dtSearched)
                 ar.Add(tablename)
                 HttpContext.Current.Session("CurrentReportCenterSession") = ar
-                Return SearchedDataTable
+                Return dtSearched
             End If
 
         Catch ex As Exception
@@ -275,8 +280,8 @@ Public Class Search
 
                         strval &= "FromDate:" & dtpicker.FromDate.Value.ToShortDateString
                         strval &= ";ToDate:" & dtpicker.ToDate.Value.ToShortDateString
-                        fieldid &= " >= '" & dtpicker.FromDate.Value.Date & "' And "
-                        lastfld &= " <= '" & dtpicker.ToDate.Value.Date & "' "
+                        fieldid &= " >= '" & gf_GetMeDate(dtpicker.FromDate.Value.Date) & "' And "
+                        lastfld &= " <= '" & gf_GetMeDate(dtpicker.ToDate.Value.Date) & "' "
                         fieldid &= lastfld
                         ismatch = True
                     Else
@@ -291,7 +296,7 @@ Public Class Search
                     If dtpicker.ToDate.HasValue Then
                         HttpContext.Current.Session(dtpicker.ID) = "To^" & CType(dtpicker.FindControl("ddlrange"), DropDownList).SelectedItem.Text & "^" & dtpicker.ToDate.Value.ToShortDateString
                         strval &= "ToDate:" & dtpicker.ToDate.Value.ToShortDateString
-                        fieldid &= " <= '" & dtpicker.ToDate.Value.Date & "' "
+                        fieldid &= " <= '" & gf_GetMeDate(dtpicker.ToDate.Value.Date) & "' "
                         ismatch = True
                     Else
                         b_hasrelation = False
@@ -578,9 +583,6 @@ Public Class Search
         If Not String.IsNullOrEmpty(fldvalue) Then
             If fldvalue.Contains("'") Then
                 fldvalue = fldvalue.Replace("'", "''")
-                If fldvalue.IndexOf("'") <> 0 Then
-                    fldvalue = fldvalue.Substring(0, fldvalue.LastIndexOf("'") + 1)
-                End If
             End If
 
         End If
@@ -668,6 +670,7 @@ Public Class Search
             End If
             If loadtable Then
                 result = gf_GetDataTable(sqlquery)
+                cTable.DataTable = result
             Else
                 If Not SearchedDataTable Is Nothing Then
                     result = cTable.DataTable
@@ -756,7 +759,8 @@ Public Class Search
                 If Not HttpContext.Current.Session(ctrl.ID) Is Nothing Then
                     Dim strvalue As String = HttpContext.Current.Session(ctrl.ID).ToString
                     Dim strarr As String() = strvalue.Split("^")
-                    CType(ctrl.FindControl("ddlrange"), DropDownList).SelectedItem.Text = strarr(1)
+                    Dim ddlRange As DropDownList = CType(ctrl.FindControl("ddlrange"), DropDownList)
+                    ddlRange.SelectedIndex = ddlRange.Items.IndexOf(ddlRange.Items.FindByText(strarr(1)))
                     If HttpContext.Current.Session(ctrl.ID).ToString.Contains("Both") Then
                         CType(ctrl.FindControl("txtfromdate"), TextBox).Text = strarr(2)
                         CType(ctrl.FindControl("txttodate"), TextBox).Text = strarr(3)
@@ -809,12 +813,14 @@ Public Class Search
 
 #Region "Page controls Captions"
     Public Shared Function gf_GetControlCaption(ByVal controlName As String) As String
-        If Not PageControlsCaptions.Keys.Contains(controlName) Then
-            lf_InitilizeControlCaptions()
-        End If
-        If PageControlsCaptions.Keys.Contains(controlName) Then
-            Return PageControlsCaptions(controlName)
-        End If
+        SyncLock PageControlsCaptions
+            If Not PageControlsCaptions.Keys.Contains(controlName) Then
+                lf_InitilizeControlCaptions()
+            End If
+            If PageControlsCaptions.Keys.Contains(controlName) Then
+                Return PageControlsCaptions(controlName)
+            End If
+        End SyncLock
         Return String.Empty
     End Function
     Private Shared Sub lf_InitilizeControlCaptions()
@@ -917,7 +923,7 @@ Public Class Search
         For Each dicItem In PageControls
             val = Search.gf_GetControlCaption(pageName.ToUpper.Substring(0, 2) & "_" & dicItem.Key)
             If Not String.IsNullOrEmpty(val) Then
-                If dicItem.Value.Contains("Date") Then
+                If dicItem.Value.StartsWith("FromDate:") AndAlso dicItem.Value.Contains(";ToDate:") Then
                     strVal = dicItem.Value.Replace("FromDate:", "")
                     strVal = strVal.Replace("ToDate:", "")
                     fromDate = AOCulture.gf_ApplyDateFormat(strVal.Substring(0, strVal.IndexOf(";")))
