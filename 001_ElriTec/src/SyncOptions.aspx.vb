@@ -49,7 +49,7 @@ Public Class SyncOptions
                 context = Page.Request.QueryString("context")
             End If
             If Not (Page.Request.QueryString("twoWaysync") Is Nothing) Then
-                twoWaysync = IIf(Page.Request.QueryString("twoWaysync") = 1, True, False)
+                twoWaysync = IIf(Page.Request.QueryString("twoWaysync").Trim = "1", True, False)
             End If
             hdnhdnElriTecConnection.Value = (New SQLNative).ConnectionString
             hdnUserId.Value = Session("gs_user_id").ToString.Trim
@@ -104,7 +104,7 @@ Public Class SyncOptions
                 context = Page.Request.QueryString("context")
             End If
             If Not (Page.Request.QueryString("twoWaysync") Is Nothing) Then
-                twoWaysync = IIf(Page.Request.QueryString("twoWaysync") = 1, True, False)
+                twoWaysync = IIf(Page.Request.QueryString("twoWaysync").Trim = "1", True, False)
             End If
             hdnhdnElriTecConnection.Value = (New SQLNative).ConnectionString
             hdnUserId.Value = Session("gs_user_id").ToString.Trim
@@ -139,17 +139,17 @@ Public Class SyncOptions
                     Me.hdnattachments_event.Value = oDsSync(0)("sync_folder") & "" & "/Applescript/Attachments_Event/"
                     Me.hdnattachments_email.Value = oDsSync(0)("sync_folder") & "" & "/Applescript/Attachments_Email/"
                     Me.hdnappPath.Value = oDsSync(0)("sync_folder") & "" & "/Applescript/Application/"
-                    If oDsSync(0)("mac_contacts_client") = "Entourage" Then
+                    If (oDsSync(0)("mac_contacts_client") & "") = "Entourage" Then
                         Me.hdncontactSyncID.Value = "sync_id_entourage"
                     Else
                         Me.hdncontactSyncID.Value = "sync_id_apple"
                     End If
-                    If oDsSync(0)("mac_events_client") = "Entourage" Then
+                    If (oDsSync(0)("mac_events_client") & "") = "Entourage" Then
                         Me.hdneventSyncID.Value = "sync_id_entourage"
                     Else
                         Me.hdneventSyncID.Value = "sync_id_apple"
                     End If
-                    If oDsSync(0)("mac_email_client") = "Entourage" Then
+                    If (oDsSync(0)("mac_email_client") & "") = "Entourage" Then
                         Me.hdnmailSyncID.Value = "sync_id_entourage"
                     Else
                         Me.hdnmailSyncID.Value = "sync_id_apple"
@@ -172,7 +172,7 @@ Public Class SyncOptions
                     Me.hdnEventSyncApp.Value = oDsSync(0)("mac_events_client") & ""
                     Me.hdnEmailSyncApp.Value = oDsSync(0)("mac_email_client") & ""
 
-                    Me.hdnSyncFolder.Value = oDsSync(0)("sync_folder")
+                    Me.hdnSyncFolder.Value = oDsSync(0)("sync_folder") & ""
                     Me.hdnFlagUploadAttachments.Value = oDsSync(0)("flag_upload_attachment_on_server") & ""
                     Try
                         Me.hdnSyncUtilityMDT.Value = File.GetLastWriteTime(Server.MapPath("../Sync/BRINOMEX_SyncApplication.zip")).ToString("MM/dd/yyyy hh:mm:ss")
@@ -199,13 +199,14 @@ Public Class SyncOptions
         Dim dtTimeInfo As String
         Dim currentTimeZone As TimeZone = TimeZone.CurrentTimeZone
         dtTimeInfo = "ZONEID:" & currentTimeZone.StandardName.Replace(" ", "#") & "|."
-        dtTimeInfo &= "YEAR:" & DateTime.Now.Year & "|."
-        dtTimeInfo &= "MONTH:" & DateTime.Now.Month & "|."
-        dtTimeInfo &= "DAY:" & DateTime.Now.Day & "|."
-        dtTimeInfo &= "HOUR:" & DateTime.Now.Hour & "|."
-        dtTimeInfo &= "MINUTE:" & DateTime.Now.Minute & "|."
-        dtTimeInfo &= "SECOND:" & DateTime.Now.Second & "|."
-        dtTimeInfo &= "MILLISECOND:" & DateTime.Now.Millisecond & "|."
+        Dim dtNow As DateTime = DateTime.Now
+        dtTimeInfo &= "YEAR:" & dtNow.Year & "|."
+        dtTimeInfo &= "MONTH:" & dtNow.Month & "|."
+        dtTimeInfo &= "DAY:" & dtNow.Day & "|."
+        dtTimeInfo &= "HOUR:" & dtNow.Hour & "|."
+        dtTimeInfo &= "MINUTE:" & dtNow.Minute & "|."
+        dtTimeInfo &= "SECOND:" & dtNow.Second & "|."
+        dtTimeInfo &= "MILLISECOND:" & dtNow.Millisecond & "|."
         Return dtTimeInfo
     End Function
 End Class
