@@ -158,7 +158,7 @@ Public Class SystemFormats
             ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('Information saved successfully.','MID');", True)
             hdnBufferState.Value = "0"
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('Default formats could not be restored.','MID');", True)
         End Try
     End Sub
 End Class
