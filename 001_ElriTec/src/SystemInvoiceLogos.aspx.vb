@@ -53,7 +53,7 @@ Public Class SystemInvoiceLogos
         If HiddenHeaderOrFooter.Value = "invoice_footer" Then
             lsMsg = fp_AddLogo("invoice_footer", myFile, imgInvoiceFooter)
         Else
-            lsMsg = fp_AddLogo(HiddenHeaderOrFooter.Value, myFile, imgInvoiceHeader)
+            lsMsg = fp_AddLogo("invoice_header", myFile, imgInvoiceHeader)
         End If
 
         ' An empty message means the upload succeeded, so no alert is shown.
