@@ -89,13 +89,14 @@ Public Class SystemPrintSetUp
         Dim lsSQL As String
         Dim lsId As String
 
-        ' Any failing statement is skipped and execution continues, so the inline-report setting
-        ' below is still written if the record save fails.
+        ' An empty label or envelope list leaves that choice unset. A failing lookup, insert or
+        ' update raises its error to the caller, so the inline-report setting below is not written.
         On Error Resume Next
 
         lo_Printer.standard_paper = ddStandardPaper.SelectedItem.Text
         lo_Printer.standard_label = ddStandardLabel.SelectedItem.Text
         lo_Printer.standard_envelope = ddStandardEnvelope.SelectedItem.Text
+        On Error GoTo 0
 
         lsSQL = "SELECT preferences_printer_id FROM preferences_printer WHERE ol_client_id = '" & Replace(CStr(Session("gs_ol_client")), "'", "''") & "';"
         lsId = gf_ExecuteQueryScalar(lsSQL, HttpContext.Current.Session("cnGlobal"))
