@@ -97,6 +97,7 @@ Partial Public Class TEDetail
             _timeexpenseObj = CType(Session("_timeExpObj"), Time_Expense)
             Page.MaintainScrollPositionOnPostBack = True
         Catch ex As Exception
+            Throw
         Finally
 
             AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
@@ -144,7 +145,9 @@ Partial Public Class TEDetail
                     Call fp_FillProjectDD()
                     Call fp_FillTEGrid("ALL")
                     If Session("DVEMP") Is Nothing Then
-                        ddEmployee.Items.FindByValue(Session("gs_user_id").ToString).Selected = True
+                        If ddEmployee.Items.FindByValue(Session("gs_user_id").ToString) IsNot Nothing Then
+                            ddEmployee.Items.FindByValue(Session("gs_user_id").ToString).Selected = True
+                        End If
                     End If
                 Else
                     ddEmployee.Items.Clear()
@@ -226,7 +229,9 @@ Partial Public Class TEDetail
                             End If
                         ElseIf (resultRow(0)(2) IsNot DBNull.Value) Then
                             ddRole.SelectedIndex = -1
-                            ddRole.Items.FindByValue(resultRow(0)(2).ToString.ToString()).Selected = True
+                            If ddRole.Items.FindByValue(resultRow(0)(2).ToString.ToString()) IsNot Nothing Then
+                                ddRole.Items.FindByValue(resultRow(0)(2).ToString.ToString()).Selected = True
+                            End If
                         End If
                     End If
                 End If
