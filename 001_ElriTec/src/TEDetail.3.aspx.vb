@@ -160,14 +160,14 @@ Partial Public Class TEDetail
             ddlteemployee.DataBind()
             If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") = False OrElse Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") = False Then
                 ddlteemployee.SelectedIndex = -1
-                ddlteemployee.SelectedIndex = 1
+                ddlteemployee.SelectedIndex = 0
             Else
                 ddlteemployee.SelectedIndex = -1
                 ddlteemployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
             End If
 
             If Request.QueryString("Emp") = "" Then
-                ddlteemployee.SelectedIndex = 1
+                ddlteemployee.SelectedIndex = Math.Min(1, ddlteemployee.Items.Count - 1)
             Else
                 ' The Emp query-string value is used only if it is in the list.
                 ddlteemployee.SelectedValue = Request.QueryString("Emp")
@@ -186,14 +186,14 @@ Partial Public Class TEDetail
 
             If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") = False OrElse Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") = False Then
                 ddEmployee.SelectedIndex = -1
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = 0
             Else
                 ddEmployee.SelectedIndex = -1
                 ddEmployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
             End If
 
             If Request.QueryString("Emp") = "" Then
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = Math.Min(1, ddEmployee.Items.Count - 1)
             Else
                 ddEmployee.SelectedValue = Request.QueryString("Emp")
             End If
