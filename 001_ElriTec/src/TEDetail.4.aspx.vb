@@ -38,7 +38,7 @@ Partial Public Class TEDetail
             Dim strGUID As System.Guid = Nothing
 
             '----------------------------------------------------------------------------------------------------If Condition Edit_All--------------------------------------------------------
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_all") = True OrElse Session("gs_user_id").ToString() = Me.HiddenEmpName.Value Then
+            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_all") = True OrElse (Session("gs_user_id").ToString() = Me.HiddenEmpName.Value AndAlso (objTimeExpense.State = BoState.[New] OrElse String.Equals(objTimeExpense.user_id.ToString(), Session("gs_user_id").ToString(), StringComparison.OrdinalIgnoreCase))) Then
                 If objTimeExpense.State = BoState.[New] Then
                     objTimeExpense.time_expense_id = System.Guid.NewGuid()
                     _ParamList.Add("time_expense_id")
@@ -488,7 +488,7 @@ Partial Public Class TEDetail
                         _ParamList.Add("clc_display_receipt_attached")
                     End If
                 Catch ex As Exception
-
+                    Throw
                 End Try
 
                 objTimeExpense.ParamList = _ParamList
@@ -566,7 +566,7 @@ Partial Public Class TEDetail
             End If
 
         Catch ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Error Message", "<script language=Javascript> alert('The slip could not be saved.'); </script>")
         Finally
             ' OT 2298 New page view
             AOCulture.gf_SaveUserPageView(Me, Security.SecModules.TimeExpense, "TEDetail", _timeexpenseObj.time_expense_id.ToString())
@@ -638,7 +638,7 @@ Partial Public Class TEDetail
                     DocMainPath = TimeLockRegLic.ff_LocalPath(DocMainPath.Replace("/", "\"))
                     Dim _count As Integer = 1
                     While File.Exists(DocMainPath & "/Expense_Receipts/" & FileName_TEDoc)
-                        FileName_TEDoc = Left(uploadName, uploadName.Length - 5) & _count.ToString() & "." & strExtention
+                        FileName_TEDoc = Path.GetFileNameWithoutExtension(uploadName) & _count.ToString() & "." & strExtention
                         filenamechanged.Value = "An Expense Receipt file with the same name already exists for this Project at:" + DocMainPath + "\Expense_Receipts.  The new Expense Receipt file  has been renamed to:[" + FileName_TEDoc + "]"
                         _count = _count + 1
                     End While
@@ -652,6 +652,7 @@ Partial Public Class TEDetail
                 End If
             End If
         Catch ex As Exception
+            Throw
 
         End Try
 
