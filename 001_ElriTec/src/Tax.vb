@@ -349,6 +349,7 @@ Public Class tax
         dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), str)
       Else
         str = "SELECT * FROM tax"
+        dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), str)
       End If
       Return dt
     Catch ex As Exception
