@@ -128,7 +128,7 @@ Partial Public Class Time1
 
             ' There is no leading space here because both possible preceding fragments end with
             ' one. Within a day, the most recently created slips come first.
-            ls_SQL = ls_SQL & "ORDER BY Slip_Date,Time_Expense.create_date DESC;"
+            ls_SQL = ls_SQL & "ORDER BY CONVERT(VARCHAR(8),Time_Expense.Slip_Date,112),Time_Expense.create_date DESC;"
 
             cmd.CommandText = ls_SQL
             da = New SqlClient.SqlDataAdapter(cmd)
@@ -182,8 +182,9 @@ Partial Public Class Time1
                 End If
             End If
         Catch ex As Exception
+            Throw
         Finally
-            If Not dt Is Nothing Then
+            If Not dt Is Nothing AndAlso dt.Columns.Contains("Hours") Then
                 ' This runs in Finally so the total is set even when the query fails. sum skips
                 ' null Hours, such as those in the placeholder row.
                 txttotaltime.Text = dt.Compute("sum(Hours)", String.Empty).ToString
@@ -237,6 +238,7 @@ Partial Public Class Time1
 
             End If
         Catch ex As Exception
+            Throw
         Finally
 
             ' This is in Finally so the hidden fields are registered even when the body throws.
@@ -274,22 +276,22 @@ Partial Public Class Time1
                         'Selects user if user has 
                         ' all view security but no edit all security security
                         ddEmployee.SelectedIndex = -1
-                        ' Selects the second item in the order returned by gf_GetTEEmployees. No
+                        ' Selects the user's own row, the only item gf_GetTEEmployees returns here. No
                         ' blank item is inserted in this branch.
-                        ddEmployee.SelectedIndex = 1
+                        ddEmployee.SelectedIndex = 0
                     End If
                 Else
                     'Selects user if user has 
                     ' all view security but no
                     ' view all hours security
                     ddEmployee.SelectedIndex = -1
-                    ddEmployee.SelectedIndex = 1
+                    ddEmployee.SelectedIndex = 0
                 End If
             Else
                 'Selects user if user does not have 
                 ' all view security 
                 ddEmployee.SelectedIndex = -1
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = 0
             End If
 
             Dim llFromEditExpense As Boolean
@@ -304,6 +306,7 @@ Partial Public Class Time1
             'Sets empID
             cmdMe_Click(Nothing, Nothing, llFromEditExpense)   ': Call is necessary here
         Catch ex As Exception
+            Throw
 
         End Try
 
