@@ -65,7 +65,7 @@ Partial Public Class Time1
                 ' rate is used instead.
                 If job_code_bill_rate = -1 OrElse job_code_bill_rate = 0 Then
                     If Not l_datatable Is Nothing AndAlso l_datatable.Rows.Count > 0 Then
-                        l_temp_average_cost_rate = l_datatable(0).Item("bill_rate")
+                        l_temp_average_cost_rate = l_datatable(0).Item("bill_rate").ToString
                         ' if there is no average cost rate, set to 0
                         If Not Decimal.TryParse(l_temp_average_cost_rate, obj.bill_rate) Then
                             obj.bill_rate = 0
@@ -86,11 +86,11 @@ Partial Public Class Time1
                     l_datatable = TypeHelper.gf_GetDataTable(l_string_sql)
 
                     If Not l_datatable Is Nothing AndAlso l_datatable.Rows.Count > 0 Then
-                        l_temp_average_cost_rate = l_datatable(0).Item("cost_rate")
+                        l_temp_average_cost_rate = l_datatable(0).Item("cost_rate").ToString
                         If Not Decimal.TryParse(l_temp_average_cost_rate, obj.bill_rate) Then
 
                             ' average cost rate is invalid or nothing; check default cost rate
-                            l_temp_average_cost_rate = l_datatable(0).Item("default_cost_rate")
+                            l_temp_average_cost_rate = l_datatable(0).Item("default_cost_rate").ToString
                             If Not Decimal.TryParse(l_temp_average_cost_rate, obj.bill_rate) Then
                                 obj.bill_rate = 0
                             End If
