@@ -24,10 +24,10 @@ Partial Public Class Time1
             If Split(HiddenContextDayDate.Value, "*")(0) IsNot Nothing AndAlso Split(HiddenContextDayDate.Value, "*")(0).Trim <> "#12:00:00 AM#".Trim Then
                 lDateMsg = AOCulture.gf_ConvertToSystemDate(Split(HiddenContextDayDate.Value, "*")(0))
                 fp_FillTE_grid(lDateMsg)
-                fp_ColorCodeWeeKDays(lDateMsg)
+                fp_ColorCodeWeeKDays(Split(HiddenContextDayDate.Value, "*")(1))
             Else
                 fp_FillTE_grid(Date.MinValue)
-                fp_ColorCodeWeeKDays(Split(HiddenContextDayDate.Value, "*")(0))
+                fp_ColorCodeWeeKDays(Split(HiddenContextDayDate.Value, "*")(1))
             End If
         Catch ex As Exception
         End Try
@@ -100,6 +100,7 @@ Partial Public Class Time1
             End If
             lf_InitializeControls(False)
         Catch objException As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> alert('Time Slip could not be deleted.'); </script>")
         End Try
 
     End Sub
@@ -167,7 +168,7 @@ Partial Public Class Time1
                 lrecTEDet.State = BoState.Old
             End If
 
-            lrecTEDet.modified_by_id = lrecTEDet.created_by_id
+            Guid.TryParse(Session("gs_user_id").ToString(), lrecTEDet.modified_by_id)
             lArrList.Add(TimeAndExpense.TEType.modified_by_id.ToString)
 
 
@@ -180,6 +181,7 @@ Partial Public Class Time1
                         Exit For
                     End If
                 Next
+                Guid.TryParse(Session("gs_user_id").ToString(), lrecTEDet.modified_by_id)
             End If
 
             If Not String.IsNullOrEmpty(txtSlipDateheader.Text) Then
@@ -370,6 +372,7 @@ Partial Public Class Time1
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & If(lenumBOState = BoState.New, "Time Slip Saved Successfully.", "Time Slip Updated Successfully.") & "','MID'); </script>")
             fp_FillTE_grid(lrecTEDet.slip_date)
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> alert('Time Slip could not be saved.'); </script>")
         Finally
 
         End Try
