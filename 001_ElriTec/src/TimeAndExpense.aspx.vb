@@ -77,6 +77,7 @@ Public Class TimeAndExpense
             ' only because it is stored back here.
             Session("UserTEPref") = userTePref
         Catch ex As Exception
+            Throw
 
         Finally
         End Try
@@ -163,6 +164,7 @@ Public Class TimeAndExpense
                 gf_SaveUserPageView(Me, Security.SecModules.TimeExpense, "Time", "")
             End If
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -176,7 +178,7 @@ Public Class TimeAndExpense
         Dim proj As DataTable = Nothing
         Try
             If Not String.IsNullOrEmpty(projctid) Then
-                If Not Guid.TryParse(_timeexpobj.project_id.ToString(), _timeexpobj.project_id) Then
+                If Not Guid.TryParse(projctid, _timeexpobj.project_id) Then
                     _timeexpobj.project_id = Guid.Empty
                     result = False
                 End If
@@ -190,13 +192,13 @@ Public Class TimeAndExpense
             ParamFieldList.Add("project_id")
             proj = gf_GetDataTable("select isnull(flag_slip_approval,0) as flag_slip_approval,  project_Name,Project_Number from project where project_id='" & _timeexpobj.project_id.ToString & "'")
             If proj IsNot Nothing AndAlso proj.Rows.Count > 0 Then
-                _timeexpobj.clc_project_name = proj(0).Item("project_Name").ToString
+                _timeexpobj.clc_project_name = proj.Rows(0).Item("project_Name").ToString
                 ParamFieldList.Add("clc_project_name")
-                _timeexpobj.clc_project_number = proj(0).Item("Project_Number").ToString
+                _timeexpobj.clc_project_number = proj.Rows(0).Item("Project_Number").ToString
                 ParamFieldList.Add("clc_project_number")
                 ' isnull in the query turns a missing approval flag into 0, so this comparison
                 ' never sees DBNull.
-                If proj(0).Item("flag_slip_approval") = 1 Then
+                If proj.Rows(0).Item("flag_slip_approval") = 1 Then
                     _timeexpobj.clc_project_requires_approval = 1
                     ParamFieldList.Add("clc_project_requires_approval")
                 Else
@@ -234,7 +236,9 @@ Public Class TimeAndExpense
                     timeobj.flag_approved = 0
                     ' An approved image becomes complete before the billed or draft check below.
                     ' That check therefore only sees slips that were not approved.
-                    timeobj.completion_image = timeobj.completion_image.Replace("slip_approved.png", "slip_complete.png")
+                    If timeobj.completion_image IsNot Nothing Then
+                        timeobj.completion_image = timeobj.completion_image.Replace("slip_approved.png", "slip_complete.png")
+                    End If
                     timeobj.modify_date = Date.Now
                     timeobj.create_date = Date.Now
                     timeobj.qblinkid = ""
@@ -245,7 +249,7 @@ Public Class TimeAndExpense
 
                     ' A copy of a billed or draft slip starts as complete and loses its invoice
                     ' link and amount.
-                    If timeobj.completion_image.Contains("slip_billed.png") OrElse timeobj.completion_image.Contains("slip_draft.png") Then
+                    If timeobj.completion_image IsNot Nothing AndAlso (timeobj.completion_image.Contains("slip_billed.png") OrElse timeobj.completion_image.Contains("slip_draft.png")) Then
                         timeobj.completion_image = timeobj.completion_image.Replace("slip_billed.png", "slip_complete.png").Replace("slip_draft.png", "slip_complete.png")
                         timeobj.invoiced_amount = 0
                         timeobj.clc_invoice_number = ""
@@ -259,6 +263,8 @@ Public Class TimeAndExpense
                 TEID.Value = timeobj.time_expense_id.ToString
             End If
         Catch ex As Exception
+            Session("_timeExpObj") = Nothing
+            Throw
 
         End Try
     End Sub
