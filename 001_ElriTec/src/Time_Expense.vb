@@ -1021,9 +1021,11 @@ Public Class Time_Expense
                             If obj IsNot Nothing AndAlso obj.ToString <> "0" Then
                             Else
                                 ' The CASE gives 1 only when user, phase, job code, non-zero hours
-                                ' and a non-zero bill rate are all present. It reads the slips of
-                                ' the source project.
-                                obj = mdlData.gf_ExecuteQueryScalar("SELECT " &
+                                ' and a non-zero bill rate are all present. It reads this slip's
+                                ' stored row.
+                                Dim oSlipSql As New SQLNative
+                                oSlipSql.AddParameter("@time_expense_id", SqlDbType.VarChar, sliprow("time_expense_id").ToString)
+                                obj = oSlipSql.ExecuteScalar("SELECT " &
                                     "CASE WHEN user_id IS NULL THEN 0 ELSE " & vbTab & vbTab &
                                     "CASE WHEN phase_id IS NULL THEN 0 ELSE " & vbTab & vbTab & vbTab &
                                     "CASE WHEN job_code_id IS NULL THEN 0 ELSE " & vbTab & vbTab & vbTab & vbTab & vbTab &
@@ -1037,7 +1039,7 @@ Public Class Time_Expense
                                     "Te.[hours], te.bill_rate " &
                                     "FROM time_expense TE " &
                                     "INNER JOIN project P ON TE.project_id = P.project_id " &
-                                    "WHERE TE.project_id = '" & slipProjectID.ToString & "'  ", DirectCast(sender.Session("cnGlobal"), SqlConnection))
+                                    "WHERE TE.time_expense_id = @time_expense_id  ") & ""
                                 ' An approved slip becomes complete outright. An incomplete slip
                                 ' becomes complete only when the check above gave 1.
                                 If sliprow("completion_image") = "../AO_Images/slip_approved.png" _
@@ -1430,7 +1432,7 @@ Public Class Time_Expense
             '' slip type
             If oTimeExpense("slip_type_id").ToString = "2" Then ' expense
                 Dim slipAcID As Guid, AcNewID As Guid
-                If Guid.TryParse(oTimeExpense("account_id").ToString, slipAcID) Then
+                If Guid.TryParse(oTimeExpense("account_code_id").ToString, slipAcID) Then
                     If Not (Guid.TryParse(param.NewValue, AcNewID) _
                     AndAlso param.NewValue <> System.Guid.Empty.ToString) Then
                         Exit Sub
@@ -1440,7 +1442,7 @@ Public Class Time_Expense
                         sBillrate = OoAccountCodeDT(0)("default_amount").ToString()
                         nBillrate = 0
                         If Decimal.TryParse(sBillrate, nBillrate) Then
-                            oTimeExpense("bill_rate") = slipPrjMemDT(0)("default_amount")
+                            oTimeExpense("bill_rate") = OoAccountCodeDT(0)("default_amount")
                             Exit Sub
                         End If
                     End If
@@ -2055,7 +2057,7 @@ Public Class Time_Expense
                     ' set new GUID
                     newTaskType.project_task_type_id = Guid.NewGuid()
                     newTaskType.Insert_project_task_type()
-                    Return newTaskType.pref_task_type_id
+                    Return newTaskType.project_task_type_id
                 Next
 
             Else
