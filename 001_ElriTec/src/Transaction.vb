@@ -100,6 +100,7 @@ Public Class Transaction
                     TransactionDAL.gf_UpdateTransaction(Me, GlobalConnection, sqlTrn)
                 End If
 
+                Dim sourceAmountNegated As Boolean = False
                 For Each Item In Me.TransactionItems
                     Dim flag_diff_payment As Boolean?
                     ' Comparing Nullable Guids gives Nothing when either side is Nothing, and If
@@ -121,12 +122,11 @@ Public Class Transaction
                         _Target_transaction.amount = Item.amount
                         _Target_transaction.flag_payment_from_retainer = 0
                         _Target_transaction.flag_payment_to_retainer = 1
-                        ' The target uses the next number after this transaction rather than one
-                        ' from gf_GetNewTransactionNumber.
-                        _Target_transaction.trans_no = Me.trans_no + 1
-                        ' Taken from Me.amount before Me.amount is negated further down, so the
-                        ' target records the positive transfer amount.
-                        _Target_transaction.clc_retainer_balance = Me.amount
+                        ' The target takes its number from gf_GetNewTransactionNumber.
+                        _Target_transaction.trans_no = TransactionDAL.gf_GetNewTransactionNumber(GlobalConnection, sqlTrn)
+                        ' Me.amount is negated only once further down, so the target records the
+                        ' positive transfer amount.
+                        _Target_transaction.clc_retainer_balance = If(sourceAmountNegated, -Me.amount, Me.amount)
                         _Target_transaction.clc_project_name = Item._tProjectName
                         _Target_transaction.clc_project_number = Item._tProjectnumber
                         TransactionDAL.gf_AddTransaction(_Target_transaction, GlobalConnection, sqlTrn)
@@ -152,7 +152,10 @@ Public Class Transaction
                         TransactionItemDALC.gf_CreateNewTransactionItem(Item, GlobalConnection, sqlTrn)
                         ' Runs after the clone was taken, so only this source transaction is
                         ' stored with the negated amount.
-                        Me.amount *= -1
+                        If Not sourceAmountNegated Then
+                            Me.amount *= -1
+                            sourceAmountNegated = True
+                        End If
                         TransactionDAL.gf_UpdateTransaction(Me, GlobalConnection, sqlTrn)
                     Else
                         Item.flag_exported_for_accounting = flag_exported_to_accounting
@@ -524,10 +527,11 @@ Public Class Transaction
         If invoice_id_ON IsNot Nothing AndAlso invoice_id_ON.Value = invoice_id Then
             ' columnName is placed directly into the SQL, so callers must pass a real invoice
             ' column.
-            command.CommandText = "update invoice set  " & columnName & "=" & columnName & "-" & tAmount & " where  project_id='" & project_id.ToString & "' and invoice_id='" & invoice_id.ToString & "'  "
+            command.CommandText = "update invoice set  " & columnName & "=" & columnName & "-@tAmount where  project_id='" & project_id.ToString & "' and invoice_id='" & invoice_id.ToString & "'  "
         Else
-            command.CommandText = "update invoice set  " & columnName & "=" & columnName & "-" & tAmount & " where  invoice_id=( select top 1 invoice_id from invoice where project_id='" & project_id.ToString & "' and create_date>'" & gf_GetMeDate(create_date) & "'and invoice_id<>'" & invoice_id.ToString & "' order by create_date asc ) "
+            command.CommandText = "update invoice set  " & columnName & "=" & columnName & "-@tAmount where  invoice_id=( select top 1 invoice_id from invoice where project_id='" & project_id.ToString & "' and create_date>'" & gf_GetMeDate(create_date) & "'and invoice_id<>'" & invoice_id.ToString & "' order by create_date asc ) "
         End If
+        command.Parameters.AddWithValue("@tAmount", tAmount)
 
         Return command.ExecuteNonQuery()
     End Function
@@ -668,9 +672,7 @@ Public Class Transaction
         Me.trans_id = transid
         Try
             Using GlobalConnection As New SqlConnection(New SQLNative().ConnectionString)
-                ' Issues a fresh number. Only amount and clc_amount_remaining are read from the
-                ' stored row.
-                Me.trans_no = TransactionDAL.gf_GetNewTransactionNumber(GlobalConnection, Nothing)
+                ' Only trans_no, amount and clc_amount_remaining are read from the stored row.
                 If GlobalConnection.State <> ConnectionState.Open Then
                     GlobalConnection.Open()
                 End If
@@ -684,6 +686,7 @@ Public Class Transaction
 
                 _projectval = TransactionDAL.gf_GetTransactionByID(transid, GlobalConnection, Nothing)
                 If _projectval IsNot Nothing AndAlso _projectval.Rows.Count > 0 Then
+                    Me.trans_no = CInt(_projectval(0)("trans_no"))
                     Me.amount = gettablefieldval(_projectval(0)("amount"), SqlDbType.Decimal)
                     Me.clc_amount_remaining = gettablefieldval(_projectval(0)("clc_amount_remaining"), SqlDbType.Decimal)
                 End If
