@@ -54,6 +54,8 @@ Partial Public Class TransactionDetailInvoiceList
             End If
 
         Catch ex As Exception
+            Trace.TraceMode = TraceMode.SortByTime
+            Trace.Warn(ex.Message)
         Finally
 
             ' Runs even when loading fails, so the currency and date info is always on the page.
