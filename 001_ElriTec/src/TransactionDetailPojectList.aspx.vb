@@ -140,7 +140,7 @@ Partial Public Class TransactionDetailPojectList
                     If Not project_retainer_balance Is DBNull.Value OrElse project_retainer_balance Is Nothing Then
                         _row(_clctfield) = project_retainer_balance - _transamount
                     Else
-                        _row(_clctfield) = _transamount
+                        _row(_clctfield) = -_transamount
                     End If
                     _clctfield = "clc_t_project_balance"
                 End If
@@ -151,7 +151,7 @@ Partial Public Class TransactionDetailPojectList
             If Not _project_balance Is DBNull.Value OrElse _project_balance Is Nothing Then
                 _row(_clctfield) = _project_balance - _transamount
             Else
-                _row(_clctfield) = _transamount
+                _row(_clctfield) = -_transamount
             End If
         End If
 
