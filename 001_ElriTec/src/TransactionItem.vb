@@ -86,7 +86,7 @@ Public Class TransactionItem
                 Dim tran = conn.BeginTransaction
                 If State = BoState.New Then
                     TransactionItemDALC.gf_CreateNewTransactionItem(Me, conn, tran)
-                ElseIf State = BoState.Old Then
+                ElseIf State = BoState.Old OrElse State = BoState.Dirty Then
                     TransactionItemDALC.gf_UpdateTransactionItem(Me, conn, tran)
                 End If
                 If tran IsNot Nothing Then
