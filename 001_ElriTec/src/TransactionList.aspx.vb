@@ -51,14 +51,14 @@ Public Partial Class TransactionList
                 ' A failed Date.TryParse resets fdate to Date.MinValue.
                 If Date.TryParse(Page.Request.QueryString("fromdate"), fdate) = True Then
                     fromdate = AOCulture.gf_ConvertToSystemDate(fdate.ToString())
-                ElseIf Session("transactionfromdate") IsNot Nothing AndAlso Date.TryParse(Session("invoicefromdate").ToString(), fdate) = True Then
+                ElseIf Session("transactionfromdate") IsNot Nothing AndAlso Date.TryParse(Session("transactionfromdate").ToString(), fdate) = True Then
                     fromdate = AOCulture.gf_ConvertToSystemDate(fdate.ToString())
                 End If
                 ' The end date is read by position, not by name. It is the second query-string
                 ' value and needs at least two values present.
                 If Page.Request.QueryString.Count > 1 AndAlso Date.TryParse(Page.Request.QueryString(1), tdate) = True Then
                     todate = AOCulture.gf_ConvertToSystemDate(tdate.ToString())
-                ElseIf Session("transactiontodate") IsNot Nothing AndAlso Date.TryParse(Session("invoicetodate").ToString(), tdate) = True Then
+                ElseIf Session("transactiontodate") IsNot Nothing AndAlso Date.TryParse(Session("transactiontodate").ToString(), tdate) = True Then
                     todate = AOCulture.gf_ConvertToSystemDate(tdate.ToString())
                 End If
 
