@@ -37,6 +37,7 @@ Public Class TypeHelper
 
     Public Shared Sub gf_SetPrmSQlTypeAndValue(ByVal classObject As Object, ByVal ObjectProperty As PropertyInfo, ByRef prmsqltype As SqlDbType, ByRef _prmvalue As Object)
         Dim _value As Object
+        prmsqltype = SqlDbType.Variant
         ' Matching FullName with Contains also catches nullable types, because the full name of
         ' Nullable(Of Int32) contains System.Int32.
         If ObjectProperty.PropertyType.FullName.Contains("System.Int32") Then
@@ -70,6 +71,7 @@ Public Class TypeHelper
             Exit Sub
 
         ElseIf prmsqltype = SqlDbType.Variant Then
+            _prmvalue = If(_value Is Nothing, DBNull.Value, _value)
             Exit Sub
         End If
 
