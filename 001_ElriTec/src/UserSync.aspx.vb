@@ -37,7 +37,7 @@ Partial Class UsersSync
                 txtStart.Text = Session("gridUser_Filter_txtStartText")
             End If
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             End If
             If Session("gridUser_Filter_txtContains") & "" <> "" Then
                 txtContains.Text = Session("gridUser_Filter_txtContains")
@@ -378,6 +378,9 @@ Partial Class UsersSync
             txtLastSyncContacts.Text = ""
             txtLastSyncEmails.Text = ""
             txtLastSyncEvents.Text = ""
+            hdncontactsync.Value = ""
+            hdnemailsync.Value = ""
+            hdneventsync.Value = ""
 
             chkEntourageEmail.Checked = False
             chkAppleMailEmail.Checked = False
@@ -385,6 +388,7 @@ Partial Class UsersSync
             chkAddrBookContacts.Checked = False
 
             chkUploadAtt.Checked = False
+            chkArchive.Checked = False
             chkEntourageEvent.Checked = False
             chkiCalEvent.Checked = False
             chkOutlook.Checked = False
@@ -392,6 +396,7 @@ Partial Class UsersSync
             ddType.SelectedValue = ""
             txtOutlookFolder.Text = ""
             txtScratchFolder.Text = ""
+            txtEmailSignature.Text = ""
 
         End If
 
