@@ -27,7 +27,7 @@ Public Class UsersDashboards
 
         If Not IsPostBack Then
             If (Session("gridUser_Filter_txtStartText") & "") <> "" Then txtStart.Text = Session("gridUser_Filter_txtStartText")
-            If (Session("gridUser_Filter_ddOrAnd") & "") <> "" Then ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+            If (Session("gridUser_Filter_ddOrAnd") & "") <> "" Then ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             If (Session("gridUser_Filter_txtContains") & "") <> "" Then txtContains.Text = Session("gridUser_Filter_txtContains")
             If (Session("gridUser_Filter_chkActive") & "") <> "" Then chkActive.Checked = Session("gridUser_Filter_chkActive")
             If (Session("gridUser_Filter_chkOnLeave") & "") <> "" Then chkOnLeave.Checked = Session("gridUser_Filter_chkOnLeave")
@@ -194,7 +194,7 @@ Public Class UsersDashboards
 
         If gridUser.Items.Count > 0 Then
             gp_gridUserRefresh(gridUser)
-            Call fp_FillControls(gridUser.SelectedItem.Cells(9).Text)
+            Call fp_FillControls(gridUser.SelectedItem.Cells(0).Text)
         End If
     End Sub
     '***********************************************************************************************
@@ -346,7 +346,10 @@ Public Class UsersDashboards
             rroUserChartCategories.chart_category_id = Guid.Parse(e.Item.Cells(0).Text)
             rroUserChartCategories.Insert_user_chart_categories()
         Else
-            rroUserChartCategories.Delete_user_chart_categories_by_chart_category_id(Guid.Parse(e.Item.Cells(0).Text))
+            Dim lo_Sql As New SQLNative
+            lo_Sql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, Guid.Parse(gridUser.SelectedItem.Cells(0).Text))
+            lo_Sql.AddParameter("@chart_category_id", SqlDbType.UniqueIdentifier, Guid.Parse(e.Item.Cells(0).Text))
+            lo_Sql.ExecuteSql("DELETE FROM [user_chart_categories] WHERE [user_id] = @user_id AND [chart_category_id] = @chart_category_id;")
         End If
         fp_bindChartCategoryGrid()
     End Sub
@@ -376,7 +379,10 @@ Public Class UsersDashboards
             rroUserHomeMasterItem.home_master_item_id = Guid.Parse(e.Item.Cells(0).Text)
             rroUserHomeMasterItem.Insert_user_home_master_items()
         Else
-            rroUserHomeMasterItem.Delete_user_home_master_items_by_home_master_item_id(Guid.Parse(e.Item.Cells(0).Text))
+            Dim lo_Sql As New SQLNative
+            lo_Sql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, Guid.Parse(gridUser.SelectedItem.Cells(0).Text))
+            lo_Sql.AddParameter("@home_master_item_id", SqlDbType.UniqueIdentifier, Guid.Parse(e.Item.Cells(0).Text))
+            lo_Sql.ExecuteSql("DELETE FROM [user_home_master_items] WHERE [user_id] = @user_id AND [home_master_item_id] = @home_master_item_id;")
         End If
         fp_bindHomePortalsGrid()
     End Sub
