@@ -49,9 +49,11 @@ Partial Class UsersDefaults
         End If
 
         ' Every user starts with cSEL 0; only ids found in the stored setting are set to 1 below.
-        ls_sql = "SELECT user_logon, user_id, 0 AS cSEL FROM [user_table] u WHERE u.ol_client_id = 1 AND " & _
+        ls_sql = "SELECT user_logon, user_id, 0 AS cSEL FROM [user_table] u WHERE u.ol_client_id = @ol_client_id AND " & _
                   "u.is_licensed = 1 AND u.status = 'Active' ORDER BY u.user_logon;"
-        lo_ds = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), ls_sql)
+        Dim lo_SqlNative As New SQLNative
+        lo_SqlNative.AddParameter("@ol_client_id", SqlDbType.Int, Session("gs_ol_client"))
+        lo_ds = lo_SqlNative.ExecuteSqlDatatable(ls_sql)
 
         If Not lo_ds Is Nothing AndAlso lo_ds.Rows.Count > 0 Then
             Dim ls_UsersForUpdatePatchNotification As String = gf_GetSettings("", "UsersForUpdatePatchNotification", "", "String")
@@ -147,7 +149,7 @@ Partial Class UsersDefaults
         End If
 
         ' The label uses the count posted in CountHiddenField, not the checkboxes counted above.
-        If Me.CountHiddenField.Value = 0 Then
+        If Val(Me.CountHiddenField.Value) = 0 Then
             txtRemindersFor.Text = "All Users"
         Else
             txtRemindersFor.Text = Me.CountHiddenField.Value & " Selected"
