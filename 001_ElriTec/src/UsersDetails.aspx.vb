@@ -42,7 +42,7 @@ Public Class UsersDetails
             End If
 
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             End If
             If Session("gridUser_Filter_txtContains") & "" <> "" Then
                 txtContains.Text = Session("gridUser_Filter_txtContains")
@@ -76,7 +76,9 @@ Public Class UsersDetails
             Call fp_Refresh()
             fp_CheckForDefaultGroup()
             fillAjaxSessions()
-            fp_fillDropdowns()
+            If gridUser.SelectedItem IsNot Nothing Then
+                fp_fillDropdowns()
+            End If
             If Session("AccessPreferences") = False Then
                 divFilterUsers.Visible = False
                 divProjectsUsers.Visible = False
@@ -408,7 +410,7 @@ Public Class UsersDetails
 
     End Sub
     Private Sub ddType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddType.SelectedIndexChanged
-        fp_GetAddressDetails(ViewState("Contact_id"), ddType.SelectedIndex + 1)
+        fp_GetAddressDetails(ViewState("Contact_id"), ddType.SelectedValue)
         fp_GetCommunicationDetails(ViewState("Contact_id"))
         getUserAddType(ViewState("Contact_id"))
         ScriptManager.RegisterStartupScript(Me.Page, Me.GetType(), "ReAssign", "javascript: ReassignAjaxList();", True)
@@ -707,8 +709,8 @@ Public Class UsersDetails
             objocCommunication.UpdateCommunicationDetails()
         Next
 
-        Dim objProjectMember As New Project_member
         For i As Integer = 0 To gridProject.Items.Count - 1
+            Dim objProjectMember As New Project_member
             If (CType(gridProject.Items(i).FindControl("HiddenRole"), HiddenField).Value <> "") Then
                 objProjectMember.role_id = Guid.Parse(CType(gridProject.Items(i).FindControl("HiddenRole"), HiddenField).Value)
             End If
