@@ -80,8 +80,8 @@ Partial Public Class UsersFormats
       End If
 
       'middle_initialvarst_Array
-      If ldt_User.Rows.Item(0).Item("first_name").ToString <> "" Then
-        ' This slot depends on first name being non-empty, not on middle initial.
+      If ldt_User.Rows.Item(0).Item("middle_initial").ToString <> "" Then
+        ' This slot depends on middle initial being non-empty.
         sbJS.AppendFormat("st[3] = '{0}';" & vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_User.Rows.Item(0).Item("middle_initial").ToString))
       End If
 
