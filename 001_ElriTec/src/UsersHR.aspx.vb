@@ -41,7 +41,7 @@ Public Class UsersHR
                 txtStart.Text = Session("gridUser_Filter_txtStartText")
             End If
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             End If
             If Session("gridUser_Filter_txtContains") & "" <> "" Then
                 txtContains.Text = Session("gridUser_Filter_txtContains")
@@ -513,6 +513,7 @@ Public Class UsersHR
             obj_user_hr.ol_client_id = Session("gs_ol_client")
             obj_user_hr.user_hr_id = Guid.NewGuid()
             obj_user_hr.Insert_user_hr()
+            txtUserHRID.Value = obj_user_hr.user_hr_id.ToString()
         Else
             obj_user_hr.Update_user_hr(Guid.Parse(str_temp))
         End If
@@ -521,14 +522,16 @@ Public Class UsersHR
     Private Sub cmdDeletePhoto_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles cmdDeletePhoto.Click
         Dim obj_user_hr As user_hr
         Try
+            Dim g_user_hr_id As Guid = Guid.Parse(txtUserHRID.Value)
             gp_DeletePicture(imgPicture)
 
             'Update Picture Image in DB
             obj_user_hr = New user_hr
             obj_user_hr.picture_image = System.DBNull.Value.ToString
-            obj_user_hr.Update_user_hr(Guid.Parse(txtUserHRID.Value))
+            obj_user_hr.Update_user_hr(g_user_hr_id)
 
         Catch ex As Exception
+            Alert.Show(ex.Message)
         End Try
 
     End Sub
