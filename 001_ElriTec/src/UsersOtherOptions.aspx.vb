@@ -30,7 +30,7 @@ Partial Public Class UsersOtherOptions
                 Me.txtStart.Text = Session("gridUser_Filter_txtStartText")
             End If
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                Me.ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                Me.ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             End If
             If Session("gridUser_Filter_txtContains") & "" <> "" Then
                 Me.txtContains.Text = Session("gridUser_Filter_txtContains")
@@ -340,6 +340,9 @@ Partial Public Class UsersOtherOptions
 
     Private Sub lnkSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkSave.Click
         cmdSave_Click(Nothing, Nothing)
+        If gridUser.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('Information saved successfully.','MID');", True)
     End Sub
 
