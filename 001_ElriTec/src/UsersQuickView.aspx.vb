@@ -85,8 +85,8 @@ Partial Class UsersQuickView
             If Not IsDate(dsTo) Then dsTo = ""
         End If
 
-        If dsfrom = "" AndAlso dsTo = "" Then
-            dsfrom = gf_ExecuteQueryScalar("Select MIN(slip_date) FROM time_expense", Session("cnGlobal"))
+        If dsfrom = "" OrElse dsTo = "" Then
+            If dsfrom = "" Then dsfrom = gf_ExecuteQueryScalar("Select MIN(slip_date) FROM time_expense", Session("cnGlobal"))
             If Not IsDate(dsTo) Then dsTo = gf_ExecuteQueryScalar("Select MAX(slip_date) FROM time_expense", Session("cnGlobal"))
             If Not IsDate(dsTo) Then dsTo = DateAdd(DateInterval.Year, 10, Today.Date)
             If dsfrom = "" Then dsfrom = Today.Date
@@ -192,7 +192,7 @@ Partial Class UsersQuickView
         Dim ol_clnt As New ol_client()
 
         If txtControlHours.Text.Trim <> "" Then
-            ol_clnt.eff_control_hrs = CInt(txtControlHours.Text)
+            ol_clnt.eff_control_hrs = If(IsNumeric(txtControlHours.Text.Trim), CInt(txtControlHours.Text), 0)
         Else
             ol_clnt.ParamList = New ArrayList
             ol_clnt.ParamList.Add("eff_control_hrs")
@@ -324,6 +324,7 @@ Partial Class UsersQuickView
             End If
 
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Reports), "PrintError", "<script language=Javascript>alert('The report could not be printed.');</script>")
         End Try
     End Sub
 
