@@ -30,7 +30,7 @@ Public Class UsersReports
             End If
             ' COMBO FILTER
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             End If
             ' TEXT FILTER
             If Session("gridUser_Filter_txtContains") & "" <> "" Then
@@ -395,7 +395,9 @@ Public Class UsersReports
         Next
 
         ' Rebinding shows the saved flags and refreshes the custom highlighting.
-        bindReportGrid(gridUser.SelectedItem.Cells(0).Text, gridUser.SelectedItem.Cells(1).Text)
+        If gridUser.SelectedItem IsNot Nothing Then
+            bindReportGrid(gridUser.SelectedItem.Cells(0).Text, gridUser.SelectedItem.Cells(1).Text)
+        End If
     End Sub
     Private Sub ddType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddType.SelectedIndexChanged
         ' Without a selected user there is no grid row to bind reports for.
