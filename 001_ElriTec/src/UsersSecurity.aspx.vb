@@ -27,7 +27,7 @@ Public Class UsersSecurity
                 txtStart.Text = Session.Item("gridUser_Filter_txtStartText")
             End If
             If Session.Item("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = Session.Item("gridUser_Filter_ddOrAnd")
+                ddOrAnd.SelectedValue = Session.Item("gridUser_Filter_ddOrAnd")
             End If
             If Session.Item("gridUser_Filter_txtContains") & "" <> "" Then
                 txtContains.Text = Session.Item("gridUser_Filter_txtContains")
