@@ -34,7 +34,7 @@ Public Class UsersTimeExpense
 
         If Not IsPostBack Then
             If Session("gridUser_Filter_txtStartText") & "" <> "" Then txtStart.Text = Session("gridUser_Filter_txtStartText")
-            If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+            If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             If Session("gridUser_Filter_txtContains") & "" <> "" Then txtContains.Text = Session("gridUser_Filter_txtContains")
             If Session("gridUser_Filter_chkActive") & "" <> "" Then chkActive.Checked = Session("gridUser_Filter_chkActive")
             If Session("gridUser_Filter_chkOnLeave") & "" <> "" Then chkOnLeave.Checked = Session("gridUser_Filter_chkOnLeave")
@@ -378,6 +378,7 @@ Public Class UsersTimeExpense
     End Sub
     Private Sub lnkSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkSave.Click
         cmdSave_Click(Nothing, Nothing)
+        If gridUser.SelectedItem Is Nothing Then Return
         ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('Information saved successfully.','MID');", True)
     End Sub
 
