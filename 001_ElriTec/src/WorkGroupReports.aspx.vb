@@ -43,7 +43,11 @@ Public Class WorkGroupReports
             "LEFT JOIN (SELECT DISTINCT security_group_id FROM [user_table] WHERE (is_deleted IS NULL OR is_deleted = 0) AND ol_client_id = " & Session("gs_ol_client") & ") UT " &
             "ON UT.security_group_id = security_group.security_group_id " &
             "ORDER BY name ASC;"
-        gridGroup.DataSource = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection), lsSQL)
+        Dim ldtGroup As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection), lsSQL)
+        If ViewState("OrderBy") & "" <> "" Then
+            ldtGroup.DefaultView.Sort = ViewState("OrderBy").ToString()
+        End If
+        gridGroup.DataSource = ldtGroup.DefaultView
         gridGroup.DataBind()
     End Sub
 
