@@ -45,9 +45,12 @@ Public Class WorkGroupSecurity
         ls_sql = "SELECT security_group.[security_group_id], [name], [is_default], UT.[security_group_id] AS USG_ID FROM security_group " & _
                         "LEFT JOIN (SELECT DISTINCT security_group_id FROM [user_table] WHERE (is_deleted IS NULL OR is_deleted = 0) AND ol_client_id = " & Session("gs_ol_client") & ") " & _
                         "UT ON UT.security_group_id = security_group.security_group_id " & _
-                        "ORDER BY name ASC;"
+                        "WHERE security_group.ol_client_id = @ol_client_id " & _
+                        "ORDER BY " & If(ViewState("OrderBy") & "" <> "", CStr(ViewState("OrderBy")), "name ASC") & ";"
 
-        gridGroup.DataSource = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), ls_sql)
+        Dim lo_SqlNative As New SQLNative
+        lo_SqlNative.AddParameter("@ol_client_id", SqlDbType.Int, Session("gs_ol_client"))
+        gridGroup.DataSource = lo_SqlNative.ExecuteSqlDatatable(ls_sql)
         gridGroup.DataBind()
     End Sub
 
