@@ -58,7 +58,7 @@ Public Class contact_projects
 
             If Not Session("ContactId") Is Nothing Or Session("ContactId") & "" <> "" Then
                 ls_SQL = " SELECT DISTINCT PJ.project_id,PJ.project_number,PJ.project_name,pj.status,PJ.project_type_display as clc_category,PJ.project_leader_id,PJ.principle_id,PJ.clc_project_type_name " & _
-                  "  from project PJ inner join project_contact pc on pc.contact_id = PJ.contact_id AND PJ.project_id IN (SELECT DISTINCT(pc.project_id) FROM project_contact pc  WHERE pc.contact_id = '" & Session("ContactId").ToString & "'  AND PJ.ol_client_id =" & Session("gs_ol_client").ToString & ")"
+                  "  from project PJ inner join project_contact pc on pc.project_id = PJ.project_id AND PJ.project_id IN (SELECT DISTINCT(pc.project_id) FROM project_contact pc  WHERE pc.contact_id = '" & Session("ContactId").ToString & "'  AND PJ.ol_client_id =" & Session("gs_ol_client").ToString & ")"
                 If DDcategory.SelectedIndex > 0 Then
                     ls_SQL = ls_SQL & " AND pj.project_type_display='" & DDcategory.SelectedItem.Text.ToString.Replace("'", "''") & "'"
                 End If
