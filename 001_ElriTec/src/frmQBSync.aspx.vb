@@ -24,6 +24,7 @@ Public Class frmQBSync
 
             Call gf_WriteSettings("AOQB_SYNC", "USER_ID", "{" & System.Web.HttpContext.Current.Session("gs_user_id").ToString & "}")
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
