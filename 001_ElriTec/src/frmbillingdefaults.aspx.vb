@@ -102,6 +102,7 @@ Public Class BillingDefaults
                 Else If dr.Rows(0).Item("pref_invoice_output") & "" = "1" Then optPDF.Checked = False : optRTF.Checked = True : optViewer.Checked = False _
                 Else optPDF.Checked = False : optRTF.Checked = False : optViewer.Checked = True 'default is 2 which will be viewer
 
+                txtInvoicePathMAC.Text = dr.Rows(0).Item("invoices_path_mac") & ""
                 txtInvoicePathPC.Text = dr.Rows(0).Item("invoices_path_pc") & ""
 
             End If
