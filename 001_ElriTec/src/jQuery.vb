@@ -112,8 +112,8 @@ Public Class jQuery
     Public Shared Function RemoveSingleQuotes(ByVal pStringWithQuotes As String) As String
         ' This matches a quote that follows a word character, whitespace, one of the listed
         ' symbols or another quote, and that is itself followed by a non-quote character. For
-        ' "it's", the match "t's" becomes "t\'s".
-        Dim sqregex As Regex = New Regex("(\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')[^\']")
+        ' "it's", the match "t'" becomes "t\'".
+        Dim sqregex As Regex = New Regex("(\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')(?=[^\'])")
         Dim sQMatchs As MatchCollection = sqregex.Matches(pStringWithQuotes)
         Dim sqCount As Integer = 0
 
