@@ -33,6 +33,7 @@ Public Module mdlData
             End If
             strReturn = svar.ToString
         Catch Ex As Exception
+            mdlGlobalProcs.gp_ExceptionHandler(Ex)
             strReturn = String.Empty
         Finally
             cmd = Nothing
@@ -69,6 +70,7 @@ Public Module mdlData
             End If
 
         Catch Ex As Exception
+            mdlGlobalProcs.gp_ExceptionHandler(Ex)
             strReturn = 0
         Finally
             cmd = Nothing
@@ -183,6 +185,7 @@ Public Module mdlData
             Return objDT
 
         Catch objException As Exception
+            mdlGlobalProcs.gp_ExceptionHandler(objException)
             Return Nothing
         Finally
             objDT.Dispose()
@@ -206,6 +209,7 @@ Public Module mdlData
             Return objData
 
         Catch ex As Exception
+            mdlGlobalProcs.gp_ExceptionHandler(ex)
             Return Nothing
         Finally
             objDataAdapter.Dispose()
@@ -263,8 +267,9 @@ Public Module mdlData
                     lsTemp = "NULL"
                 Else
                     Dim numStr As String = ""
-                    numStr = CDec(gf_ConvertUSNumToGlobalDecimal(lsTemp))
+                    numStr = gf_ConvertUSNumToGlobalDecimal(lsTemp)
                     If IsNumeric(numStr) Then
+                        numStr = CDec(numStr)
                         numStr = gf_ConvertNumToUSDecimal(numStr)
                         lsTemp = "" & numStr & ""
                     Else
@@ -276,7 +281,7 @@ Public Module mdlData
                 If lsTemp = "" Then
                     lsTemp = "NULL"
                 Else
-                    lsTemp = FormatNumber(CDec(lsTemp), 2, TriState.False, TriState.False, TriState.False)
+                    lsTemp = CDec(lsTemp).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture)
                 End If
             Case "date"
                 If pFieldName.ToLower = "lastupdated" Then
@@ -324,9 +329,10 @@ Public Module mdlData
                     lsTemp = "NULL"
                 Else
                     Dim numStr As String = ""
-                    numStr = CDec(gf_ConvertUSNumToGlobalDecimal(lsTemp))
+                    numStr = gf_ConvertUSNumToGlobalDecimal(lsTemp)
 
                     If IsNumeric(numStr) Then
+                        numStr = CDec(numStr)
                         numStr = gf_ConvertNumToUSDecimal(numStr)
                         lsTemp = "" & numStr & ""
                     Else
@@ -337,7 +343,7 @@ Public Module mdlData
                 If lsTemp = "" Then
                     lsTemp = "NULL"
                 Else
-                    lsTemp = FormatNumber(CDec(lsTemp), 2, TriState.False, TriState.False, TriState.False)
+                    lsTemp = CDec(lsTemp).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture)
                 End If
             Case "date", "date2"
                 If lsTemp = "" Then
@@ -413,7 +419,8 @@ Public Module mdlData
                         connectionString = HttpContext.Current.Session("gs_ConnectString").ToString().Replace(HttpContext.Current.Session("gs_saPWD").ToString(), "*****")
                     End If
                     If HttpContext.Current.Session("Password") <> "" Then
-                        connectionString = HttpContext.Current.Session("gs_ConnectString").ToString().Replace(HttpContext.Current.Session("Password").ToString(), "*****")
+                        If connectionString = "" Then connectionString = HttpContext.Current.Session("gs_ConnectString").ToString()
+                        connectionString = connectionString.Replace(HttpContext.Current.Session("Password").ToString(), "*****")
                     End If
                 Else
                     connectionString = ""
@@ -458,6 +465,7 @@ Public Module mdlData
                     Dim cn As New SqlClient.SqlConnection(HttpContext.Current.Session.Item("gs_ConnectString"))
                     Try
                         cn.Open()
+                        CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection).Close()
                         HttpContext.Current.Session.Item("cnGlobal") = cn
                     Catch objException As SqlClient.SqlException
                         ls_MsgText = HttpContext.Current.Session.Item("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
@@ -611,6 +619,7 @@ Public Module mdlData
             Return objDT
 
         Catch objException As Exception
+            mdlGlobalProcs.gp_ExceptionHandler(objException)
             Return Nothing
         Finally
             objDT.Dispose()
