@@ -184,13 +184,13 @@ recheck:
             End Try
 
             'Added 22 May 2014
-            If CInt(lstr_Major) >= CInt(lstr_CurrentMajor) And CInt(lstr_Minor) >= CInt(lstr_CurrentMinor) And CInt(lstr_IncBug) > CInt(lstr_CurrentIncBug) Then
+            If CInt(lstr_Major) > CInt(lstr_CurrentMajor) OrElse (CInt(lstr_Major) = CInt(lstr_CurrentMajor) AndAlso (CInt(lstr_Minor) > CInt(lstr_CurrentMinor) OrElse (CInt(lstr_Minor) = CInt(lstr_CurrentMinor) AndAlso CInt(lstr_IncBug) > CInt(lstr_CurrentIncBug)))) Then
                 'Patch update
                 If lstr_Optional <> "1" Then
                     'Reset the WebDocument
                     lstr_WebDoc = ""
-                    ' Reached only when the feed's major and minor are each at least the current
-                    ' ones, its build part is strictly greater, and the optional flag is not "1".
+                    ' Reached only when the feed's version is newer than the current one, compared
+                    ' by major, then minor, then build part, and the optional flag is not "1".
                     ' Example: feed 14.2.8 against current 14.2.7 reaches here.
                     If MessageOnly Then
                         lstr_LatestVersion = lstr_Major & "." & lstr_Minor & "." & lstr_IncBug
@@ -287,7 +287,7 @@ recheck:
             Else
                 ''Read the contents into Streemreader
 
-                postreplystream = New IO.StreamReader(Response.GetResponseStream, System.Text.Encoding.UTF7)
+                postreplystream = New IO.StreamReader(Response.GetResponseStream, System.Text.Encoding.UTF8)
                 lstr_WebDoc = postreplystream.ReadToEnd
                 ''Close the streems
                 postreplystream.Close()
@@ -348,6 +348,8 @@ recheck:
                     llo_WebRequest = gf_CreateRequestObject(URL, pDataIn, pContentType, pMethod, UseProxy, ProxyAddress, ProxyPort, Domain, UserName, PassWord, pTimeOut)
                     llo_WebRequest.Proxy = Nothing
                     llo_WebResponse = DirectCast(llo_WebRequest.GetResponse(), HttpWebResponse)
+                Else
+                    Throw
                 End If
 
             End Try
@@ -501,6 +503,7 @@ Public Class NewsList
     End Sub
 
     Private Shared m_newslst As List(Of News)
+    Private Shared ReadOnly m_newsLock As New Object()
     ''' <summary>
     ''' Caches the raw news feed for all requests. Once filled it is not fetched again, even if the
     ''' list is replaced.
@@ -530,10 +533,12 @@ Public Class NewsList
     ''' </summary>
     Public Shared Property GetNews() As List(Of News)
         Get
-            If (GetNewsList.Count = 0) Then
-                FillNews()
-            End If
-            Return m_newslst
+            SyncLock m_newsLock
+                If (GetNewsList.Count = 0) Then
+                    FillNews()
+                End If
+                Return m_newslst
+            End SyncLock
         End Get
         Set(value As List(Of News))
             m_newslst = value
