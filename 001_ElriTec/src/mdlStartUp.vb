@@ -107,11 +107,9 @@ Public Module mdlStartUp
                             Try
                                 CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection).Open()
                             Catch ex As Exception
+                                System.Diagnostics.Trace.TraceError("Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & " " & ex.ToString())
                                 ls_ErrorMessage = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                                ls_ErrorMessage = ls_ErrorMessage + "Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
-                                ls_ErrorMessage = ls_ErrorMessage & "Error Message:-  " & ex.Message & "<BR>"
-                                ls_ErrorMessage = ls_ErrorMessage & "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                                ls_ErrorMessage = ls_ErrorMessage & "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                                ls_ErrorMessage = ls_ErrorMessage & "Please contact your administrator.<BR><BR><BR>"
 
                                 ls_AdditionalVariables = ""
                                 HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrorMessage, ls_AdditionalVariables, HttpContext.Current.Session("strAdminPage")))
@@ -123,14 +121,13 @@ Public Module mdlStartUp
                         MsSqlCn = New SqlClient.SqlConnection(HttpContext.Current.Session("gs_ConnectString"))
                         Try
                             MsSqlCn.Open()
+                            CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection).Dispose()
                             HttpContext.Current.Session("cnGlobal") = MsSqlCn
                         Catch exsql As SqlClient.SqlException
 
+                            System.Diagnostics.Trace.TraceError("Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & " " & exsql.ToString())
                             ls_ErrorMessage = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                            ls_ErrorMessage = ls_ErrorMessage + "Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
-                            ls_ErrorMessage = ls_ErrorMessage & "Error Message:-  " & exsql.Message & "<BR>"
-                            ls_ErrorMessage = ls_ErrorMessage & "Error Stack Trace :-  " & exsql.StackTrace & "<BR>"
-                            ls_ErrorMessage = ls_ErrorMessage & "Error Source :-  " & exsql.Source & "<BR><BR><BR>"
+                            ls_ErrorMessage = ls_ErrorMessage & "Please contact your administrator.<BR><BR><BR>"
 
                             ls_AdditionalVariables = ""
                             HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrorMessage, ls_AdditionalVariables, HttpContext.Current.Session("strAdminPage")))
@@ -149,28 +146,23 @@ Public Module mdlStartUp
                         If exsql.Message.ToLower.Contains("login failed for user") Then
 
                             ls_ErrorMessage = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                            ls_ErrorMessage = ls_ErrorMessage + "Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
                             ls_ErrorMessage = ls_ErrorMessage & "Your database password is incorrect. "
                             ls_AdditionalVariables = "If you are administrator, please click on below link and open your existing data file."""
                             ls_AdditionalVariables = ls_AdditionalVariables & "To open database screen, you will be prompted with Windows Authentication Logon Dialog.<BR>"
                             HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrorMessage, ls_AdditionalVariables, HttpContext.Current.Session("strAdminPage")))
                             HttpContext.Current.Response.End()
                         End If
+                        System.Diagnostics.Trace.TraceError("Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & " " & exsql.ToString())
                         ls_ErrorMessage = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                        ls_ErrorMessage = ls_ErrorMessage + "Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
-                        ls_ErrorMessage = ls_ErrorMessage & "Error Message:-  " & exsql.Message & "<BR>"
-                        ls_ErrorMessage = ls_ErrorMessage & "Error Stack Trace :-  " & exsql.StackTrace & "<BR>"
-                        ls_ErrorMessage = ls_ErrorMessage & "Error Source :-  " & exsql.Source & "<BR><BR><BR>"
+                        ls_ErrorMessage = ls_ErrorMessage & "Please contact your administrator.<BR><BR><BR>"
 
                         ls_AdditionalVariables = ""
                         HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrorMessage, ls_AdditionalVariables, HttpContext.Current.Session("strAdminPage")))
                         HttpContext.Current.Response.End()
                     Catch ex As Exception
+                        System.Diagnostics.Trace.TraceError("Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & " " & ex.ToString())
                         ls_ErrorMessage = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                        ls_ErrorMessage = ls_ErrorMessage + "Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
-                        ls_ErrorMessage = ls_ErrorMessage & "Error Message:-  " & ex.Message & "<BR>"
-                        ls_ErrorMessage = ls_ErrorMessage & "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                        ls_ErrorMessage = ls_ErrorMessage & "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                        ls_ErrorMessage = ls_ErrorMessage & "Please contact your administrator.<BR><BR><BR>"
 
                         ls_AdditionalVariables = ""
                         HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrorMessage, ls_AdditionalVariables, HttpContext.Current.Session("strAdminPage")))
