@@ -48,7 +48,7 @@ Public Module mdlUncPath
 
             'Verify that the path getting passed in is local and not UNC
             If sFilePath.StartsWith("\") Then
-                Return New Uri(sFilePath).ToString
+                Return sFilePath
             Else
                 ' Only the first two characters, the drive letter and colon, are matched against
                 ' LocalName. Backslash and quote are escaped for the WQL string literal.
