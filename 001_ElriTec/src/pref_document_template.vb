@@ -92,7 +92,7 @@ Public Class pref_document_template
     ''' </summary>
     Public Property create_date() As Date
         Get
-            Return _create_date
+            Return _create_date.GetValueOrDefault()
         End Get
         Set(ByVal Value As Date)
             _create_date = Value
@@ -101,7 +101,7 @@ Public Class pref_document_template
 
     Public Property modify_date() As Date
         Get
-            Return _modify_date
+            Return _modify_date.GetValueOrDefault()
         End Get
         Set(ByVal Value As Date)
             _modify_date = Value
@@ -158,7 +158,7 @@ Public Class pref_document_template
     ''' </summary>
     Public Property folder_level() As Integer
         Get
-            Return _folder_level
+            Return _folder_level.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _folder_level = Value
@@ -176,7 +176,7 @@ Public Class pref_document_template
 
     Public Property is_top_level() As Integer
         Get
-            Return _is_top_level
+            Return _is_top_level.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_top_level = Value
@@ -185,7 +185,7 @@ Public Class pref_document_template
 
     Public Property is_quick_doc() As Integer
         Get
-            Return _is_quick_doc
+            Return _is_quick_doc.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_quick_doc = Value
@@ -194,7 +194,7 @@ Public Class pref_document_template
 
     Public Property restrict_users() As Integer
         Get
-            Return _restrict_users
+            Return _restrict_users.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _restrict_users = Value
@@ -203,7 +203,7 @@ Public Class pref_document_template
 
     Public Property unique_for_project() As Integer
         Get
-            Return _unique_for_project
+            Return _unique_for_project.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _unique_for_project = Value
@@ -212,7 +212,7 @@ Public Class pref_document_template
 
     Public Property requires_contact_data() As Integer
         Get
-            Return _requires_contact_data
+            Return _requires_contact_data.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _requires_contact_data = Value
@@ -221,7 +221,7 @@ Public Class pref_document_template
 
     Public Property requires_project_data() As Integer
         Get
-            Return _requires_project_data
+            Return _requires_project_data.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _requires_project_data = Value
@@ -230,7 +230,7 @@ Public Class pref_document_template
 
     Public Property macro_created_file() As Integer
         Get
-            Return _macro_created_file
+            Return _macro_created_file.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _macro_created_file = Value
@@ -239,7 +239,7 @@ Public Class pref_document_template
 
     Public Property add_to_projects() As Integer
         Get
-            Return _add_to_projects
+            Return _add_to_projects.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _add_to_projects = Value
@@ -248,7 +248,7 @@ Public Class pref_document_template
 
     Public Property is_envelope() As Integer
         Get
-            Return _is_envelope
+            Return _is_envelope.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_envelope = Value
@@ -257,7 +257,7 @@ Public Class pref_document_template
 
     Public Property is_label() As Integer
         Get
-            Return _is_label
+            Return _is_label.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_label = Value
@@ -266,7 +266,7 @@ Public Class pref_document_template
 
     Public Property is_invoice() As Integer
         Get
-            Return _is_invoice
+            Return _is_invoice.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_invoice = Value
@@ -275,7 +275,7 @@ Public Class pref_document_template
 
     Public Property is_project_data_report() As Integer
         Get
-            Return _is_project_data_report
+            Return _is_project_data_report.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_project_data_report = Value
@@ -284,7 +284,7 @@ Public Class pref_document_template
 
     Public Property is_project_summary_report() As Integer
         Get
-            Return _is_project_summary_report
+            Return _is_project_summary_report.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_project_summary_report = Value
@@ -293,7 +293,7 @@ Public Class pref_document_template
 
     Public Property is_project_report() As Integer
         Get
-            Return _is_project_report
+            Return _is_project_report.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_project_report = Value
@@ -302,7 +302,7 @@ Public Class pref_document_template
 
     Public Property sort_order() As Integer
         Get
-            Return _sort_order
+            Return _sort_order.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _sort_order = Value
@@ -311,7 +311,7 @@ Public Class pref_document_template
 
     Public Property shuffle() As Integer
         Get
-            Return _shuffle
+            Return _shuffle.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _shuffle = Value
@@ -320,7 +320,7 @@ Public Class pref_document_template
 
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _ol_client_id = Value
@@ -329,7 +329,7 @@ Public Class pref_document_template
 
     Public Property is_system_folder() As Integer
         Get
-            Return _is_system_folder
+            Return _is_system_folder.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_system_folder = Value
@@ -383,7 +383,7 @@ Public Class pref_document_template
 
     Public Property is_new_doc_folder() As Integer
         Get
-            Return _is_new_doc_folder
+            Return _is_new_doc_folder.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_new_doc_folder = Value
@@ -392,7 +392,7 @@ Public Class pref_document_template
 
     Public Property is_sequenced() As Integer
         Get
-            Return _is_sequenced
+            Return _is_sequenced.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_sequenced = Value
@@ -401,7 +401,7 @@ Public Class pref_document_template
 
     Public Property sequence_number() As Integer
         Get
-            Return _sequence_number
+            Return _sequence_number.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _sequence_number = Value
@@ -410,7 +410,7 @@ Public Class pref_document_template
 
     Public Property temp_internal() As Integer
         Get
-            Return _temp_internal
+            Return _temp_internal.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _temp_internal = Value
@@ -437,7 +437,7 @@ Public Class pref_document_template
 
     Public Property is_system_file() As Integer
         Get
-            Return _is_system_file
+            Return _is_system_file.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_system_file = Value
