@@ -58,7 +58,7 @@ Public Class pref_document_template_filter
 
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _ol_client_id = Value
@@ -67,7 +67,7 @@ Public Class pref_document_template_filter
 
     Public Property use_filter() As Integer
         Get
-            Return _use_filter
+            Return _use_filter.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _use_filter = Value
@@ -103,7 +103,7 @@ Public Class pref_document_template_filter
 
     Public Property is_quick_doc() As Integer
         Get
-            Return _is_quick_doc
+            Return _is_quick_doc.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_quick_doc = Value
