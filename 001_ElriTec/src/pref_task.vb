@@ -54,7 +54,7 @@ Public Class pref_task
 	' Use this property to load or return the Integer.
 	Public Property ol_client_id() As Integer
 		Get
-			Return _ol_client_id
+			Return _ol_client_id.GetValueOrDefault()
 		End Get
 		Set(ByVal Value As Integer)
 			_ol_client_id = Value
@@ -84,7 +84,7 @@ Public Class pref_task
 	' Use this property to load or return the Integer.
 	Public Property sort_order() As Integer
 		Get
-			Return _sort_order
+			Return _sort_order.GetValueOrDefault()
 		End Get
 		Set(ByVal Value As Integer)
 			_sort_order = Value
@@ -114,7 +114,7 @@ Public Class pref_task
 	' Use this property to load or return the System.Double.
 	Public Property budget_hours() As Double
 		Get
-			Return _budget_hours
+			Return _budget_hours.GetValueOrDefault()
 		End Get
 		Set(ByVal Value As Double)
 			_budget_hours = Value
