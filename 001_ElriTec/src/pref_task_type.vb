@@ -193,14 +193,15 @@ Public Class pref_task_type
 
 		strSQL = "DELETE FROM pref_task_type WHERE pref_task_type_id = '" & p_id.ToString() & "';"
 		sql = New SQLNative()
-		' The type row is deleted first, and the result of this call is discarded. The two deletes
+		' The type row is deleted first, and the result of this call is kept. The two deletes
 		' run as separate calls.
-		sql.ExecuteSql(strSQL,false)
+		Dim typeDeleted As Boolean = (sql.ExecuteSql(strSQL,false) <> 0)
 
 		' Delete associated tasks
 		strSQL = "DELETE FROM pref_task WHERE pref_task_type_id = '" & p_id.ToString() & "';"
-		' The return value reflects only the delete of the associated tasks.
-		Return (sql.ExecuteSql(strSQL,false) <> 0)
+		' The return value reflects only the delete of the type row.
+		sql.ExecuteSql(strSQL,false)
+		Return typeDeleted
 
 	End Function
 
