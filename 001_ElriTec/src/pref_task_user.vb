@@ -55,7 +55,7 @@ Public Class pref_task_user
 	' Use this property to load or return the Integer.
 	Public Property ol_client_id() As Integer
 		Get
-			Return _ol_client_id
+			Return _ol_client_id.GetValueOrDefault()
 		End Get
 		Set(ByVal Value As Integer)
 			_ol_client_id = Value
