@@ -161,8 +161,7 @@ Public Class project_misc
 
     ''' <summary>
     ''' Any failure, such as a p_id that does not parse as a GUID or no connection in the session,
-    ''' is caught and leaves the object with default values. A caller sees the same result for "not
-    ''' found" and "failed".
+    ''' is passed on to the caller. When no row is found, the object keeps its default values.
     ''' </summary>
     Public Sub New(ByVal p_id As String)
 
@@ -193,8 +192,8 @@ Public Class project_misc
                                 If dt.Rows(0)(col.ColumnName) IsNot System.DBNull.Value Then
                                     ' SetValue needs the column's runtime type to fit the property
                                     ' type. An int column fits Nullable(Of Integer), but a
-                                    ' mismatch throws, the Catch below takes it, and properties
-                                    ' not yet reached stay at their defaults.
+                                    ' mismatch throws, and the Catch below passes it on to the
+                                    ' caller.
                                     pi.SetValue(Me, dt.Rows(0)(col.ColumnName), Nothing)
                                 End If
                             End If
@@ -204,7 +203,7 @@ Public Class project_misc
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
