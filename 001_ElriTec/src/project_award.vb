@@ -307,9 +307,10 @@ Public Class project_award
                 .Item("award_image") = Me.award_image
             End If
 
-            ' When create_date is unset, this also stamps the stored creation date with the
-            ' current time.
-            .Item("create_date") = If(Me.create_date.HasValue, Me.create_date, DateTime.Now)
+            ' When create_date is unset, the stored creation date is kept.
+            If Me.create_date.HasValue Then
+                .Item("create_date") = Me.create_date
+            End If
 
             .Item("modify_date") = If(Me.modify_date.HasValue, Me.modify_date, DateTime.Now)
 
