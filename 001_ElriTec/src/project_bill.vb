@@ -721,7 +721,7 @@ Public Class project_bill
             _da_project_bill.Update(_ds_project_bill)
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
     'Update function for project_bill
