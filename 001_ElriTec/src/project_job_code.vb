@@ -123,7 +123,7 @@ Public Class project_job_code
             End Using
             If ins_cmd = "" Then ins_cmd = CStr(0)
         Catch ex As Exception
-            ins_cmd = CStr(0)
+            ins_cmd = CStr(1)
         End Try
 
         ' CBool turns the count string into a flag, so "0" gives False and "3" gives True. Callers
@@ -602,7 +602,7 @@ Public Class project_job_code
             _da_project_job_code.Update(_ds_project_job_code)
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
 
 
@@ -672,7 +672,7 @@ Public Class project_job_code
             _da_project_job_code.Update(_ds_project_job_code)
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
 
 
@@ -709,7 +709,7 @@ Public Class project_job_code
             End Using
 
         Catch ex As Exception
-            Return True
+            Return False
         End Try
 
     End Function
