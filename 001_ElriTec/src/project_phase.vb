@@ -833,7 +833,7 @@ Public Class project_phase
                        " COALESCE(PP.clc_budget_fees_fixed,0) AS clc_budget_fees_fixed, " & _
                        " Case " & _
                        " WHEN clc_budget_fees_fixed > 0 THEN PP.clc_invoiced_fees_fixed " & _
-                       " PP.clc_budget_fees_fixed  " & _
+                       " / PP.clc_budget_fees_fixed  " & _
                        " ELSE 0 " & _
                        " END  AS PreviousInvoicedPercent, " & _
                        " COALESCE(PP.clc_invoiced_fees_fixed,0) AS PreviousInvoiced, " & _
@@ -846,7 +846,7 @@ Public Class project_phase
                        " WHERE PP.ol_client_id = 1 AND " & _
                        " PP.project_id = @project_id AND " & _
                        " (PP.flag_hourly_fee = 0 OR PP.flag_hourly_fee IS NULL) AND " & _
-                       " ((PP.flag_show_on_invoice = 1 AND (PP.parent_id IS NULL OR PP.parent_id = 0)) " & _
+                       " ((PP.flag_show_on_invoice = 1 AND (PP.parent_id IS NULL OR PP.parent_id = '00000000-0000-0000-0000-000000000000')) " & _
                        " OR " & _
                        " (PP.flag_show_on_invoice = 1 AND PP.parent_id IS NOT NULL AND PP.parent_id IN " & _
                        " (SELECT PP2.project_phase_id FROM project_phase PP2 WHERE PP2.node_expanded_for_billing = 1 and PP2.project_id = @project_id AND PP2.ol_client_id = 1)))" & _
@@ -1095,6 +1095,7 @@ Public Class project_phase
                 Next
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -1195,7 +1196,7 @@ Public Class project_phase
             End If
 
         Catch ex As Exception
-            Return False
+            Throw
         End Try
 
     End Function
@@ -1886,7 +1887,7 @@ Public Class project_phase
                 budget_fees_fixed = 0
             End If
 
-            If flag_hourly_fee = True Then
+            If flag_hourly_fee <> 0 Then
                 dr_project_phase("clc_invoiced_fees_remaining") = budget_fees_hourly - dTotal
             Else
                 dr_project_phase("clc_invoiced_fees_remaining") = budget_fees_fixed - dTotal
