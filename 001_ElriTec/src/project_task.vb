@@ -167,7 +167,7 @@ Public Class project_task
 
     Public Property budget_hours() As Double
         Get
-            Return _budget_hours
+            Return _budget_hours.GetValueOrDefault()
         End Get
         Set(ByVal value As Double)
             _budget_hours = value
@@ -512,12 +512,14 @@ Public Class project_task
                         pt.budget_amount = 0.0
                     End If
 
+                    If Not IsDBNull(dr("budget_start_date")) Then pt.budget_start_date = CType(dr("budget_start_date"), Date)
+
                     pt.Update_project_task(dr("project_task_id"))
 
                 End If
             Next
         Catch ex As Exception
-            Exit Sub
+            Throw
 
         End Try
 
@@ -650,7 +652,7 @@ Public Class project_task
         Dim budgetHours As Double = 0
         Dim clcActualHour As Double = 0
         proxy = New SQLNative
-        SqlQuery = "SELECT project_task.task, project_task.budget_hours from project_task where project_task.parent_id='" + parentTaskId.ToString + "';"
+        SqlQuery = "SELECT project_task.task, project_task.budget_hours, project_task.clc_actual_hours from project_task where project_task.parent_id='" + parentTaskId.ToString + "';"
 
         reader = proxy.ExecuteSqlReader(SqlQuery)
 
@@ -659,11 +661,12 @@ Public Class project_task
                 If IsNumeric(reader("budget_hours")) Then
                     budgetHours = budgetHours + Double.Parse(CStr(reader("budget_hours")))
                 End If
-                If IsNumeric(reader("budget_hours")) Then
-                    clcActualHour = clcActualHour + Double.Parse(CStr(reader("budget_hours")))
+                If IsNumeric(reader("clc_actual_hours")) Then
+                    clcActualHour = clcActualHour + Double.Parse(CStr(reader("clc_actual_hours")))
                 End If
             End While
         End If
+        reader.Close()
         Dim retVar(1) As Double
         retVar(0) = budgetHours
         retVar(1) = clcActualHour
@@ -693,7 +696,9 @@ Public Class project_task
             End If
 
         End If
-        sql = "DELETE FROM project_task WHERE parent_id = '" & p_id.ToString & "';"
+        sql = "WITH sub_tasks AS (SELECT project_task_id FROM project_task WHERE parent_id = '" & p_id.ToString & "' " & _
+              "UNION ALL SELECT pt.project_task_id FROM project_task pt INNER JOIN sub_tasks st ON pt.parent_id = st.project_task_id) " & _
+              "DELETE FROM project_task WHERE project_task_id IN (SELECT project_task_id FROM sub_tasks);"
         nt.ExecuteSql(sql, False)
 
         sql = "DELETE FROM project_task WHERE project_task_id = '" & p_id.ToString & "';"
@@ -770,7 +775,8 @@ Public Class project_task
             UpdateTaskStatus(parentTaskId)
 
         Catch ex As Exception
-            If Not reader.IsClosed Then reader.Close()
+            If reader IsNot Nothing AndAlso Not reader.IsClosed Then reader.Close()
+            Throw
         End Try
 
         '############ Logic Ends Here ############
