@@ -529,8 +529,10 @@ Partial Public Class Project_Documents
             fp_setGridtotalRecords(tot)
             Return dt
         Catch ex As Exception
-            grid.CurrentPageIndex = grid.CurrentPageIndex - 1
-            grid.DataBind()
+            If grid.CurrentPageIndex > 0 Then
+                grid.CurrentPageIndex = grid.CurrentPageIndex - 1
+                grid.DataBind()
+            End If
         End Try
     End Function
 
@@ -762,8 +764,10 @@ Partial Public Class Project_Documents
             fp_setGridtotalRecords(tot)
 
         Catch ex As Exception
-            grid.CurrentPageIndex = grid.CurrentPageIndex - 1
-            grid.DataBind()
+            If grid.CurrentPageIndex > 0 Then
+                grid.CurrentPageIndex = grid.CurrentPageIndex - 1
+                grid.DataBind()
+            End If
         End Try
     End Sub
 
