@@ -93,6 +93,7 @@ Partial Public Class ProjectRoles
         fp_Sort(e)
     End Sub
     Private Sub ddList_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddList.SelectedIndexChanged
+        gridRoles.CurrentPageIndex = 0
         bindGrid()
     End Sub
 
