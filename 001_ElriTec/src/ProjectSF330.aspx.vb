@@ -93,6 +93,7 @@ Partial Public Class ProjectSF330
 
     End Sub
     Private Sub ddList_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddList.SelectedIndexChanged
+        gridSF330.CurrentPageIndex = 0
         bindGrid()
     End Sub
 
