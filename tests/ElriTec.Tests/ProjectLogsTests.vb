@@ -161,6 +161,24 @@ Public Class ProjectLogsTests
         Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM drawing_project WHERE drawing_id = '" & lo_Drawing.drawing_id.ToString & "';"))
     End Sub
 
+    ' ProjectLogs' drawings grid "delete": the drawing and its project link row both go.
+    <Fact>
+    Public Sub DeleteDrawing_FromTheGrid_RemovesItsProjectLink()
+        fp_Session()
+        Dim lo_Drawing As New Records.drawing With {.drawing_id = Guid.NewGuid, .drawing_nr = "A-102", .title = "Roof plan", .ol_client_id = 1, .create_date = Now}
+        lo_Drawing.Insert_drawing()
+        Dim lo_Link As New drawing_project With {.drawing_project_id = Guid.NewGuid, .drawing_id = lo_Drawing.drawing_id, .project_id = New Guid(fc_Project), .ol_client_id = 1}
+        lo_Link.Insert_drawing_project()
+        Dim lo_Page = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectLogs))
+        Dim lo_Item As New Web.UI.WebControls.DataGridItem(0, 0, Web.UI.WebControls.ListItemType.Item)
+        lo_Item.Cells.Add(New Web.UI.WebControls.TableCell With {.Text = lo_Drawing.drawing_id.ToString})
+        GetType(ProjectLogs).GetMethod("gridDrawing_DeleteCommand", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, _
+            New Object() {Nothing, New Web.UI.WebControls.DataGridCommandEventArgs(lo_Item, Nothing, New Web.UI.WebControls.CommandEventArgs("Delete", Nothing))})
+
+        Assert.Equal("0|0", fp_Scalar("SELECT CAST((SELECT COUNT(*) FROM drawing WHERE drawing_id = '" & lo_Drawing.drawing_id.ToString & "') AS VARCHAR(10)) + '|' + " & _
+            "CAST((SELECT COUNT(*) FROM drawing_project WHERE drawing_id = '" & lo_Drawing.drawing_id.ToString & "') AS VARCHAR(10));"))
+    End Sub
+
     <Fact>
     Public Sub ChecklistTasks_CompletedBudget_GivesThePhaseProgress()
         fp_Session()
