@@ -277,4 +277,23 @@ Public Class ProjectTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project WHERE project_id = '" & lo_Used.project_id.ToString & "';"))
     End Sub
 
+    ' Project > General, accrual figures: a project that cost twice its net billing shows -100% profitability.
+    <Fact>
+    Public Sub GeneralTab_CostTwiceTheNetBilling_ShowsMinus100Profitability()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-600", "Kiln")
+        Dim ls_Id As String = lo_Project.project_id.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO invoice (invoice_id, project_id, invoice_amount, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Id & "', 1000, 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, hours, cost_rate, completion_image, slip_type_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Id & "', 20, 100, 'Complete', 1, 1);")
+        Web.HttpContext.Current.Session("pid") = ls_Id
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectGeneral)), ProjectGeneral)
+        For Each ls_Box In {"txtTotalCostToDate", "txtNetBillPlusMarkup", "txtTotalAccuredProfit", "txtProfitability"}
+            GetType(ProjectGeneral).GetProperty(ls_Box, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.TextBox)
+        Next
+        GetType(ProjectGeneral).GetMethod("fp_AccruedCalculations", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal("-100%", CType(GetType(ProjectGeneral).GetProperty("txtProfitability", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text)
+    End Sub
+
 End Class
