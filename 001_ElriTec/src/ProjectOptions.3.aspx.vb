@@ -45,7 +45,7 @@ Partial Public Class ProjectOptions
         Catch ex As Exception
 
         Finally
-            rsRead.Close()
+            If rsRead IsNot Nothing Then rsRead.Close()
             fp_fillDates()
         End Try
 
@@ -172,7 +172,7 @@ Partial Public Class ProjectOptions
 
                                 Case "two_rates"
                                     'This part of code gets executed wrongly if job_code_id is null, so check for that
-                                    If IsDBNull(taxrow("job_code_id")) OrElse taxrow("job_code_id") = Nothing Then
+                                    If IsDBNull(taxrow("job_code_id")) OrElse taxrow("job_code_id") = Nothing OrElse dtadd.Select("project_job_code_id = '" & taxrow("job_code_id").ToString & "'").Length = 0 Then
                                         Continue For
                                     End If
                                     taxrow_add = dtadd.Select("project_job_code_id = '" & taxrow("job_code_id").ToString & "'")(0)
@@ -211,6 +211,7 @@ Partial Public Class ProjectOptions
                                 time_exp.total = taxrow("bill_rate")
                             Else
                                 'keep original
+                                time_exp.total = taxrow("total")
                             End If
                             aList.Add("total")
 
