@@ -234,7 +234,7 @@ Partial Public Class ProjectOptions
         Finally
             dtrPro.Close()
         End Try
-        fp_setRetainerCtrls()
+        If Session("pid") & "" <> "" Then fp_setRetainerCtrls()
 
         'fetch unposted draft inv no
         sSQL = "SELECT invoice_number FROM invoice WHERE project_id = '" & CStr(Session("pid") & "").Replace("'", "''") & "'"
