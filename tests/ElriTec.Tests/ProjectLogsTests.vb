@@ -303,6 +303,31 @@ Public Class ProjectLogsTests
         Assert.Equal({"", "Admin"}, lo_List.Items.Cast(Of Web.UI.WebControls.ListItem).Select(Function(i) i.Text).ToArray())
     End Sub
 
+    ' ProjectRFIDetail's Done on an RFI opened from the project: the project's number, kept in the session by
+    ' ProjectDetailView (pnum), goes to the RFI's number column, not the project's name (pname).
+    <Fact>
+    Public Sub RfiSave_FromTheProject_KeepsItsNumber()
+        fp_Session()
+        Dim lo_Rfi As New rfi
+        lo_Rfi.rfi_id = Guid.NewGuid
+        lo_Rfi.description = "Anchor bolts?"
+        lo_Rfi.created_by_id = New Guid(CompanyDatabase.AdminID)
+        lo_Rfi.ol_client_id = 1
+        lo_Rfi.Insert_rfi()
+
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectRFIDetail)), ProjectRFIDetail)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each ls_Box In {"txtDueDate", "txtCreatedDate", "txtCreateTime", "txtclcprojectnamefull", "txtDateReturned", "txtDateReceived", "txtDescription"}
+            GetType(ProjectRFIDetail).GetProperty(ls_Box, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.TextBox With {.Text = If(ls_Box = "txtDescription", "Anchor bolts at grid 2?", "")})
+        Next
+        Dim lo_State = CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)
+        lo_State("Project_ID") = fc_Project
+        lo_State("RFI_ID") = lo_Rfi.rfi_id.ToString
+        GetType(ProjectRFIDetail).GetMethod("fp_Update_Existing_Record", lo_Flags).Invoke(lo_Page, New Object() {""})
+
+        Assert.Equal("L-11|Anchor bolts at grid 2?", fp_Scalar("SELECT clc_project_number + '|' + description FROM rfi WHERE rfi_id = '" & lo_Rfi.rfi_id.ToString & "';"))
+    End Sub
+
     ' Project General's "Add milestone" with a typed name: the milestone event carries the project's number and name,
     ' which the Event List report and the calendar read from the event row.
     <Fact>
