@@ -239,4 +239,27 @@ Public Class BillingTests
         End Try
     End Sub
 
+    ' Billing options' Save of the tax settings (fp_SaveTaxDets): a rate left empty is stored as 0, not as the rate
+    ' typed before it (two rates: PST then GST; slip specific: time then expenses).
+    <Fact>
+    Public Sub TaxOptionsSave_AnEmptySecondRateIsZero()
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each ls_Method In {"two_rates", "slip_specific"}
+            Dim lo_Page As New ProjectOptions
+            For Each lo_Field In GetType(ProjectOptions).GetFields(lo_Flags)
+                If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+            Next
+            Dim lo_Type = CType(GetType(ProjectOptions).GetProperty("ddlTaxType", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DropDownList)
+            lo_Type.Items.Add(ls_Method)
+            lo_Type.SelectedIndex = 0
+            For Each ls_Box In {"txtapplyPST", "txtTimeTxt"}
+                CType(GetType(ProjectOptions).GetProperty(ls_Box, lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "5"
+            Next
+            Dim lo_Bill As New project_bill
+            GetType(ProjectOptions).GetMethod("fp_SaveTaxDets", lo_Flags).Invoke(lo_Page, {lo_Bill})
+
+            Assert.Equal(0.0, CDbl(If(ls_Method = "two_rates", lo_Bill.tax_rate2, lo_Bill.tax_rate_exp)))
+        Next
+    End Sub
+
 End Class
