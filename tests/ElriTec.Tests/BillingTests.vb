@@ -262,4 +262,30 @@ Public Class BillingTests
         Next
     End Sub
 
+    ' Billing options' "Recalculate taxes" (btntaxdone) with two rates: each slip's total with tax comes from its own total;
+    ' a slip whose rate type sets no new total keeps it, and a slip whose job code the project lacks is skipped.
+    <Fact>
+    Public Sub RecalculateTaxes_TwoRates_EachSlipFromItsOwnTotal()
+        Const lc_Project As String = "0000b104-0000-0000-0000-000000000000"
+        fp_Execute("INSERT INTO project (project_id, project_number, project_name, status, contact_id, flag_billable, ol_client_id) VALUES ('" & lc_Project & "', '2026-104', 'Harbor Pier', 'Active', '0000c101-0000-0000-0000-000000000000', 1, 1);")
+        fp_Execute("INSERT INTO project_bill (project_bill_id, project_id, ol_client_id, tax_method, tax_rate1, tax_rate2) VALUES (NEWID(), '" & lc_Project & "', 1, 'two_rates', 0.05, 0.1);")
+        fp_Execute("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, tax_tworates_userate1, tax_tworates_userate2, ol_client_id) VALUES ('0000f104-0000-0000-0000-000000000000', '" & lc_Project & "', 'Drawings', 1, 1, 1);")
+        For Each ls_Slip In {"0000a141|0000f104|1|2|10|0", "0000a142|0000f999|1|2|10|0", "0000a143|0000f104|3|0|0|100"}
+            Dim la_Part = ls_Slip.Split("|"c)
+            fp_Execute("INSERT INTO time_expense (time_expense_id, project_id, job_code_id, slip_type_id, rate_type_id, hours, bill_rate, total, charge_status_id, flag_tax1, tax1, flag_tax2, tax2, completion_image, ol_client_id) VALUES " & _
+                       "('" & la_Part(0) & "-0000-0000-0000-000000000000', '" & lc_Project & "', '" & la_Part(1) & "-0000-0000-0000-000000000000', 1, " & la_Part(2) & ", " & la_Part(3) & ", " & la_Part(4) & ", " & la_Part(5) & ", 1, 1, 0.05, 1, 0.1, '../AO_Images/slip_complete.png', 1);")
+        Next
+        Web.HttpContext.Current.Session("pid") = lc_Project
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectOptions
+        For Each lo_Field In GetType(ProjectOptions).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+
+        GetType(ProjectOptions).GetMethod("btntaxdone_Click", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+
+        Assert.Equal("20|23", fp_Scalar("SELECT CAST(total AS varchar) + '|' + CAST(total_with_tax AS varchar) FROM time_expense WHERE time_expense_id = '0000a141-0000-0000-0000-000000000000';"))
+        Assert.Equal("100|115", fp_Scalar("SELECT CAST(total AS varchar) + '|' + CAST(total_with_tax AS varchar) FROM time_expense WHERE time_expense_id = '0000a143-0000-0000-0000-000000000000';"))
+    End Sub
+
 End Class
