@@ -288,4 +288,28 @@ Public Class BillingTests
         Assert.Equal("100|115", fp_Scalar("SELECT CAST(total AS varchar) + '|' + CAST(total_with_tax AS varchar) FROM time_expense WHERE time_expense_id = '0000a143-0000-0000-0000-000000000000';"))
     End Sub
 
+    ' Billing options' phase grid (lf_fillprojectPhase) on three phase levels, parents sorted before their children:
+    ' a top phase's actual fee adds up its grandchildren's slips through its child phase.
+    <Fact>
+    Public Sub PhaseGrid_ThreeLevels_TopPhaseCountsItsGrandchildsFees()
+        Const lc_Project As String = "0000b105-0000-0000-0000-000000000000"
+        fp_Execute("INSERT INTO project (project_id, project_number, project_name, status, contact_id, flag_billable, ol_client_id) VALUES ('" & lc_Project & "', '2026-105', 'Harbor Dock', 'Active', '0000c101-0000-0000-0000-000000000000', 1, 1);")
+        fp_Execute("INSERT INTO project_phase (project_phase_id, project_id, phase_name, parent_id, node_has_children, sort_order, flag_hourly_fee, budget_fees_fixed, ol_client_id) VALUES " & _
+                   "('0000e151-0000-0000-0000-000000000000', '" & lc_Project & "', 'Design', NULL, 1, 1, 0, 1000, 1), " & _
+                   "('0000e152-0000-0000-0000-000000000000', '" & lc_Project & "', 'Drawings', '0000e151-0000-0000-0000-000000000000', 1, 2, 0, 500, 1), " & _
+                   "('0000e153-0000-0000-0000-000000000000', '" & lc_Project & "', 'Details', '0000e152-0000-0000-0000-000000000000', 0, 3, 0, 200, 1);")
+        fp_Execute("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, flag_cap, ol_client_id) VALUES ('0000f105-0000-0000-0000-000000000000', '" & lc_Project & "', 'Drawings', 1, 1);")
+        fp_Execute("INSERT INTO time_expense (time_expense_id, project_id, phase_id, job_code_id, slip_type_id, total, ol_client_id) VALUES " & _
+                   "('0000a151-0000-0000-0000-000000000000', '" & lc_Project & "', '0000e153-0000-0000-0000-000000000000', '0000f105-0000-0000-0000-000000000000', 1, 300, 1);")
+        Web.HttpContext.Current.Session("pid") = lc_Project
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectOptions
+        GetType(ProjectOptions).GetField("_ProjectPhaseGrd", lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.GridView)
+
+        lo_Page.lf_fillprojectPhase()
+
+        Dim lo_State = CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)
+        Assert.Equal(300.0, CDbl(CType(lo_State("PhaseTable"), DataTable).Select("phase_name = 'Design'")(0)("FeeExp")))
+    End Sub
+
 End Class
