@@ -186,7 +186,7 @@ Public Class ProjectSearch
                 Search.gb_RequestFromReportCenter = False
             Else
                 If Request.QueryString("AssignProject") = "y" Then
-                    Server.Transfer(pathProjectList & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&assignId=" & Request.QueryString("_id") & "&Pid=" & Request.QueryString("Pid") & "&AssignProject=y&caller=" & Request.QueryString("caller") & "&LogID=" & Request.QueryString("LogID") & "&PName= " & Request.QueryString("PName") & "")
+                    Server.Transfer(pathProjectList & "&LogPage=" & Server.UrlEncode(Request.QueryString("LogPage")) & "&_id=" & Server.UrlEncode(Request.QueryString("_id")) & "&assignId=" & Server.UrlEncode(Request.QueryString("_id")) & "&Pid=" & Server.UrlEncode(Request.QueryString("Pid")) & "&AssignProject=y&caller=" & Server.UrlEncode(Request.QueryString("caller")) & "&LogID=" & Server.UrlEncode(Request.QueryString("LogID")) & "&PName=" & Server.UrlEncode(Request.QueryString("PName")) & "")
 
                 Else
                     Server.Transfer(pathProjectList)
