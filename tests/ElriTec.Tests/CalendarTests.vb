@@ -208,4 +208,18 @@ Public Class CalendarTests
         Assert.Equal(180.0, CDbl(lo_Slip("clc_time_total")))
     End Sub
 
+    ' The recurrence window's "The <First..Last> <day>" choices of a month, as its combos give them (First = 0 .. Last = 4).
+    ' March 2027 begins on a Monday: its Tuesdays are the 2nd, 9th, 16th, 23rd and 30th; February's third Monday is the 15th.
+    <Fact>
+    Public Sub Recurrence_DayOfTheMonthChoices_AreTheDaysTheyName()
+        Dim lo_Page As New Recurrence
+        Dim lo_Monthly = GetType(Recurrence).GetMethod("RetrieveCalc_Monthly_Date", fc_Flags)
+        Dim lo_Start = GetType(Recurrence).GetMethod("getStartDay", fc_Flags)
+
+        Assert.Equal(#3/2/2027#, lo_Monthly.Invoke(lo_Page, New Object() {"2", #3/1/2027#, 0}))
+        Assert.Equal(#3/30/2027#, lo_Monthly.Invoke(lo_Page, New Object() {"2", #3/1/2027#, 4}))
+        Assert.Equal(15, lo_Start.Invoke(lo_Page, New Object() {Recurrence.Start.Third, Recurrence.Type.Monday, #2/1/2027#}))
+        Assert.Equal(28, lo_Start.Invoke(lo_Page, New Object() {Recurrence.Start.Last, Recurrence.Type.Day, #2/1/2027#}))
+    End Sub
+
 End Class
