@@ -296,4 +296,28 @@ Public Class ProjectTests
         Assert.Equal("-100%", CType(GetType(ProjectGeneral).GetProperty("txtProfitability", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text)
     End Sub
 
+    ' The project summary's phase grid rolls child phases up into their parent: the parent's hours are its
+    ' children's, and its rate is their fees over those hours (two children at 100 an hour give 100).
+    <Fact>
+    Public Sub ProjectSummary_ParentPhase_RateIsItsChildrensFeesOverTheirHours()
+        Dim lo_Tbl As New DataTable
+        For Each ls_Col In {"project_phase_id", "parent_id"}
+            lo_Tbl.Columns.Add(ls_Col, GetType(String))
+        Next
+        For Each ls_Col In {"node_has_children", "flag_hourly_fee"}
+            lo_Tbl.Columns.Add(ls_Col, GetType(Integer))
+        Next
+        For Each ls_Col In {"BasicHours", "ActRate", "ActFeeExp", "InvFeeExp", "InvHRFee", "InvPerc", "ActPerc", "InvRem", "BudFeeExp", "BudHourlyFee"}
+            lo_Tbl.Columns.Add(ls_Col, GetType(Double))
+        Next
+        lo_Tbl.Rows.Add("P", DBNull.Value, 1, 0, 0, 0, 0, 0, 0, 0, 0, 0, 4000, 0)
+        lo_Tbl.Rows.Add("C1", "P", 0, 0, 10, 100, 1000, 0, 0, 0, 0.5, 2000, 2000, 0)
+        lo_Tbl.Rows.Add("C2", "P", 0, 0, 20, 100, 2000, 0, 0, 0, 1, 0, 2000, 0)
+
+        GetType(ProjectSummary).GetMethod("fp_VerifyColSums", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(New ProjectSummary, New Object() {lo_Tbl})
+
+        Assert.Equal(30.0, lo_Tbl.Rows(0)("BasicHours"))
+        Assert.Equal(100.0, lo_Tbl.Rows(0)("ActRate"))
+    End Sub
+
 End Class
