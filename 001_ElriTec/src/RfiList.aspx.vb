@@ -271,6 +271,7 @@ Public Class RFIList
             End If
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RptErr", "alert('The report could not be generated.');", True)
         End Try
     End Sub
 
