@@ -67,7 +67,7 @@ Partial Public Class SubmittalsList
                 If pFind = True Then
 
                     Dim FindIn As String()
-                    FindIn = {"user_table.clc_user_Name", "submittal.submittal_nr", "value_lists_values.description", "project.project_number", "project.project.project_name", "submittal.clc_event_description"}
+                    FindIn = {"user_table.clc_user_Name", "submittal.submittal_nr", "value_lists_values.description", "project.project_number", "project.project_name", "submittal.clc_event_description"}
                     Me.GridSubmittalsList.DataSource = gf_QuickSearchTable(gs_SQL & " submittal " & gs_JoinClaus, " submittal", FindIn, txtFind.Text.Trim)
                     Me.GridSubmittalsList.DataBind()
                 Else
@@ -296,6 +296,7 @@ Partial Public Class SubmittalsList
             End If
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "PrintErr", "alert('Unable to print the submittal list.');", True)
         End Try
     End Sub
 End Class 'SubmittalsList
