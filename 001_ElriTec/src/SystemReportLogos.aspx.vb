@@ -56,9 +56,8 @@ Partial Class SystemReportLogos
         If Me.HiddenHeaderOrFooter.Value = "report_footer" Then
             sMSG = fp_AddLogo("report_footer", myFile, Me.imgReportFooter)
         Else
-            ' Any value other than report_footer, including an empty one, is passed through as the
-            ' field name, with the header image as the preview.
-            sMSG = fp_AddLogo(Me.HiddenHeaderOrFooter.Value, myFile, Me.imgReportHeader)
+            ' Any value other than report_footer, including an empty one, updates the header logo.
+            sMSG = fp_AddLogo("report_header", myFile, Me.imgReportHeader)
         End If
 
 
