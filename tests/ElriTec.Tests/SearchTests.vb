@@ -87,6 +87,16 @@ Public Class SearchTests
         Assert.Equal(0, lo_Hits.Rows.Count)
     End Sub
 
+    ' Text with an apostrophe is searched whole: "owner's punch" does not shrink to "owner'".
+    <Fact>
+    Public Sub NotesSearch_TextWithAnApostrophe_MatchesTheWholeText()
+        fp_Execute("IF NOT EXISTS (SELECT 1 FROM note WHERE note_id = '5e000003-0000-0000-0000-000000000000') " &
+            "INSERT INTO note (note_id, note_comment, create_date, created_by_id, ol_client_id) VALUES ('5e000003-0000-0000-0000-000000000000', N'Owner''s punch list', GETDATE(), '" & CompanyDatabase.AdminID & "', 1), ('5e000004-0000-0000-0000-000000000000', N'Owner''s fee letter', GETDATE(), '" & CompanyDatabase.AdminID & "', 1)")
+        Dim lo_Hits As DataTable = fp_SearchNotes(fp_Form("txtnote_comment", "owner's punch"))
+
+        Assert.Equal({"Owner's punch list"}, lo_Hits.AsEnumerable().Select(Function(r) r("note_comment").ToString()).ToArray())
+    End Sub
+
     ' Documents search: narrowing (Reduce) by what every found document matches leaves an empty list.
     <Fact>
     Public Sub DocumentsSearch_ReducedByWhatEveryRowMatches_ListsNothing()
