@@ -263,6 +263,23 @@ Public Class ReportTests
         Assert.Contains("Harbor Holdings", ls_Text)
     End Sub
 
+    ' Run Report's sort (Reports.btnRunReport: the picked labels through fp_CreateSortBy onto the report's data):
+    ' "Principal" orders the project list by its principal.
+    <Fact>
+    Public Sub RunReport_ProjectListByPrincipal_OrdersByThePrincipal()
+        Dim lo_Session = fp_Session(CompanyDatabase.AdminID)
+        If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM project WHERE project_number = 'R-300';", f_Db.Connection) = "0" Then
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, clc_project_principle_name, ol_client_id) VALUES " & _
+                            "('0000e100-0000-0000-0000-000000000003', 'R-300', 'Zinc Works', 'Young', 1), ('0000e100-0000-0000-0000-000000000004', 'R-400', 'Alder Hall', 'Adams', 1);")
+        End If
+        lo_Session("Reports_report_id") = "00000D03-0000-0000-0000-000000000000"
+        Dim lo_View As New DataView(New SQLNative().ExecuteSqlDataSet(gf_ExecuteQueryScalar("SELECT sql_query FROM report WHERE report_id = '00000D03-0000-0000-0000-000000000000';", f_Db.Connection), "ReportDS").Tables(0))
+
+        lo_View.Sort = GetType(Reports).GetMethod("fp_CreateSortBy", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(New Reports, {"Principal,"})
+
+        Assert.Equal({"Adams", "Young"}, lo_View.Cast(Of DataRowView).Where(Function(r) Not IsDBNull(r("PRINCLAST"))).Select(Function(r) r("PRINCLAST").ToString()).ToArray())
+    End Sub
+
     ' The report center sorts the list reports by its own keys: "Client" of the project list is CONLAST, CONFIRST,
     ' PROJNO, "Company Name" of the contact list Company, CONLAST, CONFIRST, TABNO.
     <Fact>
