@@ -410,7 +410,7 @@ Public Class InvoiceList
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "PrintErr", "alert('The invoice list could not be printed.');", True)
         End Try
     End Sub
 
