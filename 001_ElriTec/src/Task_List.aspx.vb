@@ -238,6 +238,7 @@ Partial Class TaskList
             End If
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Reports), "PrintErr", "<script language=Javascript>alert('The report could not be printed.');</script>")
         End Try
 
     End Sub
