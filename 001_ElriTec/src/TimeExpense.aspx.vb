@@ -171,7 +171,7 @@ Public Class TimeExpense
                 GoTo ApplyCommonFilters
 SetDefaultRequirements:         '// default object requirements
 
-                sql_where = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd") & "' AND '" & Today.ToString("yyyyMMdd") & "' AND "
+                sql_where = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND "
 
                 sql_select_Union = sql_select_Union.Replace("WHERE", sql_where)
                 sql_select_charge = sql_select_charge.Replace("WHERE", sql_where)
@@ -292,6 +292,7 @@ ApplyCommonFilters:
             End If
         Catch ex As Exception
             If Not rdr Is Nothing Then rdr.Close()
+            gp_ExceptionHandler(ex)
         Finally
         End Try
 
