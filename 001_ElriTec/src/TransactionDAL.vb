@@ -2,8 +2,8 @@ Imports System.Data.SqlClient
 Imports System.Web
 Public Class TransactionDAL
     ''' <summary>
-    ''' Every method overwrites this one shared field. A command must finish running before another
-    ''' method of this class is called.
+    ''' Every method overwrites this field, of which each thread holds its own copy. A command must
+    ''' finish running before another method of this class is called on the same thread.
     ''' </summary>
     <ThreadStatic()> Private Shared _cmd As SqlCommand
     Public Shared gs_newtransactionSQL = "INSERT INTO transaction_table" & _
@@ -74,7 +74,7 @@ Public Class TransactionDAL
                 .Parameters.Add(New SqlParameter("@created_by_id", SqlDbType.UniqueIdentifier)).Value = If(transObj.created_by_id.HasValue = True, transObj.created_by_id, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@clc_contact_name", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(transObj.clc_contact_name), transObj.clc_contact_name, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@clc_project_number", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(transObj.project_number), transObj.project_number, DBNull.Value)
-                .Parameters.Add(New SqlParameter("@clc_project_name", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(transObj.project_number), transObj.project_number, DBNull.Value)
+                .Parameters.Add(New SqlParameter("@clc_project_name", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(transObj.clc_project_name), transObj.clc_project_name, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@credit_amount", SqlDbType.Decimal)).Value = If(transObj.credit_amount.HasValue = True, transObj.credit_amount, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@retainer_amount", SqlDbType.Decimal)).Value = If(transObj.retainer_amount.HasValue = True, transObj.retainer_amount, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@temp_project_number", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(transObj.temp_project_number), transObj.temp_project_number, DBNull.Value)
@@ -122,6 +122,7 @@ Public Class TransactionDAL
            ByVal _trn As SqlTransaction) As Integer
 
         Try
+            Dim newTransNo As Integer = gf_GetNewTransactionNumber(_con, _trn)
             _cmd = _con.CreateCommand()
             With _cmd
                 .CommandText = gs_newtransactionSQL
@@ -130,9 +131,11 @@ Public Class TransactionDAL
                 .Parameters.Clear()
 
                 .Parameters.Add(New SqlParameter("@trans_id", SqlDbType.UniqueIdentifier)).Value = trans_id
+                .Parameters.Add(New SqlParameter("@trans_no", SqlDbType.Int)).Value = newTransNo
+                .Parameters.Add(New SqlParameter("@transfer_trans_id", SqlDbType.UniqueIdentifier)).Value = DBNull.Value
                 .Parameters.Add(New SqlParameter("@project_id", SqlDbType.UniqueIdentifier)).Value = project_id
                 .Parameters.Add(New SqlParameter("@contact_id", SqlDbType.UniqueIdentifier)).Value = contact_id
-                .Parameters.Add(New SqlParameter("@ol_client_id", SqlDbType.UniqueIdentifier)).Value = ol_client_id
+                .Parameters.Add(New SqlParameter("@ol_client_id", SqlDbType.Int)).Value = ol_client_id
                 .Parameters.Add(New SqlParameter("@create_date", SqlDbType.DateTime)).Value = create_date
                 ' On insert, modify_date is the creation time.
                 .Parameters.Add(New SqlParameter("@modify_date", SqlDbType.DateTime)).Value = create_date
@@ -157,8 +160,8 @@ Public Class TransactionDAL
                 .Parameters.Add(New SqlParameter("@created_by_id", SqlDbType.UniqueIdentifier)).Value = created_by_id
                 .Parameters.Add(New SqlParameter("@qblinkid", SqlDbType.VarChar)).Value = If(Not String.IsNullOrEmpty(qblinkid), qblinkid, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@clc_contact_name", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(clc_contact_name), clc_contact_name, DBNull.Value)
-                .Parameters.Add(New SqlParameter("@clc_project_number", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(project_number), project_number, DBNull.Value)
-                .Parameters.Add(New SqlParameter("@clc_project_name", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(project_number), project_number, DBNull.Value)
+                .Parameters.Add(New SqlParameter("@clc_project_number", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(clc_project_number), clc_project_number, DBNull.Value)
+                .Parameters.Add(New SqlParameter("@clc_project_name", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(clc_project_name), clc_project_name, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@temp_project_number", SqlDbType.NVarChar)).Value = If(Not String.IsNullOrEmpty(temp_project_number), temp_project_number, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@clc_transaction_type", SqlDbType.VarChar)).Value = If(Not String.IsNullOrEmpty(clc_transaction_type), clc_transaction_type, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@flag_payment_from_retainer", SqlDbType.Int)).Value = If(flag_payment_from_retainer = True, 1, 0)
@@ -172,10 +175,8 @@ Public Class TransactionDAL
                 .Parameters.Add(New SqlParameter("@credit_amount", SqlDbType.Decimal)).Value = If(credit_amount.HasValue = True, credit_amount, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@retainer_amount", SqlDbType.Decimal)).Value = If(retainer_amount.HasValue = True, retainer_amount, DBNull.Value)
 
-                .ExecuteNonQuery()
+                Return .ExecuteNonQuery()
             End With
-
-            Return _cmd.ExecuteNonQuery()
         Catch ex As SqlException
             Throw ex
         Catch ex As Exception
