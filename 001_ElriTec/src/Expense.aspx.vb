@@ -309,7 +309,7 @@ Partial Class Expense
                Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") = False OrElse _
                Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_all") = False Then
                 ddEmployee.SelectedIndex = -1
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = 0
             Else
                 ddEmployee.SelectedIndex = -1
                 ddEmployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
