@@ -133,6 +133,22 @@ Public Class TransactionTests
         Assert.Equal(0D, CDec(fp_Scalar("SELECT ISNULL(clc_project_retainer_balance, 0) FROM project WHERE project_id = '" & f_Project.ToString & "';")))
     End Sub
 
+    ' A retainer transfer (flag 3) to two items of the other project: the source is stored negated once, and each
+    ' target gets a number of its own.
+    <Fact>
+    Public Sub RetainerTransfer_InTwoItems_NegatesTheSourceOnce()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Retainer", 300)
+        lo_Trans.flag_payment_from_retainer = 3
+        TransactionDetail.lf_AddTransactionItem(lo_Trans, f_Project2, 100, Nothing)
+        TransactionDetail.lf_AddTransactionItem(lo_Trans, f_Project2, 200, Nothing)
+        lo_Trans.gf_save()
+
+        Dim ls_Id As String = lo_Trans.trans_id.ToString
+        Assert.Equal(-300D, CDec(fp_Scalar("SELECT amount FROM transaction_table WHERE trans_id = '" & ls_Id & "';")))
+        Assert.Equal(3, CInt(fp_Scalar("SELECT COUNT(DISTINCT trans_no) FROM transaction_table WHERE trans_id = '" & ls_Id & "' OR transfer_trans_id = '" & ls_Id & "';")))
+    End Sub
+
     ' Editing takes an item off again (the invoice owes it again), deleting undoes the rest; the project's list shows them.
     <Fact>
     Public Sub Transaction_EditedAndDeleted_GivesTheInvoicesBack()
