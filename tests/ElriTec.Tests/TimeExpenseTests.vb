@@ -70,6 +70,22 @@ Public Class TimeExpenseTests
         Assert.Equal("Drafter", lo_Row("employee_role").ToString)
     End Sub
 
+    ' Neither the job code, the member nor the employee's resource record has a rate: the company's default cost rate is taken.
+    <Fact>
+    Public Sub TimeCard_NoRateAnywhere_TakesTheDefaultCostRate()
+        Try
+            gf_ExecuteQuery(f_Db.Connection, "UPDATE project_member SET bill_rate = NULL WHERE user_id = '" & TimeExpenseDatabase.EmployeeB & "'; " & _
+                "UPDATE user_hr SET cost_rate = NULL WHERE user_id = '" & TimeExpenseDatabase.EmployeeB & "'; UPDATE preferences_user_defaults SET cost_rate = 55;")
+            Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeB, TimeExpenseDatabase.JobCodeWithoutRate, 2)
+
+            Assert.Equal(55.0, CDbl(lo_Slip.bill_rate))
+            Assert.Equal(110.0, CDbl(lo_Slip.total))
+        Finally
+            gf_ExecuteQuery(f_Db.Connection, "UPDATE project_member SET bill_rate = 90 WHERE user_id = '" & TimeExpenseDatabase.EmployeeB & "'; " & _
+                "UPDATE user_hr SET cost_rate = 30 WHERE user_id = '" & TimeExpenseDatabase.EmployeeB & "'; UPDATE preferences_user_defaults SET cost_rate = 0;")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ExpenseSlip_FlatRate_IsItsOwnTotal()
         Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithRate, 1)
