@@ -173,4 +173,19 @@ Public Class TransactionTests
         Assert.Equal(0, Transaction.gf_GetProjectTransactions(f_Project, 1).Rows.Count)
     End Sub
 
+    ' An item loaded with its transaction and marked exported for accounting is saved on its own.
+    <Fact>
+    Public Sub LoadedItem_MarkedExported_IsSaved()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Payment", 1000)
+        fp_ApplyPage().applyToInvoice(f_Invoice1, 1000, lo_Trans)
+        lo_Trans.gf_save()
+
+        Dim lo_Item = Transaction.gf_GetTransaction(lo_Trans.trans_id).TransactionItems.First()
+        lo_Item.flag_exported_for_accounting = 1
+        Assert.Equal(1, lo_Item.gf_Save())
+
+        Assert.Equal("1", fp_Scalar("SELECT flag_exported_for_accounting FROM transaction_items WHERE transaction_item_id = '" & lo_Item.transaction_item_id.ToString & "';"))
+    End Sub
+
 End Class
