@@ -461,6 +461,9 @@ Public Class UsersHR
 
     Private Sub lnkSave_Click(sender As Object, e As System.EventArgs) Handles lnkSave.Click
         cmdSave_Click(Nothing, Nothing)
+        If gridUser.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         System.Web.UI.ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('Information saved successfully.','MID');", True)
     End Sub
 
