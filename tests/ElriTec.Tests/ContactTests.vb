@@ -148,6 +148,27 @@ Public Class ContactTests
         Assert.Equal("2026-11-20|Called about the site visit", gf_ExecuteQueryScalar("SELECT CONVERT(VARCHAR(10), N.create_date, 120) + '|' + CAST(N.note_comment AS NVARCHAR(MAX)) FROM note N INNER JOIN note_contact NC ON N.note_id = NC.note_id WHERE NC.contact_id = '" & lo_Phone.contact_id.ToString & "';", f_Db.Connection))
     End Sub
 
+    ' The contact's Projects tab (contact_projects.fp_getprojectdetails) lists a project the contact is assigned to
+    ' whose own contact is someone else.
+    <Fact>
+    Public Sub ProjectsTab_ListsAnAssignedProjectOfAnotherContact()
+        Dim lo_Session = f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Client = fp_AddContact("Ivo", "Lund", "Reno", ""), lo_Engineer = fp_AddContact("Jana", "Kral", "Reno", "")
+        Dim ls_Project As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, contact_id, ol_client_id) VALUES ('" & ls_Project & "', 'CP-1', 'Quay', '" & lo_Client.contact_id.ToString & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_contact (project_contact_id, project_id, contact_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Project & "', '" & lo_Engineer.contact_id.ToString & "', 1);")
+        lo_Session("ContactId") = lo_Engineer.contact_id.ToString
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(contact_projects)), contact_projects)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Grid As New Web.UI.WebControls.DataGrid
+        For Each lo_Control In New Dictionary(Of String, Object) From {{"_gridproject", lo_Grid}, {"_DDcategory", New Web.UI.WebControls.DropDownList}, {"_DDproj_status", New Web.UI.WebControls.DropDownList}}
+            GetType(contact_projects).GetField(lo_Control.Key, lo_Flags).SetValue(lo_Page, lo_Control.Value) ' the grid's row events are left out
+        Next
+        GetType(contact_projects).GetMethod("fp_getprojectdetails", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal({"CP-1"}, CType(lo_Grid.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r("project_number").ToString).ToArray())
+    End Sub
+
     <Fact>
     Public Sub ContactCheckBox_InsertThenUpdate_KeepsTheSelection()
         f_Db.NewSession(CompanyDatabase.AdminID)
