@@ -90,6 +90,24 @@ Public Class PreferenceTests
         Assert.Equal("2000|6|Monthly", fp_Scalar("SELECT invoice_number + '|' + CAST(timer_round_to_minutes AS varchar(10)) + '|' + billing_period_timespan FROM invoice_defaults WHERE invoice_defaults_id = '" & ls_ID & "';"))
     End Sub
 
+    ' Billing > Defaults opened (fp_fillControls) shows the stored Mac invoice path, which its Save writes back.
+    <Fact>
+    Public Sub BillingDefaults_Opened_ShowTheStoredMacInvoicePath()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE invoice_defaults SET invoices_path_mac = '/Volumes/Office/Invoices';")
+        Dim lo_Boxes As New List(Of Web.UI.Control)
+        For Each ls_ID In ("txtInvNo txtTimerRound txtExpenseMarkup txtBillingEfficiency txtInvoicePathMAC txtInvoicePathPC chkSlipRequire chkShowBillingHeaderFooter " & _
+                           "optShowProjectBalance optShowInvoiceTotal optPDF optRTF optViewer ddPaymentTerms ddExpenseMarkup ddBillingPeriod ddInvoiceTemplate").Split(" "c)
+            lo_Boxes.Add(If(ls_ID.StartsWith("txt"), New Web.UI.WebControls.TextBox, If(ls_ID.StartsWith("chk"), New Web.UI.WebControls.CheckBox, _
+                If(ls_ID.StartsWith("opt"), New Web.UI.WebControls.RadioButton, CType(New Web.UI.WebControls.DropDownList, Web.UI.Control)))))
+            lo_Boxes.Last.ID = ls_ID
+        Next
+
+        fp_Page(Of BillingDefaults)(lo_Boxes.ToArray()).fp_fillControls()
+
+        Assert.Equal("/Volumes/Office/Invoices", CType(lo_Boxes(4), Web.UI.WebControls.TextBox).Text)
+    End Sub
+
     ' A request for pPage (the worker request gives it the application's path) in pSession, as the current one.
     Private Function fp_Request(ByVal pPage As String, ByVal pQuery As String, ByVal pSession As Web.SessionState.IHttpSessionState) As Web.HttpContext
         Dim lo_Context As New Web.HttpContext(New Web.Hosting.SimpleWorkerRequest(pPage, pQuery, New IO.StringWriter()))
