@@ -73,7 +73,7 @@ Public Class JS
 
     Public Shared Function RemoveSingleQuotes(ByVal pStringWithQuotes As String) As String
         Dim regExpression As Regex = New Regex( _
-                "(^'|\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')(?:[^\']|$)")
+                "(^'|\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')(?=[^\']|$)")
         Dim matchs As MatchCollection = regExpression.Matches(pStringWithQuotes)
 
         For i As Integer = 0 To matchs.Count - 1
