@@ -42,8 +42,11 @@ Public Class WorkGroupReports
         lsSQL = "SELECT security_group.[security_group_id], [name], [is_default], UT.[security_group_id] AS USG_ID FROM security_group " &
             "LEFT JOIN (SELECT DISTINCT security_group_id FROM [user_table] WHERE (is_deleted IS NULL OR is_deleted = 0) AND ol_client_id = " & Session("gs_ol_client") & ") UT " &
             "ON UT.security_group_id = security_group.security_group_id " &
+            "WHERE security_group.ol_client_id = @ol_client_id " &
             "ORDER BY name ASC;"
-        Dim ldtGroup As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection), lsSQL)
+        Dim lo_SqlNative As New SQLNative
+        lo_SqlNative.AddParameter("@ol_client_id", SqlDbType.Int, Session("gs_ol_client"))
+        Dim ldtGroup As DataTable = lo_SqlNative.ExecuteSqlDatatable(lsSQL)
         If ViewState("OrderBy") & "" <> "" Then
             ldtGroup.DefaultView.Sort = ViewState("OrderBy").ToString()
         End If
