@@ -289,6 +289,7 @@ Public Class UsersSecurity
 
 
         Next li
+        If gridUser.SelectedItem Is Nothing Then Exit Sub
         bindPrivilegeGrid(gridUser.SelectedItem.Cells(0).Text, gridUser.SelectedItem.Cells(1).Text)
         'Changes For Security
         If gridUser.SelectedItem.Cells(0).Text.ToUpper = Session.Item("gs_user_id").ToString.ToUpper Then
