@@ -232,7 +232,7 @@ Public Class NotesList
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RptErr", "alert('Unable to generate the report.');", True)
         End Try
     End Sub
 
