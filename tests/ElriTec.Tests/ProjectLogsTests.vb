@@ -226,6 +226,39 @@ Public Class ProjectLogsTests
         Assert.Equal("0", fp_Scalar("SELECT node_has_children FROM project_task WHERE project_task_id = '" & lo_Main.project_task_id.ToString & "';"))
     End Sub
 
+    ' The checklist task popup's save recalculates the phase (fp_RecalcTasks): a main task gets its
+    ' sub tasks' budget and keeps its own budget start date; its "Delete task" takes every level of
+    ' sub task with it.
+    <Fact>
+    Public Sub ChecklistMainTask_RecalcKeepsItsStartDate_DeleteTakesEverySubTaskLevel()
+        fp_Session()
+        Dim lo_Main As New project_task, lo_Sub As New project_task, lo_SubSub As New project_task
+        For Each lo_Task In {lo_Main, lo_Sub, lo_SubSub}
+            lo_Task.project_task_id = Guid.NewGuid
+            lo_Task.project_id = New Guid(fc_Project)
+            lo_Task.phase_id = New Guid(fc_Phase)
+            lo_Task.task = "Site Survey"
+            lo_Task.ol_client_id = 1
+        Next
+        lo_Main.node_has_children = 1
+        lo_Main.budget_start_date = #3/2/2026#
+        lo_Sub.node_has_children = 1
+        lo_Sub.parent_id = lo_Main.project_task_id
+        lo_SubSub.parent_id = lo_Sub.project_task_id
+        lo_SubSub.budget_hours = 6
+        lo_Main.Insert_project_task()
+        lo_Sub.Insert_project_task()
+        lo_SubSub.Insert_project_task()
+
+        project_task.fp_RecalcTasks(fc_Phase)
+
+        Assert.Equal(6.0, CDbl(fp_Scalar("SELECT budget_hours FROM project_task WHERE project_task_id = '" & lo_Main.project_task_id.ToString & "';")))
+        Assert.Equal(#3/2/2026#, CDate(fp_Scalar("SELECT budget_start_date FROM project_task WHERE project_task_id = '" & lo_Main.project_task_id.ToString & "';")))
+
+        Assert.True(New project_task().Delete_project_task(lo_Main.project_task_id))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_task WHERE project_task_id IN ('" & lo_Sub.project_task_id.ToString & "', '" & lo_SubSub.project_task_id.ToString & "');"))
+    End Sub
+
     <Fact>
     Public Sub ProjectToDo_IsSavedOnTheProject_AndDeleted()
         fp_Session()
