@@ -320,4 +320,27 @@ Public Class ProjectTests
         Assert.Equal(100.0, lo_Tbl.Rows(0)("ActRate"))
     End Sub
 
+    ' ProjectAwardDetailView's save: the award's edited fields are stored and its creation date stays.
+    <Fact>
+    Public Sub EditAward_KeepsItsCreationDate()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-510", "Pavilion")
+        Dim lo_Award As New project_award
+        lo_Award.project_award_id = Guid.NewGuid
+        lo_Award.project_id = lo_Project.project_id
+        lo_Award.name = "Design Prize"
+        lo_Award.ol_client_id = 1
+        lo_Award.create_date = #5/4/2020#
+        lo_Award.Insert_project_award()
+
+        Dim lo_Edit As New project_award
+        lo_Edit.name = "Design Prize 2020"
+        lo_Edit.flag_use = 1
+        lo_Edit.sort_order = 1
+        lo_Edit.Update_project_award(lo_Award.project_award_id)
+
+        Assert.Equal("Design Prize 2020", fp_Scalar("SELECT name FROM project_award WHERE project_award_id = '" & lo_Award.project_award_id.ToString & "';"))
+        Assert.Equal(#5/4/2020#, CDate(fp_Scalar("SELECT create_date FROM project_award WHERE project_award_id = '" & lo_Award.project_award_id.ToString & "';")))
+    End Sub
+
 End Class
