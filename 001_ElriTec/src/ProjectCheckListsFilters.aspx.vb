@@ -765,6 +765,7 @@ Public Class ProjectCheckListsFilters
                 If dr("node_has_children") Then
                     oProjTask.node_has_children = dr("node_has_children")
                 End If
+                If Not IsDBNull(dr("budget_start_date")) Then oProjTask.budget_start_date = dr("budget_start_date")
                 oProjTask.Update_project_task(dr("project_task_id"))
 
             Next
