@@ -78,8 +78,10 @@ Public Class contact_projects
 
         Catch ex As Exception
 
-            gridproject.CurrentPageIndex = gridproject.CurrentPageIndex - 1
-            gridproject.DataBind()
+            If gridproject.CurrentPageIndex > 0 Then
+                gridproject.CurrentPageIndex = gridproject.CurrentPageIndex - 1
+                gridproject.DataBind()
+            End If
         End Try
     End Sub
     Private Sub gridproject_DeleteCommand(ByVal pid As String)
