@@ -262,10 +262,11 @@ Partial Public Class ProjectGeneral
             vl_strSql = "SELECT project_misc.project_misc_id FROM project_misc WHERE project_misc.project_id = '" & vl_project_id & "' ORDER BY project_misc.project_misc_id ASC"
             vl_project_Misc_id = gf_ExecuteQueryScalar(vl_strSql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
+            vl_sql = "SELECT document_id FROM document WHERE file_unc_path ='" & vl_documentPath & "'"
+            vl_documentPath = gf_ExecuteQueryScalar(vl_sql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+
             If vl_project_Misc_id <> "" Then
                 Dim objProjectInvoice As New project_misc(vl_project_Misc_id)
-                vl_sql = "SELECT document_id FROM document WHERE file_unc_path ='" & vl_documentPath & "'"
-                vl_documentPath = gf_ExecuteQueryScalar(vl_sql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 objProjectInvoice.project_misc_id = Guid.Parse(vl_project_Misc_id)
                 objProjectInvoice.photo_folder_id = Guid.Parse(vl_documentPath)
 
@@ -273,9 +274,6 @@ Partial Public Class ProjectGeneral
 
             Else
 
-                Dim lo_SqlNative As New SQLNative
-                lo_SqlNative.AddParameter("@file_unc_path", SqlDbType.VarChar, vl_documentPath.Replace("''", "'"))
-                vl_documentPath = lo_SqlNative.ExecuteScalar("SELECT document_id FROM document WHERE file_unc_path = @file_unc_path") & ""
                 Dim vl_ProjMiscId As Guid = Guid.NewGuid
                 Dim objProjectInvoice1 As New project_misc(vl_ProjMiscId.ToString)
                 objProjectInvoice1.project_id = Guid.Parse(vl_project_id)
