@@ -253,7 +253,13 @@ Partial Public Class Invoice
         End If
 
         HttpContext.Current.Session("CalledFrom") = "Invoices"
-        rptObj.Load_report(Nothing, 0, Nothing, Nothing, False, Nothing, True, "", "")
+        Try
+            rptObj.Load_report(Nothing, 0, Nothing, Nothing, False, Nothing, True, "", "")
+        Catch ex As Exception
+            Alert.Show(ex.Message)
+            HttpContext.Current.Session("AbortTemplateLoad") = True
+            Return False
+        End Try
         '#######END MULTIPLE INVOICE#################
 
         HttpContext.Current.Session.Item("InvoicePDF") = rptObj.RptDoc_view_report

@@ -203,7 +203,7 @@ Public Class report
         lo_tableLogonInfo21.ConnectionInfo.Password = HttpContext.Current.Session("gs_saPWD")
 
         'APPLY THE CONNECTION INFO TO SUBREPORTS 
-        Dim rptSub_lr_Invoice_report As New CrystalDecisions.CrystalReports.Engine.ReportDocument()
+        Dim rptSub_lr_Invoice_report As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim rptTables As CrystalDecisions.CrystalReports.Engine.Tables
         Dim sec As CrystalDecisions.CrystalReports.Engine.Section
         Dim sub_count As CrystalDecisions.CrystalReports.Engine.SubreportObject
@@ -1247,6 +1247,7 @@ Public Class report
             End Select
         Next
 
+        On Error GoTo 0
         _RptDoc_view_report.VerifyDatabase()
 
         'create the export folder next to the reports folder
@@ -1265,7 +1266,7 @@ Public Class report
 
         Dim iStartPos As Integer
 
-        Dim ls_filter As String = HttpContext.Current.Session("IR_InvNum").ToString.Replace("<", "")
+        Dim ls_filter As String = Convert.ToString(HttpContext.Current.Session("IR_InvNum")).Replace("<", "")
         ls_filter = ls_filter.Replace(">", "")
         Select Case sViewOption
             Case "PDF"
@@ -1296,6 +1297,7 @@ Public Class report
                     File.Delete(ReportFile)
                 End If
 
+                On Error GoTo 0
                 _RptDoc_view_report.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, ReportFile)
             Case "RTF"
                 ReportFile = ReportFile.Replace(".rpt", "_" & HttpContext.Current.Session("gs_user_id") & ".rtf")
@@ -1326,6 +1328,7 @@ Public Class report
                     File.Delete(ReportFile)
                 End If
 
+                On Error GoTo 0
                 _RptDoc_view_report.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.RichText, ReportFile)
             Case "EXPORT"
                 ReportFile = ReportFile.Replace(".rpt", "_" & HttpContext.Current.Session("gs_user_id") & ".csv")
@@ -1354,7 +1357,7 @@ Public Class report
                 CrExportOptions = New CrystalDecisions.Shared.ExportOptions()
                 CrDiskFileDestinationOptions = CrystalDecisions.Shared.ExportOptions.CreateDiskFileDestinationOptions()
                 CrExportOptions.FormatOptions = CrystalDecisions.Shared.CsvExportSectionsOption.ExportIsolated
-                CrExportOptions.ExportFormatType = CrystalDecisions.Shared.ExportFormatType.ExcelRecord
+                CrExportOptions.ExportFormatType = CrystalDecisions.Shared.ExportFormatType.CharacterSeparatedValues
                 CrExportOptions.ExportDestinationType = CrystalDecisions.Shared.ExportDestinationType.DiskFile
                 CrDiskFileDestinationOptions.DiskFileName = ReportFile
                 CrExportOptions.ExportDestinationOptions = CrDiskFileDestinationOptions
@@ -1366,6 +1369,7 @@ Public Class report
                 If File.Exists(ReportFile) Then
                     File.Delete(ReportFile)
                 End If
+                On Error GoTo 0
                 _RptDoc_view_report.Export(CrExportOptions)
         End Select
 
@@ -1472,6 +1476,9 @@ Public Class report
             End If
 
         End If
+        If ls_reportRow Is Nothing Then
+            Return "Selected report does not exist."
+        End If
         If fp_OverrideDayOfWeek(ws_reportIDChar) = True Then
             ls_querystring = "select start_of_week_day_number from invoice_defaults"
             ls_DOW = gf_ExecuteQueryScalar(ls_querystring, HttpContext.Current.Session("cnGlobal"))
@@ -1501,7 +1508,7 @@ Public Class report
         End If
         If Not IsNothing(ls_WhereClause) Then
             If Not String.IsNullOrEmpty(ls_ReportSQLQuery) Then
-                ls_ReportSQLQuery = ls_ReportSQLQuery.ToString.ToUpper.Insert(ls_ReportSQLQuery.LastIndexOf("WHERE") + 5, ls_WhereClause.ToUpper)
+                ls_ReportSQLQuery = ls_ReportSQLQuery.ToString.Insert(ls_ReportSQLQuery.LastIndexOf("WHERE", StringComparison.OrdinalIgnoreCase) + 5, ls_WhereClause)
             End If
         End If
         rpt.ReportPath = ws_reportPath

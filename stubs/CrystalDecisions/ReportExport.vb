@@ -1,6 +1,6 @@
 ' Part of the stand-in for SAP Crystal Reports for .NET (see Engine.vb): what a report shows (its title, the
 ' formula values, the rows and those of its subreports) and the writers for the export formats the project
-' asks for: PDF (through PDFsharp), RTF and, for ExcelRecord, the rows as CSV.
+' asks for: PDF (through PDFsharp), RTF and, for CharacterSeparatedValues, the rows as CSV.
 
 Namespace CrystalDecisions.CrystalReports.Engine
 
@@ -86,7 +86,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
             Select Case format
                 Case ExportFormatType.PortableDocFormat : WritePdf(doc, parts, fileName)
                 Case ExportFormatType.RichText : File.WriteAllText(fileName, Rtf(doc, parts), Encoding.ASCII)
-                Case ExportFormatType.ExcelRecord : File.WriteAllText(fileName, Csv(parts(0)), Encoding.UTF8)
+                Case ExportFormatType.CharacterSeparatedValues : File.WriteAllText(fileName, Csv(parts(0)), Encoding.UTF8)
             End Select
         End Sub
 

@@ -5,7 +5,7 @@ Namespace CrystalDecisions.[Shared]
     Public Enum ExportFormatType
         RichText = 2
         PortableDocFormat = 5
-        ExcelRecord = 8
+        CharacterSeparatedValues = 11
     End Enum
 
     Public Enum ExportDestinationType
