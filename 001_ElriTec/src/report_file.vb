@@ -64,7 +64,7 @@ Public Class report_file
     ''' </summary>
     Public Property is_caller As Int32
         Get
-            Return _is_caller
+            Return _is_caller.GetValueOrDefault()
         End Get
         Set(value As Int32)
             _is_caller = value
