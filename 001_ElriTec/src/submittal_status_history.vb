@@ -172,7 +172,7 @@ Public Class submittal_status_history
         ' NULL, stay, because NULL = 0 is not true in SQL.
         Dim strsql As String = "DELETE FROM submittal_status_history WHERE submittal_status_history_id = '" & p_id.ToString & "' AND is_system=0;"
         Dim SqlNat As New SQLNative
-        SqlNat.ExecuteSql(strsql, False)
+        Return SqlNat.ExecuteSql(strsql, False) <> 0
     End Function
 
 End Class
