@@ -99,7 +99,7 @@ Partial Class TransactionListf
         Try
 
             ' Once Find All has run, every later bind on this page takes the full-list branch,
-            ' whatever arguments are passed.
+            ' whatever arguments are passed, until a quick search clears the flag.
             If Not ViewState("_findALL") Is Nothing Then
                 _findAll = CType(ViewState("_findALL"), Boolean)
             End If
@@ -126,6 +126,7 @@ Partial Class TransactionListf
                         ' Builds a quoted list for the IN clause. Two rows give "'guid1','guid2'",
                         ' and a null trans_id gives "''".
                         Dim s As String = String.Join(",", SearchedDataTable.AsEnumerable().[Select](Function(d) "'" + Convert.ToString(d.Field(Of Guid?)("trans_id")) + "'").ToArray())
+                        If s = String.Empty Then s = "NULL"
 
                         gf_BindGrid(Me, projecttransactionGrd, "transaction_table", True, gs_SQL & " transaction_table " & gs_JoinClaus & " where transaction_table.trans_id in(" & s & ") ", 15)
 
@@ -187,7 +188,7 @@ Partial Class TransactionListf
 
             ' The new page index must be set before rebinding, or the old page is shown.
             projecttransactionGrd.PageIndex = e.NewPageIndex
-            lf_BindGrid()
+            lf_BindGrid(, , Not ViewState("_pFind") Is Nothing)
         Catch ex As Exception
 
         End Try
@@ -206,7 +207,7 @@ Partial Class TransactionListf
             Dim _CSVValues As String
 
             ' Rebinding first leaves a DataTable in DataSource, which the DataView below re-sorts.
-            lf_BindGrid()
+            lf_BindGrid(, , Not ViewState("_pFind") Is Nothing)
 
             ' A first click on a new column sorts DESC. Clicking the same column again flips
             ' between DESC and ASC.
@@ -334,7 +335,7 @@ Partial Class TransactionListf
             If _Settings = "" Then
 
                 'No Settings record exists, use the default sort order
-                Me.ViewState("sortBy") = "note_comment ASC"
+                Me.ViewState("sortBy") = "notes ASC"
             Else
                 'Settings record exists. Take value and extract the column and the 
                 Me.ViewState("sortBy") = _Settings.Split("|")(2)  'this is the sort order
@@ -350,6 +351,8 @@ Partial Class TransactionListf
     End Sub
 
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
+        ViewState("_findALL") = Nothing
+        ViewState("_pFind") = True
         lf_BindGrid(, , True)
     End Sub
 
