@@ -87,7 +87,7 @@ Public Class frmNewdatabase
                     txtSQLServerName.Text = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "ServerName", Session("gs_SettingPath"))
                     txtDatabaseName.Text = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "InitialCatalog", Session("gs_SettingPath"))
                     txtSQLUserID.Text = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "UID", Session("gs_SettingPath"))
-                    txtSQLPassword.Text = DoEncrypt(TimeLockRegLic.ff_GetSettings("APPSETTINGS", "PWD", Session("gs_SettingPath")))
+                    txtSQLPassword.Text = DoDecrypt(TimeLockRegLic.ff_GetSettings("APPSETTINGS", "PWD", Session("gs_SettingPath")))
                     Dim Uwini As String = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "UseWinAuth", Session("gs_SettingPath"))
                     If Uwini = "0" Or Uwini = "" Then
                         chkAuthenticationMode.Items(0).Selected = True
@@ -278,10 +278,12 @@ Public Class frmNewdatabase
                     If strResult <> "" Then
                         txtMessage.Text = strResult
                         IsDBCreated = False
+                        LocalCN.Close()
                         Exit Sub
                     End If
                 Catch lx_SQL As SqlException
                     txtMessage.Text = lx_SQL.Message & "<BR>" & "Error Code: " & lx_SQL.ErrorCode
+                    LocalCN.Close()
                     Exit Sub
                 Catch exp As Exception
                     Dim msg As String = "ElriTec encountered problem when trying to open your database.<BR><BR>"
@@ -359,6 +361,8 @@ Public Class frmNewdatabase
                     System.Web.HttpContext.Current.Response.End()
                     IsDBCreated = False
                     Exit Sub
+                Finally
+                    If localDBcn IsNot Nothing Then localDBcn.Close()
                 End Try
                 If localDBcn.State = ConnectionState.Open Then
                     localDBcn.Close()
@@ -586,6 +590,7 @@ Public Class frmNewdatabase
             End If
         Catch ex As Exception
             f_ErrorMessage = ex.Message & "<BR>" & ex.StackTrace
+            pCreateDBErrorMsg = f_ErrorMessage
             Return False
         End Try
     End Function
