@@ -16,7 +16,7 @@ Public Class frmOtherSettings
                 pSettingPath = Request.QueryString("SettingPath") + "AO2014Setting.ini"
                 Session("gs_SettingPath") = pSettingPath
                 Try
-                    Dim dirInfo As New System.IO.DirectoryInfo(pSettingPath)
+                    Dim dirInfo As New System.IO.DirectoryInfo(Request.QueryString("SettingPath"))
                     gp_ApplyFolderPermission(dirInfo)
                 Catch ex As Exception
 
