@@ -176,6 +176,21 @@ Public Class ReportTests
         Assert.DoesNotContain("INV-1001", ls_Text)
     End Sub
 
+    ' The collection report to PDF where its export file can't be written (a folder holds its name): the run fails
+    ' with the reason instead of returning as if the file were there.
+    <Fact>
+    Public Sub CollectionReport_ExportFails_ReportsTheFailure()
+        fp_Session(CompanyDatabase.AdminID)
+        Dim ls_Blocked As String = IO.Path.Combine(f_Site, "ReportExport", "Collection Report_" & CompanyDatabase.AdminID & ".pdf")
+        If IO.File.Exists(ls_Blocked) Then IO.File.Delete(ls_Blocked)
+        IO.Directory.CreateDirectory(ls_Blocked)
+        Try
+            Assert.ThrowsAny(Of Exception)(Function() fp_RunReport("00000001-0000-0000-0000-000000000000", "PDF", "", Nothing, Nothing))
+        Finally
+            IO.Directory.Delete(ls_Blocked)
+        End Try
+    End Sub
+
     ' One ReportAjax.ashx request in the current session: the posted description of the session's report.
     Private Function fp_SaveDescription(ByVal pText As String) As String
         Dim lo_Out As New IO.StringWriter()
@@ -261,6 +276,14 @@ Public Class ReportTests
         Dim ls_Text As String = fp_PrintedText(lo_Session, "Invoice Statement by Client")
         Assert.Contains("INV-3001", ls_Text)
         Assert.Contains("Harbor Holdings", ls_Text)
+    End Sub
+
+    ' A module page's print of a report that the report table doesn't hold: PrintReport says so.
+    <Fact>
+    Public Sub PrintReport_ReportNotInTheReportTable_SaysItDoesNotExist()
+        fp_Session(CompanyDatabase.AdminID)
+
+        Assert.Equal("Selected report does not exist.", report.PrintReport("Site Diary", 0, Nothing, Nothing, Nothing, Nothing, False, "", ""))
     End Sub
 
     ' Run Report's sort (Reports.btnRunReport: the picked labels through fp_CreateSortBy onto the report's data):
