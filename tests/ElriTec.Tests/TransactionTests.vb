@@ -188,4 +188,36 @@ Public Class TransactionTests
         Assert.Equal("1", fp_Scalar("SELECT flag_exported_for_accounting FROM transaction_items WHERE transaction_item_id = '" & lo_Item.transaction_item_id.ToString & "';"))
     End Sub
 
+    ' The transaction list (ListForms/TransactionList.aspx) with no saved sort: after Find All, a quick search lists
+    ' only what it finds, sorted by notes, and paging keeps it.
+    <Fact>
+    Public Sub TransactionList_QuickSearchAfterFindAll_KeepsItsRowsWhenPaging()
+        fp_AddClient()
+        For li_N As Integer = 16 To 1 Step -1
+            Dim lo_Trans = fp_NewTransaction("Payment", li_N)
+            lo_Trans.notes = "Ledger check " & li_N.ToString("00")
+            TransactionDetail.lf_AddTransactionItem(lo_Trans, f_Project, li_N, Nothing)
+            lo_Trans.gf_save()
+        Next
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New TransactionListf
+        For Each lo_Field In GetType(TransactionListf).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
+        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current.Request)
+        Dim lo_Grid = CType(GetType(TransactionListf).GetProperty("projecttransactionGrd", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.GridView)
+        Dim lf_Notes = Function() CType(lo_Grid.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r("notes").ToString).ToArray()
+        Dim la_Found = Enumerable.Range(1, 16).Select(Function(n) "Ledger check " & n.ToString("00")).ToArray()
+        GetType(TransactionListf).GetMethod("fp_getGridSortOrder", lo_Flags).Invoke(lo_Page, Nothing)
+
+        GetType(TransactionListf).GetMethod("lnkbtnFindAll_Click", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+        CType(GetType(TransactionListf).GetProperty("txtFind", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "Ledger check"
+        GetType(TransactionListf).GetMethod("cmdFind_Click", lo_Flags).Invoke(lo_Page, {Nothing, Nothing})
+        Assert.Equal(la_Found, lf_Notes())
+
+        GetType(TransactionListf).GetMethod("grdtransactions_PageIndexChanging", lo_Flags).Invoke(lo_Page, {lo_Grid, New Web.UI.WebControls.GridViewPageEventArgs(1)})
+        Assert.Equal(la_Found, lf_Notes())
+    End Sub
+
 End Class
