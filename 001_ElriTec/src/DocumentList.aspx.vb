@@ -156,10 +156,10 @@ Public Class DocumentList
 
     Private Sub grdDocus_PageIndexChanging(sender As Object, e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grdDocus.PageIndexChanging
         Me.grdDocus.PageIndex = e.NewPageIndex
-        If Me.ViewState("FindAll") = True Then  'Show All Document Not just current projects
+        If Me.ViewState("FindAll") = True And Not Me.ViewState("QuickFind") = True Then  'Show All Document Not just current projects
             lf_BindGrid(True)
         Else
-            lf_BindGrid()
+            lf_BindGrid(False, CBool(Me.ViewState("QuickFind") = True))
         End If
     End Sub
 
@@ -352,10 +352,10 @@ Public Class DocumentList
 
         If Me.ViewState("griddatasource") Is Nothing Then
 
-            If Me.ViewState("FindAll") = True Then  'Show All Document Not just current projects
+            If Me.ViewState("FindAll") = True And Not Me.ViewState("QuickFind") = True Then  'Show All Document Not just current projects
                 lf_BindGrid(True, True)
             Else
-                lf_BindGrid()
+                lf_BindGrid(False, CBool(Me.ViewState("QuickFind") = True))
             End If
         End If
 
@@ -413,6 +413,7 @@ Public Class DocumentList
     Private Sub lnkbtnFindAll_Click(sender As Object, e As EventArgs) Handles lnkbtnFindAll.Click
         lf_BindGrid(True, True)
         Me.ViewState("FindAll") = True
+        Me.ViewState("QuickFind") = False
     End Sub
 
     Private Sub updateAllThumbnails_Click(sender As Object, e As EventArgs) Handles updateAllThumbnails.Click
@@ -458,6 +459,7 @@ Public Class DocumentList
     End Sub
 
     Private Sub cmdFind_Click(sender As Object, e As ImageClickEventArgs) Handles cmdFind.Click
+        Me.ViewState("QuickFind") = txtFind.Text.Trim <> ""
         If txtFind.Text.Trim <> "" Then
             lf_BindGrid(False, True)
         Else
