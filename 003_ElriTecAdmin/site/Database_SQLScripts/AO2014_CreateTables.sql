@@ -2674,7 +2674,7 @@ CREATE TABLE [value_lists_values] (
 )
 GO
 -- Stored procedures the code calls (parameters as Contact.vb, ContactCommunicationDetails.vb,
--- Transaction.vb and Invoice.9.vb pass them)
+-- Transaction.vb and Invoice.FinalizeAndDelete.vb pass them)
 CREATE PROCEDURE sp_ContactCheckBox_INS_byPK
     @contact_check_box_id uniqueidentifier,
     @contact_id uniqueidentifier,
@@ -2744,7 +2744,7 @@ GO
 
 -- Recalculates the previous balance of every invoice of one project after an invoice or a payment is
 -- deleted. A new invoice takes as previous_balance the account_balance of the project's latest invoice
--- (Invoice.4.vb calculatePreviousBalance), so account_balance - previous_balance is the invoice's own
+-- (Invoice.LineItemsAndBalances.vb calculatePreviousBalance), so account_balance - previous_balance is the invoice's own
 -- share. Each invoice's previous balance becomes the sum of the own shares of the invoices before it
 -- (by invoice_date, then create_date), and its account_balance moves by the same amount. Both SET
 -- expressions read the values from before the UPDATE.
