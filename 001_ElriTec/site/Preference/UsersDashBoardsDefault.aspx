@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Default.2.aspx.vb" Inherits="ElriTec.UsersDashBoardsDefault" EnableEventValidation="false" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="UsersDashBoardsDefault.aspx.vb" Inherits="ElriTec.UsersDashBoardsDefault" EnableEventValidation="false" %>
 <%-- Popup of Users > Dashboards (UserID=): the home-screen layouts of the user (add, duplicate, delete, rename) and the element of each place. Event validation is off: Mono refuses a post-back whose hidden field the page script changed (hdnRowChanged, hdnUserDetails, ...). --%>
 <!DOCTYPE html>
 <html>
