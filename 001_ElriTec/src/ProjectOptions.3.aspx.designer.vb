@@ -1,4 +1,0 @@
-Partial Public Class ProjectOptions
-    Inherits Global.System.Web.UI.Page
-
-End Class
