@@ -1427,7 +1427,7 @@ function fp_OptionsInit() {
         6: 'The project has slips on hold in this period.',
         7: 'There are no invoiceable slips for this selection: choose an invoice template and check the slips and dates.' }[sDialog];
     if (msg) alert(msg);
-    // the stored time and expense slip methods come in hdnInvTimeLst / hdnInvExpLst (ProjectOptions.2)
+    // the stored time and expense slip methods come in hdnInvTimeLst / hdnInvExpLst (ProjectOptions.ControlValuesAndTax)
     if (fp_Val('hdnInvTimeLst')) fp_SetVal('invoicetimeslipLst', fp_Val('hdnInvTimeLst'));
     if (fp_Val('hdnInvExpLst')) fp_SetVal('invoiceexpenceLst', fp_Val('hdnInvExpLst'));
 }
