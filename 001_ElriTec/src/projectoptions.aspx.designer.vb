@@ -1,3 +1,6 @@
+Option Strict On
+Option Explicit On
+
 Partial Public Class ProjectOptions
     Inherits System.Web.UI.Page
 
