@@ -253,7 +253,7 @@ Partial Public Class AOAjax : Implements System.Web.IHttpHandler, System.Web.Ses
             ' The offset is applied only when it is non-zero and the date is present and parses.
             ' Otherwise the date is written exactly as received.
             If pTimeDiffInSeconds <> 0 AndAlso pLastSyncDate <> "" AndAlso IsDate(ConvertToUSDateFormat(pLastSyncDate)) Then
-                'GOA-1748 put all dates in US format to avoid confusion
+                'put all dates in US format to avoid confusion
                 Dim sd As DateTime = New DateTime()
                 ' Example: with pTimeDiffInSeconds = 3600, a last sync of 10:00:00 AM is written
                 ' as 11:00:00 AM, and a negative offset moves it earlier.

@@ -74,7 +74,7 @@ Public Class BillingAccounting
     Private Sub gridOther_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles gridOther.SortCommand
         ' DataSource is not kept across postbacks, so the table is queried again before sorting.
         fp_fillOtherGrid()
-        'Pr::3585:Preserving sort direction
+        'Preserving sort direction
         If ViewState("sSortDir") IsNot Nothing AndAlso ViewState("sSortDir").ToString() = "Asc" Then
             ViewState("sSortDir") = "Desc"
         Else
@@ -215,7 +215,7 @@ Public Class BillingAccounting
 
     Private Sub gridExpense_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles gridExpense.SortCommand
         fp_fillExpenseGrid()
-        'Pr::3585:Preserving sort direction
+        'Preserving sort direction
         If ViewState("sSortDir") IsNot Nothing AndAlso ViewState("sSortDir").ToString() = "Asc" Then
             ViewState("sSortDir") = "Desc"
         Else

@@ -91,7 +91,7 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
     End Sub
 
     Protected Sub ddCategory_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles ddCategory.SelectedIndexChanged
-        'W-000384 Conversion of Dashboard charts into SQL-Server specific
+        'Conversion of Dashboard charts into SQL-Server specific
         If ddCategory.SelectedIndex <> -1 Then
 
             If Not Request.Item(postEventSourceID) Is Nothing Then
@@ -136,7 +136,7 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
         Dim dtmToDate As Date
 
         If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
-            'W-000480 Previously Saved Daterange opens as default on form load
+            'Previously Saved Daterange opens as default on form load
             If dt.Rows(0)("filter_range") & "" <> "" AndAlso dt.Rows(0)("filter_range") & "" <> "Custom" AndAlso dt.Rows(0)("filter_range") & "" <> "-None-" Then
                 Call gp_selStaticDate(CStr(dt.Rows(0)("filter_range") & ""), dtmFromDate, dtmToDate)
 
@@ -219,7 +219,7 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
 
         preview_chart.ChartAreas("chartArea").AxisX.Interval = 1
 
-        'W-000384 - Conversion of Dashboard charts into SQL-Server specific
+        'Conversion of Dashboard charts into SQL-Server specific
         If Not dtChartSeries Is Nothing Then
             If dtChartSeries.Rows.Count = 0 Then
                 Exit Sub
@@ -268,7 +268,7 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                                 ViewState("NoCharge") = ViewState("NoCharge").ToString.Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
                             End If
                         End If
-                        'W-000620 Executive Dashboard (Employee Filter not working)
+                        'Executive Dashboard (Employee Filter not working)
                         If Not chkPrincipal.SelectedItem Is Nothing Then
                             Dim sPrincipalsSelected As String = ""
                             Dim sPrincipalVal As Object
@@ -358,8 +358,8 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                                 ViewState("UnionQuery") = ViewState("UnionQuery").ToString().Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & gf_ConvertToSystemDate(dateRange.ToDate) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & gf_ConvertToSystemDate(dateRange.ToDate) & "' ")
                             End If
                         End If
-                        'W-000850 Interactive multi select drop down for multi selection of hours by Employee in project and by Principal in Fee
-                        'W-000620 Executive Dashboard (Employee Filter not working)
+                        'Interactive multi select drop down for multi selection of hours by Employee in project and by Principal in Fee
+                        'Executive Dashboard (Employee Filter not working)
                         If Not chkPrincipal.SelectedItem Is Nothing Then
                             Dim sPrincipalsSelected As String = ""
                             Dim sPrincipalVal As Object
@@ -459,7 +459,7 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                                 ViewState("UnionQuery") = ViewState("UnionQuery").ToString().Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
                             End If
                         End If
-                        'W-000620 Executive Dashboard (Employee Filter not working)
+                        'Executive Dashboard (Employee Filter not working)
                         If Not chkPrincipal.SelectedItem Is Nothing Then
                             Dim sPrincipalsSelected As String = ""
                             Dim sPrincipalVal As Object
@@ -741,7 +741,7 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
         chartFilter.chart_filter_id = Guid.NewGuid()
         chartFilter.user_id = Guid.Parse(Session("gs_user_id").ToString())
         chartFilter.chart_id = Guid.Parse(ddCategory.SelectedValue.ToString())
-        'W-000932 Save Filter
+        'Save Filter
         If hdnDateFrom.Value <> "" Then
             chartFilter.datefrom = AOCulture.gf_ConvertToSystemDate(hdnDateFrom.Value)
         Else

@@ -10,7 +10,6 @@ Partial Public Class ChecklistTaskSearch
 
 #Region "Page Load"
     '9/26/12
-    'Ticket 3016
     'Search results goes to datagrid
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
@@ -205,7 +204,6 @@ Partial Public Class ChecklistTaskSearch
             Session("TaskSearchFindControl") = objSearch.PageControlsWithValues
 
             '9/26/12
-            'Ticket 3016
             If bRequestFromReport Then
                 ' The count comes from the table stored as the result, which is the merged or
                 ' reduced table for extend and reduce.

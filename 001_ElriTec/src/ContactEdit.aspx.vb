@@ -106,7 +106,6 @@ Partial Public Class ContactEdit
 
                     End If
                 End If
-                ' issue MM 1032
                 If Not Request.QueryString("PanelToShow") Is Nothing Then
                     Me.Page.ClientScript.RegisterStartupScript(GetType(ContactEdit), "Function Call", "<script language=Javascript> openContactDetils('" & HttpUtility.JavaScriptStringEncode(Request.QueryString("PanelToShow")) & "','" & HttpUtility.JavaScriptStringEncode(Request.QueryString("InnerLink")) & "'); </script>")
                 End If
@@ -152,7 +151,7 @@ Partial Public Class ContactEdit
                         End If
 
                     ElseIf Request.Form(postEventSourceID).Trim = "imgEnvelope" Then
-                        fp_PrintEnvelopesAndLabels("Envelope") ' Issue 1377
+                        fp_PrintEnvelopesAndLabels("Envelope")
                     ElseIf Request.Form(postEventSourceID).Trim = "imgLabel" Then
                         fp_PrintEnvelopesAndLabels("Label")
                     End If
@@ -297,7 +296,7 @@ Partial Public Class ContactEdit
                     If hdnConfirmTabChange.Value = "true" AndAlso hdnPreviousTab.Value <> "" Then
                         sAddressID = mdlData.gf_ExecuteQueryScalar("Select address_id FROM address WHERE contact_id = '" & Me.ViewState("ContactId").ToString & "' AND tab_number=" & CInt(hdnPreviousTab.Value.Substring(2, 1)) & "", HttpContext.Current.Session("cnGlobal"))
                         If sAddressID <> "" Then
-                            fp_UpdateAddressDetails(sAddressID) ' Issue 1377
+                            fp_UpdateAddressDetails(sAddressID)
                             btnSave_Click(Nothing, Nothing)
                         End If
 
@@ -499,7 +498,6 @@ Partial Public Class ContactEdit
 
     Function fp_IsClient() As Boolean
         Try
-            ' MM-517
 
             Dim address_count As String
             If Not Me.ViewState("ContactId") Is Nothing AndAlso Me.ViewState("ContactId").ToString <> "" Then
@@ -728,7 +726,7 @@ Partial Public Class ContactEdit
             fp_saveaddressfields()
             For i As Integer = 0 To CInt(Session("tabcount")) - 1
 
-                ' Start Changes MM 591 : Clear All fields When user click on the new tab
+                ' Clear All fields When user click on the new tab
 
                 If ("#t" & CStr(i + 1) = pTab_name) = False Then ' For new tab click
 
@@ -736,8 +734,7 @@ Partial Public Class ContactEdit
                 Else
 
                     ' For existing tab click & data show in address tab then it save.
-                    fp_GetSavedAddressField() ' MM-221
-                    ' End Changes MM 591
+                    fp_GetSavedAddressField()
 
                     arr(i) = arr(i)
 
@@ -953,7 +950,6 @@ Partial Public Class ContactEdit
             hdnSelectedTab.Value = hdnSelectedTab.Value
         End If
 
-        ' End Changes MM 519
         fp_GetAddressDetails(hdnSelectedTab.Value)
         If pIsNewTab Then
             ScriptManager.RegisterStartupScript(Me.Page, GetType(ContactEdit), "alertme", "InitialSetup();", True)
@@ -1063,14 +1059,12 @@ Partial Public Class ContactEdit
     Private Sub fp_SaveContact()
         Dim objContact As New Contact
         objContact.contact_id = Guid.NewGuid()
-        ' Start changes MM-1618
         If Not Session("ContactListIDs") Is Nothing Then
             Session("ContactListIDs") = Session("ContactListIDs") & "|." & objContact.contact_id.ToString
         Else
             Session("ContactListIDs") = objContact.contact_id.ToString()
         End If
         hdnIDcollection.Value = Session("ContactListIDs")
-        ' End Changes MM-1618
         objContact.contact_name = txt_name.Text.Trim
         objContact.ol_client_id = Session("gs_ol_client")
         objContact.company_name = txt_company.Text.Trim
@@ -1120,7 +1114,6 @@ Partial Public Class ContactEdit
         Me.ViewState("ContactId") = objContact.contact_id.ToString
         Session("ContactId") = objContact.contact_id.ToString
 
-        ' issue 741
         Dim str_sqlins As String = ""
         If chkActive.Checked Then
             str_sqlins = "INSERT INTO user_contact (user_contact_id,contact_id, user_id,ol_client_id) VALUES (NEWID(), '" & Me.ViewState("ContactId").ToString & "', '" & HttpContext.Current.Session("gs_user_id") & "', '" & HttpContext.Current.Session("gs_ol_client") & "')"
@@ -1195,7 +1188,6 @@ Partial Public Class ContactEdit
         objContact.created_by_id = Guid.Parse(Session("gs_user_id"))
         objContact.modified_by_id = Guid.Parse(Session("gs_user_id"))
         objContact.clc_flag_sync = If(chkOutlook.Checked = True, 1, 0)
-        ' Bug Id 90
         Dim array_string As String = ""
         Dim sSQL As String = ""
 
@@ -1209,7 +1201,6 @@ Partial Public Class ContactEdit
         sSQL = ""
         sSQL = "SELECT COUNT(I.contact_id) FROM invoice I LEFT JOIN transaction_table T ON I.contact_id=T.contact_id WHERE I.contact_id='" & Me.ViewState("ContactId") & "'"
         sSQL = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
-        'Bug Id 90
         If CInt(sSQL) = 0 Then
             If array_string = "yes" Then
 
@@ -1234,7 +1225,6 @@ Partial Public Class ContactEdit
             objSqlNative = New SQLNative
             Dim ls_SQL As String = String.Empty
 
-            ' Changed query for bug-751
             ls_SQL = "SELECT c.created_by_id, c.contact_name,c.company_name as primaryCompany,c.job_title,c.salutation,c.first_name,c.middle_initial,c.last_name,address.address1," _
                      & "address.address2, " _
                      & " address.city,address.state,address.country,address.zip,address.company_name as secCompany,c.contact_type,c.clc_flag_active,c.clc_flag_sync,c.flag_lock,address.directory_flag,address.billing_flag,address.sync_flag,address.mailing_flag, " _
@@ -1356,7 +1346,7 @@ Partial Public Class ContactEdit
                 hdnCanLock.Value = False
             End If
 
-            ' code start for delete permission MM-554
+            ' code start for delete permission
             If Session("SecContact")(2) = "0" And Session("gs_user_id") = ViewState("created_by_id") Then
                 hdnDelContact.Value = "false"
             Else
@@ -1367,7 +1357,7 @@ Partial Public Class ContactEdit
             Else
                 hdnDelConatctall.Value = "true"
             End If
-            ' code ends MM-554
+            ' code ends
             If (fp_IsClient()) Then
 
                 ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "ShowHidePanels", "ShowInvoiceAndTransactionTabs(true)", True)
@@ -1401,13 +1391,11 @@ Partial Public Class ContactEdit
                 coladdress = CType(gvrobj.Cells(1), DataControlFieldCell).Text
                 If coladdress <> "0" Then
 
-                    ' Start Changes MM-638
                     objcomm.DeleteCommunicationDetail(Guid.Parse(coladdress))
 
                     If (Not Session("ContactId") Is Nothing) Then
                         Contact.fg_UpdateModifyDate(New Guid(Session("ContactId").ToString()), Now)
                     End If
-                    ' End changes MM-638
 
                     Me.ViewState("flag_DeleteMessage") = True
                     btnSave_Click(Nothing, Nothing)
@@ -1434,7 +1422,6 @@ Partial Public Class ContactEdit
 
             End If
 
-            ' Start changes issue 782
             If e.CommandName = "Moveupdown" Then
 
                 If hdnSortOrderSecond.Value = "" Then
@@ -1466,7 +1453,7 @@ Partial Public Class ContactEdit
                     fp_FillContactCommunication()
                 End If
 
-            End If ' End changes issue 782
+            End If
 
         Catch ex As Exception
         End Try
@@ -1615,9 +1602,7 @@ Partial Public Class ContactEdit
         If Not Session("ContactId") Is Nothing Then
             If Session("ContactId") <> "" Then
 
-                ' Start changes MM-1618
                 Dim newContactID = Guid.NewGuid()
-                ' End changes MM-1618
 
                 Dim dt As DataTable
                 Dim dataadapter As SqlClient.SqlDataAdapter
@@ -1677,9 +1662,7 @@ Partial Public Class ContactEdit
                     edr = edt.NewRow()
                     edr.ItemArray = dr.ItemArray
                     edr("address_id") = Guid.NewGuid
-                    ' Start changes MM-1618
                     edr("contact_id") = newContactID
-                    ' End changes MM-1618
                     edr("qblinkid") = ""
                     edt.Rows.Add(edr)
 
@@ -1829,7 +1812,6 @@ Partial Public Class ContactEdit
                 fp_SaveContact()
                 fp_SaveAddressDetails(hdnSelectedTab.Value, True)
                 isnewtabct = True
-                ' Bug ID: #00092
             End If
 
             Dim user_id As String = String.Concat(gf_ExecuteQueryScalar("SELECT user_id FROM contact WHERE contact_id = '" & Me.ViewState("ContactId") & "'", HttpContext.Current.Session("cnGlobal")), "")
@@ -1912,7 +1894,6 @@ Partial Public Class ContactEdit
 
     Private Sub fp_getFormat()
         Dim ls_contact_format As String = pref_User_functions.gf_GetPreferenceLocaleValue("contact_name_display_format")
-        ' bug id c in bug.doc document
         ls_contact_format = ls_contact_format.Replace("<", "{").Replace(">", "}")
         hdnContactFormat.Value = ls_contact_format
         phone_format.Value = pref_User_functions.gf_GetPreferenceLocaleValue("phone_number_format")

@@ -8,14 +8,12 @@ Public Class ContactFormats
     Inherits Page
 
     Protected Sub Page_Load(sender As Object, e As System.EventArgs) Handles Me.Load
-        ' ticket # 1556
         If Session("ID") <> Session.SessionID Then
             Me.MaintainScrollPositionOnPostBack = False
             gp_DisplaySessionTimeOutMessage()
             Response.Write(gs_SessionExpireMessageRoot)
             Response.End()
         End If
-        ' 11592
         JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         fp_FillArray()
@@ -26,7 +24,7 @@ Public Class ContactFormats
 
 
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Formats:ContactFormats", "") ' ticket 5703
+            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Formats:ContactFormats", "")
         End If
 
     End Sub

@@ -175,7 +175,7 @@ Partial Public Class Contact_Event
                 If txt_Type.Text.Trim <> "Type" Then
                     .EventType = txt_Type.Text.Trim
 
-                    ' '' TFS#1755-Events that are of event type 'TO DO' and 'MILESTONE'
+                    ' '' Events that are of event type 'TO DO' and 'MILESTONE'
                     ' '' start with the status 'Pending'
                     If (txt_Type.Text.Trim().ToUpper() = "TO DO") Or (txt_Type.Text.Trim().ToUpper() = "MILESTONE") Then
                         .clc_eventstatus = "Pending"
@@ -206,7 +206,7 @@ Partial Public Class Contact_Event
                 .create_date = DateTime.UtcNow()
                 .modify_date = DateTime.Now()
 
-                .Event_Title = txt_title.Text '' TFS#2780
+                .Event_Title = txt_title.Text
                 .EventAllDay = False
                 lo_event.GUIDevent_id = Guid.NewGuid()
                 If .SaveRecord("", "") Then

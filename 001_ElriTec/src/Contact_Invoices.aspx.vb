@@ -125,7 +125,7 @@ Public Class Contact_Invoice
                 Else
                     DirectCast(e.Item.FindControl("cmd_detail"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Edit Invoice','Billing & Payments');return false;")
                 End If
-            Case ListItemType.Footer 'SWP-48
+            Case ListItemType.Footer
                 DirectCast(e.Item.FindControl("txtAcctBalValue"), TextBox).Text = AOCulture.gf_ApplyCurrencyFormat(fd_acct_Balance.ToString, 2)
                 DirectCast(e.Item.FindControl("txtRetBal"), TextBox).Text = AOCulture.gf_ApplyCurrencyFormat(fd_Ret_Balance.ToString, 2)
                 DirectCast(e.Item.FindControl("txtamount"), TextBox).Text = AOCulture.gf_ApplyCurrencyFormat(fd_total_amt.ToString, 2)
@@ -331,7 +331,7 @@ Public Class Contact_Invoice
 
             Dim ReportDocumentname As String = "ReportDocument_" & ls_print_method
             Dim reportToOpen As String = report.PrintReport(ls_print_method, 0, ls_finance_note_xml, Nothing, Nothing, Nothing, False, ls_report_name, "")
-            If reportToOpen = String.Empty Then 'SR-211
+            If reportToOpen = String.Empty Then
                 If Session(ReportDocumentname) IsNot Nothing Then
                     Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Reports), "MyWin", "<script language=Javascript>window.open('../ReportCenter/ReportView.aspx?SessionName=" + Server.UrlEncode(ReportDocumentname) + "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
                 End If

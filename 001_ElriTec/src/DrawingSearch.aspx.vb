@@ -37,7 +37,7 @@ Partial Public Class DrawingSearch
         Me.txtproject_name_fm.Attributes.Add("tablename", sTblName)
 
         Me.txtproject_number_fm.Attributes.Add("tablename", sTblName)
-        Me.txtdescription_fm.Attributes.Add("tablename", "value_lists_values") ' 2Aug2010 bug fix # 1536
+        Me.txtdescription_fm.Attributes.Add("tablename", "value_lists_values")
 
         Try
 

@@ -81,7 +81,6 @@ Partial Class EventDetails
             End If
             fp_FillDropDowns(DDProjectID)
             fp_FillDropDowns(DDType)
-            'Bug 4030
             If Request.QueryString("pEventType") IsNot Nothing AndAlso Not Request.QueryString("pEventType") = "" Then
                 DDType.SelectedIndex = DDType.Items.IndexOf(DDType.Items.FindByText(Request.QueryString("pEventType")))
                 DDType_SelectedIndexChanged(Nothing, Nothing)
@@ -268,7 +267,6 @@ Partial Class EventDetails
 
     Private Sub fp_checkConflict(ByVal tbl As Object)
         Try
-            'Bug 4420
             Dim tblConflict As DataTable = New DataTable()
             Dim tblConflictDateCheck As DataTable = New DataTable()
             tblConflict = CType(tbl, DataTable)
@@ -459,11 +457,11 @@ Partial Class EventDetails
             txtDate.Text = Format(CDate(tblEventDetails1.Rows(0)("event_date").ToString), "d")
         End If
         If Not tblEventDetails1.Rows(0)("start_time").ToString = "" Then
-            'Bug 4733 - Event Start time changes even after editing the end time
+            'Event Start time changes even after editing the end time
             txtStartTime.Text = Format(CDate(tblEventDetails1.Rows(0)("start_time").ToString), "hh:mm tt")
         End If
         If Not tblEventDetails1.Rows(0)("end_time").ToString = "" Then
-            'Bug 4733 - Event Start time changes even after editing the end time
+            'Event Start time changes even after editing the end time
             txtEndTime.Text = Format(CDate(tblEventDetails1.Rows(0)("end_time").ToString), "hh:mm tt")
         End If
         txtHrs.Text = tblEventDetails1.Rows(0)("duration") & ""
@@ -508,7 +506,6 @@ Partial Class EventDetails
         hdnuserid.Value = tblEventDetails1.Rows(0)("created_by_id").ToString
         hdnEventId.Value = pEventID
 
-        'Bug 1928
         ScriptManager.RegisterStartupScript(Me, Me.GetType(), "key", "Save();", True)
     End Sub
 
@@ -525,7 +522,6 @@ Partial Class EventDetails
                 SelectCommand = "SELECT project_id, project_number, project_name FROM Project "
                 DDTextField = "project_number"
                 DDValueField = "project_id"
-                'Bug 3328
                 ddProjectName.DataTextField = "project_name"
                 ddProjectName.DataValueField = "project_id"
 
@@ -537,17 +533,15 @@ Partial Class EventDetails
                 pDropDown.DataSource = PMSPhasesview
                 pDropDown.DataBind()
 
-                'Bug 3328
                 PMSPhasesview.Sort = "project_name ASC"
                 ddProjectName.DataSource = PMSPhasesview
                 ddProjectName.DataBind()
 
                 pDropDown.Items.Insert(0, "")
-                'Bug 3328
                 ddProjectName.Items.Insert(0, "")
             Case "DDType"
-                'Bug 4131 Submittal & RFI option should not be available in Event type dropdown.
-                'Bug 4548 check the SelectCommand
+                'Submittal & RFI option should not be available in Event type dropdown.
+                'check the SelectCommand
                 SelectCommand = "SELECT event_type_id, name FROM event_type WHERE name not in ('Submittal', 'RFI') order by sort_order"
                 DDTextField = "name"
                 DDValueField = "event_type_id"
@@ -563,7 +557,7 @@ Partial Class EventDetails
     Private Sub fp_fillAssignedDocuments()
         Dim strSelectCmd As String = ""
         If Not Request.QueryString("pEventID") Is Nothing Then
-            'Bug 4619 :show the Black Arrow DD only for Active Documents so add d.document_status 
+            'show the Black Arrow DD only for Active Documents so add d.document_status 
             strSelectCmd = "SELECT ed.event_document_id,  d.document_id , isNull(d.clc_file_type_icon,'../AO_Images/Close.gif')as clc_file_type_icon , d.title as 'Title', d.description as 'Description',d.file_unc_path,d.clc_project_number, d.clc_project_name, "
             strSelectCmd &= "d.clc_file_type ,d.document_date as 'Date', d.created_by_id "
             strSelectCmd &= "FROM document d "
@@ -659,7 +653,6 @@ Partial Class EventDetails
             End If
             objEvents.EventAllDay = ChkAllDay.Checked
 #End Region
-            'Bug 3328
             objEvents.ProjectName = ddProjectName.SelectedItem.Text
             objEvents.ProjectNumber = DDProjectID.SelectedItem.Text
 
@@ -708,7 +701,6 @@ Partial Class EventDetails
             End If
 
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "refreshparent", "window.close; window.parent.location ='../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & ViewState("sEventID").ToString & "&Page=Calendar';", True)
-            'bug 4555
         Else
             If Not DDProjectID.SelectedValue Is Nothing Then
                 If Not DDProjectID.SelectedValue = "" Then
@@ -748,7 +740,6 @@ Partial Class EventDetails
                 objEvents.clc_eventstatus = ""
             End If
 
-            'bug 4609
             objEvents.flag_progress_done = If(chkstatus.Checked = True, 1, 0)
 
             objEvents.ProjectName = ddProjectName.SelectedItem.Text
@@ -1117,8 +1108,8 @@ Partial Class EventDetails
         Dim Started_Month As Short
 
 
-        'Bug 2598: Monthly Pattern Selection
-        'Bug2229 Monthly Events Pattern 1
+        'Monthly Pattern Selection
+        'Monthly Events Pattern 1
 
 #End Region
 
@@ -1380,7 +1371,6 @@ Partial Class EventDetails
         If String.Concat(Request.QueryString("project_id"), "") <> "" Then
 
             DDProjectID.SelectedValue = Request.QueryString("project_id")
-            'Bug 3328
             ddProjectName.SelectedValue = Request.QueryString("project_id")
 
         End If
@@ -1451,7 +1441,6 @@ Partial Class EventDetails
     End Sub
 
     Protected Sub DDProjectID_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DDProjectID.SelectedIndexChanged
-        'Bug 3328
         ddProjectName.SelectedValue = DDProjectID.SelectedValue
         Assign_DatasourcesToAssignGrids()
         Page_PreRender(Nothing, Nothing, False)
@@ -1592,7 +1581,6 @@ Partial Class EventDetails
 
             'Adding Onclick for removal of grid row
             If Session("CalenderSec")(4) = "0" Then
-                ' bug id:- 3883 
                 CType(e.Item.FindControl("cmd_deleteDoc"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete Assigned Documents','Calendar'); return false; ")
             Else
                 CType(e.Item.FindControl("cmd_deleteDoc"), ImageButton).Attributes.Add("onclick", "javascript: return confirm('Are you sure you want to delete this Document?');")

@@ -321,7 +321,7 @@ Partial Public Class Invoice
 
             ' get the hours and data;
             'Use capped rate
-            'Defect #345 - variable strSQL is shared between Slips and Expenses functions, so don't use it.
+            'variable strSQL is shared between Slips and Expenses functions, so don't use it.
             Dim lsSQL As String
             ' In SQL, flag_hourly_fee <> 1 is not true for NULL, so phases with a NULL flag are
             ' left out here.

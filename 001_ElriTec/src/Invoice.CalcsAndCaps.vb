@@ -28,7 +28,7 @@ Partial Public Class Invoice
                 "ORDER BY ii.invoice_date DESC)"
 
             ls_PreviousBalance = CStr(rsSQL.ExecuteScalar(strSQL))
-            '(4/7/06 2635)	Always default to zero
+            'Always default to zero
             If Not IsNumeric(ls_PreviousBalance) Then
                 ls_PreviousBalance = 0
             End If
@@ -40,7 +40,6 @@ Partial Public Class Invoice
     End Function
 
     '****************************************************************
-    '(11/10/2006 2786)
     '1:Calculate The Adjustment Amount (in Project Billing Module)
     '****************************************************************
     Private Shared Function ff_SetAdjustmentTotals(ByRef objinv As Invoice, ByVal pProjectID As String, ByVal pAdjustmentType As String, ByVal pAdjustmentBy As String, ByVal pAdjustmentValue As Double) As Double
@@ -72,7 +71,7 @@ Partial Public Class Invoice
     End Function
 
     '****************************************************************
-    '(12/1/2006	2823)	To calculate Due Date with invoice date 
+    'To calculate Due Date with invoice date 
     ' and payment terms code
     '****************************************************************
     Private Shared Function ff_CalcDueDate(ByRef objinv As Invoice) As DateTime
@@ -145,8 +144,8 @@ Partial Public Class Invoice
             objinv.retainer_payment_to = CDbl(ls_Value1)
 
             ls_Value1 = 0
-            '(2/13/07) 3106 Add a flag to check if it is billed to client already
-            '(12/05/08) 4598 Improper Calculation with Retainer From and showing on invoice. Add condition of invoice_id_on is null
+            'Add a flag to check if it is billed to client already
+            'Improper Calculation with Retainer From and showing on invoice. Add condition of invoice_id_on is null
             strSQL = "SELECT SUM(retainerFrom) as retainerFrom, SUM(retainerFromForInvoice) as retainerFromForInvoice " & _
                 "FROM(SELECT CASE WHEN invoice_id IS NOT NULL THEN ISNULL(T.amount,0) ELSE 0 END As retainerFrom, CASE WHEN invoice_id IS NULL THEN ISNULL(T.amount, 0)" & _
              " ELSE 0 END As retainerFromForInvoice, invoice_id, TI.transaction_item_id FROM [transaction_items] TI INNER JOIN [transaction_table] T ON T.trans_id = TI.trans_id WHERE" & _
@@ -171,7 +170,6 @@ Partial Public Class Invoice
             'Modified:	06/18/04
             'Added:		Parameter	pShowRetainer
             '***************************************************
-            '(11/14/2006)	2884)
             'Consider the retainer payment whethar it appears on 
             'current invoice or next invoice
             'if boolean pShowRetainer = 1 it always appears on 
@@ -186,7 +184,7 @@ Partial Public Class Invoice
 
             oRs.Close()
 
-            '(7/20/05) 3565	Refunded payments back to client should decrement money to payment
+            'Refunded payments back to client should decrement money to payment
             strSQL = "SELECT SUM(T.amount) FROM [transaction_table] T INNER JOIN [transaction_items] TI ON T.trans_id = TI.trans_id WHERE T.ol_client_id = 1 AND T.project_id = '{" & Replace(pProjectID, "'", "''") & "}' AND T.flag_refund_retainer = 1 AND TI.invoice_id_on IS null"
 
             ls_Value1 = CStr(rsSQL.ExecuteScalar(strSQL))
@@ -207,10 +205,10 @@ Partial Public Class Invoice
 
             objinv.retainer_balance = CDbl(ls_Value1)
 
-            '(2/13/07) 3106 Credit & Adjustmnet
+            'Credit & Adjustmnet
             ls_Value1 = 0
 
-            '(12/05/08) 4598 Improper Calculation with creditsForInvoice and showing on invoice. Add condition of invoice_id_on is null
+            'Improper Calculation with creditsForInvoice and showing on invoice. Add condition of invoice_id_on is null
             strSQL = "SELECT SUM(credits) as credits, SUM(creditsForInvoice) as creditsForInvoice " & _
                 "FROM(SELECT CASE WHEN invoice_id IS NOT NULL THEN ISNULL(T.amount,0) ELSE 0 END As credits, CASE WHEN invoice_id IS NULL THEN ISNULL(T.amount, 0)" & _
                 " ELSE 0 END As creditsForInvoice, invoice_id, TI.transaction_item_id FROM [transaction_items] TI INNER JOIN [transaction_table] T ON T.trans_id = TI.trans_id WHERE" & _
@@ -253,7 +251,7 @@ Partial Public Class Invoice
     '******************************************************************
     ' FUNCTION:     fp_NoChargeCalcs()
     '
-    '(7/28/06	2727)	When no charge was clickced for the invoice
+    'When no charge was clickced for the invoice
     '                   Tax and Reimbursable charges get set to zero
     '******************************************************************
     Private Shared Function fp_NoChargeCalcs(ByVal pProjectID As String) As Boolean
@@ -263,7 +261,7 @@ Partial Public Class Invoice
             rsSQL = New SQLNative
             strSQL = "UPDATE time_expense SET invoiced_amount = 0 "
             strSQL += "WHERE project_id = '{" + Replace(pProjectID, "'", "''") + "}' " & " AND completion_image = '" & HttpContext.Current.Session("IMAGE_PATH") & "slip_draft.png' AND "
-            '(7/25/07) 3345	Added reimbursable condition
+            'Added reimbursable condition
             strSQL += "(flag_reimbursable = 1 OR charge_status_id = 0)"
 
             rsSQL.ExecuteSql(strSQL, False)

@@ -108,7 +108,7 @@ Partial Public Class Invoice
             setDraftStatus_time_expense(objInv, "Time", "Basic") 'only basic Comment 2 and 3
             'Calculate the DSE DPE rate
             If objInv.invoice_method = "Multiple of DSE/DPE" Then applyDseDpeRate(objInv, "Basic") 'only BASIC Comment 37
-            'nocharge - If construction/unit cost nocharge should pertain to construction value. FAST-1257 - Applying the no charge logic to only "construction_value amt" slip at this point.
+            'nocharge - If construction/unit cost nocharge should pertain to construction value. Applying the no charge logic to only "construction_value amt" slip at this point.
             If objInv.invoice_method = "Stipulated Sum" Or objInv.invoice_method = "Percent of Construction" Or objInv.invoice_method = "Unit Cost" Then
                 applyNoCharge(objInv, "Time", "Basic", True)
             Else

@@ -17,7 +17,6 @@ Public Class InvoiceDetail
             Response.End()
         End If
 
-        'issue 20576 : JIRA 
         JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
@@ -68,7 +67,7 @@ Public Class InvoiceDetail
             End If
             invoicemethodTxt.Text = InvoiceObj.invoice_method
 
-            'issue -14 debit memo changes on 09may2012
+            'debit memo changes on 09may2012
             invoiceTerm.Text = InvoiceObj.TermDays
             remitdateTxt.Text = InvoiceObj.remit_date
 
@@ -310,7 +309,7 @@ Public Class InvoiceDetail
         End If
 
         If InvoiceDAL.gf_DeleteInvoice(Page.Request.QueryString("InvoiceID").ToString, l_projid) = True Then
-            'AS-448:  If the page is opened from history, it gives views of incorrect grid.
+            'If the page is opened from history, it gives views of incorrect grid.
 
             'check  on delete from where it came to UI
 
@@ -324,7 +323,7 @@ Public Class InvoiceDetail
                 ClientScript.RegisterStartupScript(Me.GetType(), "ClosePage", "window.close(); parent.window.opener.document.location=parent.window.opener.document.location;", True)
             Else
 
-                'AS-448:  If the page is opened from history, it gives views of incorrect grid.
+                'If the page is opened from history, it gives views of incorrect grid.
 
                 ClientScript.RegisterStartupScript(Me.GetType(), "ClosePage", "window.close(); parent.window.opener.document.location='../Billing/ProjectInvoices.aspx';", True)
             End If

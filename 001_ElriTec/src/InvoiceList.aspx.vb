@@ -12,7 +12,7 @@ Public Class InvoiceList
     ''' Comma-separated list of quoted invoice GUIDs from the last bind. It is kept in Session so
     ''' sorting and printing work on the same set of rows the user last saw.
     ''' </summary>
-    Dim InvoiceIDs As String 'CR20140131
+    Dim InvoiceIDs As String
     ''' <summary>
     ''' The text ends with "from ", so callers must append the table name and the join, as in gs_SQL
     ''' + " invoice " + gs_JoinClaus.
@@ -88,7 +88,6 @@ Public Class InvoiceList
             ElseIf Page.Request.QueryString("requestFromSearch") Is Nothing Then
                 Call Search.gf_BindGrid(Me, Me.grdInvoices, "Invoice", True, gs_SQL + " invoice " + gs_JoinClaus, 15)
             ElseIf pFind Then
-                'CR20140121
                 FindData = New String() {"clc_leader_name", "invoice_number", "project.project_number", "project.project_name", "project.clc_contact_name"}
                 grdInvoices.DataSource = gf_QuickSearchTable(gs_SQL + " invoice " + gs_JoinClaus, " invoice", FindData, txtFind.Text.Trim)
                 grdInvoices.DataBind()
@@ -110,11 +109,10 @@ Public Class InvoiceList
                 End If
                 hdnInvId.Value = ""
             End If
-            'CR20140108
             InvoiceIDs = String.Join(",", (From row In dtGridData Select "'" + Convert.ToString(row.Field(Of Guid)("invoice_id")) + "'").ToArray())
             Session("invoiceIDs") = InvoiceIDs
 
-            'CR20140127 - Sum of Total Invoice amount is being computed ; NOTE: it doesn't take into account any pagination
+            'Sum of Total Invoice amount is being computed ; NOTE: it doesn't take into account any pagination
             txtSumTotalInvoice.Text = AOCulture.gf_ApplyCurrencyFormat(dtGridData.Compute("Sum(AMT)", ""), 2)
             'End CR
             If Not grdInvoices.DataSource Is Nothing Then
@@ -293,14 +291,14 @@ Public Class InvoiceList
 
 
     End Sub
-    Protected Sub lnkFindAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkFindAll.Click 'CR20140127
-        Dim dtGridData As DataTable 'CR20140108
+    Protected Sub lnkFindAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkFindAll.Click
+        Dim dtGridData As DataTable
         Try
             ' Lists every invoice and replaces the saved ID list. Later sorts and prints use this
             ' full set.
             Call Search.gf_BindGrid(Me, Me.grdInvoices, "Invoice", True, gs_SQL + " invoice " + gs_JoinClaus, 15)
             dtGridData = CType(grdInvoices.DataSource, DataTable)
-            'CR20140108 - Pass all invoice Id's to Pound Sign
+            'Pass all invoice Id's to Pound Sign
 
             InvoiceIDs = String.Join(",", (From row In dtGridData Select "'" + Convert.ToString(row.Field(Of Guid)("invoice_id")) + "'").ToArray())
             Session("invoiceIDs") = InvoiceIDs

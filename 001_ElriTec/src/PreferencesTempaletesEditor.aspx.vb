@@ -269,7 +269,7 @@ Partial Public Class DocumentsTemplate
 
 
                 ' The path entered is a file or folder but cannot find in the DB
-                ' Displaying a warning to the user - EX-195
+                ' Displaying a warning to the user
                 Dim lsTreeInfo() = tvTemplate.SelectedNode.Value.Split("^")
                 lblMissingDoc.Visible = True
                 hdnPrefDocID.Value = ""
@@ -1238,7 +1238,7 @@ Partial Public Class DocumentsTemplate
                 Else
                     Dim newNode As TreeNode = New TreeNode(rootDirectory.Name)
 
-                    ' EX-311 - displaying the color scheme for templates
+                    ' displaying the color scheme for templates
                     If ViewState("ShowDocColorScheme") = True Then
                         If Not CheckNodeIsSaved(newNode, rootDirectory.FullName, True, dtUNCPath) Then
                             newNode.Text = "<FONT COLOR='green'>" & rootDirectory.Name & "</FONT>"
@@ -1285,7 +1285,7 @@ Partial Public Class DocumentsTemplate
                     Else
                         Dim newNode As TreeNode = New TreeNode(rootFile.Name)
 
-                        ' EX-311 - displaying the color scheme for templates
+                        ' displaying the color scheme for templates
                         If ViewState("ShowDocColorScheme") = True Then
                             If Not CheckNodeIsSaved(newNode, rootFile.FullName, True, dtUNCPath) Then
                                 newNode.Text = "<FONT COLOR='green'>" & rootFile.Name & "</FONT>"
@@ -1572,8 +1572,8 @@ Partial Public Class DocumentsTemplate
                 Else
                     doc_template.is_system_folder = 0
                 End If
-                doc_template.requires_project_data = 1 ' By EX-194
-                doc_template.requires_contact_data = 1 ' By EX-194
+                doc_template.requires_project_data = 1
+                doc_template.requires_contact_data = 1
 
                 lsDocTypeID = pref_document_type.gf_GetDocType(docType, True)
             Else
@@ -1582,8 +1582,8 @@ Partial Public Class DocumentsTemplate
                 Else
                     doc_template.is_system_file = 0
                 End If
-                doc_template.requires_project_data = 0 ' By EX-194
-                doc_template.requires_contact_data = 1 ' By EX-194
+                doc_template.requires_project_data = 0
+                doc_template.requires_contact_data = 1
 
                 Dim docFile As New FileInfo(doc_template.file_name)
 

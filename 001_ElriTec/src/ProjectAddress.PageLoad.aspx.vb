@@ -63,7 +63,6 @@ Partial Public Class ProjectAddress
                     treeviewJobCodes_SelectedNodeChanged(Nothing, Nothing)
                 End If
 
-                ' Defect 5048
                 treeviewJobCodes.Attributes.Add("onclick", "_TreeCheckBoxPostBack()")
                 fp_ValidateProjectNumber()
 
@@ -158,7 +157,6 @@ Partial Public Class ProjectAddress
                         End If
                     End If
 
-                    '' defect 3841
                     If Request.Form(postEventSourceID).Trim() = "treeviewJobCodes_TreeNodeCheckChanged" Then
                         treeviewJobCodes_TreeNodeCheckChanged(Nothing, Nothing)
 
@@ -278,7 +276,7 @@ Partial Public Class ProjectAddress
             ' text goes through TruncateString with a limit of 13.
             If Len(lblDepartment.Text) > 10 Then
                 lblDepartment.ToolTip = lblDepartment.Text
-                lblDepartment.Text = TypeHelper.TruncateString(lblDepartment.Text, 13, True)  ' Defect 6187
+                lblDepartment.Text = TypeHelper.TruncateString(lblDepartment.Text, 13, True)
             End If
 
             'get employee name in the drop downs
@@ -311,7 +309,6 @@ Partial Public Class ProjectAddress
         'Returns: 1 table row, address1, address2, 
         '	      city, state, zip, country
         '**********************************************
-        'case 2515
         Dim strsql As String
         Dim dt As New DataTable
         Dim prjAddress As project_address
@@ -512,7 +509,6 @@ Partial Public Class ProjectAddress
             Dim strsql, strprojid As String
 
             strprojid = Session("pid")
-            ' Defect 5507
             strsql = " SELECT (CASE WHEN [project_phase_job_code].project_phase_id IS NULL THEN 0 ELSE 1 END) AS assigned_flag, "
             strsql = strsql & " project_job_code.project_job_code_id, project_job_code.job_code_name, [project_phase_job_code].project_phase_job_code_id"
             strsql = strsql & " FROM project_job_code"
@@ -541,7 +537,7 @@ Partial Public Class ProjectAddress
                     Else
                         node.Checked = False
                     End If
-                    '' Defect 3838 - Start from the parent check box to child by recursively call this function
+                    '' Start from the parent check box to child by recursively call this function
                     If node.ChildNodes.Count > 0 Then
                         fp_SetChildCheck(node, dtJobCode)
                     End If

@@ -132,7 +132,6 @@ Partial Public Class ProjectAddress
         Catch Exp As Exception
 
         End Try
-        ' E3-115 
         If (Session("ProjectSec")(20) = "0") Then
             txtPhaseDetails.Enabled = False
             txtBudgetHrs.Enabled = False
@@ -421,7 +420,7 @@ Partial Public Class ProjectAddress
                 ' This must run before the tree is cleared below, because it works from the
                 ' deleted node's place in the current tree.
                 fp_updateParentBudgetedHRS(treeviewPhases.SelectedNode)
-                fp_ClearControls() 'CLOUD-257 when phase delete all fields will reset
+                fp_ClearControls() 'when phase delete all fields will reset
 
                 ' Reload templates according to project type
                 LoadTemplatePhases()

@@ -31,13 +31,11 @@ Public Class ProjectList
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         Try
 
-            'Start TAR 12483 
             If Not Request.QueryString("assignId") = Nothing Then
                 gridProject.Columns(8).Visible = True
             Else
                 gridProject.Columns(8).Visible = False
             End If
-            'End TAR 12483
 
             If Session("ID") <> Session.SessionID Then
                 MaintainScrollPositionOnPostBack = False
@@ -54,9 +52,7 @@ Public Class ProjectList
 
             If Page.IsPostBack = False Then
                 If Session("pid") <> Nothing Then
-                    ''Start of TAR 8805
                     ViewState("old_ProjectId") = Session("pid")
-                    ''End of TAR 8805
                 End If
 
                 'Get design of grid
@@ -69,7 +65,7 @@ Public Class ProjectList
                     hdnCanCreatePro.Value = False
                 End If
 
-                'Tar 4492 - checking for filtered project list condition
+                'checking for filtered project list condition
                 If Not Request.QueryString("isFiltered") = Nothing Then
                     ViewState("FilteredProjectList") = True
                 End If
@@ -148,7 +144,6 @@ Public Class ProjectList
             Do While 1
                 If Listtype = "All" Or Listtype = "List" Then
                     If Session("flteredProjList") & "" <> "" AndAlso ViewState("FilteredProjectList") = True Then
-                        ' TAR 3822 
                         sSQL = sSQLALL + " Project LEFT JOIN contact C ON project.contact_id = C.contact_id LEFT JOIN user_table U ON project.project_leader_id = U.user_id " + "WHERE project_id in (" + Session("flteredProjList") + ") "
                     Else
                         sSQL = sSQLALL + " Project LEFT JOIN contact C ON project.contact_id = C.contact_id LEFT JOIN user_table U ON project.project_leader_id = U.user_id"
@@ -258,7 +253,6 @@ Public Class ProjectList
     ''' </summary>
     Private Sub gridProject_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridProject.ItemCommand
 
-        'Start of TAR 12483
         If (e.CommandName = "cmdAssign") Then
 
             hdnPid.Value = CType(e.Item.FindControl("lblpid"), Label).Text
@@ -269,7 +263,6 @@ Public Class ProjectList
             Assign_project(strAssignId, hdnPid.Value, hdnPnum.Value, hdnPname.Value)
 
         End If
-        'END OF TAR 12483
 
     End Sub
 
@@ -306,7 +299,6 @@ Public Class ProjectList
                 DirectCast(e.Item.FindControl("lblpname"), Label).Text = sName.Substring(0, 35) & ".."
             End If
 
-            'Start TAR 12742
             If e.Item.Cells(3).Text.Length > 20 Then
                 e.Item.Cells(3).Text = e.Item.Cells(3).Text.Substring(0, 10) & ".."
             End If
@@ -315,12 +307,11 @@ Public Class ProjectList
                 e.Item.Cells(5).Text = e.Item.Cells(5).Text.Substring(0, 10) & ".."
             End If
 
-            'TAR 14390(Phase-II). Previously when we click on 'Activities' link the status 
+            'Previously when we click on 'Activities' link the status 
             'column's information is showing for different projects. Now the status information is showing correct.
             If e.Item.Cells(4).Text.Length > 20 Then
                 e.Item.Cells(4).Text = e.Item.Cells(4).Text.Substring(0, 10) & ".."
             End If
-            'end TAR 12742
 
         End If
 
@@ -431,7 +422,7 @@ Public Class ProjectList
 
     End Sub
 
-    'Start of TAR 12483, Implement AssignID for Projects
+    'Implement AssignID for Projects
     Private Sub Assign_project(ByVal assignid As String, ByVal prjid As String, ByVal prjnumber As String, ByVal prjname As String)
 
         Dim sCallback As String
@@ -521,7 +512,6 @@ Public Class ProjectList
         End Try
 
     End Sub
-    'End Of TAR 12483
 
     Protected Sub lnkMyList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkMyList.Click
         If Me.Page.Request.QueryString("requestFromSearch") IsNot Nothing Then

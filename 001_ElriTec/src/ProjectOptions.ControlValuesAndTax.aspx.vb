@@ -255,7 +255,7 @@ Partial Public Class ProjectOptions
         ' numeric checks.
         txtapplyPST.Text = txtapplyPST.Text.Replace("%", "")
         txtapplyGST.Text = txtapplyGST.Text.Replace("%", "")
-        'NIT#00001724-Invoiced amount is wrong on invoicing
+        'Invoiced amount is wrong on invoicing
         If ddlTaxType.SelectedValue = "flat_rate" Then
             ' Flat rate sets only tax_rate1; the other rate fields on obj are not touched.
             If IsNumeric(txtapplyPST.Text.Trim) Then

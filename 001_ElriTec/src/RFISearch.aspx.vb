@@ -21,11 +21,9 @@ Partial Public Class RFISearch
 
         Dim sTableName As String = "rfi_contact"
 
-        'ava27724 ava27724- Start
 
         txtcontact_id_ft.Attributes.Add("tablename", sTableName)
 
-        'ava27724 ava27724- End
 
         txtcontact_id_ft.Attributes.Add("tablename", sTableName)
         txtcontact_id_ft.Attributes.Add("HiddenField", "hdncontact_id_ft")
@@ -176,7 +174,6 @@ Partial Public Class RFISearch
             Session("RFISearchFindControlHidden") = objSearch.PageControlsWithHiddenFields
 
 
-            'Changes done for ava23648 start
             If (bRequestFromReport) Then
                 Dim iRecordCount As Integer = 0
                 If Not IsNothing(Search.SearchedDataTable) Then
@@ -189,7 +186,6 @@ Partial Public Class RFISearch
                 Search.gb_RequestFromReportCenter = False
                 Exit Sub
             End If
-            'Changes done for ava23648 end
 
             Server.Transfer(sTransferUrl)
         Catch ex As Exception

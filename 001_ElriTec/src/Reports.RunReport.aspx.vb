@@ -39,7 +39,6 @@ Partial Public Class Reports
                 ' full data is loaded again at label 1 with the found-set ids.
                 sSQLStatement = "SELECT TOP 1 " & (sSQLStatement.TrimStart()).Remove(0, 6)
             End If
-            '845
             If drsstart_date_ft.Visible Then
                 Dim sdate, eDate As String
                 If Not IsNothing(drsstart_date_ft.FromDate) Then

@@ -85,7 +85,6 @@ Partial Class SubmittalsSearch
     End Sub
 
 
-    'PAF-8173
     Private Sub Page_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
     End Sub
 
@@ -103,7 +102,6 @@ Partial Class SubmittalsSearch
         ' naming container, its ClientID gains a prefix and the click does nothing.
         strButtonClicked = lobjButtonClicked.ClientID.ToUpper
 
-        'PAF-6122           20121115
         'Incorporated code to do incremental (addititive) search and to reduce the result set from
         'a previous search.  The formerly existing "btnsearch" only processed one search condition, rendering
         'it necessary to clean search fields after performing a search.
@@ -131,7 +129,6 @@ Partial Class SubmittalsSearch
                 strUrlList = Search.ReportCenterURL
             End If
 
-            'PAF-6122           20121019
             'Modified to avoid multiple search methods invoked for each search field.
             lobjSearch = New Search
 
@@ -253,7 +250,7 @@ Partial Class SubmittalsSearch
             Session("SubmittalsSearchFindControlHidden") = lobjSearch.PageControlsWithHiddenFields
 
 
-            'Pre-2012R2 (PAF-5872 - Part III)
+            'Pre-2012R2
             If bRequestFromReport = True Then
                 Dim recCount As Integer = 0
                 If IsNothing(Search.SearchedDataTable) = False Then

@@ -568,7 +568,7 @@ Partial Public Class TEDetail
         Catch ex As Exception
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Error Message", "<script language=Javascript> alert('The slip could not be saved.'); </script>")
         Finally
-            ' OT 2298 New page view
+            ' New page view
             AOCulture.gf_SaveUserPageView(Me, Security.SecModules.TimeExpense, "TEDetail", _timeexpenseObj.time_expense_id.ToString())
         End Try
 

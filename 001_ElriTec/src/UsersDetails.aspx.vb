@@ -261,7 +261,7 @@ Public Class UsersDetails
 #End Region
     Private Sub UsersDetails_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         If gridUser.SelectedIndex <> -1 Then
-            If gridUser.Items.Count = 0 Then Exit Sub 'ref #5593
+            If gridUser.Items.Count = 0 Then Exit Sub
             Dim ls_SQL As String
             ls_SQL = "SELECT COUNT(*) FROM Contact WHERE Contact_ID ='" + Replace(gridUser.SelectedItem.Cells(9).Text, "'", "''") + "';"
             ls_SQL = gf_ExecuteQueryScalar(ls_SQL, cnGlobal)

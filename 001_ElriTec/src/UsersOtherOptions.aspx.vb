@@ -105,7 +105,7 @@ Partial Public Class UsersOtherOptions
         Dim li_item As New ListItem("", (Guid.Empty.ToString))
         Me.ddFGroup.Items.Insert(0, li_item)
 
-        'got the lookup of URl from the value_list table for literature 5942
+        'got the lookup of URl from the value_list table
         lr_dt = Nothing
         lr_row = Nothing
 

@@ -247,7 +247,6 @@ Public Class WorkGroupSecurity
             ' The onchange event of the textbox is invoking javascript code
             CType(e.Item.FindControl("txtname"), TextBox).Attributes.Add("onchange", "fpSetRowChangedState(this)")
 
-            'Defect #392 begin
             If lsAddedRecord & "" <> "" Then 'if item was later added else javascript error occurs
                 ' Only in effect while btnAddRecord_Click runs: the GUID is replaced by the row's
                 ' index, which btnAddRecord_Click then reads after the rebind.
@@ -257,7 +256,6 @@ Public Class WorkGroupSecurity
 
             End If
         End If
-        'Defect #392 end
     End Sub
 
     Private Sub gridGroup_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles gridGroup.SelectedIndexChanged

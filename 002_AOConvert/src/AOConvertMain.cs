@@ -1981,7 +1981,6 @@ namespace AOConvert
 
                 if (lnCurrentMinorBuildNum < 218)
                 {
-                    //Fix for Ticket # 20141225-449
                     DataTable dtPhase = new DataTable();
                     OleDbDataAdapter objDA = new OleDbDataAdapter();
 
@@ -2010,7 +2009,6 @@ namespace AOConvert
 
                 if (lnCurrentMinorBuildNum < 223)
                 {
-                    //Fix for Ticket # 20141225-450
                     cmd.CommandText = "UPDATE time_expense SET flag_employee_reimbursable  = 0 WHERE flag_employee_reimbursable IS NULL;";
                     cmd.ExecuteNonQuery();
                     fp_UpdateAppVersion(223);
@@ -2018,7 +2016,6 @@ namespace AOConvert
 
                 if (lnCurrentMinorBuildNum < 224)
                 {
-                    //Fix for Ticket # 20141225-451
                     cmd.CommandText = "UPDATE invoice_lineitems SET flag_show_on_invoice  = 1;";
                     cmd.ExecuteNonQuery();
                     fp_UpdateAppVersion(224);
@@ -2026,7 +2023,6 @@ namespace AOConvert
 
                 if (lnCurrentMinorBuildNum < 226)
                 {
-                    //Fix for Ticket # 20141226-734
                     cmd.CommandText = "UPDATE time_expense SET slip_date=DATEADD(D, 0, DATEDifF(D, 0, slip_date));";
                     cmd.ExecuteNonQuery();
                     fp_UpdateAppVersion(226);
@@ -2034,7 +2030,6 @@ namespace AOConvert
 
                 if (lnCurrentMinorBuildNum < 246)
                 {
-                    //Fix for Ticket #20150204-738
                     cmd.CommandText = "UPDATE project_bill SET invoice_summarize_by = 0 WHERE invoice_summarize_by IS NULL";
                     cmd.ExecuteNonQuery();
 
@@ -2073,7 +2068,7 @@ namespace AOConvert
                 // saved.
                 if (lnCurrentMinorBuildNum < 248)
                 {
-                    //Fix for Ticket #20150205-450 - Create SP_INVOICE_SORT_ORDER Stored procedure
+                    //Create SP_INVOICE_SORT_ORDER Stored procedure
                     if (!System.IO.File.Exists(System.Windows.Forms.Application.StartupPath + "\\Script\\SP_INVOICE_SORT_ORDER.sql"))
                     {
                         Errfile.WriteLine("Error in ff_ApplyUpdates2013: Update 248, File not found: " + System.Windows.Forms.Application.StartupPath + "\\Script\\SP_INVOICE_SORT_ORDER.sql");
@@ -2113,7 +2108,7 @@ namespace AOConvert
 
                 if (lnCurrentMinorBuildNum < 274)
                 {
-                    //Fix for Ticket #20150224-731 - Create SP_SETTASKSORT Stored procedure 
+                    //Create SP_SETTASKSORT Stored procedure 
                     if (!System.IO.File.Exists(System.Windows.Forms.Application.StartupPath + "\\Script\\SP_SETTASKSORT.sql"))
                     {
                         Errfile.WriteLine("Error in ff_ApplyUpdates2013: Update 248, File not found: " + System.Windows.Forms.Application.StartupPath + "\\Script\\SP_SETTASKSORT.sql");
@@ -2142,7 +2137,7 @@ namespace AOConvert
 
                 if (lnCurrentMinorBuildNum < 276)
                 {
-                    //Fix for Ticket #20150224-731 - Correct Task Sort For Task Less Than 100
+                    //Correct Task Sort For Task Less Than 100
                     if (!System.IO.File.Exists(System.Windows.Forms.Application.StartupPath + "\\Script\\SP_CORRECTTASKSORT.sql"))
                     {
                         Errfile.WriteLine("Error in ff_ApplyUpdates2013: Update 248, File not found: " + System.Windows.Forms.Application.StartupPath + "\\Script\\SP_CORRECTTASKSORT.sql");
@@ -2186,7 +2181,7 @@ namespace AOConvert
                     cmd.CommandText = "DELETE FROM user_security_report WHERE report_id NOT IN (SELECT report_id from report) OR report_id >= '00000099-0000-0000-0000-000000000000'; ";
                     cmd.ExecuteNonQuery();
 
-                    //Delete record into user_security_report which is missing ol_client_id, fixed for Ticket #20150122-455
+                    //Delete record into user_security_report which is missing ol_client_id
                     cmd.CommandText = "DELETE FROM user_security_report WHERE ol_client_id IS NULL; ";
                     cmd.ExecuteNonQuery();
 
@@ -2292,7 +2287,6 @@ namespace AOConvert
                     }
 
 
-                    //To fix Ticket #20150207-734
                     cmd.CommandText = "UPDATE invoice SET INVOICE_TITLE = PB.INVOICE_TITLE FROM project_bill PB INNER JOIN invoice I ON PB.project_id = I.project_id";
                     cmd.ExecuteNonQuery();
 
@@ -2456,7 +2450,6 @@ namespace AOConvert
                 cmd.CommandText = "UPDATE security_privilege SET name ='Edit Time Slip(s) Cost Rate', code='edit_time_cost' where code='edit_cost'";
                 cmd.ExecuteNonQuery();
 
-                //Fix for Ticket #20150623-701
                 cmd.CommandText = "UPDATE preferences SET doc_storage_path_win=doc_storage_path_win + '\\Templates2012' WHERE doc_storage_path_win NOT LIKE '%Templates2012'";
                 cmd.ExecuteNonQuery();
 
@@ -2544,7 +2537,6 @@ namespace AOConvert
         /// <summary>
         /// Recursive function used update the display phase name led by parent
         /// </summary>
-        /// <remarks> Fix for Ticket # 20141225-649</remarks>
         private void fp_UpdateChildren(string pParentId)
         {
             OleDbDataAdapter objDA = new OleDbDataAdapter();
@@ -2906,7 +2898,6 @@ namespace AOConvert
 
                 if (lnCurrentMinorBuildNum < 75)
                 {
-                    //Fix for Ticket # 20150304-516
                     cmd.CommandText = "UPDATE project_phase SET clc_actual_hours = (SELECT SUM(hours) FROM time_expense WHERE slip_type_id = 1 AND project_phase.project_phase_id = time_expense.phase_id);";
                     cmd.ExecuteNonQuery();
 
@@ -2924,7 +2915,7 @@ namespace AOConvert
 
                 if (lnCurrentMinorBuildNum < 90)
                 {
-                    //Creates the flag_auto_sync_emails column in user_sync_options if it doesn't exists else shows exception. Fix for Ticket #20150528-617.					
+                    //Creates the flag_auto_sync_emails column in user_sync_options if it doesn't exists else shows exception.					
                     try
                     {
                         cmd.CommandText = "ALTER TABLE user_sync_options ADD flag_auto_sync_emails INT NOT NULL DEFAULT(1);";
@@ -2936,16 +2927,15 @@ namespace AOConvert
                     }
                 }
 
-                //Added for Ticket #20140905-400. Changed values of column completion_image in time_expense table.
+                //Changed values of column completion_image in time_expense table.
                 fp_UpdateAppVersion(1);
                 cmd.CommandText = "UPDATE time_expense SET completion_image = '../AO_Images/slip_nocharge.png' WHERE charge_status_id = 0 AND completion_image like '%slip_complete.png%'";
                 cmd.ExecuteNonQuery();
 
-                //Added for Ticket #20140827-791. Added new column mreports_param10 to the report table.
+                //Added new column mreports_param10 to the report table.
                 cmd.CommandText = "ALTER TABLE report ADD mreports_param10 VARCHAR(100) NULL;";
                 cmd.ExecuteNonQuery();
 
-                //Added for Ticket # 201604028-646
                 cmd.CommandText = "ALTER TABLE invoice_options ADD Flag_Show_Task INT NULL;";
                 cmd.ExecuteNonQuery();
 
@@ -2958,7 +2948,6 @@ namespace AOConvert
                 cmd.CommandText = "UPDATE Project_Bill SET flag_Show_Task = (SELECT flag_use_tasks_for_time FROM project WHERE project.project_id=Project_Bill.project_id);";
                 cmd.ExecuteNonQuery();
 
-                //Added for Ticket #20161205-617
                 cmd.CommandText = "ALTER TABLE report ADD mreports_param11 VARCHAR(100) NULL;";
                 cmd.ExecuteNonQuery();
 
@@ -2970,7 +2959,6 @@ namespace AOConvert
                 cmd.CommandText = "UPDATE transaction_items SET  transaction_items.amount = TI.amount * -1 FROM transaction_items TI INNER JOIN transaction_table TT ON TT.trans_id = TI.trans_id WHERE TI.invoice_id IS NULL AND ISNULL(TI.flag_retainer, 0) = 1 AND  ISNULL(TI.flag_retainer_payment_to, 0) = 0 ;";
                 cmd.ExecuteNonQuery();
 
-                //Ticket #20170131-939
                 cmd.CommandText = "UPDATE security_privilege_category SET name = 'Project Tasks' WHERE security_privilege_category_id = '00000007-0000-0000-0000-000000000000';";
                 cmd.ExecuteNonQuery();
 
@@ -3075,7 +3063,7 @@ namespace AOConvert
                 {
                     drSource = gf_GetDataTable(cnSource, sSQL, lnPage, limit, 500000, false);
 
-                    //Ticket#201506-03-680 added the below code to add column if it doesnt exists
+                    //added the below code to add column if it doesnt exists
                     if (ls_TableName.ToUpper() == "USER_SYNC_OPTIONS")
                     {
                         if (!drSource.Columns.Contains("flag_auto_sync_emails"))
