@@ -229,8 +229,8 @@ Partial Public Class TEDetail
                             End If
                         ElseIf (resultRow(0)(2) IsNot DBNull.Value) Then
                             ddRole.SelectedIndex = -1
-                            If ddRole.Items.FindByValue(resultRow(0)(2).ToString.ToString()) IsNot Nothing Then
-                                ddRole.Items.FindByValue(resultRow(0)(2).ToString.ToString()).Selected = True
+                            If ddRole.Items.FindByValue(resultRow(0)(2).ToString()) IsNot Nothing Then
+                                ddRole.Items.FindByValue(resultRow(0)(2).ToString()).Selected = True
                             End If
                         End If
                     End If

@@ -211,7 +211,7 @@ Partial Public Class Time1
             If l_time_expense Is Nothing Then
                 lblpercentComplete.Text = ""
             Else
-                lblpercentComplete.Text = "(" & String.Format("{0:p2}", Time_Expense.gf_GetPhasePercentComplete(l_time_expense.project_id.ToString, CStr(l_time_expense.phase_id.ToString))) & ")"
+                lblpercentComplete.Text = "(" & String.Format("{0:p2}", Time_Expense.gf_GetPhasePercentComplete(l_time_expense.project_id.ToString, l_time_expense.phase_id.ToString)) & ")"
             End If
 
 
