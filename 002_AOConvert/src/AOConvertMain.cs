@@ -1670,8 +1670,7 @@ namespace AOConvert
                 DeleteShare("AO2012_Docs");
                 ff_ShareFolder(sharedFolderpath, "AO2012_Docs", "");
                 string sConvertedLocalSharePath = ConvertLocalFolderPathToIPBasedUNCPath(sharedFolderpath);
-                string ConvertLocalShare1 = sConvertedLocalSharePath;
-                return ConvertLocalShare1;
+                return sConvertedLocalSharePath;
             }
             catch (Exception)
             {
