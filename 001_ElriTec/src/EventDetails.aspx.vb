@@ -1634,7 +1634,7 @@ Partial Class EventDetails
     Private Sub gridProjectContacts_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridProjectContacts.ItemDataBound
         If (e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or _
               e.Item.ItemType = ListItemType.SelectedItem Or e.Item.ItemType = ListItemType.AlternatingItem) Then
-            e.Item.Attributes.Add("ondblclick", "javascript:window.parent.location = '../Contact/ContactEdit.aspx?Page=Contact&ContactId=" & e.Item.Cells(0).Text & "'")
+            e.Item.Attributes.Add("ondblclick", "javascript:window.parent.location = '../Contact/ContactEdit.aspx?Page=Contact&ContactId=" & e.Item.Cells(CONST_ATTENDEE_GRID_COLUMN_INDEX).Text & "'")
             If (Not CType(e.Item.Cells(5).Text, String) = "") And (Not CType(e.Item.Cells(5).Text, String) = "&nbsp;") Then
                 CType(e.Item.FindControl("chkProjContact"), CheckBox).Checked = True
             End If
