@@ -605,7 +605,7 @@ Partial Class EventDetails
             If strMaxEventID.Trim() = "" Then
                 strMaxEventID = CType(1, String)
             End If
-            objEvents.Event_id = CInt(CType(strMaxEventID, Integer) + 1)
+            objEvents.Event_id = CType(strMaxEventID, Integer) + 1
 
             If Not DDProjectID.SelectedValue = "" Then
                 objEvents.ProjectID = Guid.Parse(DDProjectID.SelectedValue)
