@@ -384,7 +384,7 @@ Public Class AOOService
             Dim ld_Rate As Double = If(lo_Code IsNot Nothing, lf_Num(lo_Code("bill_rate")), 0)
             If ld_Rate = 0 AndAlso lo_HR IsNot Nothing Then ld_Rate = lf_Num(lo_HR("bill_rate"))
             Dim lo_Values As New Dictionary(Of String, Object) From {
-                {"slip_type_id", 1}, {"project_id", lf_Guid(e.ProjectID)}, {"phase_id", lf_Guid(e.PhaseID)}, {"job_code_id", lf_Guid(e.JobCodeID)},
+                {"slip_type_id", CInt(SlipType.Time)}, {"project_id", lf_Guid(e.ProjectID)}, {"phase_id", lf_Guid(e.PhaseID)}, {"job_code_id", lf_Guid(e.JobCodeID)},
                 {"task_id", lf_Guid(e.TaskID)}, {"slip_date", lf_ParseDate(e.SlipDate)}, {"hours", e.Hours}, {"bill_rate", ld_Rate},
                 {"cost_rate", If(lo_HR IsNot Nothing, lf_Num(lo_HR("cost_rate")), 0.0)}, {"total", e.Hours * ld_Rate},
                 {"clc_slip_code", If(lo_Code IsNot Nothing, lf_Text(lo_Code("job_code_name")), "")}, {"description", e.Description & ""}, {"notes", e.Notes & ""}}
@@ -401,7 +401,7 @@ Public Class AOOService
             Dim lo_Code As DataRow = lf_Row(lo_Token, "SELECT name FROM account_code WHERE account_code_id = @id AND upper(account_type) = 'EXPENSE';", lf_Guid(e.ExpenseID))
             If lo_Code Is Nothing Then Throw New AOOServiceException("Unknown expense type: " & e.ExpenseID)
             Dim lo_Values As New Dictionary(Of String, Object) From {
-                {"slip_type_id", 2}, {"project_id", lf_Guid(e.ProjectID)}, {"phase_id", lf_Guid(e.PhaseID)}, {"account_code_id", lf_Guid(e.ExpenseID)},
+                {"slip_type_id", CInt(SlipType.Expense)}, {"project_id", lf_Guid(e.ProjectID)}, {"phase_id", lf_Guid(e.PhaseID)}, {"account_code_id", lf_Guid(e.ExpenseID)},
                 {"slip_date", lf_ParseDate(e.SlipDate)}, {"hours", e.Quantity}, {"cost_rate", e.Amount}, {"bill_rate", e.Amount},
                 {"total", e.Quantity * e.Amount}, {"clc_slip_code", lf_Text(lo_Code("name"))}, {"flag_reimbursable", e.Reimbursable},
                 {"description", e.Description & ""}, {"notes", e.Notes & ""}}
