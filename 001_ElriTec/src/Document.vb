@@ -163,9 +163,9 @@ Public Class Document
         ElseIf pMode = 2 Then
             lsPath = lf_JoinPath(dtPref.Rows(0)("doc_link_path_win").ToString, "Storage\Contact Docs")
         Else
-            Dim lsProjectId As Guid
-            If Not Guid.TryParse(Convert.ToString(pId), lsProjectId) Then Return ""
-            Dim dtProject As DataTable = lf_GetDataTable("SELECT folder, project_folder_path FROM project WHERE project_id = @id;", lsProjectId)
+            Dim lgProjectId As Guid
+            If Not Guid.TryParse(Convert.ToString(pId), lgProjectId) Then Return ""
+            Dim dtProject As DataTable = lf_GetDataTable("SELECT folder, project_folder_path FROM project WHERE project_id = @id;", lgProjectId)
             If dtProject Is Nothing OrElse dtProject.Rows.Count = 0 Then Return ""
             lsPath = dtProject.Rows(0)("project_folder_path").ToString
             If lsPath.Trim = "" AndAlso dtProject.Rows(0)("folder").ToString <> "" Then
@@ -191,27 +191,27 @@ Public Class Document
     ''' document made from that template for project pProjectId is meant. "" when none is found.
     ''' </summary>
     Public Shared Function getdocFileUNCPath(ByVal pId As String, ByVal pIsTemplate As Boolean, ByVal pProjectId As String) As String
-        Dim lsId, lsProjectId As Guid
-        If Not Guid.TryParse(pId, lsId) Then Return ""
+        Dim lgId, lgProjectId As Guid
+        If Not Guid.TryParse(pId, lgId) Then Return ""
         Dim nativeSql As New SQLNative
         Dim lsSQL As String = "SELECT file_unc_path FROM document WHERE " & If(pIsTemplate, "pref_document_template_id", "document_id") & " = @id"
-        nativeSql.AddParameter("@id", SqlDbType.UniqueIdentifier, lsId)
-        If Guid.TryParse(Convert.ToString(pProjectId), lsProjectId) Then
+        nativeSql.AddParameter("@id", SqlDbType.UniqueIdentifier, lgId)
+        If Guid.TryParse(Convert.ToString(pProjectId), lgProjectId) Then
             lsSQL = lsSQL & " AND clc_project_id = @project_id"
-            nativeSql.AddParameter("@project_id", SqlDbType.UniqueIdentifier, lsProjectId)
+            nativeSql.AddParameter("@project_id", SqlDbType.UniqueIdentifier, lgProjectId)
         End If
         Return Convert.ToString(nativeSql.ExecuteScalar(lsSQL & ";"))
     End Function
 
     ''' <summary>document_id (as text) of the document stored at pPath, within project pProjectId when given; "" when none.</summary>
     Public Shared Function gf_GetIdFromPath(ByVal pPath As String, ByVal pProjectId As String) As String
-        Dim lsProjectId As Guid
+        Dim lgProjectId As Guid
         Dim nativeSql As New SQLNative
         Dim lsSQL As String = "SELECT document_id FROM document WHERE file_unc_path = @file_unc_path"
         nativeSql.AddParameter("@file_unc_path", SqlDbType.NVarChar, Convert.ToString(pPath).Replace("/", "\"))
-        If Guid.TryParse(Convert.ToString(pProjectId), lsProjectId) Then
+        If Guid.TryParse(Convert.ToString(pProjectId), lgProjectId) Then
             lsSQL = lsSQL & " AND clc_project_id = @project_id"
-            nativeSql.AddParameter("@project_id", SqlDbType.UniqueIdentifier, lsProjectId)
+            nativeSql.AddParameter("@project_id", SqlDbType.UniqueIdentifier, lgProjectId)
         End If
         Return Convert.ToString(nativeSql.ExecuteScalar(lsSQL & ";"))
     End Function
@@ -301,9 +301,9 @@ Public Class Document
     ''' row under the folder pFolderPath's document (a file's folder gets its row when it has none), linked to Session("pid").
     ''' </summary>
     Public Shared Function gf_SaveDocument(ByVal pPage As System.Web.UI.Page, ByVal pFileName As String, ByVal pFilePath As String, ByVal pFolderPath As String, ByVal pType As String) As Guid
-        Dim lsSession As System.Web.SessionState.HttpSessionState = pPage.Session
-        Dim lsProjectId As Guid = Guid.Parse(lsSession("pid").ToString)
-        Dim lsUserId As Guid = Guid.Parse(lsSession("gs_user_id").ToString)
+        Dim loSession As System.Web.SessionState.HttpSessionState = pPage.Session
+        Dim lgProjectId As Guid = Guid.Parse(loSession("pid").ToString)
+        Dim lgUserId As Guid = Guid.Parse(loSession("gs_user_id").ToString)
         Dim doc As New Document
         With doc
             .document_id = Guid.NewGuid
@@ -311,22 +311,22 @@ Public Class Document
             .modify_date = Date.Now
             .document_date = Date.Now
             .last_viewed_date = Date.Now
-            .created_by_id = lsUserId
-            .modified_by_id = lsUserId
-            .last_viewed_by_id = lsUserId
+            .created_by_id = lgUserId
+            .modified_by_id = lgUserId
+            .last_viewed_by_id = lgUserId
             .ol_client_id = 1
             .title = pFileName
             .file_name = pFileName
             .file_unc_path = lf_UncPath(pFilePath)
             .doc_path = .file_unc_path
             .document_status = "Active"
-            .clc_project_id = lsProjectId
-            .clc_project_number = Convert.ToString(lsSession("pnum"))
-            .clc_project_name = Convert.ToString(lsSession("pname"))
-            Dim lsParentId As Guid
+            .clc_project_id = lgProjectId
+            .clc_project_number = Convert.ToString(loSession("pnum"))
+            .clc_project_name = Convert.ToString(loSession("pname"))
+            Dim lgParentId As Guid
             Dim lsFolder As String = lf_UncPath(pFolderPath).TrimEnd("\"c)
-            If Guid.TryParse(gf_GetIdFromPath(lsFolder, lsProjectId.ToString), lsParentId) Then
-                .parent_id = lsParentId
+            If Guid.TryParse(gf_GetIdFromPath(lsFolder, lgProjectId.ToString), lgParentId) Then
+                .parent_id = lgParentId
             ElseIf pType <> "Folder" AndAlso lsFolder.Contains("\") Then
                 ' a folder the page made on disk only (Project_Photos\<pid>): its row first, so the file has a parent
                 .parent_id = gf_SaveDocument(pPage, lsFolder.Substring(lsFolder.LastIndexOf("\"c) + 1), lsFolder, lsFolder.Substring(0, lsFolder.LastIndexOf("\"c)), "Folder")
@@ -339,11 +339,11 @@ Public Class Document
                 .clc_file_ext = Path.GetExtension(pFileName)
                 lsTypeId = pref_document_type.gf_GetDocType(.clc_file_ext.TrimStart("."c), False)
             End If
-            Dim lsType As Guid
-            If Guid.TryParse(lsTypeId, lsType) Then
-                .clc_file_type_id = lsType
-                .pref_document_type_id = lsType
-                Dim dtType As DataTable = lf_GetDataTable("SELECT ext_type, clc_image_scaled FROM pref_document_type WHERE pref_document_type_id = @id;", lsType)
+            Dim lgTypeId As Guid
+            If Guid.TryParse(lsTypeId, lgTypeId) Then
+                .clc_file_type_id = lgTypeId
+                .pref_document_type_id = lgTypeId
+                Dim dtType As DataTable = lf_GetDataTable("SELECT ext_type, clc_image_scaled FROM pref_document_type WHERE pref_document_type_id = @id;", lgTypeId)
                 If dtType IsNot Nothing AndAlso dtType.Rows.Count > 0 Then
                     .clc_file_type = dtType.Rows(0)("ext_type").ToString
                     .clc_file_type_icon = dtType.Rows(0)("clc_image_scaled").ToString
@@ -354,7 +354,7 @@ Public Class Document
         Dim docProject As New document_project
         docProject.document_project_id = Guid.NewGuid
         docProject.document_id = doc.document_id
-        docProject.project_id = lsProjectId
+        docProject.project_id = lgProjectId
         docProject.ol_client_id = 1
         docProject.Insert_document_project()
         Return doc.document_id
