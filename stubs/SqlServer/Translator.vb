@@ -28,11 +28,11 @@ Public Class Translator
 
     Sub New(engine As Engine, root As TSqlFragment)
         E = engine : Toks = root.ScriptTokenStream
-        root.Accept(New Walker(AddressOf Scan1))
-        root.Accept(New Walker(AddressOf Scan2))
+        root.Accept(New Walker(AddressOf CollectTableNames))
+        root.Accept(New Walker(AddressOf MarkRewrites))
     End Sub
 
-    Sub Scan1(n As TSqlFragment)
+    Sub CollectTableNames(n As TSqlFragment)
         Select Case True
             Case TypeOf n Is NamedTableReference
                 Dim t = CType(n, NamedTableReference), name = t.SchemaObject.BaseIdentifier.Value
@@ -69,7 +69,7 @@ Public Class Translator
         Next
     End Sub
 
-    Sub Scan2(n As TSqlFragment)
+    Sub MarkRewrites(n As TSqlFragment)
         Select Case True
             Case TypeOf n Is StringLiteral, TypeOf n Is BinaryLiteral, TypeOf n Is LeftFunctionCall, TypeOf n Is RightFunctionCall,
                  TypeOf n Is ConvertCall, TypeOf n Is CastCall, TypeOf n Is TryConvertCall, TypeOf n Is TryCastCall, TypeOf n Is TopRowFilter,
