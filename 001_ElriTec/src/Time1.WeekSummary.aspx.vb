@@ -33,16 +33,16 @@ Partial Public Class Time1
             Dim lblInt() As Label = {lbl_IntTotal_SUN, lbl_IntTotal_MON, lbl_IntTotal_TUE, lbl_IntTotal_WED, lbl_IntTotal_THU, lbl_IntTotal_FRI, lbl_IntTotal_SAT}
             Dim lblEntered() As Label = {Hrs_Entered_SUN, Hrs_Entered_MON, Hrs_Entered_TUE, Hrs_Entered_WED, Hrs_Entered_THU, Hrs_Entered_FRI, Hrs_Entered_SAT}
             Dim lblDay() As Label = {lblSunday, lblMonday, lblTuesday, lblWednesday, lblThursday, lblFriday, lblSaturday}
-            Dim lsHours As Func(Of Double, String) = Function(v) If(v = 0, "-", "<a href'><Font Color='Black'>" & String.Format("{0:0.##}", v) & "</Font></a>")
+            Dim fmtHours As Func(Of Double, String) = Function(v) If(v = 0, "-", "<a href'><Font Color='Black'>" & String.Format("{0:0.##}", v) & "</Font></a>")
             Dim weekChg, weekNonChg, weekInt, weekReq As Double
 
             For i As Integer = 0 To 6
                 Dim slipDay As Date = weekStart.AddDays(i)
-                Dim chg As Double = 0, nonChg As Double = 0, int As Double = 0
+                Dim chg As Double = 0, nonChg As Double = 0, internal As Double = 0
                 For Each r As DataRow In dt.Rows
                     If CDate(r("slip_date")).Date <> slipDay Then Continue For
                     If r("project_type_display").ToString.ToUpper = "INTERNAL" Then
-                        int += CDbl(r("hours"))
+                        internal += CDbl(r("hours"))
                     ElseIf CInt(r("charge_status_id")) = 1 Then
                         chg += CDbl(r("hours"))
                     Else
@@ -51,21 +51,21 @@ Partial Public Class Time1
                 Next
                 Dim req As Double = 0
                 If dtReq IsNot Nothing AndAlso dtReq.Rows.Count > 0 Then req = Val(dtReq.Rows(0)("req_hours" & (CInt(slipDay.DayOfWeek) + 1)).ToString)
-                lblChg(i).Text = lsHours(chg)
-                lblNonChg(i).Text = lsHours(nonChg)
-                lblInt(i).Text = lsHours(int)
-                lblEntered(i).Text = lsHours(chg + nonChg + int)
-                fp_FillLabelData(lblDay(i).Text.ToUpper, lsHours(req), "", "")
-                weekChg += chg : weekNonChg += nonChg : weekInt += int : weekReq += req
+                lblChg(i).Text = fmtHours(chg)
+                lblNonChg(i).Text = fmtHours(nonChg)
+                lblInt(i).Text = fmtHours(internal)
+                lblEntered(i).Text = fmtHours(chg + nonChg + internal)
+                fp_FillLabelData(lblDay(i).Text.ToUpper, fmtHours(req), "", "")
+                weekChg += chg : weekNonChg += nonChg : weekInt += internal : weekReq += req
             Next
 
             Dim weekEntered As Double = weekChg + weekNonChg + weekInt
-            lbl_ChgTotal.Text = lsHours(weekChg)
-            lbl_NonChgTotal.Text = lsHours(weekNonChg)
-            lbl_IntTotal.Text = lsHours(weekInt)
-            Hrs_Entered_Total.Text = lsHours(weekEntered)
-            Hrs_Req_Total.Text = lsHours(weekReq)
-            Hrs_Rem_Total.Text = lsHours(weekReq - weekEntered)
+            lbl_ChgTotal.Text = fmtHours(weekChg)
+            lbl_NonChgTotal.Text = fmtHours(weekNonChg)
+            lbl_IntTotal.Text = fmtHours(weekInt)
+            Hrs_Entered_Total.Text = fmtHours(weekEntered)
+            Hrs_Req_Total.Text = fmtHours(weekReq)
+            Hrs_Rem_Total.Text = fmtHours(weekReq - weekEntered)
             Slip_Eff_Total.Text = If(weekReq = 0, "0.00%", String.Format("{0:0.##}", weekEntered / weekReq * 100) + "%")
         Catch ex As Exception
         End Try
