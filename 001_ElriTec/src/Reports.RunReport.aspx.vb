@@ -213,7 +213,7 @@ Partial Public Class Reports
                     Dim sFoundSetPKs As String = ""
                     Dim sBaseTable As String = ""
                     If chkUseCurrentFoundSet.Checked AndAlso Not dt_CurrentSearchtable Is Nothing AndAlso dt_CurrentSearchtable.Rows.Count > 0 Then
-                        Dim columnObj As New ai
+                        Dim columnObj As New FoundSetIds
                         If Not (Session("CurrentReportCenterSession") Is Nothing) Then
                             Dim searchpageinfo As New ArrayList()
                             searchpageinfo = Session("CurrentReportCenterSession")

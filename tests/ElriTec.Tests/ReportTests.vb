@@ -74,7 +74,7 @@ Public Class ReportTests
         Dim lo_Report As New report With {.ReportPath = "../Reports/" & lo_Row("name") & ".rpt", .sViewOption = pFormat, .dsViewReport = New DataView(lo_Data.Tables(0))}
         If pFoundSet IsNot Nothing Then
             ' "Use the records found": the found set's ids (its first column) kept in the report data's first column.
-            Dim lo_Ids As New ai With {.sColumnName = pFoundSet.Columns(0).Caption}
+            Dim lo_Ids As New FoundSetIds With {.sColumnName = pFoundSet.Columns(0).Caption}
             lo_Report.dsViewReport.RowFilter = lo_Data.Tables(0).Columns(0).Caption & " IN (" & String.Join(",", pFoundSet.AsEnumerable().Select(AddressOf lo_Ids.tPrimaryIDColumn)) & ")"
         End If
         lo_Report.Load_report(pSelection, If(pNames Is Nothing, 0, pNames.Length), pNames, pValues, True, "")

@@ -2,7 +2,7 @@
 ''' Turns rows of a search result into the items of an SQL "IN (...)" list of their id column
 ''' sColumnName, for dt.AsEnumerable().Select(AddressOf ...): ids that are not numbers are quoted.
 ''' </summary>
-Public Class ai
+Public Class FoundSetIds
 
     Public Property sColumnName As String
 
