@@ -63,7 +63,7 @@ Partial Public Class Invoice
             'once got basic services of selected hourly -> mark as invoiced
             If String.Concat(objInv.hourlyBasicSvcSQLQuery, "") = String.Empty Then objInv.hourlyBasicSvcSQLQuery = "NULL"
             'mark as draft
-            setDraftStatus_time_expense(objInv, "Time", "Basic") 'only basic Comment 2 and 3
+            setDraftStatus_time_expense(objInv, "Time", "Basic") 'only basic
             'nocharge
             applyNoCharge(objInv, "Time", "Basic", False)
             'adjustment
@@ -105,9 +105,9 @@ Partial Public Class Invoice
             'once got basic services of selected hourly -> mark as invoiced
             If String.Concat(objInv.hourlyBasicSvcSQLQuery, "") = String.Empty Then objInv.hourlyBasicSvcSQLQuery = "NULL"
             'mark as draft
-            setDraftStatus_time_expense(objInv, "Time", "Basic") 'only basic Comment 2 and 3
+            setDraftStatus_time_expense(objInv, "Time", "Basic") 'only basic
             'Calculate the DSE DPE rate
-            If objInv.invoice_method = "Multiple of DSE/DPE" Then applyDseDpeRate(objInv, "Basic") 'only BASIC Comment 37
+            If objInv.invoice_method = "Multiple of DSE/DPE" Then applyDseDpeRate(objInv, "Basic") 'only BASIC
             'nocharge - If construction/unit cost nocharge should pertain to construction value. Applying the no charge logic to only "construction_value amt" slip at this point.
             If objInv.invoice_method = "Stipulated Sum" Or objInv.invoice_method = "Percent of Construction" Or objInv.invoice_method = "Unit Cost" Then
                 applyNoCharge(objInv, "Time", "Basic", True)
@@ -140,7 +140,7 @@ Partial Public Class Invoice
             getUnbilledTimeSlips(ls_projectID, objInv, objInv.ol_client_id, lb_ApprovalReq, True)
             If String.Concat(objInv.timeSQLQuery, "") = String.Empty Then objInv.timeSQLQuery = "NULL"
             'Calculate the DSE DPE rate
-            If objInv.invoice_method = "Multiple of DSE/DPE" Then applyDseDpeRate(objInv, "Time") 'only BASIC Comment 37
+            If objInv.invoice_method = "Multiple of DSE/DPE" Then applyDseDpeRate(objInv, "Time") 'only BASIC
             'nocharge
             applyNoCharge(objInv, "Time", "Time", False)
             'adjustment
@@ -150,7 +150,7 @@ Partial Public Class Invoice
             applyTax_time(objInv, "Time")
             'total
             getTotal_time(objInv)
-            'Adjustment Amount check Comment 47
+            'Adjustment Amount check
             If (((objInv.invoice_method <> "Multiple of DSE/DPE" And objInv.invoice_method <> "Hourly Rate") And objInv.adjustmentApplyTo = 0) Or ((objInv.invoice_method = "Multiple of DSE/DPE" Or objInv.invoice_method = "Hourly Rate") And objInv.adjustmentApplyTo = 0)) And objInv.adjustmentMethod = 2 Then
                 objInv.timeAdjustment = objInv.adjustmentValue
             Else
@@ -190,7 +190,7 @@ Partial Public Class Invoice
             'expense totals 
             getTotal_expense(objInv)
 
-            'Adjustment Amount check Comment 47
+            'Adjustment Amount check
             If ((objInv.invoice_method <> "Multiple of DSE/DPE" And objInv.invoice_method <> "Hourly Rate") And objInv.adjustmentApplyTo = 1) Or ((objInv.invoice_method = "Multiple of DSE/DPE" Or objInv.invoice_method = "Hourly Rate") And objInv.adjustmentMethod = 2 And objInv.adjustmentApplyTo = 1) Then
                 objInv.expenseAdjustment = objInv.adjustmentValue
             Else
