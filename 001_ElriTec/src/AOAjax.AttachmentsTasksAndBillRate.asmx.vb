@@ -19,16 +19,11 @@ Partial Public Class AOAjax
     Private Function fp_SaveUploadedEmailAttachment(ByRef pInputStr As IO.Stream, pFileNamePath As String) As Boolean
         Dim nTempFile As FileStream
         Dim nFileLength As Long
-        Dim nStorageStructure As String
         Dim nProjectFolder As String
         Dim nDestinationStorageStructure As String
         Dim arrByteBuffer() As Byte
         Dim nTaskFolder As String
-        Dim nBQServerPath As String
-        Dim nDocID As String
         Dim strSQL As String
-        Dim nStorageType As String
-        Dim boolResult As Boolean
         Dim nCodeWord As String
 
         Try
@@ -54,13 +49,10 @@ Partial Public Class AOAjax
                 pFileNamePath = pFileNamePath.ToUpper.Replace("EmailID_".ToUpper, "").Trim()
 
                 Dim dtCheckProject As DataTable
-                Dim dtCheckContact As DataTable
 
-                Dim dc As DataColumn
                 Dim strServerPath As String = ""
                 nProjectFolder = "Project Docs"
                 Dim dt As DataTable
-                Dim nFilePath As String
                 Dim drCheckFound As DataRow
 
                 strSQL = "SELECT P.FOLDER FROM EMAIL_ATTACHMENT EA INNER JOIN EMAIL E ON E.EMAIL_ID=EA.EMAIL_ID INNER JOIN DOCUMENT_PROJECT DP ON DP.DOCUMENT_ID=E.DOCUMENT_ID INNER JOIN PROJECT P ON P.PROJECT_ID =DP.PROJECT_ID  WHERE UPPER(EA.FILENAME_ORIGINAL)  ='" & pFileNamePath.Split("^")(1).ToUpper().Replace("'", "''") & "' AND E.EMAIL_ID  ='" & pFileNamePath.Split("^")(0).ToUpper().Replace("'", "''") & "'"
@@ -102,7 +94,6 @@ Partial Public Class AOAjax
                         strServerPath = If(strServerPath.EndsWith("\"), strServerPath.Substring(0, strServerPath.Length - 1), strServerPath)
                     End If
                 End If
-                Dim nTempString As String
 
                 If isContact Then
                     nDestinationStorageStructure = strServerPath + "/Storage/" + nProjectFolder + "/[DocTypeNO]"

@@ -40,10 +40,8 @@ Partial Public Class Invoice
     ''' <remarks></remarks>
     Public Shared Sub applyAdjustment(ByVal objinv As Invoice, ByVal Type As String, ByVal pQType As String)
         Try
-            Dim db As New SQLNative
             Dim dt As New DataTable
             Dim adjustment As Decimal
-            Dim oSQL As New SQLNative
 
             Dim oTE As New Time_Expense
             Dim applayTo As New ArrayList

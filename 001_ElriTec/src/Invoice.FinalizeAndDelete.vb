@@ -379,7 +379,6 @@ Partial Public Class Invoice
     End Function
 
     Public Shared Function finalizeInvoice(ByVal pProjID As String) As Object
-        Dim db As New SQLNative
 
         Dim sSQL As String = "SELECT invoice_id from invoice WHERE project_id = '" & escapeSqlText(pProjID) & "' AND flag_draft=1"
         ' ExecuteScalar returns only the first draft found for the project.

@@ -68,7 +68,6 @@ Partial Public Class Invoice
                 objInv.credit_payment = objInv.credits + objInv.creditsForInvoice
 
                 objInv.expense_amount = objInv.expenseTotal - objInv.expense_markup_amount
-                objInv.interest = objInv.interest
                 objInv.invoice_amount = objInv.total
                 ' A value at or below zero means money already on account. Above zero, only
                 ' credits and retainer count toward invoice_paid.
@@ -170,7 +169,6 @@ Partial Public Class Invoice
         Dim rsData As SqlDataReader
         Dim SQLCmd As New SqlCommand
         Dim SQLBuilder As SqlCommandBuilder
-        Dim ls_msg As String
 
         Try
             ' Fill gives dtb the invoice_options columns for NewRow, and the command builder
@@ -291,7 +289,6 @@ Partial Public Class Invoice
         Try
             ls_msg = "SELECT invoice_report FROM project_bill " & "WHERE ol_client_id=" & CInt(ol_client_id) & " AND  project_id='{" & Replace(ls_ProjectID, "'", "''") & "}'"
 
-            Dim lo_gs_sql As New SQLNative
             ls_Value = gf_ExecuteQueryScalar(ls_msg, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
             If String.IsNullOrEmpty(ls_Value) Then
@@ -340,7 +337,6 @@ Partial Public Class Invoice
             Dim lo_sql As String
             Dim lo_value As Boolean
 
-            Dim lo_gs_sql As New SQLNative
             lo_sql = "SELECT flag_slip_approval FROM PROJECT WHERE project_id='" & Replace(ls_ProjectID, "'", "''") & "'"
             lo_value = gf_ExecuteQueryScalar(lo_sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
@@ -359,7 +355,6 @@ Partial Public Class Invoice
             lo_sql = lo_sql & " AND ol_client_id=" & CInt(ol_client_id)
             lo_sql = lo_sql & " AND flag_draft=1"
 
-            Dim lo_gs_sql As New SQLNative
             Return gf_ExecuteQueryScalar(lo_sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         Catch ex As Exception
@@ -390,7 +385,6 @@ Partial Public Class Invoice
 
             End If
 
-            Dim lo_gs_sql As New SQLNative
 
             Return gf_ExecuteQueryScalar(lo_sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         Catch ex As Exception
@@ -411,7 +405,6 @@ Partial Public Class Invoice
                 lo_sql = lo_sql & " AND TE.slip_date <=  '" & Replace(ls_cutOffEnd, "'", "''") & "'"
             End If
 
-            Dim lo_gs_sql As New SQLNative
 
             Return gf_ExecuteQueryScalar(lo_sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         Catch ex As Exception

@@ -104,7 +104,6 @@ Partial Public Class Invoice
         Dim dtPrevInvBalance As Double
         Dim dCompoundTotal As Double
         Dim ifUnpaidInvoices As Boolean
-        Dim dayCount As Double
         Dim iiLastInvBal As Double
         Dim EachInvoiceBalance As Double
         Dim sReturn As String
@@ -172,7 +171,6 @@ Partial Public Class Invoice
 
                 dDiff = DateDiff(DateInterval.Day, currentInvoiceDate, CDate(objinv.invoice_date)) 'get the difference of days between the two dates
 
-                dayCount += dtPrevInvBalance
 
                 ''Calculate interests for each invoice due only if there are days available
                 If dDiff > 0 Then
@@ -229,7 +227,6 @@ Partial Public Class Invoice
     ''From getUnpaidInvoices()
     Private Shared Function getUnpaidInvoices(ByRef objinv As Invoice) As Boolean
         Dim sSQL As String
-        Dim SQLNative As New SQLNative
         Dim dtReturn As New DataTable
 
         '3. Fetch invoice_id, invoice_balance created on the selected project && client && which are not fully paid (yet)
@@ -342,7 +339,6 @@ Partial Public Class Invoice
 
     ''From getUnbilledTimeSlips_pInvoice.
     Public Shared Sub getUnbilledTimeSlips(pProjectID As String, objinv As Invoice, ol_client_id As Integer, pSlipsReqApproval As Boolean, Optional pAdditOnly As Boolean = True)
-        Dim SQLNative As New SQLNative
         Dim dt As New DataTable
         Dim sSQL As String
 
@@ -460,7 +456,6 @@ Partial Public Class Invoice
 
     Private Shared Function applyTax_time(ByRef objinv As Invoice, pQType As String) As Boolean
         Dim sSQL As String
-        Dim SQLNative As New SQLNative
         Dim dt As New DataTable
         Dim ld_tax1, ld_tax2, ld_totaltax1, ld_totaltax2 As Double
         Dim i As Integer
