@@ -194,7 +194,6 @@ Partial Public Class AOAjax : Implements System.Web.IHttpHandler, System.Web.Ses
         ' starting with an apostrophe are comments to the tool. pLastSyncDate is ByRef and may be
         ' changed for the caller. On error the error is logged and Nothing is returned.
         Try
-            Dim sTaskSubject As String = ""
 
             Dim sCreateContacts As String = "OFF"
             Dim sCreateEmails As String = "OFF"

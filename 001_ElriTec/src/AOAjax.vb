@@ -1333,8 +1333,6 @@ Partial Public Class AOAjax
                                 End If
 
 
-                                Dim strFirstName As String = ""
-                                Dim strLastName As String = ""
                                 Dim strFullName As String = strMerArray(16)
 
                                 Dim blnProjectEmail As Boolean = False

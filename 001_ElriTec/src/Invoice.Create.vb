@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Partial Public Class Invoice
 
     Public Shared Function gf_CreateInvoice(ByVal lb_FromProject As Boolean, ByVal objInv As Invoice, ByVal bCutOffStart As Boolean, ByVal lb_ShowRetainer As Boolean, ByVal ls_TextonTop As String, Optional ByRef pInvNo As String = "", Optional ByVal pPermitted As Boolean = False, Optional ByVal pPreview As Boolean = True)
-        Dim ls_ProjectID As String, ls_EntrySQL As String = "", lb_ApprovalReq As Boolean
+        Dim ls_ProjectID As String, lb_ApprovalReq As Boolean
         ls_projectID = objInv.project_ID.ToString
         iTotal = 0
         lb_ApprovalReq = fnSlipApprovalRequird(ls_projectID)

@@ -35,9 +35,6 @@ Partial Public Class Invoice
     Public Shared Function invoiceNumber_decrement(ByVal sOldNum As String)
         Dim sOldNumSingleString As String
         Dim sOldNumIntAmount As String
-        Dim sSymbol As String
-        Dim sNewNumber As String
-        Dim sNewNumberSingleString As String
         Dim sNewNumberIntAmount As String
         Dim sNewNumberZeros As String
 

@@ -25,7 +25,6 @@ Partial Public Class Invoice
     ''' </summary>
     Public Shared Function completeNewInvoiceRecord(ByVal ls_ProjectID As String, ByRef objInv As Invoice, ByVal ls_UserID As Guid) As Boolean
         Dim ls_ExistingInv As Object
-        Dim ReturnValue As Boolean
         Dim TotalRecd As Double = Nothing
         Try
             Dim lo_sql As New SQLNative
@@ -415,7 +414,7 @@ Partial Public Class Invoice
     Public Shared Function invoiceNumber_increment(Optional ByVal IncReq As Boolean = True) As String
         Dim ls_sql As String
         Dim Separator As String
-        Dim li_Position As Integer, li_InvoiceNumber As Integer
+        Dim li_InvoiceNumber As Integer
         Dim li_length As Integer, li_ZeroCount As String, ls_StripInvNo As String
         Dim ls_new As String, ls_base As String, ls_tempInvNo As String
         Dim SeparatorList As String()

@@ -549,7 +549,6 @@ Partial Public Class Invoice
         Try
             Dim newInvoice As New Invoice
             Dim objectType As Type = newInvoice.GetType()
-            Dim allProperties() As System.Reflection.PropertyInfo = objectType.GetProperties()
             For Each col As DataColumn In _row.Table.Columns
                 ' A NULL column leaves the property at its type default: 0 for Double, Nothing for
                 ' String and Date.MinValue for dueDate. After loading, a stored NULL and a stored
