@@ -64,7 +64,7 @@ Partial Public Class AOAjax
 
                 If (Not nCodeWord Is DBNull.Value) AndAlso (Not nCodeWord Is Nothing) AndAlso (Not String.IsNullOrEmpty(nCodeWord)) Then
 
-                    nFolder = nCodeWord.ToString
+                    nFolder = nCodeWord
 
                     nProjectFolder = "Project Docs"
 
@@ -131,8 +131,8 @@ Partial Public Class AOAjax
                                 ' row sets the contact folder for every later pass. The
                                 ' default contact sorts first, e.g. contact 42 gives
                                 ' "...\Contact Docs\C42\".
-                                nDestinationStorageStructure = nDestinationStorageStructure.Replace("[DocTypeNO]", "C" & (CType(dr, Object)("contact_id").ToString()))
-                                If (CType(dr, Object)("IS_DEFAULT_CONTACT").ToString() = "1") Then
+                                nDestinationStorageStructure = nDestinationStorageStructure.Replace("[DocTypeNO]", "C" & (dr("contact_id").ToString()))
+                                If (dr("IS_DEFAULT_CONTACT").ToString() = "1") Then
 
                                     If Not Directory.Exists(nDestinationStorageStructure & strTaskFileName) Then
                                         Directory.CreateDirectory(nDestinationStorageStructure & strTaskFileName)
@@ -196,7 +196,7 @@ Partial Public Class AOAjax
     ''' <summary>
     ''' Returns True when any time entry refers to a task of the given type.
     ''' </summary>
-    Private Function ff_TaskInUse(ByVal pTaskTypeId As String) As [Boolean]
+    Private Function ff_TaskInUse(ByVal pTaskTypeId As String) As Boolean
         Try
             Dim strSQL As String = "SELECT COUNT(project_task_id) FROM project_task PT INNER JOIN time_expense TE ON PT.project_task_id = TE.task_id "
             strSQL &= "WHERE PT.project_task_type_id = '" & If(pTaskTypeId, "").Replace("'", "''") & "'"

@@ -133,7 +133,7 @@ Partial Public Class AOAjax
                 bolEntourage = True
             End If
 
-            Select Case pType.ToString().ToUpper()
+            Select Case pType.ToUpper()
 
                 Case "CONTACTS"
                     strTabName = gf_ExecuteQueryScalar("Select TOP 1 Description " & _

@@ -131,10 +131,10 @@ Partial Public Class Invoice
             sNewNumberIntAmount = (CDbl(sOldNumIntAmount) + 1)
             sNewNumberZeros = ""
 
-            For i = 1 To count - sNewNumberIntAmount.ToString.Length - 1
+            For i = 1 To count - sNewNumberIntAmount.Length - 1
                 sNewNumberZeros += "0"
             Next
-            sInvoiceNumber = sOldNumSingleString & sNewNumberZeros & sNewNumberIntAmount.ToString
+            sInvoiceNumber = sOldNumSingleString & sNewNumberZeros & sNewNumberIntAmount
 
         End If
 
@@ -392,8 +392,8 @@ Partial Public Class Invoice
             fp_UpdatePhaseCals(pProjID, InvoiceID, Invoice.Action.Finalized)
 
             'Fix overpayment and refund
-            checkOverPayments(pProjID, InvoiceID.ToString)
-            checkCredits(pProjID, InvoiceID.ToString)
+            checkOverPayments(pProjID, InvoiceID)
+            checkCredits(pProjID, InvoiceID)
         End If
 
         ' Returns True even when the project has no draft.
