@@ -24,7 +24,7 @@ Partial Public Class AOAjax
         Dim arrByteBuffer() As Byte
         Dim nTaskFolder As String
         Dim strSQL As String
-        Dim nCodeWord As String
+        Dim nFolderResult As String
 
         Try
             nFileLength = pInputStr.Length
@@ -57,14 +57,14 @@ Partial Public Class AOAjax
 
                 strSQL = "SELECT P.FOLDER FROM EMAIL_ATTACHMENT EA INNER JOIN EMAIL E ON E.EMAIL_ID=EA.EMAIL_ID INNER JOIN DOCUMENT_PROJECT DP ON DP.DOCUMENT_ID=E.DOCUMENT_ID INNER JOIN PROJECT P ON P.PROJECT_ID =DP.PROJECT_ID  WHERE UPPER(EA.FILENAME_ORIGINAL)  ='" & pFileNamePath.Split("^")(1).ToUpper().Replace("'", "''") & "' AND E.EMAIL_ID  ='" & pFileNamePath.Split("^")(0).ToUpper().Replace("'", "''") & "'"
 
-                nCodeWord = gf_ExecuteQueryScalar(strSQL, New SqlConnection((New SQLNative).ConnectionString))
+                nFolderResult = gf_ExecuteQueryScalar(strSQL, New SqlConnection((New SQLNative).ConnectionString))
                 Dim nFolder As String = String.Empty
                 Dim isContact As Boolean = False
                 Dim dtContact As DataTable = Nothing
 
-                If (Not nCodeWord Is DBNull.Value) AndAlso (Not nCodeWord Is Nothing) AndAlso (Not String.IsNullOrEmpty(nCodeWord)) Then
+                If (Not nFolderResult Is DBNull.Value) AndAlso (Not nFolderResult Is Nothing) AndAlso (Not String.IsNullOrEmpty(nFolderResult)) Then
 
-                    nFolder = nCodeWord
+                    nFolder = nFolderResult
 
                     nProjectFolder = "Project Docs"
 

@@ -109,12 +109,12 @@ Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionStat
     Private Function fp_SetDifferenceVariable(ByRef pClientCurrentTime As String) As Double
         Try
             fp_SetDifferenceVariable = 0
-            Dim lServerCurrentTime As Date
-            lServerCurrentTime = New Date
+            Dim lClientCurrentTime As Date
+            lClientCurrentTime = New Date
             If IsDate(pClientCurrentTime) = True Then
-                lServerCurrentTime = CDate(pClientCurrentTime)
+                lClientCurrentTime = CDate(pClientCurrentTime)
                 Dim lDifference As Double
-                lDifference = DateDiff(DateInterval.Second, lServerCurrentTime, System.DateTime.Now)
+                lDifference = DateDiff(DateInterval.Second, lClientCurrentTime, System.DateTime.Now)
                 fp_SetDifferenceVariable = -lDifference
                 Exit Function
             End If
@@ -211,26 +211,26 @@ Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionStat
         lChartID = System.Guid.Parse(pChart_id)
         Dim lFilterSQL As Object = lSQL + lChartID.ToString + "' AND user_id = '" & HttpContext.Current.Session("gs_user_id") & "' AND form_name = 'Dashboard'"
 
-        Dim lTask As Object = TypeHelper.gf_GetDataTable(lFilterSQL)
+        Dim lFilterTable As Object = TypeHelper.gf_GetDataTable(lFilterSQL)
         Dim result As Dictionary(Of String, Object)
         Dim json As System.Web.Script.Serialization.JavaScriptSerializer
 
-        If lTask IsNot Nothing Then
-            If lTask.Rows.Count > 0 Then
-                If lTask.Rows(0).Item("filter_range") & "" <> "" Then
-                    If lTask.Rows(0).Item("filter_range") & "" <> "Custom" Then
-                        If lTask.Rows(0).Item("filter_range") & "" <> "-None-" Then
+        If lFilterTable IsNot Nothing Then
+            If lFilterTable.Rows.Count > 0 Then
+                If lFilterTable.Rows(0).Item("filter_range") & "" <> "" Then
+                    If lFilterTable.Rows(0).Item("filter_range") & "" <> "Custom" Then
+                        If lFilterTable.Rows(0).Item("filter_range") & "" <> "-None-" Then
                             Dim dtFrom, dtTo As Date
-                            gp_selStaticDate(lTask.Rows(0).Item("filter_range") & "", dtFrom, dtTo)
-                            lTask.Rows(0).Item("dateFrom") = dtFrom
-                            lTask.Rows(0).Item("dateTo") = dtTo
+                            gp_selStaticDate(lFilterTable.Rows(0).Item("filter_range") & "", dtFrom, dtTo)
+                            lFilterTable.Rows(0).Item("dateFrom") = dtFrom
+                            lFilterTable.Rows(0).Item("dateTo") = dtTo
                         End If
                     End If
                 End If
-                lTask.TableName = "DashboardChartFilters"
+                lFilterTable.TableName = "DashboardChartFilters"
 
                 json = New System.Web.Script.Serialization.JavaScriptSerializer()
-                result = JSONHelper.DataTableToJson(lTask)
+                result = JSONHelper.DataTableToJson(lFilterTable)
                 context.Response.Write(json.Serialize(result))
             Else
                 context.Response.Write("0")

@@ -31,9 +31,9 @@ Partial Public Class AOAjax
                     If Not dt_member_role_detail Is Nothing Then
                         dt_member_role_detail.TableName = "memberRole"
                     End If
-                    Dim personDictionary As Dictionary(Of String, Object) = JSONHelper.DataTableToJson(dt_member_role_detail)
-                    For Each personData In personDictionary
-                        context.Response.Write(js.Serialize(personData))
+                    Dim tableDictionary As Dictionary(Of String, Object) = JSONHelper.DataTableToJson(dt_member_role_detail)
+                    For Each tableEntry In tableDictionary
+                        context.Response.Write(js.Serialize(tableEntry))
                     Next
                     Exit Sub
 
@@ -45,9 +45,9 @@ Partial Public Class AOAjax
                         If Not dt_proj_bill Is Nothing Then
                             dt_proj_bill.TableName = "ProjectTaxDetail"
                         End If
-                        Dim personDictionary As Dictionary(Of String, Object) = JSONHelper.DataTableToJson(dt_proj_bill)
-                        For Each personData In personDictionary
-                            context.Response.Write(js.Serialize(personData))
+                        Dim tableDictionary As Dictionary(Of String, Object) = JSONHelper.DataTableToJson(dt_proj_bill)
+                        For Each tableEntry In tableDictionary
+                            context.Response.Write(js.Serialize(tableEntry))
                         Next
                     End If
                     Exit Sub
@@ -87,8 +87,8 @@ Partial Public Class AOAjax
 
                 Case "PROJECT"
                     Dim projID As String = context.Request.QueryString("ProjetID")
-                    Dim phaseid As New Guid(projID)
-                    Dim dt As DataTable = project_member.gf_GetMemberDetail(userID, phaseid)
+                    Dim projectGuid As New Guid(projID)
+                    Dim dt As DataTable = project_member.gf_GetMemberDetail(userID, projectGuid)
                     If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                         objbillrate.billRate = dt(0)(0)
                         objbillrate.role = If(dt(0)(1) Is DBNull.Value = True, "", dt(0)(1))
@@ -110,9 +110,9 @@ Partial Public Class AOAjax
                     dtRemaining = Time_Expense.gf_GetHoursRemaining(phaseid, sliptypeid)
                     If Not dtRemaining Is Nothing AndAlso dtRemaining.Rows.Count > 0 Then
 
-                        Dim personDictionary As Dictionary(Of String, Object) = JSONHelper.DataTableToJson(dtRemaining)
-                        For Each personData In personDictionary
-                            context.Response.Write(js.Serialize(personData))
+                        Dim tableDictionary As Dictionary(Of String, Object) = JSONHelper.DataTableToJson(dtRemaining)
+                        For Each tableEntry In tableDictionary
+                            context.Response.Write(js.Serialize(tableEntry))
                         Next
                     Else
                         Dim Dic As New Dictionary(Of String, String)

@@ -110,9 +110,9 @@ Partial Public Class Invoice
         ' Desc     : Called from PDF/RTF/Report icons from list 
         Dim rptObj As New report
         Dim tbl As DataTable = New DataTable
-        Dim fuponpage As System.Web.UI.Page = New System.Web.UI.Page
+        Dim currentPage As System.Web.UI.Page = New System.Web.UI.Page
         Dim strQry As String
-        fuponpage = HttpContext.Current.Handler
+        currentPage = HttpContext.Current.Handler
 
         HttpContext.Current.Session("Temp_InvNum") = pInvNo
         HttpContext.Current.Session("IR_InvNum") = pInvNo
@@ -163,7 +163,7 @@ Partial Public Class Invoice
 
                     End If
                     If legacyFileName <> "" Then
-                        Document.gf_DownloadFile(fuponpage, legacyFileName, "")
+                        Document.gf_DownloadFile(currentPage, legacyFileName, "")
                         Return True
                     End If
                 End If
@@ -272,8 +272,8 @@ Partial Public Class Invoice
             Dim nKeyCode As String = 0
             Dim strWhereClause As String = "{Report_DataTable.PROJNO}=" & Chr(34) & tbl.Rows(0).Item("project_number").ToString & Chr(34) & " And {Report_DataTable.INVNO} <> " & Chr(34) & pInvNo & Chr(34)
             Dim strSessionName As String = "ReportDocument_" & strStmtName
-            fuponpage = New System.Web.UI.Page
-            fuponpage = HttpContext.Current.Handler
+            currentPage = New System.Web.UI.Page
+            currentPage = HttpContext.Current.Handler
             If report.PrintReport(strStmtName, CType(nKeyCode, Short), strWhereClause, Nothing, Nothing, Nothing, False, "", "") = String.Empty Then
                 HttpContext.Current.Session("CalledFrom") = "Invoices"
                 HttpContext.Current.Session.Item("ViewOption") = rptObj.sViewOption
@@ -283,7 +283,7 @@ Partial Public Class Invoice
                     rptParametersStmt += "ViewOption=VIEWER"
 
                     Dim rptUrl As String = "../ReportCenter/ReportView.aspx?SessionName=" & System.Web.HttpUtility.UrlEncode(strSessionName) & "*Test2*status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1*width=900"
-                    fuponpage.ClientScript.RegisterClientScriptBlock(GetType(ProjectOptions), "MyWin2", "<script language='javascript'> CallMultipileReports('" & rptUrl & "','" & rptParametersStmt & "',1);</script>")
+                    currentPage.ClientScript.RegisterClientScriptBlock(GetType(ProjectOptions), "MyWin2", "<script language='javascript'> CallMultipileReports('" & rptUrl & "','" & rptParametersStmt & "',1);</script>")
                 End If
             End If
         End If
@@ -295,13 +295,13 @@ Partial Public Class Invoice
         ' Desc     : Called from PDF/RTF/Report icons from list 
         Dim rptObj As New report
         Dim tbl As DataTable = New DataTable
-        Dim fuponpage As System.Web.UI.Page = New System.Web.UI.Page
+        Dim currentPage As System.Web.UI.Page = New System.Web.UI.Page
         Dim colFilteredRows() As DataRow
         Dim rw As DataRow
         Dim colRW() As DataRow
         Dim rptCtr As Integer
         Dim sqlWhere As String
-        fuponpage = HttpContext.Current.Handler
+        currentPage = HttpContext.Current.Handler
 
         HttpContext.Current.Session("ViewOption") = "VIEWER"
         HttpContext.Current.Session("CalledFrom") = "Invoices"
@@ -378,7 +378,7 @@ Partial Public Class Invoice
             HttpContext.Current.Session.Item("InvoicePDF" & rptCtr) = rptObj.RptDoc_view_report
 
             'Print REPORT
-            fuponpage.ClientScript.RegisterClientScriptBlock(GetType(ProjectBugdets), "MyWin" & rptCtr, "<script language=Javascript>window.open('../ReportCenter/Reportview.aspx?SessionName=" & rptCtr & "','" & "Test" & rptCtr & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
+            currentPage.ClientScript.RegisterClientScriptBlock(GetType(ProjectBugdets), "MyWin" & rptCtr, "<script language=Javascript>window.open('../ReportCenter/Reportview.aspx?SessionName=" & rptCtr & "','" & "Test" & rptCtr & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
 
         Next
         Return True

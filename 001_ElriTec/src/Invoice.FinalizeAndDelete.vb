@@ -273,8 +273,8 @@ Partial Public Class Invoice
                 ' 315.
                 timeExpense.total_with_tax = timeExpense.total + timeExpense.total_with_tax
                 columns.Add("total_with_tax")
-                Dim strGuid As Guid
-                timeExpense.invoice_id = strGuid
+                Dim emptyGuid As Guid
+                timeExpense.invoice_id = emptyGuid
                 columns.Add("invoice_id")
 
                 timeExpense.time_expense_id = dt.Rows(iSlipCount)("time_expense_id")

@@ -98,18 +98,18 @@ Partial Public Class Invoice
 
     ''From getPastDueInterest()
     Private Shared Function calculatePastDueInterest(ByRef objinv As Invoice) As Double
-        Dim intCalculatePastDueInterest As Double
+        Dim dPastDueInterest As Double
         Dim currentInvoiceDate, CurrentBalanceDueDate As Date
         Dim dDiff As Short
-        Dim dtPrevInvBalance As Double
+        Dim dSimpleInterest As Double
         Dim dCompoundTotal As Double
         Dim ifUnpaidInvoices As Boolean
-        Dim iiLastInvBal As Double
-        Dim EachInvoiceBalance As Double
+        Dim dInvoiceBalance As Double
+        Dim dInterestTotal As Double
         Dim sReturn As String
         Dim dCompoundinterest As Double
-        Dim iDayinYear As Double
-        Dim icompoundMultiplier As Double
+        Dim dYearFraction As Double
+        Dim dCompoundMultiplier As Double
 
         Try
 
@@ -140,14 +140,14 @@ Partial Public Class Invoice
             End If
 
         Catch ex As Exception
-            intCalculatePastDueInterest = 0
-            Return intCalculatePastDueInterest
+            dPastDueInterest = 0
+            Return dPastDueInterest
         End Try
 
         '2.1 Fetchs all unpaid invoices
         ifUnpaidInvoices = getUnpaidInvoices(objinv)
 
-        dtPrevInvBalance = 0
+        dSimpleInterest = 0
 
         '1. Fix 1 X 100: Recalculate every previous unpaid invoice accordingly to the new cycle based on the balance due date.
         CurrentBalanceDueDate = getLastInvoiceDate(objinv)
@@ -160,7 +160,7 @@ Partial Public Class Invoice
             For i = 0 To dt.Rows.Count - 1
 
                 '2.1.1 Balance due for each available invoice
-                iiLastInvBal = CDbl(dt.Rows(i).Item("invoice_amount").ToString) - CDbl(dt.Rows(i).Item("invoice_paid").ToString)
+                dInvoiceBalance = CDbl(dt.Rows(i).Item("invoice_amount").ToString) - CDbl(dt.Rows(i).Item("invoice_paid").ToString)
 
                 '2.1.2
                 If IsDate(dt.Rows(i).Item("invoice_date")) Then
@@ -174,54 +174,54 @@ Partial Public Class Invoice
 
                 ''Calculate interests for each invoice due only if there are days available
                 If dDiff > 0 Then
-                    dtPrevInvBalance = (iiLastInvBal * (CDbl(objinv.interestRate) / 100)) / 365 * dDiff
+                    dSimpleInterest = (dInvoiceBalance * (CDbl(objinv.interestRate) / 100)) / 365 * dDiff
 
                     ''Compound interest applies only when the flag is set.
                     If objinv.compoundInterest <> Nothing AndAlso CBool(objinv.compoundInterest) Then
 
-                        dtPrevInvBalance = 0
+                        dSimpleInterest = 0
 
                         ''2. Get days count between the invoice and the current one divided by days on a year
-                        iDayinYear = dDiff / 365
+                        dYearFraction = dDiff / 365
 
                         ''3. Get compound interest multiplier
                         If CDbl(objinv.interestTerms) = 0 Then
-                            icompoundMultiplier = 365
+                            dCompoundMultiplier = 365
                         Else
-                            icompoundMultiplier = 365 / CDbl(objinv.interestTerms)
+                            dCompoundMultiplier = 365 / CDbl(objinv.interestTerms)
                         End If
 
                         ''4. Get the interest rate divided by 100
                         dCompoundinterest = (CDbl(objinv.interestRate) / 100)
 
                         ''5. Apply Compound Interest Formula.
-                        dCompoundinterest = iiLastInvBal * ((dCompoundinterest / icompoundMultiplier + 1) ^ (icompoundMultiplier * iDayinYear))
+                        dCompoundinterest = dInvoiceBalance * ((dCompoundinterest / dCompoundMultiplier + 1) ^ (dCompoundMultiplier * dYearFraction))
 
                         ''6. Subtract the balance to keep only the interest.
-                        dCompoundinterest = dCompoundinterest - iiLastInvBal
+                        dCompoundinterest = dCompoundinterest - dInvoiceBalance
 
                         dCompoundTotal += dCompoundinterest
 
                     End If
 
-                    EachInvoiceBalance += dtPrevInvBalance
+                    dInterestTotal += dSimpleInterest
 
                 End If
 
             Next
 
             ''6. Save the result && send it back.
-            If EachInvoiceBalance > 0 Or dCompoundTotal > 0 Then
-                EachInvoiceBalance = EachInvoiceBalance + dCompoundTotal
+            If dInterestTotal > 0 Or dCompoundTotal > 0 Then
+                dInterestTotal = dInterestTotal + dCompoundTotal
             Else
-                EachInvoiceBalance = 0
+                dInterestTotal = 0
             End If
-            objinv.interest = EachInvoiceBalance
+            objinv.interest = dInterestTotal
             Return -1
 
         End If
 
-        Return intCalculatePastDueInterest
+        Return dPastDueInterest
     End Function
 
     ''From getUnpaidInvoices()

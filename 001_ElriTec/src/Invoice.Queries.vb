@@ -840,7 +840,7 @@ Partial Public Class Invoice
     ''' </summary>
     Public Shared Function gf_GetTable(sqlstr As String) As DataTable
         Try
-            Dim dita As SqlDataAdapter
+            Dim da As SqlDataAdapter
             Dim sCommand As SqlCommand
             Dim resultdatatable As DataTable
             Dim olclientSQLClass As New SQLNative
@@ -858,10 +858,10 @@ Partial Public Class Invoice
 
                 ' The result table always carries this name, whatever the query returns.
                 resultdatatable = New DataTable("project invoices_total")
-                dita = New SqlClient.SqlDataAdapter(sCommand)
+                da = New SqlClient.SqlDataAdapter(sCommand)
                 ' Fill finds the connection already open and leaves it open. The Using block
                 ' closes it once the table is filled.
-                dita.Fill(resultdatatable)
+                da.Fill(resultdatatable)
                 Return resultdatatable
             End Using
         Catch SQLEx As SqlException
