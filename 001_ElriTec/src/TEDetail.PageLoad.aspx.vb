@@ -34,10 +34,8 @@ Partial Public Class TEDetail
         End If
         hdnAOMode.Value = Session("Mode")
         Try
-            '''''''''''''''''''''''''''''''''<adding_new_modules_10/08/2013>''''''''''''''''''''''''''''
             'Initializing the security....
             Session("TimeExpenseSec") = Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "sd")
-            '''''''''''''''''''''''''''''''''</adding_new_modules_10/08/2013Ends>''''''''''''''''''''''''''
             pnlApprovedcontrols.Visible = False
             Session("TEselectedEmpID") = Nothing
             'Complete page load only in first time access of page
@@ -208,7 +206,6 @@ Partial Public Class TEDetail
             End If
             If TimeAndExpense.gf_GetUserPrefSetting(Me).time_expense_slip_proj_id <> Guid.Empty Then
                 HiddenProjectName.Value = TimeAndExpense.gf_GetUserPrefSetting(Me).time_expense_slip_proj_id.ToString
-                ''below setting is added as fixed issue. #has_time: #001
                 Dim obj As DataTable = TypeHelper.gf_GetDataTable("select ISNULL(flag_use_tasks_for_time, 0) as futft,project_name,project_number from project where project_id='" & HiddenProjectName.Value & "'")
                 For Each j In obj.Rows
                     Hiddenusertaskfortask.Value = If(j("futft").ToString() = "1", "1", "0")
