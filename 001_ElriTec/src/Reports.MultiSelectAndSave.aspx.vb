@@ -358,7 +358,6 @@ Partial Public Class Reports
         Dim strQuery As String = "SELECT * FROM report WHERE report_id = '" + Guid.Parse(Session("Reports_report_id").ToString).ToString + "'"
         Dim SN As New SQLNative
         Dim i As Integer
-        Dim cntAddr As Integer
         Dim n As Integer
         Dim strDocumentType As String
         Dim cnSavedReport As SqlClient.SqlConnection
@@ -482,7 +481,6 @@ Partial Public Class Reports
             End If
 
             If chkAddressToUse.Checked Then
-                cntAddr = 0
                 ' param09 gets one flag per grid row, each followed by a comma. For example, three
                 ' rows with the first and last checked give "1,0,1,".
                 For i = 0 To gridAddressToUse.Rows.Count - 1 Step 1
@@ -491,10 +489,8 @@ Partial Public Class Reports
                     n = CInt(CType(gridAddressToUse.Rows(i).FindControl("chked"), CheckBox).Checked)
                     If n = -1 Then
                         custReport.mreports_param09 = custReport.mreports_param09 + "1,"
-                        cntAddr = cntAddr + 1
                     Else
                         custReport.mreports_param09 = custReport.mreports_param09 + "0,"
-                        cntAddr = cntAddr + 1
                     End If
                 Next
             End If

@@ -139,8 +139,6 @@ Partial Public Class Reports
                         End If
                     Next
                 End If
-                Dim sFirstSortDD As String
-                sFirstSortDD = ""
                 If ddOne.Items.Count > 0 Then
                     ' Only the text "Detail" selects the detail layout. Any other choice sets
                     ' summary.

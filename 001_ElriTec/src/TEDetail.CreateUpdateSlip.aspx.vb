@@ -43,7 +43,6 @@ Partial Public Class TEDetail
                     objTimeExpense.time_expense_id = System.Guid.NewGuid()
                     _ParamList.Add("time_expense_id")
                 Else
-                    objTimeExpense.time_expense_id = objTimeExpense.time_expense_id
                     _ParamList.Add("time_expense_id")
                 End If
 

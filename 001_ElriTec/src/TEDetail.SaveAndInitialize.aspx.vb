@@ -245,8 +245,6 @@ Partial Public Class TEDetail
         chkClientNR.Checked = IIf(_timeexpenseObj.flag_reimbursable = 1, 1, 0)
         chkER.Checked = IIf(_timeexpenseObj.flag_employee_reimbursable = 1, 1, 0)
         setapproveby()
-        Dim rate As Double
-        rate = _timeexpenseObj.bill_rate
         pname.Value = _timeexpenseObj.clc_project_name
         pnumber.Value = _timeexpenseObj.clc_project_number
         txtPhaseName.Text = _timeexpenseObj.clc_display_phasename
@@ -254,10 +252,6 @@ Partial Public Class TEDetail
         imgSlipstatus.ImageUrl = IIf(_timeexpenseObj.completion_image.Trim <> "", _timeexpenseObj.completion_image, "../AO_Images/slip_incomplete.png")
         txttask.Text = _timeexpenseObj.clc_display_taskname
 
-        Dim rate1 As New Decimal
-        Decimal.TryParse(txtRate.Text, rate1)
-        Dim hours1 As New Decimal
-        Decimal.TryParse(txtHours.Text, hours1)
         lblAmount.Text = AOCulture.gf_ApplyCurrencyFormat(_timeexpenseObj.total, 3)
         lblTotalWithTax.Text = String.Format("{0:f}", _timeexpenseObj.total_with_tax)
 

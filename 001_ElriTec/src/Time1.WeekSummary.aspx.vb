@@ -77,7 +77,7 @@ Partial Public Class Time1
     ''' </summary>
     Private Sub fp_FillLabelData(ByVal pDay As String, ByVal pReqValue As String, ByVal pRemValue As String, ByVal pEff As String)
 
-        Dim lstrHrs_Rem As String, lstrHrs_Req As String
+        Dim lstrHrs_Rem As String
         Dim lstrHrs_Entered As String
         Dim LC As System.Web.UI.WebControls.Label()
         Dim L As Label, lstrDogoneID As String
