@@ -247,10 +247,10 @@ Partial Public Class TEDetail
         Try
             If e.Row.RowType = System.Web.UI.WebControls.DataControlRowType.DataRow Then
                 Dim div1 As HtmlControls.HtmlGenericControl = e.Row.FindControl("div_Hrs")
-                div1.Style.Add("background-color", CType(e.Row.DataItem, Object)("BackColor"))
+                div1.Style.Add("background-color", e.Row.DataItem("BackColor"))
 
                 If Request.QueryString("TEID") <> "" Then
-                    If CType(e.Row.DataItem, Object)("TEID").ToString = Request.QueryString("TEID") Then
+                    If e.Row.DataItem("TEID").ToString = Request.QueryString("TEID") Then
                         ' Only the first match is kept.
                         If HiddenIndexWanted.Value = "" Then
                             HiddenIndexWanted.Value = e.Row.DataItemIndex

@@ -191,7 +191,7 @@ Partial Public Class TEDetail
             Dim empID As Guid = Guid.Empty
             If TimeAndExpense.gf_GetUserPrefSetting(Me).time_expense_slip_emp <> Guid.Empty Then
                 empID = TimeAndExpense.gf_GetUserPrefSetting(Me).time_expense_slip_emp
-                Dim isDateSet As Boolean = If(String.IsNullOrEmpty(txtDate.Text), True, False)
+                Dim isDateSet As Boolean = String.IsNullOrEmpty(txtDate.Text)
                 Call ddEmployee_SelectedIndexChanged(Nothing, Nothing)
                 ddlteemployee.SelectedIndex = -1
                 If ddlteemployee.Items.FindByValue(empID.ToString) IsNot Nothing Then

@@ -256,7 +256,7 @@ Partial Public Class TEDetail
         lblTotalWithTax.Text = String.Format("{0:f}", _timeexpenseObj.total_with_tax)
 
         ' Any type other than Expense counts as a time slip.
-        isTimeSlip = IIf(_timeexpenseObj.slip_type_id <> SlipType.Expense, True, False)
+        isTimeSlip = (_timeexpenseObj.slip_type_id <> SlipType.Expense)
         optTime.Checked = isTimeSlip
         optExpense.Checked = Not isTimeSlip
 
@@ -288,7 +288,7 @@ Partial Public Class TEDetail
         ddChargeStatus.Items.FindByValue(_timeexpenseObj.charge_status_id).Selected = True
 
         ' Val("1") is 1, so only slip type 1 counts as time here.
-        _istime = IIf(_timeexpenseObj.slip_type_id = Val("1"), True, False)
+        _istime = (_timeexpenseObj.slip_type_id = Val("1"))
         imgSlipstatus.ImageUrl = IIf(_timeexpenseObj.completion_image.Trim <> "", _timeexpenseObj.completion_image, "../AO_Images/slip_incomplete.png")
 
         If _timeexpenseObj.rate_type_id <> 0 Then

@@ -131,7 +131,7 @@ Partial Public Class Time1
                     ' removed, for example 8 - 9.5 gives "(1.5)". An exact match shows "-". IIf
                     ' evaluates every argument, so all the conversions and both markup strings are
                     ' built whatever the result.
-                    Hrs_Rem_SUN.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).ToString.Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Hrs_Rem_SUN.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     ' This fallback uses a fixed "0.00%" rather than the "0.##" form used above.
                     Slip_Eff_SUN.Text = "0.00%"
@@ -159,7 +159,7 @@ Partial Public Class Time1
                 If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
 
                     Slip_Eff_MON.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_MON.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).ToString.Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Hrs_Rem_MON.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_MON.Text = "0.00%"
                     Hrs_Rem_MON.Text = Hrs_Req_MON.Text
@@ -184,7 +184,7 @@ Partial Public Class Time1
                 If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
 
                     Slip_Eff_TUE.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_TUE.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).ToString.Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Hrs_Rem_TUE.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_TUE.Text = "0.00%"
                     Hrs_Rem_TUE.Text = Hrs_Req_TUE.Text
@@ -209,7 +209,7 @@ Partial Public Class Time1
 
                 If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
                     Slip_Eff_Wed.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_WED.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).ToString.Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Hrs_Rem_WED.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_Wed.Text = "0.00%"
                     Hrs_Rem_WED.Text = Hrs_Req_WED.Text
@@ -234,7 +234,7 @@ Partial Public Class Time1
                 If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
 
                     Slip_Eff_THU.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_THU.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).ToString.Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Hrs_Rem_THU.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_THU.Text = "0.00%"
                     Hrs_Rem_THU.Text = Hrs_Req_THU.Text
@@ -259,7 +259,7 @@ Partial Public Class Time1
                 If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
 
                     Slip_Eff_FRI.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_FRI.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).ToString.Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Hrs_Rem_FRI.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_FRI.Text = "0.00%"
                     Hrs_Rem_FRI.Text = Hrs_Req_FRI.Text
@@ -288,7 +288,7 @@ Partial Public Class Time1
                     Hrs_Rem_SAT.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, _
                                                 IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, _
                                                     "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", _
-                                                    "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).ToString.Replace("-", "") + ")</Font></b></a>"), _
+                                                    "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), _
                                                 "-"))
                 Else
                     Slip_Eff_SAT.Text = "0.00%"
