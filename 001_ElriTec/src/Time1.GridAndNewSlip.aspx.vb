@@ -424,7 +424,7 @@ Partial Public Class Time1
             starting_slip_date = Date.Parse(AOCulture.gf_ConvertToSystemDate(txtTEWeek.Text))
 
 
-            If Not String.IsNullOrEmpty(ddEmployee.SelectedValue) And ddEmployee.SelectedValue <> "00000000-0000-0000-0000-000000000000" Then
+            If Not String.IsNullOrEmpty(ddEmployee.SelectedValue) And ddEmployee.SelectedValue <> Guid.Empty.ToString() Then
                 sUserSelect = " te.user_id='" & Guid.Parse(ddEmployee.SelectedValue).ToString() & "' " & " AND " & " "
             End If
             sUserSelect &= " (te.slip_date >= '" & starting_slip_date & "' AND te.slip_date <= '" & starting_slip_date.AddDays(6) & "') AND "
