@@ -22,8 +22,8 @@ Partial Public Class Reports
         Dim i As Integer
         Dim j As Integer
         Dim strReportTitle As String
-        Dim strTMP1 As String
-        Dim strTMP2 As String
+        Dim strJobCodeFlag As String
+        Dim strPhaseFlag As String
 
         ' Guid.Parse throws unless the session value is a GUID, so only GUID text goes into the
         ' query string.
@@ -156,18 +156,18 @@ Partial Public Class Reports
                             ' param05 holds two flags as "phase|jobcode". For example "1|0" checks
                             ' Phase and unchecks Job Code. Mid is 1-based, so positions 1 and 3
                             ' are read and the bar at position 2 is skipped.
-                            strTMP2 = SQLReader("mreports_param05")
-                            strTMP1 = SQLReader("mreports_param05")
+                            strPhaseFlag = SQLReader("mreports_param05")
+                            strJobCodeFlag = SQLReader("mreports_param05")
 
-                            strTMP2 = Mid(Trim(strTMP2), 1, 1)
-                            strTMP1 = Mid(Trim(strTMP1), 3, 1)
-                            If strTMP2 = "1" Then
+                            strPhaseFlag = Mid(Trim(strPhaseFlag), 1, 1)
+                            strJobCodeFlag = Mid(Trim(strJobCodeFlag), 3, 1)
+                            If strPhaseFlag = "1" Then
                                 chkPhase.Checked = True
                             Else
                                 chkPhase.Checked = False
                             End If
 
-                            If strTMP1 = "1" Then
+                            If strJobCodeFlag = "1" Then
                                 chkJobCode.Checked = True
                             Else
                                 chkJobCode.Checked = False

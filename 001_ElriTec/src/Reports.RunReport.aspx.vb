@@ -84,11 +84,11 @@ Partial Public Class Reports
 
             Try
                 Dim oReport As New report
-                ' i holds the first sort column's text and is passed to Load_report as well as
+                ' sFirstSort holds the first sort column's text and is passed to Load_report as well as
                 ' heading the sort list.
-                Dim i As String
+                Dim sFirstSort As String
                 If firstSortDD.Items.Count > 0 Then
-                    i = firstSortDD.SelectedItem.ToString
+                    sFirstSort = firstSortDD.SelectedItem.ToString
                     ' sSort is a comma list with a trailing comma, for example
                     ' "Project,Employee,".
                     sSort &= firstSortDD.SelectedItem.ToString & ","
@@ -512,7 +512,7 @@ Partial Public Class Reports
                     End Select
 
                     'Load Report with dataview
-                    oReport.Load_report(sSkip, iParamterCount, gsParameters, gsValues, bsortOrder, i, False, sProjectFoundset, "")
+                    oReport.Load_report(sSkip, iParamterCount, gsParameters, gsValues, bsortOrder, sFirstSort, False, sProjectFoundset, "")
 
 
                     ' Create session object of crystal report control

@@ -13,7 +13,7 @@ Partial Public Class Reports
 
         Dim sSql As String = "SELECT * FROM report WHERE report_id = '" & Session("Reports_report_id").ToString() & "'"
         Dim rd As SqlDataReader
-        Dim ssql2 As String
+        Dim sReportName As String
         Dim oSQL As New SQLNative
         Dim strAddressTypes() As String
         Dim arayIsDefaultType() As Integer
@@ -25,13 +25,13 @@ Partial Public Class Reports
         End If
 
         If Me.ViewState("CustomReportSelected") = True Then
-            ssql2 = report.GetReportName(Session("Reports_Parent_report_id").ToString())
+            sReportName = report.GetReportName(Session("Reports_Parent_report_id").ToString())
         Else
-            ssql2 = report.GetReportName(Session("Reports_report_id").ToString())
+            sReportName = report.GetReportName(Session("Reports_report_id").ToString())
         End If
 
 
-        Select Case ssql2
+        Select Case sReportName
 
             Case ("Avery 5160"), ("Avery 5161"), ("Avery 5162"), ("Avery 5164"), ("Avery 5660"), ("Address Book"), ("Contact List")
 
@@ -156,7 +156,7 @@ Partial Public Class Reports
     Private Sub fp_PopulateNodes(ByVal dt As DataTable, ByVal nodes As TreeNodeCollection, ByVal bIsSub As Boolean)
         Dim tb As DataRow
         Dim tn As TreeNode
-        Dim xyz As String
+        Dim sHiddenReportIDs As String
 
         For Each tb In dt.Rows
             tn = New TreeNode
@@ -164,8 +164,8 @@ Partial Public Class Reports
             tn.Value = tb("report_id").ToString()
             tn.SelectAction = TreeNodeSelectAction.SelectExpand
             If Session("Mode").ToString().ToUpper() = "HOST" Then
-                xyz = "00000081-0000-0000-0000-000000000000, 00000019-0000-0000-0000-000000000000, 0000000f-0000-0000-0000-000000000000"
-                If xyz.Contains(tn.Value) Then
+                sHiddenReportIDs = "00000081-0000-0000-0000-000000000000, 00000019-0000-0000-0000-000000000000, 0000000f-0000-0000-0000-000000000000"
+                If sHiddenReportIDs.Contains(tn.Value) Then
                     Continue For
                 End If
             End If
@@ -251,24 +251,24 @@ Partial Public Class Reports
     End Function
     Private Sub fp_ProjectStatus()
 
-        Dim ssql As String = ""
-        Dim specialreport As String = "SELECT mreports_param10 FROM report WHERE report_id = '" & Session("Reports_report_id").ToString() & "'"
+        Dim sReportName As String = ""
+        Dim sSql As String = "SELECT mreports_param10 FROM report WHERE report_id = '" & Session("Reports_report_id").ToString() & "'"
         Dim rd As SqlDataReader
         Dim osql As SQLNative
 
         If Me.ViewState("CustomReportSelected") = True Then
             osql = New SQLNative
-            rd = osql.ExecuteSqlReader(specialreport)
+            rd = osql.ExecuteSqlReader(sSql)
             rd.Read()
         End If
 
         If Me.ViewState("CustomReportSelected") = True Then
-            ssql = report.GetReportName(Session("Reports_Parent_report_id").ToString())
+            sReportName = report.GetReportName(Session("Reports_Parent_report_id").ToString())
         Else
-            ssql = report.GetReportName(Session("Reports_report_id").ToString())
+            sReportName = report.GetReportName(Session("Reports_report_id").ToString())
         End If
 
-        Select Case ssql
+        Select Case sReportName
 
             Case ("Accounts Receivable Report"), ("Bill Statement"), ("Billing Summary"), ("Contact Bills List"), ("Contact Transactions List"), ("Detail Bill Report"), ("Payments"), ("Retainer Report"), ("Transactions"), ("Accounts Receivable 8 Steps"), ("Accounts Receivable Detail"), ("Work In Hand"), ("Billing Analysis"), ("Cash Receipts YTD Comparison"), ("WIP with AR Aging"), ("WIP Reconciliation"), ("Credit Memo")
 
@@ -291,24 +291,24 @@ Partial Public Class Reports
     End Sub
     Private Sub fp_SelectGeneralDateRange()
 
-        Dim ssql As String = ""
-        Dim specialreport As String = "SELECT mreports_param11 FROM report WHERE report_id = '" & Session("Reports_report_id").ToString() & "'"
+        Dim sReportName As String = ""
+        Dim sSql As String = "SELECT mreports_param11 FROM report WHERE report_id = '" & Session("Reports_report_id").ToString() & "'"
         Dim rd As SqlDataReader
         Dim osql As SQLNative
 
         If Me.ViewState("CustomReportSelected") = True Then
             osql = New SQLNative
-            rd = osql.ExecuteSqlReader(specialreport)
+            rd = osql.ExecuteSqlReader(sSql)
             rd.Read()
         End If
 
         If Me.ViewState("CustomReportSelected") = True Then
-            ssql = report.GetReportName(Session("Reports_Parent_report_id").ToString())
+            sReportName = report.GetReportName(Session("Reports_Parent_report_id").ToString())
         Else
-            ssql = report.GetReportName(Session("Reports_report_id").ToString())
+            sReportName = report.GetReportName(Session("Reports_report_id").ToString())
         End If
 
-        Select Case ssql
+        Select Case sReportName
 
             Case ("Profitability - Accrued"), ("Profitability - Accrued With Expenses"), ("Profitability - Cash"), ("Profitability - Cash With Expenses"), ("Employee Performance"), ("WIP Reconciliation")
 
