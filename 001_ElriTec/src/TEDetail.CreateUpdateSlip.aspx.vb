@@ -13,7 +13,7 @@ Partial Public Class TEDetail
         Try
             Dim objTimeExpense As Time_Expense
             Dim _ParamList As New System.Collections.ArrayList
-            Dim blnInsert As Boolean = True
+            Dim blnUpdate As Boolean = True
             Dim blnShowApproval As Boolean = False
             Dim blnCheckCompleted As Boolean
             Dim isaTime As Boolean
@@ -27,15 +27,15 @@ Partial Public Class TEDetail
 
             '---------------------------------------------- Logic for Creating or updating Time Expense table filed.
             If _timeexpenseObj.State = BoState.New Then
-                blnInsert = False
+                blnUpdate = False
                 System.Guid.TryParse(Session("gs_user_id"), objTimeExpense.created_by_id)
                 _ParamList.Add("created_by_id")
             ElseIf _timeexpenseObj.State = BoState.Old Then
-                blnInsert = True
+                blnUpdate = True
             End If
             objTimeExpense.modified_by_id = objTimeExpense.created_by_id
             _ParamList.Add("modified_by_id")
-            Dim strGUID As System.Guid = Nothing
+            Dim emptyGuid As System.Guid = Nothing
 
             '----------------------------------------------------------------------------------------------------If Condition Edit_All--------------------------------------------------------
             If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_all") = True OrElse (Session("gs_user_id").ToString() = Me.HiddenEmpName.Value AndAlso (objTimeExpense.State = BoState.[New] OrElse String.Equals(objTimeExpense.user_id.ToString(), Session("gs_user_id").ToString(), StringComparison.OrdinalIgnoreCase))) Then
@@ -102,7 +102,7 @@ Partial Public Class TEDetail
                 Else
                     blnCheckCompleted = True
                     If objTimeExpense.State = BoState.Old Then
-                        objTimeExpense.phase_id = strGUID
+                        objTimeExpense.phase_id = emptyGuid
                         _ParamList.Add("phase_id")
 
                         'DIsplay Display Event Name  Phase Name
@@ -213,10 +213,10 @@ Partial Public Class TEDetail
 
                 If isaTime = True AndAlso Not TimeLockRegLic.gs_ProdFlavorFullName.ToUpper() = "BASIC" Then
 
-                    Dim tempTimeGUID As DateTime = Nothing
+                    Dim parsedTime As DateTime = Nothing
 
                     'Start time 
-                    If DateTime.TryParse(Me.HiddenStartTime.Value, tempTimeGUID) AndAlso Not String.IsNullOrEmpty(Me.txtStartTime.Text) Then
+                    If DateTime.TryParse(Me.HiddenStartTime.Value, parsedTime) AndAlso Not String.IsNullOrEmpty(Me.txtStartTime.Text) Then
 
                         objTimeExpense.start_time = CType(Me.HiddenStartTime.Value, DateTime)
                         _ParamList.Add("start_time")
@@ -227,10 +227,10 @@ Partial Public Class TEDetail
                         End If
                     End If
 
-                    tempTimeGUID = Nothing
+                    parsedTime = Nothing
 
                     'End time 
-                    If DateTime.TryParse(Me.HiddenEndTime.Value, tempTimeGUID) AndAlso Not String.IsNullOrEmpty(Me.txtEndTime.Text) Then
+                    If DateTime.TryParse(Me.HiddenEndTime.Value, parsedTime) AndAlso Not String.IsNullOrEmpty(Me.txtEndTime.Text) Then
 
                         objTimeExpense.end_time = CType(Me.HiddenEndTime.Value, DateTime)
                         _ParamList.Add("end_time")
@@ -272,8 +272,8 @@ Partial Public Class TEDetail
                 ' Slip code(For Type Expense Account_Code_ID) / EmployeeRole and Role_Id
                 If isaTime = False Then
                     If Me.ddExpenseType.SelectedValue = "" Then
-                        If blnInsert Then
-                            objTimeExpense.account_code_id = strGUID
+                        If blnUpdate Then
+                            objTimeExpense.account_code_id = emptyGuid
                             _ParamList.Add("account_code_id")
 
                             'display Slip Code 
@@ -291,11 +291,11 @@ Partial Public Class TEDetail
                     End If
                 Else
                     If Me.ddRole.SelectedValue = "" Then
-                        If blnInsert Then
+                        If blnUpdate Then
                             objTimeExpense.employee_role = Nothing
                             _ParamList.Add("employee_role")
 
-                            objTimeExpense.role_id = strGUID
+                            objTimeExpense.role_id = emptyGuid
                             _ParamList.Add("role_id")
                         End If
                     Else
@@ -404,8 +404,8 @@ Partial Public Class TEDetail
                     objTimeExpense.clc_display_taskname = Me.txttask.Text
                     _ParamList.Add("clc_display_taskname")
                 Else
-                    If blnInsert Then
-                        objTimeExpense.task_id = strGUID
+                    If blnUpdate Then
+                        objTimeExpense.task_id = emptyGuid
                         _ParamList.Add("task_id")
 
                         'display task name
@@ -416,7 +416,7 @@ Partial Public Class TEDetail
                 txttask.Text = _timeexpenseObj.clc_display_taskname
 
                 '--------------------------------------------------------------------
-                If blnInsert Then
+                If blnUpdate Then
                     objTimeExpense.modify_date = Date.Now
                     _ParamList.Add("modify_date")
                 Else
@@ -468,18 +468,18 @@ Partial Public Class TEDetail
                     If Not isaTime AndAlso floadreceipt.HasFile() AndAlso Not String.IsNullOrEmpty(Me.HiddenEmpName.Value) Then
                         ' Load the Document 
 
-                        gf_CreateRecipt(objTimeExpense, lnkrcpt, floadreceipt, filenamechanged, _ParamList, blnInsert)
-                    ElseIf blnInsert AndAlso Not isaTime Then
+                        gf_CreateRecipt(objTimeExpense, lnkrcpt, floadreceipt, filenamechanged, _ParamList, blnUpdate)
+                    ElseIf blnUpdate AndAlso Not isaTime Then
                         If objTimeExpense.flag_receipt = 1 AndAlso String.IsNullOrEmpty(Me.hdnreceiptName.Value) Then
 
-                            lf_DeleteRecipt(objTimeExpense.project_id.ToString(), lnkrcpt.Text, blnInsert)
+                            lf_DeleteRecipt(objTimeExpense.project_id.ToString(), lnkrcpt.Text, blnUpdate)
                             objTimeExpense.flag_receipt = 0
                             _ParamList.Add("flag_receipt")
 
                             objTimeExpense.clc_display_receipt_attached = Nothing
                             _ParamList.Add("clc_display_receipt_attached")
                         End If
-                    ElseIf blnInsert AndAlso isaTime Then
+                    ElseIf blnUpdate AndAlso isaTime Then
                         objTimeExpense.flag_receipt = 0
                         _ParamList.Add("flag_receipt")
 
@@ -536,7 +536,7 @@ Partial Public Class TEDetail
 
             ' Now start the insert of updatd.
             Dim oTempState As BoState = objTimeExpense.State
-            objTimeExpense.CreateUpdateTimeExpense(blnInsert, False)
+            objTimeExpense.CreateUpdateTimeExpense(blnUpdate, False)
 
             If objTimeExpense.slip_type_id = 2 Then
                 _istime = False
