@@ -108,14 +108,14 @@ Partial Public Class Time1
     Protected Sub cmdMe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs, Optional ByVal hassession As Boolean = False) Handles cmdMe.Click
 
         Try
-            Dim lintEmpID As String
-            lintEmpID = Session("gs_user_id").ToString()
+            Dim lstrEmpID As String
+            lstrEmpID = Session("gs_user_id").ToString()
 
             If hassession Then
-                lintEmpID = Session("TEselectedEmpID").ToString()
+                lstrEmpID = Session("TEselectedEmpID").ToString()
             End If
             ddEmployee.SelectedIndex = -1
-            ddEmployee.Items.FindByValue(lintEmpID).Selected = True
+            ddEmployee.Items.FindByValue(lstrEmpID).Selected = True
             fp_SetTimeCardWeek(False, True, IsPostBack)
             gridTE_HiddenuserID.Value = ddEmployee.SelectedValue
             lf_InitializeControls(True)
@@ -128,7 +128,7 @@ Partial Public Class Time1
     End Sub
 
     Protected Sub btnNew_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnNew.Click
-        Dim lrecTEDet As Time_Expense, lClearJobPhase, lPhaseRateChnaged As Boolean
+        Dim lrecTEDet As Time_Expense, lClearJobPhase, lIncomplete As Boolean
         Dim lNewRecord As Boolean
         Dim lArrList As ArrayList
         Dim lenumBOState As BoState
@@ -142,7 +142,7 @@ Partial Public Class Time1
             lrecTEDet = New Time_Expense
 
             lClearJobPhase = False
-            lPhaseRateChnaged = False
+            lIncomplete = False
             lArrList = New ArrayList
             If Not String.IsNullOrEmpty(gridTE_HiddenuserID.Value) Then
                 If gridTE_HiddenuserID.Value = Guid.Empty.ToString() Then
@@ -208,7 +208,7 @@ Partial Public Class Time1
 
             Else
                 'Incomplete
-                lPhaseRateChnaged = True
+                lIncomplete = True
                 If lrecTEDet.State = BoState.Old Then
                     lrecTEDet.job_code_id = Guid.Empty
                     lArrList.Add(TimeAndExpense.TEType.job_code_id.ToString)
@@ -232,7 +232,7 @@ Partial Public Class Time1
 
             Else
                 'incomplete
-                lPhaseRateChnaged = True
+                lIncomplete = True
                 If lrecTEDet.State = BoState.Old Then
                     lrecTEDet.phase_id = Guid.Empty
                     lArrList.Add(TimeAndExpense.TEType.phase_id.ToString)
@@ -255,7 +255,7 @@ Partial Public Class Time1
                 lrecTEDet.hours = dHours
                 lArrList.Add(TimeAndExpense.TEType.hours.ToString)
             Else
-                lPhaseRateChnaged = True
+                lIncomplete = True
             End If
             If lrecTEDet.rate_type_id <> RateTypes.Custom_Rate Then
                 lrecTEDet.rate_type_id = RateTypes.Standard_Rate
@@ -324,10 +324,10 @@ Partial Public Class Time1
 
             'Set clc_display_projectname
             If Not TimeAndExpense.gf_setProjectInfo(gridTE_HiddenProjectHeader.Value, lrecTEDet, lArrList) Then
-                lPhaseRateChnaged = True
+                lIncomplete = True
             End If
 
-            gf_SetJobCodeRate(lrecTEDet, lArrList, lClearJobPhase, False, lPhaseRateChnaged)
+            gf_SetJobCodeRate(lrecTEDet, lArrList, lClearJobPhase, False, lIncomplete)
             If TEDetail.ApplyTax(lrecTEDet) Then
                 lArrList.Add(TimeAndExpense.TEType.tax_method.ToString)
                 lArrList.Add(TimeAndExpense.TEType.tax1.ToString)
@@ -341,10 +341,10 @@ Partial Public Class Time1
             lrecTEDet.clc_total = lrecTEDet.total
             lrecTEDet.clc_time_total = lrecTEDet.total
             If lrecTEDet.total <= 0 Then
-                lPhaseRateChnaged = True
+                lIncomplete = True
             End If
 
-            If lPhaseRateChnaged Then
+            If lIncomplete Then
                 lrecTEDet.completion_image = Session("IMAGE_PATH") & "slip_incomplete.png"
                 lArrList.Add(TimeAndExpense.TEType.completion_image.ToString)
 
@@ -416,7 +416,7 @@ Partial Public Class Time1
         Dim iIndex As Integer = 0
         Dim sUserSelect As String
         Dim starting_slip_date As Date
-        Dim se As String
+        Dim sSessionName As String
         Try
 
             Dim sReport As String = "Time Card"
@@ -430,10 +430,10 @@ Partial Public Class Time1
             sUserSelect &= " (te.slip_date >= '" & starting_slip_date & "' AND te.slip_date <= '" & starting_slip_date.AddDays(6) & "') AND "
 
 
-            se = "ReportDocument_" & sReport
+            sSessionName = "ReportDocument_" & sReport
 
-            If report.PrintReport(sReport, iIndex, Nothing, sUserSelect, Nothing, Nothing, False, "", "") = String.Empty AndAlso Session(se) IsNot Nothing Then
-                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Reports), "MyWin", "<script language=Javascript>window.open('../ReportCenter/ReportView.aspx?SessionName=" + Server.UrlEncode(se) + "','Test','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
+            If report.PrintReport(sReport, iIndex, Nothing, sUserSelect, Nothing, Nothing, False, "", "") = String.Empty AndAlso Session(sSessionName) IsNot Nothing Then
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Reports), "MyWin", "<script language=Javascript>window.open('../ReportCenter/ReportView.aspx?SessionName=" + Server.UrlEncode(sSessionName) + "','Test','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
             End If
         Catch ex As Exception
 

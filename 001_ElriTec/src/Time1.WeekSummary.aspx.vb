@@ -77,25 +77,25 @@ Partial Public Class Time1
     ''' </summary>
     Private Sub fp_FillLabelData(ByVal pDay As String, ByVal pReqValue As String, ByVal pRemValue As String, ByVal pEff As String)
 
-        Dim lstrHrs_Rem As String
+        Dim lstrHrs_Req As String
         Dim lstrHrs_Entered As String
         Dim LC As System.Web.UI.WebControls.Label()
-        Dim L As Label, lstrDogoneID As String
+        Dim L As Label, lstrDayLabelID As String
 
         ' The day is picked by the header labels' displayed text, not their IDs, so this list must
         ' hold all seven day headers.
         LC = New Label() {lblSunday, lblMonday, lblTuesday, lblWednesday, lblThursday, lblFriday, lblSaturday}
         For Each L In LC
             ' Only the label text is upper-cased, so pDay must already be upper-case to match. If
-            ' no header matches, lstrDogoneID stays Nothing, no Case below is taken and nothing is
+            ' no header matches, lstrDayLabelID stays Nothing, no Case below is taken and nothing is
             ' updated. If two headers show the same day, the first in the list wins.
             If L.Text.ToUpper = pDay Then
-                lstrDogoneID = L.ID
+                lstrDayLabelID = L.ID
                 Exit For
             End If
         Next
 
-        Select Case lstrDogoneID
+        Select Case lstrDayLabelID
             Case "lblSunday"
 
                 ' The required value is stored with its markup first, and the number is then read
@@ -106,9 +106,9 @@ Partial Public Class Time1
                 ' number that CDbl accepts under the current culture; any other leftover markup
                 ' makes CDbl throw.
                 If Hrs_Req_SUN.Text.Contains("<b>") Then
-                    lstrHrs_Rem = Hrs_Req_SUN.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
+                    lstrHrs_Req = Hrs_Req_SUN.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
                 Else
-                    lstrHrs_Rem = Hrs_Req_SUN.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
+                    lstrHrs_Req = Hrs_Req_SUN.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
                 ' The entered-hours label is read as it already stands; this method never writes
@@ -122,16 +122,16 @@ Partial Public Class Time1
 
                 ' "-" marks a missing value on either side. Required "0" is excluded so the
                 ' efficiency division below is never by zero.
-                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
+                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Req <> "-" AndAlso lstrHrs_Req <> "0" Then
                     ' Efficiency is entered / required * 100, with up to two decimals and trailing
                     ' zeros dropped. For example, 6 of 8 gives "75%" and 7.5 of 8 gives "93.75%".
-                    Slip_Eff_SUN.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
+                    Slip_Eff_SUN.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Req) * 100) + "%"
                     ' Remaining is required minus entered. A shortfall shows in brown, for example
                     ' 8 - 6 gives "2". Overtime shows in green in parentheses with the minus sign
                     ' removed, for example 8 - 9.5 gives "(1.5)". An exact match shows "-". IIf
                     ' evaluates every argument, so all the conversions and both markup strings are
                     ' built whatever the result.
-                    Hrs_Rem_SUN.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Hrs_Rem_SUN.Text = CStr(IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     ' This fallback uses a fixed "0.00%" rather than the "0.##" form used above.
                     Slip_Eff_SUN.Text = "0.00%"
@@ -145,9 +145,9 @@ Partial Public Class Time1
 
                 Hrs_Req_MON.Text = pReqValue
                 If Hrs_Req_MON.Text.Contains("<b>") Then
-                    lstrHrs_Rem = Hrs_Req_MON.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
+                    lstrHrs_Req = Hrs_Req_MON.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
                 Else
-                    lstrHrs_Rem = Hrs_Req_MON.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
+                    lstrHrs_Req = Hrs_Req_MON.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
                 If Hrs_Entered_MON.Text.Contains("<b>") Then
@@ -156,10 +156,10 @@ Partial Public Class Time1
                     lstrHrs_Entered = Hrs_Entered_MON.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
-                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
+                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Req <> "-" AndAlso lstrHrs_Req <> "0" Then
 
-                    Slip_Eff_MON.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_MON.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Slip_Eff_MON.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Req) * 100) + "%"
+                    Hrs_Rem_MON.Text = CStr(IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_MON.Text = "0.00%"
                     Hrs_Rem_MON.Text = Hrs_Req_MON.Text
@@ -170,9 +170,9 @@ Partial Public Class Time1
 
                 Hrs_Req_TUE.Text = pReqValue
                 If Hrs_Req_TUE.Text.Contains("<b>") Then
-                    lstrHrs_Rem = Hrs_Req_TUE.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
+                    lstrHrs_Req = Hrs_Req_TUE.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
                 Else
-                    lstrHrs_Rem = Hrs_Req_TUE.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
+                    lstrHrs_Req = Hrs_Req_TUE.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
                 If Hrs_Entered_TUE.Text.Contains("<b>") Then
@@ -181,10 +181,10 @@ Partial Public Class Time1
                     lstrHrs_Entered = Hrs_Entered_TUE.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
-                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
+                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Req <> "-" AndAlso lstrHrs_Req <> "0" Then
 
-                    Slip_Eff_TUE.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_TUE.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Slip_Eff_TUE.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Req) * 100) + "%"
+                    Hrs_Rem_TUE.Text = CStr(IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_TUE.Text = "0.00%"
                     Hrs_Rem_TUE.Text = Hrs_Req_TUE.Text
@@ -196,9 +196,9 @@ Partial Public Class Time1
 
                 Hrs_Req_WED.Text = pReqValue
                 If Hrs_Req_WED.Text.Contains("<b>") Then
-                    lstrHrs_Rem = Hrs_Req_WED.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
+                    lstrHrs_Req = Hrs_Req_WED.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
                 Else
-                    lstrHrs_Rem = Hrs_Req_WED.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
+                    lstrHrs_Req = Hrs_Req_WED.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
                 If Hrs_Entered_WED.Text.Contains("<b>") Then
@@ -207,9 +207,9 @@ Partial Public Class Time1
                     lstrHrs_Entered = Hrs_Entered_WED.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
-                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
-                    Slip_Eff_Wed.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_WED.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
+                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Req <> "-" AndAlso lstrHrs_Req <> "0" Then
+                    Slip_Eff_Wed.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Req) * 100) + "%"
+                    Hrs_Rem_WED.Text = CStr(IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_Wed.Text = "0.00%"
                     Hrs_Rem_WED.Text = Hrs_Req_WED.Text
@@ -220,9 +220,9 @@ Partial Public Class Time1
 
                 Hrs_Req_THU.Text = pReqValue
                 If Hrs_Req_THU.Text.Contains("<b>") Then
-                    lstrHrs_Rem = Hrs_Req_THU.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
+                    lstrHrs_Req = Hrs_Req_THU.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
                 Else
-                    lstrHrs_Rem = Hrs_Req_THU.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
+                    lstrHrs_Req = Hrs_Req_THU.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
                 If Hrs_Entered_THU.Text.Contains("<b>") Then
@@ -231,10 +231,10 @@ Partial Public Class Time1
                     lstrHrs_Entered = Hrs_Entered_THU.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
-                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
+                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Req <> "-" AndAlso lstrHrs_Req <> "0" Then
 
-                    Slip_Eff_THU.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_THU.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Slip_Eff_THU.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Req) * 100) + "%"
+                    Hrs_Rem_THU.Text = CStr(IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_THU.Text = "0.00%"
                     Hrs_Rem_THU.Text = Hrs_Req_THU.Text
@@ -245,9 +245,9 @@ Partial Public Class Time1
 
                 Hrs_Req_FRI.Text = pReqValue
                 If Hrs_Req_FRI.Text.Contains("<b>") Then
-                    lstrHrs_Rem = Hrs_Req_FRI.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
+                    lstrHrs_Req = Hrs_Req_FRI.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
                 Else
-                    lstrHrs_Rem = Hrs_Req_FRI.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
+                    lstrHrs_Req = Hrs_Req_FRI.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
                 If Hrs_Entered_FRI.Text.Contains("<b>") Then
@@ -256,10 +256,10 @@ Partial Public Class Time1
                     lstrHrs_Entered = Hrs_Entered_FRI.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
-                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
+                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Req <> "-" AndAlso lstrHrs_Req <> "0" Then
 
-                    Slip_Eff_FRI.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
-                    Hrs_Rem_FRI.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
+                    Slip_Eff_FRI.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Req) * 100) + "%"
+                    Hrs_Rem_FRI.Text = CStr(IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) <> 0, IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), "-"))
                 Else
                     Slip_Eff_FRI.Text = "0.00%"
                     Hrs_Rem_FRI.Text = Hrs_Req_FRI.Text
@@ -270,9 +270,9 @@ Partial Public Class Time1
 
                 Hrs_Req_SAT.Text = pReqValue
                 If Hrs_Req_SAT.Text.Contains("<b>") Then
-                    lstrHrs_Rem = Hrs_Req_SAT.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
+                    lstrHrs_Req = Hrs_Req_SAT.Text.Replace("<a href'><b><Font Color='Black'>", "").Replace("</Font></b></a>", "")
                 Else
-                    lstrHrs_Rem = Hrs_Req_SAT.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
+                    lstrHrs_Req = Hrs_Req_SAT.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
                 If Hrs_Entered_SAT.Text.Contains("<b>") Then
@@ -281,14 +281,14 @@ Partial Public Class Time1
                     lstrHrs_Entered = Hrs_Entered_SAT.Text.Replace("<a href'><Font Color='Black'>", "").Replace("</Font></a>", "")
                 End If
 
-                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Rem <> "-" AndAlso lstrHrs_Rem <> "0" Then
-                    Slip_Eff_SAT.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Rem) * 100) + "%"
+                If lstrHrs_Entered <> "-" AndAlso lstrHrs_Req <> "-" AndAlso lstrHrs_Req <> "0" Then
+                    Slip_Eff_SAT.Text = String.Format("{0:0.##}", CDbl(lstrHrs_Entered) / CDbl(lstrHrs_Req) * 100) + "%"
                     ' This is the same three-way result as the other days: brown for a shortfall,
                     ' green in parentheses for overtime, and "-" when entered equals required.
-                    Hrs_Rem_SAT.Text = CStr(IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) <> 0, _
-                                                IIf(CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered) > 0, _
-                                                    "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", _
-                                                    "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Rem) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), _
+                    Hrs_Rem_SAT.Text = CStr(IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) <> 0, _
+                                                IIf(CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered) > 0, _
+                                                    "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)) + "</Font></b></a>", _
+                                                    "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", CDbl(lstrHrs_Req) - CDbl(lstrHrs_Entered)).Replace("-", "") + ")</Font></b></a>"), _
                                                 "-"))
                 Else
                     Slip_Eff_SAT.Text = "0.00%"
