@@ -250,7 +250,7 @@ Partial Public Class ProjectOptions
         Dim cutoffFlag As Boolean = False
         Dim cutoffDate As Date
         Dim draftInvoice As Invoice = New Invoice
-        Dim bResult As Integer
+        Dim iResult As Integer
 
         Dim draftInvNumber As String
 
@@ -353,12 +353,12 @@ Partial Public Class ProjectOptions
 
         draftInvoice.alt_invoice_number = hdnCustInvNo.Value
 
-        bResult = Invoice.gf_CreateInvoice(True, draftInvoice, cutoffFlag, showretainerChk.Checked, showprojectbalanceRdo.Checked * -1, draftInvNumber, CBool(hdnPermitted.Value), True)
+        iResult = Invoice.gf_CreateInvoice(True, draftInvoice, cutoffFlag, showretainerChk.Checked, showprojectbalanceRdo.Checked * -1, draftInvNumber, CBool(hdnPermitted.Value), True)
 
         hdnDraftInvNo.Value = draftInvNumber 'Set Draft Invoice number to hidden variable
         fp_setRetainerCtrls()
 
-        If bResult = 0 Then
+        If iResult = 0 Then
             'Created fine
             hdnDraftExists.Value = 1
             lnkViewDraft.Visible = True
@@ -374,7 +374,7 @@ Partial Public Class ProjectOptions
             'Open PROJECT PREVIEW WINDOW for General Drafting tab
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectOptions), "MyWin", "<script language=Javascript>window.open('" + "../ReportCenter/Reportview.aspx?SessionName=" + Chr(34) + "','Test','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
 
-        ElseIf bResult = 1 Then
+        ElseIf iResult = 1 Then
             'already exists
             Alert.Show("Draft Invoice already there")
             lnkViewDraft.Visible = True
@@ -386,19 +386,19 @@ Partial Public Class ProjectOptions
                 End If
             End If
 
-        ElseIf bResult = 4 Then
+        ElseIf iResult = 4 Then
             'Project has been selected, but not Client, return and ask them to check
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectOptions), "MyWin", "sDialog = 4;", True)
 
-        ElseIf bResult = 5 Then
+        ElseIf iResult = 5 Then
             ' taxes not defined correctly
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectOptions), "MyWin", "sDialog = 5;", True)
 
-        ElseIf bResult = 6 Then
+        ElseIf iResult = 6 Then
             ' there is invalid data in the system.  please contact your administrator
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectOptions), "MyWin", "sDialog = 6;", True)
 
-        ElseIf bResult = 7 Then
+        ElseIf iResult = 7 Then
             'there are no invoicable time sips for this selection
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectOptions), "MyWin", "sDialog = 7;", True)
 

@@ -205,12 +205,12 @@ Partial Public Class ProjectOptions
             gf_ApplyFormat(AOCulture.Format.Controls, pocfeeTxb, hourlyAmountTxb, txtTotActFee, txtTotPastAmt, txtTotCurrAmt _
                            , txtTotRem, txtRetAvail, txtRetApply, txtInvAmt, txtInvBal)
 
-            Dim dummyvalue As String = txtannualrate.Text
-            Dim dummyResult As Decimal = 0
+            Dim annualRateText As String = txtannualrate.Text
+            Dim parsedRate As Decimal = 0
             ' The rate is held as a whole percent, e.g. 12 becomes 0.12 and shows as "12.00 %" in
             ' the current culture. Text already formatted this way does not parse, so a later
             ' PreRender does not divide it again.
-            If Decimal.TryParse(dummyvalue, dummyResult) Then
+            If Decimal.TryParse(annualRateText, parsedRate) Then
                 txtannualrate.Text = (Single.Parse(txtannualrate.Text) / 100).ToString("P")
             End If
 
@@ -373,17 +373,17 @@ Partial Public Class ProjectOptions
     ''' </summary>
     Private Sub fp_fillDates()
         Dim invoicedate, cutofenddate, cutofstartdate As String
-        Dim dummy1 As String
-        Dim format1 As String
-        dummy1 = ""
-        format1 = "INVOICEDATE"
-        invoicedate = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings(dummy1, format1))
-        dummy1 = ""
-        format1 = "CUTOFENDDATE"
-        cutofenddate = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings(dummy1, format1))
-        dummy1 = ""
-        format1 = "CUTOFSTARTDATE"
-        cutofstartdate = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings(dummy1, format1))
+        Dim settingSection As String
+        Dim settingKey As String
+        settingSection = ""
+        settingKey = "INVOICEDATE"
+        invoicedate = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings(settingSection, settingKey))
+        settingSection = ""
+        settingKey = "CUTOFENDDATE"
+        cutofenddate = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings(settingSection, settingKey))
+        settingSection = ""
+        settingKey = "CUTOFSTARTDATE"
+        cutofstartdate = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings(settingSection, settingKey))
 
         hdncutofenddate.Value = cutofenddate
         hdninvoicedate.Value = invoicedate
