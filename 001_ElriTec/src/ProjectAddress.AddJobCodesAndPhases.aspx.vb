@@ -243,7 +243,6 @@ Partial Public Class ProjectAddress
 
     Protected Sub linkAddChildPhase_Click(sender As Object, e As EventArgs) Handles linkAddChildPhase.Click
         Try
-            Dim isReq As Boolean = False
             Dim sql As String
             hdnTaskReq.Value = "False"
             sql = "SELECT ISNULL(flag_use_tasks_for_time, 0) AS FTT FROM project WHERE project_id = '" & Session("pid").ToString() & "'"

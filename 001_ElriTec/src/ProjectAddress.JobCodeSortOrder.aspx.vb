@@ -28,7 +28,6 @@ Partial Public Class ProjectAddress
     Private Sub SetJobCodeSortOrder(ByVal selNodeVal As String, ByVal _node As TreeNode, ByVal sortType As String, ByVal prjId As String)
         Try
             If _node Is Nothing Then Exit Sub
-            Dim objPRJJobCode As New project_job_code
             Dim sSql, sOutput, sSortOrder, sAnotherId, nextValue, ID As String
             Dim selectNodeSelected As Integer
 
@@ -224,7 +223,6 @@ Partial Public Class ProjectAddress
             ' inserted.
             Dim sProjectID As Guid = Guid.Parse(CType(Session("pid"), String))
             Dim rowCount_ As Integer
-            Dim nullGuid As Guid
             sSql = "SELECT PPJC.pref_job_code_id, PJC.description " &
             "FROM pref_phases_job_codes PPJC " &
             "INNER JOIN pref_job_codes PJC ON PPJC.pref_job_code_id = PJC.pref_job_code_id " &

@@ -222,7 +222,6 @@ Partial Public Class ProjectAddress
     End Sub
     Private Sub CheckUncheckNodes(ByVal pChecked As Boolean, ByVal pValue As String, ByVal pnode As TreeNode)
         Try
-            Dim lsValue As String = pnode.ChildNodes.Count
             Dim lsPhaseId As String = Me.treeviewPhases.SelectedNode.Value
             Dim project_phase_job_code As New project_phase_job_code
             For Each tn As TreeNode In pnode.ChildNodes
@@ -239,7 +238,6 @@ Partial Public Class ProjectAddress
                 Else
                     project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(lsPhaseId), Guid.Parse(pValue), True)
                 End If
-                lsValue = pnode.Text
                 CheckUncheckNodes(pChecked, pValue, pnode)
             Next
         Catch ex As Exception

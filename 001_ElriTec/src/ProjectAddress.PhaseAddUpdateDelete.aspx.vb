@@ -322,7 +322,6 @@ Partial Public Class ProjectAddress
             If tv.Parent Is Nothing Then Return
             Dim lsParentID As String = System.Guid.Parse(tv.Parent.Value).ToString
 
-            Dim project_phase As New project_phase()
             Dim lsSQLQuery As String = "SELECT SUM(budget_hours) as budget_hours FROM  project_phase " _
                                         & " WHERE parent_id = '" & lsParentID & "';"
 

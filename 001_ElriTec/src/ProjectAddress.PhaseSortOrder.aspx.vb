@@ -28,11 +28,9 @@ Partial Public Class ProjectAddress
                 parentVal = Replace(_node.Parent.Value, "'", "''")
             End If
 
-            Dim objphase As New project_phase
             Dim strsql As String
             Dim strMaxSort As String
             Dim strCurValue As String
-            Dim strReqValue As String
             Dim strReqValueID As String
             Dim strPhase As String
             '---- for regular sort ---------

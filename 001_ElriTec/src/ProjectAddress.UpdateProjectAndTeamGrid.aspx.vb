@@ -162,8 +162,6 @@ Partial Public Class ProjectAddress
             ' project row below is saved whether or not a folder existed.
             If System.IO.Directory.Exists(ViewState("pDocPath")) = True Then
 
-                Dim dInfoNew As New System.IO.DirectoryInfo(ViewState("pDocPath"))
-
                 'if directory exists then rename it
                 Rename(ViewState("pDocPath"), TimeLockRegLic.ff_LocalPath(strPrjDocPath))
 
