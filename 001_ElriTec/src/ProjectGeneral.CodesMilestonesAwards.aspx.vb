@@ -7,8 +7,6 @@ Partial Public Class ProjectGeneral
 
     'Awards DataGrid
     Protected Sub fp_bindAwards()
-        Dim conn1 As SqlConnection
-        Dim ds As DataSet
         Dim dt As DataTable
         Dim sSql As String
         Dim projectId As String
@@ -16,8 +14,6 @@ Partial Public Class ProjectGeneral
         Try
             ' If Session("pid") is missing, ToString throws and the awards grid is not bound.
             projectId = Session("pid").ToString
-            conn1 = New SqlClient.SqlConnection
-            ds = New DataSet
             sSql = "SELECT project_award_id,name,award_year,flag_use FROM project_award"
             sSql = sSql & " WHERE project_id= "
             ' The project id is compared as a quoted string, with single quotes doubled.

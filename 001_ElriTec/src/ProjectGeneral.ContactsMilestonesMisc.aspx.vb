@@ -381,7 +381,6 @@ Partial Public Class ProjectGeneral
 		If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.SelectedItem Then
 			Dim event_id As Integer
 			Dim txtstatus As TextBox = e.Item.FindControl("txteventStatus")
-			Dim strTempPhoneDisplayPreviousValue As String = txtstatus.Text
 			txtstatus.Attributes.Add("onclick", "return Eventstatus('" + CType(e.Item.FindControl("txteventStatus"), TextBox).ClientID + "');")
 			' Typing is blocked, so the status can only be changed through the Eventstatus click
 			' handler.
@@ -529,16 +528,12 @@ Partial Public Class ProjectGeneral
 
 
 		Dim lsProjectID As String
-		Dim lcn As SqlConnection
-		Dim ds As DataSet
 		Dim lssql As String
 		Dim dt As DataTable
 
 		Try
 
 			lsProjectID = Replace(Session("pid").ToString, "'", "''")
-			lcn = New SqlConnection
-			ds = New DataSet
 
 			lssql = "select a.project_member_id,a.user_id,b.clc_user_name,a.member_role,isnull(a.flag_use_for_proposal,0)as flag_use_for_proposal from project_member a"
 			lssql &= " inner join user_table b "
@@ -559,16 +554,12 @@ Partial Public Class ProjectGeneral
 
 
 		Dim lsProjectID As String
-		Dim lcn As SqlConnection
-		Dim ds As DataSet
 		Dim lssql As String
 		Dim dt As DataTable
 
 		Try
 
 			lsProjectID = Replace(Session("pid").ToString, "'", "''")
-			lcn = New SqlConnection
-			ds = New DataSet
 
 			lssql = "SELECT project_publication_id,publication_name,publication_year,flag_use FROM project_publication"
 			lssql &= " WHERE project_id= " & "'" & lsProjectID & "' ORDER BY project_publication_id desc;"
