@@ -20,7 +20,7 @@ Partial Public Class ProjectAddress
             Dim i As Integer
             Dim maxsortorder As String
             Dim sqlcheck As String
-            If hdn_jobcode.Value.ToString() = String.Empty Or hdn_jobcode.Value.ToString() = "undefined" Then
+            If hdn_jobcode.Value = String.Empty Or hdn_jobcode.Value = "undefined" Then
                 Exit Try
             End If
 
@@ -250,7 +250,7 @@ Partial Public Class ProjectAddress
                 hdnTaskReq.Value = "True"
             End If
 
-            Dim selectedPhaseId As String = treeviewPhases.SelectedNode.Value.ToString().Replace("'", "''")
+            Dim selectedPhaseId As String = treeviewPhases.SelectedNode.Value.Replace("'", "''")
 
             If Not CBool(hdnTaskReq.Value) Then
                 sql = "SELECT COUNT(*) FROM time_expense WHERE phase_id = '" & selectedPhaseId & "' AND task_id IS NOT NULL AND project_id = '" & Session("pid").ToString() & "'"

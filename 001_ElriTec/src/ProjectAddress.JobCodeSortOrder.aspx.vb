@@ -227,7 +227,7 @@ Partial Public Class ProjectAddress
             "FROM pref_phases_job_codes PPJC " &
             "INNER JOIN pref_job_codes PJC ON PPJC.pref_job_code_id = PJC.pref_job_code_id " &
             "WHERE PPJC.ol_client_id = '" & fp_SqlText(Session("gs_ol_client").ToString) & "'" &
-            " AND PPJC.pref_phase_id = '" & fp_SqlText(sPrefPhaseId.ToString) & "';"
+            " AND PPJC.pref_phase_id = '" & fp_SqlText(sPrefPhaseId) & "';"
 
             dtPrefPhJC = New DataTable
             dtPrjPhJC = New DataTable

@@ -125,7 +125,7 @@ Partial Public Class ProjectAddress
                 If dr("bill_rate").ToString <> String.Empty Then
                     Me.txtBillRate.Text = dr("bill_rate")
                 Else
-                    Me.txtBillRate.Text = CInt(0)
+                    Me.txtBillRate.Text = 0
                 End If
                 If dt.Rows(0)("flag_active").ToString <> "0" And dt.Rows(0)("flag_active").ToString <> "" Then
                     chkJovcodeActive.Checked = True
@@ -459,11 +459,11 @@ Partial Public Class ProjectAddress
             Dim project_job_code As New project_job_code
             For Each childnode In Pnode.ChildNodes
                 childnodevalue = childnode.Value
-                project_job_code.flag_cap = CInt(flagcap)
+                project_job_code.flag_cap = flagcap
                 project_job_code.project_job_code_id = Guid.Parse(childnodevalue)
                 project_job_code.Update_project_job_code(Guid.Parse(childnodevalue))
 
-                updateJobcodeFlagCap(childnode, CInt(flagcap))
+                updateJobcodeFlagCap(childnode, flagcap)
             Next
 
         Catch ex As Exception
