@@ -231,8 +231,8 @@ Partial Public Class ProjectAddress
             osubphase.Insert_project_phase(True)
             treeviewPhases.Nodes.Clear()
             fp_PopulateRootLevel()
-            Dim s As String = osubphase.project_phase_id.ToString
-            Dim subchild As TreeNode = treeviewPhases.FindNode(s)
+            Dim newPhaseId As String = osubphase.project_phase_id.ToString
+            Dim subchild As TreeNode = treeviewPhases.FindNode(newPhaseId)
             subchild.Selected = True
             treeviewPhases_SelectedNodeChanged(Nothing, Nothing)
 

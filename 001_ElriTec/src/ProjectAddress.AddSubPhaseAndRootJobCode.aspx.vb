@@ -47,15 +47,15 @@ Partial Public Class ProjectAddress
             objProjectPhase.flag_show_on_invoice = 1
             objProjectPhase.parent_id = Guid.Parse(ParentId)
             Dim sSQLStmnt As String
-            Dim ibasado As String
+            Dim sMaxSortOrder As String
             ' The new phase goes after its existing siblings. If the maximum sibling order is 3,
             ' the new one gets 4. With no siblings the scalar is empty and the order starts at 1.
             sSQLStmnt = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & objProjectPhase.project_id.ToString & "' AND parent_id='" & objProjectPhase.parent_id.ToString & "';"
-            ibasado = gf_ExecuteQueryScalar(sSQLStmnt, CType(Context.Current.Session("cnGlobal"), SqlConnection))
-            If ibasado = "" Then
+            sMaxSortOrder = gf_ExecuteQueryScalar(sSQLStmnt, CType(Context.Current.Session("cnGlobal"), SqlConnection))
+            If sMaxSortOrder = "" Then
                 objProjectPhase.sort_order = 1
             Else
-                objProjectPhase.sort_order = CInt(ibasado) + 1
+                objProjectPhase.sort_order = CInt(sMaxSortOrder) + 1
             End If
             ' The new phase row is inserted before the updates below so that it exists when
             ' records are repointed to it.
@@ -209,7 +209,7 @@ Partial Public Class ProjectAddress
             Dim objproject_job_code As project_job_code = New project_job_code
             Dim sSQLStmnt As String
             Dim newNode As TreeNode
-            Dim NewString As String
+            Dim sNewJobCodeId As String
 
             objproject_job_code.project_job_code_id = Guid.NewGuid
             objproject_job_code.ol_client_id = CShort(Session("gs_ol_client").ToString)
@@ -217,11 +217,11 @@ Partial Public Class ProjectAddress
             ' The maximum is taken over all of the project's job codes, not only root ones. With a
             ' maximum of 5 the new code gets 6, and with none it gets 1.
             sSQLStmnt = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & objproject_job_code.project_id.ToString & "';"
-            Dim ibasado As String = gf_ExecuteQueryScalar(sSQLStmnt, CType(Context.Current.Session("cnGlobal"), SqlConnection))
-            If ibasado = "" Then
+            Dim sMaxSortOrder As String = gf_ExecuteQueryScalar(sSQLStmnt, CType(Context.Current.Session("cnGlobal"), SqlConnection))
+            If sMaxSortOrder = "" Then
                 objproject_job_code.sort_order = 1
             Else
-                objproject_job_code.sort_order = CInt(ibasado) + 1
+                objproject_job_code.sort_order = CInt(sMaxSortOrder) + 1
             End If
             objproject_job_code.job_code_name = "Edit Description"
             objproject_job_code.flag_cap = 1
@@ -230,10 +230,10 @@ Partial Public Class ProjectAddress
             treeviewJobCodes.Nodes.Clear()
             PopulateJobCodeRootLevel()
 
-            NewString = objproject_job_code.project_job_code_id.ToString
+            sNewJobCodeId = objproject_job_code.project_job_code_id.ToString
             ' A root node's value path is its id alone, so FindNode locates the new code after the
             ' reload. If it is not found, newNode is Nothing and the Catch ends the routine.
-            newNode = treeviewJobCodes.FindNode(NewString)
+            newNode = treeviewJobCodes.FindNode(sNewJobCodeId)
             newNode.Selected = True
             treeviewJobCodes_SelectedNodeChanged(Nothing, Nothing)
 

@@ -28,7 +28,7 @@ Partial Public Class ProjectAddress
     Private Sub SetJobCodeSortOrder(ByVal selNodeVal As String, ByVal _node As TreeNode, ByVal sortType As String, ByVal prjId As String)
         Try
             If _node Is Nothing Then Exit Sub
-            Dim sSql, sOutput, sSortOrder, sAnotherId, nextValue, ID As String
+            Dim sSql, sOutput, sSortOrder, sAnotherId, nextValue, sSelectedValuePath As String
             Dim selectNodeSelected As Integer
 
             sSql = "SELECT sort_order FROM project_job_code " & _
@@ -36,7 +36,7 @@ Partial Public Class ProjectAddress
             sSortOrder = mdlData.gf_ExecuteQueryScalar(sSql, Web.HttpContext.Current.Session("cnGlobal"))
             ' Captured before the tree is cleared, because clearing discards the selected node; it
             ' is used to reselect the node after the rebuild.
-            ID = treeviewJobCodes.SelectedNode.ValuePath
+            sSelectedValuePath = treeviewJobCodes.SelectedNode.ValuePath
             Dim parentPath As String = ""
             If _node.Parent IsNot Nothing Then parentPath = _node.Parent.ValuePath
             ' CInt throws when no sort order was found, and the Catch then ends the method before
@@ -106,15 +106,15 @@ Partial Public Class ProjectAddress
                 End If
 
             Else
-                Dim tempNextVa As String
+                Dim sMaxSortOrderSql As String
                 If _node.ChildNodes.Count > 0 Then
-                    tempNextVa = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & fp_SqlText(prjId) & "' AND parent_id='" & fp_SqlText(_node.Parent.Value) & "';"
-                    nextValue = mdlData.gf_ExecuteQueryScalar(tempNextVa, Web.HttpContext.Current.Session("cnGlobal"))
+                    sMaxSortOrderSql = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & fp_SqlText(prjId) & "' AND parent_id='" & fp_SqlText(_node.Parent.Value) & "';"
+                    nextValue = mdlData.gf_ExecuteQueryScalar(sMaxSortOrderSql, Web.HttpContext.Current.Session("cnGlobal"))
                 Else
                     ' The highest sort_order among siblings under the same parent marks the last
                     ' position at this level.
-                    tempNextVa = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & fp_SqlText(prjId) & "' AND parent_id='" & fp_SqlText(_node.Parent.Value) & "';"
-                    nextValue = mdlData.gf_ExecuteQueryScalar(tempNextVa, Web.HttpContext.Current.Session("cnGlobal"))
+                    sMaxSortOrderSql = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & fp_SqlText(prjId) & "' AND parent_id='" & fp_SqlText(_node.Parent.Value) & "';"
+                    nextValue = mdlData.gf_ExecuteQueryScalar(sMaxSortOrderSql, Web.HttpContext.Current.Session("cnGlobal"))
                 End If
 
                 If sortType = "MoveUp" Then
@@ -194,7 +194,7 @@ Partial Public Class ProjectAddress
                 End If
             End If
 
-            fp_SelectJobCodeNode(ID, False)
+            fp_SelectJobCodeNode(sSelectedValuePath, False)
             ' Runs the selection handler directly, as if the node had been clicked, with Nothing
             ' for sender and args.
             treeviewJobCodes_SelectedNodeChanged(Nothing, Nothing)

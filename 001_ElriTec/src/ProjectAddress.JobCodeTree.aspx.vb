@@ -296,8 +296,8 @@ Partial Public Class ProjectAddress
                     project_job_code.flag_cap = 1
                 End If
 
-                Dim sort_order = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & project_job_code.project_id.ToString & "' AND parent_id='" & project_job_code.parent_id.ToString & "';"
-                Dim result As String = gf_ExecuteQueryScalar(sort_order, HttpContext.Current.Session("cnGlobal"))
+                Dim lsMaxSortOrderSql = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & project_job_code.project_id.ToString & "' AND parent_id='" & project_job_code.parent_id.ToString & "';"
+                Dim result As String = gf_ExecuteQueryScalar(lsMaxSortOrderSql, HttpContext.Current.Session("cnGlobal"))
                 If result = "" Then
                     project_job_code.sort_order = 1
                 Else
@@ -379,12 +379,12 @@ Partial Public Class ProjectAddress
             End If
 
 
-            Dim litskilltreeNode As TreeNode
-            litskilltreeNode = treeviewJobCodes.SelectedNode
-            If litskilltreeNode.Depth = 0 Then 'Root level nodes.
-                treeviewJobCodes.Nodes.Remove(litskilltreeNode)
+            Dim selectedJobCodeNode As TreeNode
+            selectedJobCodeNode = treeviewJobCodes.SelectedNode
+            If selectedJobCodeNode.Depth = 0 Then 'Root level nodes.
+                treeviewJobCodes.Nodes.Remove(selectedJobCodeNode)
             Else 'Child level nodes.
-                litskilltreeNode.Parent.ChildNodes.Remove(litskilltreeNode)
+                selectedJobCodeNode.Parent.ChildNodes.Remove(selectedJobCodeNode)
             End If
             fp_JobCodeClearControls()
 

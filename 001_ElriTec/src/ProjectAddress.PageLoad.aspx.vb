@@ -312,10 +312,10 @@ Partial Public Class ProjectAddress
         Dim strsql As String
         Dim dt As New DataTable
         Dim prjAddress As project_address
-        Dim intContactId As System.Guid
+        Dim lgProjectId As System.Guid
         Dim strProjectType As String
         Try
-            intContactId = System.Guid.Parse(Session("pid"))
+            lgProjectId = System.Guid.Parse(Session("pid"))
 
             strsql = "SELECT address1, address2, city, state, country, zip from address WHERE ol_client_id=1"
             strsql = strsql & " AND contact_id ='" & Replace(ViewState("contactId").ToString(), "'", "''") & "'"

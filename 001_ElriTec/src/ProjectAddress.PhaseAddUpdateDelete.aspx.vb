@@ -104,7 +104,7 @@ Partial Public Class ProjectAddress
                 project_phase.project_id = System.Guid.Parse(Session("pid"))
                 project_phase.project_phase_id = System.Guid.NewGuid()
                 project_phase.ol_client_id = CShort(Session("gs_ol_client").ToString)
-                Dim lsRecordsCount As String
+                Dim lsMaxSortOrder As String
 
                 Dim lsQuery As String = "SELECT max(sort_order) FROM project_phase " _
                     & "WHERE ol_client_id = 1 AND project_id='" & project_phase.project_id.ToString & "' " _
@@ -112,11 +112,11 @@ Partial Public Class ProjectAddress
 
                 ' The new phase goes after its siblings: max 4 gives sort_order 5, and an empty
                 ' scalar (no rows) gives 1.
-                lsRecordsCount = gf_ExecuteQueryScalar(lsQuery, HttpContext.Current.Session("cnGlobal"))
-                If lsRecordsCount = "" Then
+                lsMaxSortOrder = gf_ExecuteQueryScalar(lsQuery, HttpContext.Current.Session("cnGlobal"))
+                If lsMaxSortOrder = "" Then
                     project_phase.sort_order = 1
                 Else
-                    project_phase.sort_order = CInt(lsRecordsCount) + 1
+                    project_phase.sort_order = CInt(lsMaxSortOrder) + 1
                 End If
 
                 ' A new phase starts inactive, with no hourly fee or cap, shown on invoice, under
@@ -188,17 +188,17 @@ Partial Public Class ProjectAddress
             project_phase.project_id = System.Guid.Parse(Session("pid"))
             project_phase.project_phase_id = System.Guid.NewGuid()
             project_phase.ol_client_id = CShort(Session("gs_ol_client").ToString)
-            Dim lsRecordsCount As String
+            Dim lsMaxSortOrder As String
 
             Dim lsQuery As String = "SELECT max(sort_order) FROM project_phase " _
                 & "WHERE ol_client_id = 1 AND project_id='" & project_phase.project_id.ToString & "' " _
                 & "AND parent_id='" & project_phase.parent_id.ToString & "';"
 
-            lsRecordsCount = gf_ExecuteQueryScalar(lsQuery, HttpContext.Current.Session("cnGlobal"))
-            If lsRecordsCount = "" Then
+            lsMaxSortOrder = gf_ExecuteQueryScalar(lsQuery, HttpContext.Current.Session("cnGlobal"))
+            If lsMaxSortOrder = "" Then
                 project_phase.sort_order = 1
             Else
-                project_phase.sort_order = CInt(lsRecordsCount) + 1
+                project_phase.sort_order = CInt(lsMaxSortOrder) + 1
             End If
 
             project_phase.phase_name = "Edit Description"
@@ -325,10 +325,10 @@ Partial Public Class ProjectAddress
             Dim lsSQLQuery As String = "SELECT SUM(budget_hours) as budget_hours FROM  project_phase " _
                                         & " WHERE parent_id = '" & lsParentID & "';"
 
-            Dim lsRecordsCount As Double = CDbl(gf_ExecuteQueryScalar(lsSQLQuery, HttpContext.Current.Session("cnGlobal")))
+            Dim lnBudgetHoursSum As Double = CDbl(gf_ExecuteQueryScalar(lsSQLQuery, HttpContext.Current.Session("cnGlobal")))
             lsSQLQuery = "UPDATE project_phase" _
-                & " SET budget_hours=" & lsRecordsCount _
-                & ",clc_budget_hours=" & lsRecordsCount _
+                & " SET budget_hours=" & lnBudgetHoursSum _
+                & ",clc_budget_hours=" & lnBudgetHoursSum _
                 & " WHERE project_phase_id = '" & lsParentID & "';"
 
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSQLQuery)
@@ -460,7 +460,7 @@ Partial Public Class ProjectAddress
 
                 ' Deleting children changes SelectedNode, so the original node is kept here and
                 ' reselected afterwards.
-                Dim lnSelectedValue As TreeNode = treeviewPhases.SelectedNode
+                Dim objSelectedNode As TreeNode = treeviewPhases.SelectedNode
 
 
                 If treeviewPhases.SelectedNode.ChildNodes.Count > 0 Then
@@ -473,7 +473,7 @@ Partial Public Class ProjectAddress
                     Next
                 End If
 
-                lnSelectedValue.Selected = True
+                objSelectedNode.Selected = True
                 If Not treeviewPhases.SelectedNode.Parent Is Nothing Then
                     Dim strRecordsCount As String
                     Dim lsQuery As String = "SELECT COUNT(project_phase_id) FROM project_phase " _

@@ -23,12 +23,12 @@ Partial Public Class ProjectAddress
             hdnSelectedPhaseNodeSortOrder.Value = PhaseId
 
             Dim dRow As DataRow
-            Dim objDR As DataTable
+            Dim dtPhase As DataTable
             Dim Sql As String = "SELECT * FROM project_phase WHERE project_phase_id = '" & PhaseKey & "';"
 
-            objDR = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), Sql)
-            If objDR.Rows.Count > 0 Then
-                dRow = objDR.Rows(0)
+            dtPhase = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), Sql)
+            If dtPhase.Rows.Count > 0 Then
+                dRow = dtPhase.Rows(0)
                 txtPhaseDetails.Text = dRow("phase_name") & ""
                 ' A phase with no child rows is a leaf and keeps its own editable budget_hours.
                 ' hdnpreVal holds the value shown when the phase was loaded.
@@ -73,21 +73,21 @@ Partial Public Class ProjectAddress
                 End If
 
                 ' Active flag
-                If objDR.Rows(0)("flag_active").ToString <> "0" And objDR.Rows(0)("flag_active").ToString <> "" Then
+                If dtPhase.Rows(0)("flag_active").ToString <> "0" And dtPhase.Rows(0)("flag_active").ToString <> "" Then
                     chkActive.Checked = True
                 Else
                     chkActive.Checked = False
                 End If
 
                 ' Hourly Flag
-                If (objDR.Rows(0)("flag_hourly_fee").ToString <> "0" And objDR.Rows(0)("flag_hourly_fee").ToString <> "") Then
+                If (dtPhase.Rows(0)("flag_hourly_fee").ToString <> "0" And dtPhase.Rows(0)("flag_hourly_fee").ToString <> "") Then
                     chkHourly.Checked = True
                 Else
                     chkHourly.Checked = False
                 End If
 
                 ' Cap flag
-                If (objDR.Rows(0)("flag_hourly_cap").ToString <> "0" And objDR.Rows(0)("flag_hourly_cap").ToString <> "") Then
+                If (dtPhase.Rows(0)("flag_hourly_cap").ToString <> "0" And dtPhase.Rows(0)("flag_hourly_cap").ToString <> "") Then
                     chkCap.Checked = True
                 Else
                     chkCap.Checked = False
@@ -109,7 +109,7 @@ Partial Public Class ProjectAddress
                 End If
 
             End If
-            objDR.Dispose()
+            dtPhase.Dispose()
             dRow = Nothing
 
             ' Job codes belong to leaf phases only, so the list is filled only when the node has
@@ -123,7 +123,7 @@ Partial Public Class ProjectAddress
 
             ' The stored node_has_children value runs after the tree-based check above, so it
             ' decides the job code tree's final visibility.
-            If objDR.Rows(0)("node_has_children").ToString() = "1" Then
+            If dtPhase.Rows(0)("node_has_children").ToString() = "1" Then
                 treeviewJobCodes.Visible = False
             Else
                 treeviewJobCodes.Visible = True
@@ -153,8 +153,8 @@ Partial Public Class ProjectAddress
             sql += " WHERE UH.ol_client_id=1"
             ' Single quotes are doubled so the id stays inside the SQL string literal.
             sql += " AND U.user_id = '" & Replace(ViewState("EmpId"), "'", "''") & "' "
-            Dim dr As New DataTable
-            dr = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), sql)
+            Dim dtBillRate As New DataTable
+            dtBillRate = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), sql)
 
             sql = ""
             sql = "SELECT count(PM.project_member_id) FROM project_member PM " & _
@@ -184,7 +184,7 @@ Partial Public Class ProjectAddress
 
                 ' ISNULL makes a null rate 0. If the user has no user_hr row, Rows(0) throws and
                 ' no member is inserted.
-                projectMember.bill_rate = dr.Rows(0)(0)
+                projectMember.bill_rate = dtBillRate.Rows(0)(0)
 
                 projectMember.ol_client_id = 1
                 ' maxid is text, and VB's late-bound + adds it as a number: "3" becomes 4. An
@@ -378,15 +378,15 @@ Partial Public Class ProjectAddress
             End If
             ' hdnActiveInactive holds member ids joined by '^'. Empty pieces, such as one left by
             ' a trailing '^', are skipped.
-            Dim products = hdnActiveInactive.Value.Split("^"c)
-            For i As Integer = 0 To products.Length - 1
-                If products(i) <> "" Then
+            Dim memberIds = hdnActiveInactive.Value.Split("^"c)
+            For i As Integer = 0 To memberIds.Length - 1
+                If memberIds(i) <> "" Then
                     projectMember.flag_active = Flag
-                    projectMember.project_member_id = Guid.Parse(products(i))
+                    projectMember.project_member_id = Guid.Parse(memberIds(i))
                     projectMember.Update_project_member(projectMember.project_member_id)
                 End If
             Next
-            If products.Length <= 1 And products(0) = "" Then
+            If memberIds.Length <= 1 And memberIds(0) = "" Then
                 bindGrid()
             Else
                 bindGrid()
