@@ -40,11 +40,11 @@ Partial Public Class ProjectGeneral
 
         'Total Accured Profit
         vl_dblTotalAccuredProfit = vl_dblNetAccured - vl_dblCostToDate
-        Dim vl_Numerom
+        Dim vl_Sign
         If vl_dblTotalAccuredProfit < 0 Then
-            vl_Numerom = -1
+            vl_Sign = -1
         Else
-            vl_Numerom = 1
+            vl_Sign = 1
         End If
 
         'Profitability
@@ -54,7 +54,7 @@ Partial Public Class ProjectGeneral
             If vl_blankProfit = False Then
                 vl_dblProfitability = 1 - (vl_dblCostToDate / vl_dblNetAccured)
                 If Not Double.IsNaN(vl_dblProfitability) AndAlso Not Double.IsInfinity(vl_dblProfitability) Then
-                    vl_Numerom = 1
+                    vl_Sign = 1
                 Else
                     vl_dblProfitability = 0
                     vl_blankProfit = False
@@ -103,12 +103,12 @@ Partial Public Class ProjectGeneral
             vl_dblNetAccured = 0
         End If
 
-        Dim vl_Numerom As Double
+        Dim vl_Sign As Double
 
         If vl_dblNetAccured < 0 Then
-            vl_Numerom = -1
+            vl_Sign = -1
         Else
-            vl_Numerom = 1
+            vl_Sign = 1
         End If
 
 
@@ -125,7 +125,7 @@ Partial Public Class ProjectGeneral
 
         If vl_blankProfit = False Then
             vl_dblProfitabilityValue = vl_dblProfitability
-            vl_dblProfitability *= vl_Numerom
+            vl_dblProfitability *= vl_Sign
 
         Else
             vl_dblProfitabilityValue = 0
@@ -266,21 +266,21 @@ Partial Public Class ProjectGeneral
             vl_documentPath = gf_ExecuteQueryScalar(vl_sql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
             If vl_project_Misc_id <> "" Then
-                Dim objProjectInvoice As New project_misc(vl_project_Misc_id)
-                objProjectInvoice.project_misc_id = Guid.Parse(vl_project_Misc_id)
-                objProjectInvoice.photo_folder_id = Guid.Parse(vl_documentPath)
+                Dim objProjectMisc As New project_misc(vl_project_Misc_id)
+                objProjectMisc.project_misc_id = Guid.Parse(vl_project_Misc_id)
+                objProjectMisc.photo_folder_id = Guid.Parse(vl_documentPath)
 
-                objProjectInvoice.Update_project_misc(Guid.Parse(vl_project_Misc_id))
+                objProjectMisc.Update_project_misc(Guid.Parse(vl_project_Misc_id))
 
             Else
 
                 Dim vl_ProjMiscId As Guid = Guid.NewGuid
-                Dim objProjectInvoice1 As New project_misc(vl_ProjMiscId.ToString)
-                objProjectInvoice1.project_id = Guid.Parse(vl_project_id)
-                objProjectInvoice1.photo_folder_id = Guid.Parse(vl_documentPath)
-                objProjectInvoice1.ol_client_id = 1
+                Dim objNewProjectMisc As New project_misc(vl_ProjMiscId.ToString)
+                objNewProjectMisc.project_id = Guid.Parse(vl_project_id)
+                objNewProjectMisc.photo_folder_id = Guid.Parse(vl_documentPath)
+                objNewProjectMisc.ol_client_id = 1
 
-                objProjectInvoice1.Insert_project_misc()
+                objNewProjectMisc.Insert_project_misc()
 
             End If
 
@@ -431,7 +431,7 @@ Partial Public Class ProjectGeneral
         End If
 
     End Sub
-    Private Sub fp_ActiveInactiveTeam(ByVal Type As String)
+    Private Sub fp_ActiveInactiveContacts(ByVal Type As String)
         Try
             Dim vl_arrContactId() As String
             Dim vl_ProjectContact As New project_contact
@@ -464,11 +464,11 @@ Partial Public Class ProjectGeneral
     End Sub
 
     Protected Sub btnActive_Click(sender As Object, e As EventArgs) Handles btnActive.Click
-        fp_ActiveInactiveTeam("Active")
+        fp_ActiveInactiveContacts("Active")
     End Sub
 
     Protected Sub btniInactive_Click(sender As Object, e As EventArgs) Handles btniInactive.Click
-        fp_ActiveInactiveTeam("InActive")
+        fp_ActiveInactiveContacts("InActive")
     End Sub
 
 End Class

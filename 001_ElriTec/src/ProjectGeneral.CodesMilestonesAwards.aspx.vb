@@ -62,7 +62,7 @@ Partial Public Class ProjectGeneral
     Private Sub gridFunctionCodes_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridFunctionCodes.ItemCommand
         Try
             Dim projFunctionCodes As New project_function_codes
-            Dim LngPid As Guid
+            Dim projectGuid As Guid
             If e.CommandName = "Insert" Then
                 ' HiddenFooterDescription is filled by the autocomplete with the chosen code's
                 ' GUID. Empty means nothing was picked, so nothing is inserted. Any text that is
@@ -72,8 +72,8 @@ Partial Public Class ProjectGeneral
                 Else
                     ' Session("pid") must be GUID text, or Guid.Parse throws and no code is
                     ' inserted.
-                    LngPid = Guid.Parse(Session("pid"))
-                    projFunctionCodes.project_id = LngPid
+                    projectGuid = Guid.Parse(Session("pid"))
+                    projFunctionCodes.project_id = projectGuid
                     projFunctionCodes.project_function_code_id = Guid.NewGuid()
                     projFunctionCodes.ol_client_id = 1
                     projFunctionCodes.function_code_id = Guid.Parse(CType(e.Item.FindControl("HiddenFooterDescription"), HiddenField).Value)
@@ -211,15 +211,15 @@ Partial Public Class ProjectGeneral
     Private Sub gridProfileCodes_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridProfileCodes.ItemCommand
         Try
             Dim projProfileCodes As New project_profile_code
-            Dim LngPid As Guid
+            Dim projectGuid As Guid
             If e.CommandName = "Insert" Then
                 ' HiddenFooterDescription is filled by the autocomplete with the chosen code's
                 ' GUID. Empty means nothing was picked, so nothing is inserted.
                 If CType(e.Item.FindControl("HiddenFooterDescription"), HiddenField).Value = "" Then
                     Exit Sub
                 Else
-                    LngPid = Guid.Parse(Session("pid"))
-                    projProfileCodes.project_id = LngPid
+                    projectGuid = Guid.Parse(Session("pid"))
+                    projProfileCodes.project_id = projectGuid
                     projProfileCodes.project_profile_code_id = Guid.NewGuid()
                     projProfileCodes.ol_client_id = 1
                     projProfileCodes.profile_code_id = Guid.Parse(CType(e.Item.FindControl("HiddenFooterDescription"), HiddenField).Value)
