@@ -103,14 +103,14 @@ Public Class UsersDashBoardsDefault
         lSQLQuery += "WHERE hm.ol_client_id = '" & Session("gs_ol_client") & "' AND hm.user_id = '" & fp_GuidText(ViewState("user_id")) & "' ) "
         lSQLQuery &= "ORDER BY 1 ASC "
 
-        Dim d3 As DataTable = gf_GetDataTable2(Session("cnGlobal"), lSQLQuery)
+        Dim lDtSelectedElements As DataTable = gf_GetDataTable2(Session("cnGlobal"), lSQLQuery)
 
         'ddSelectedElement 
-        Dim lDr As DataRow = d3.NewRow
+        Dim lDr As DataRow = lDtSelectedElements.NewRow
         lDr(0) = ""
         lDr(1) = Guid.Empty
-        d3.Rows.InsertAt(lDr, 0)
-        ViewState("ddSelectedElement_dt") = d3
+        lDtSelectedElements.Rows.InsertAt(lDr, 0)
+        ViewState("ddSelectedElement_dt") = lDtSelectedElements
     End Sub
 
     Protected Sub bindGridElements()
