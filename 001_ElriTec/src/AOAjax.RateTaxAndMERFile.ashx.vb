@@ -400,7 +400,7 @@ Partial Public Class AOAjax
             End If
             MERFileArrayList = New System.Collections.ArrayList
             MERFileArrayList.Add(MERFileArray(0))
-            For i = 0 To MERFileArray.Length - 1
+            For i = 1 To MERFileArray.Length - 1
                 MERFileArrayList.Add(MERFileArray(i))
             Next i
             Return MERFileArrayList
