@@ -728,7 +728,7 @@ Partial Public Class AOAjax
 
                                 For z = 0 To arrFileName.Length - 1
                                     strPath = arrPaths(z)
-                                    strEventsDescription = arrFileName(z)
+                                    strEventFileName = arrFileName(z)
 
                                     strSQLStmnt = "SELECT TOP 1 D.document_id FROM document D " & vbTab & _
                                      "LEFT JOIN event_document ED ON D.document_id = ED.document_id "
@@ -1060,7 +1060,7 @@ Partial Public Class AOAjax
 
                                 For z = 0 To arrFileName.Length - 1
                                     strPath = arrPaths(z)
-                                    strEventsDescription = arrFileName(z)
+                                    strEventFileName = arrFileName(z)
 
                                     strSQLStmnt = "SELECT TOP 1 D.document_id FROM document D " & vbTab & _
                                      "LEFT JOIN event_document ED ON D.document_id = ED.document_id "
