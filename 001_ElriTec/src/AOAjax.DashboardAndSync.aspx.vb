@@ -246,7 +246,8 @@ Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionStat
         Dim lmaxRowDisplayCount As String
         Dim lMaxRows As Integer
         If context.Request.QueryString("maxRowDisplayCount") IsNot Nothing AndAlso Integer.TryParse(context.Request.QueryString("maxRowDisplayCount"), lMaxRows) Then lmaxRowDisplayCount = "TOP " + lMaxRows.ToString() + " "
-        lf_buildSQL = "SELECT distinct " + lmaxRowDisplayCount + TextFld + " as text ," + ValueFld + "  as value From " + lTable
+        ' The table and field names come from the query string: each is quoted as one name, as QUOTENAME does.
+        lf_buildSQL = "SELECT distinct " + lmaxRowDisplayCount + "[" + TextFld.Replace("]", "]]") + "] as text ,[" + ValueFld.Replace("]", "]]") + "]  as value From [" + lTable.Replace("]", "]]") + "]"
     End Function
 
 End Class
