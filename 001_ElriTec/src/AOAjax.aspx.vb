@@ -404,7 +404,8 @@ Partial Public Class AOAjax
                     For i1 = 0 To Session_Array.Length - 1
                         Dim SessionPair = Session_Array(i1)
                         Dim SessionPairArray() As String = SessionPair.Split("=")
-                        If SessionPairArray.Length > 1 Then
+                        ' Only the calendar's view and date, the values UpdateSessions also takes from the client; never the user, rights or connection.
+                        If SessionPairArray.Length > 1 AndAlso (SessionPairArray(0) = "HiddenLastView" OrElse SessionPairArray(0) = "txtGotoDate") Then
                             HttpContext.Current.Session(SessionPairArray(0)) = SessionPairArray(1)
                         End If
                     Next

@@ -92,6 +92,13 @@ Public Class AOAjaxTests
     End Sub
 
     <Fact>
+    Public Sub SetSessionsFromAJAX_SetsTheCalendarViewButNotTheUser()
+        fp_Ajax("CustomCall=SetSessionsFromAJAX&Sessions=HiddenLastView=month^gs_user_id=00000002-0000-0000-0000-000000000000")
+        Assert.Equal("month", Web.HttpContext.Current.Session("HiddenLastView"))
+        Assert.Equal(CompanyDatabase.AdminID, Web.HttpContext.Current.Session("gs_user_id"))
+    End Sub
+
+    <Fact>
     Public Sub TypeAhead_ListsTheProjectsPhasesInOrder()
         Dim ls_Json As String = fp_Ajax("CustomCall=typeAhead&tableName=Project_Phase_ajax&ID=" & fc_Project)
         Assert.StartsWith("{""Key"":""project_Phase""", ls_Json)
