@@ -17,7 +17,7 @@ Public Class ProjectAjax
         If context.Request.QueryString("LaungFunction") = "CheckDocIsAvailable" Then
             Dim strFileName As String = ""
             Dim strFileLocation As String = context.Request.QueryString("FileLocation")
-            If System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(strFileLocation)) = False Then
+            If IsDocumentPath(context, strFileLocation) = False OrElse System.IO.File.Exists(TimeLockRegLic.ff_LocalPath(strFileLocation)) = False Then
                 context.Response.Write("false")
             Else
                 context.Response.Write("true")
@@ -26,6 +26,22 @@ Public Class ProjectAjax
 
     End Sub
 
+
+    ' True when the path lies in the company's document folders (preferences), in the project's own folder, or is a
+    ' document's stored path (a linked file)
+    Protected Function IsDocumentPath(ByVal context As HttpContext, ByVal strPath As String) As Boolean
+        Try
+            Dim strFullPath As String = System.IO.Path.GetFullPath(TimeLockRegLic.ff_LocalPath(strPath))
+            For Each strFolder As String In {gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM preferences;", context.Session("cnGlobal")), Document.get_DocumentPath("", 1), Document.get_DocumentPath(context.Session("pid"), 0)}
+                If strFolder.Trim <> "" AndAlso strFullPath.StartsWith(System.IO.Path.GetFullPath(TimeLockRegLic.ff_LocalPath(strFolder.Trim.Replace("/", "\").TrimEnd("\"c) & "\")), StringComparison.OrdinalIgnoreCase) Then
+                    Return True
+                End If
+            Next
+            Return Document.gf_GetIdFromPath(strPath, "") <> ""
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
 
     Protected Sub CheckProjectDuplicate(ByVal context As HttpContext)
 

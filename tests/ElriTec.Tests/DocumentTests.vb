@@ -310,4 +310,25 @@ Public Class DocumentTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM pref_document_template WHERE file_name = 'Cover.rtf';"))
     End Sub
 
+    ' ProjectAjax.ashx?LaungFunction=CheckDocIsAvailable answers for a file in the project's folder, and not for a
+    ' file outside the company's document folders.
+    <Fact>
+    Public Sub CheckDocIsAvailableAnswersOnlyForDocumentFolders()
+        Dim lo_Project As Guid = fp_Project("D-9", "Dover")
+        Dim ls_File As String = Document.DocumentPath(lo_Project, 0) & "note.txt"
+        Document.gf_Create_Directory(Document.DocumentPath(lo_Project, 0))
+        IO.File.WriteAllText(fp_Local(ls_File), "note")
+        Dim ls_Other As String = IO.Path.GetTempFileName()
+        Dim lf_Ask As Func(Of String, String) = Function(f)
+                                                    Dim lo_Out As New IO.StringWriter()
+                                                    Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("ProjectAjax.ashx", "http://127.0.0.1/Project/ProjectAjax.ashx", "LaungFunction=CheckDocIsAvailable&FileLocation=" & Web.HttpUtility.UrlEncode(f)), New Web.HttpResponse(lo_Out))
+                                                    Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+                                                    Call New ProjectAjax().ProcessRequest(lo_Context)
+                                                    Return lo_Out.ToString()
+                                                End Function
+        Assert.Equal("true", lf_Ask(ls_File))
+        Assert.Equal("false", lf_Ask(ls_Other))
+        IO.File.Delete(ls_Other)
+    End Sub
+
 End Class
