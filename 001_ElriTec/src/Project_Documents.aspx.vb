@@ -130,6 +130,11 @@ Partial Public Class Project_Documents
     Private Sub downLoadFile()
         Try
             Dim lsPath = hdnStoreDocPath.Value
+            ' Only a document of the project, or a file inside the project's folder
+            Dim lsFolder As String = Document.get_DocumentPath(Session("pid"), 0)
+            If dtDocumentIds.Select("file_unc_path = '" & lsPath.Replace("'", "''") & "'").Length = 0 AndAlso (lsFolder = "" OrElse Not Path.GetFullPath(TimeLockRegLic.ff_LocalPath(lsPath)).StartsWith(Path.GetFullPath(TimeLockRegLic.ff_LocalPath(lsFolder)), StringComparison.OrdinalIgnoreCase)) Then
+                Exit Sub
+            End If
             Document.gf_DownloadFile(Me, lsPath, "")
 
         Catch ex As Exception

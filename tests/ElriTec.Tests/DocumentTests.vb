@@ -310,6 +310,15 @@ Public Class DocumentTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM pref_document_template WHERE file_name = 'Cover.rtf';"))
     End Sub
 
+    ' A page that sends a file (Document.gf_DownloadFile) in the current request; True when it started the download.
+    Private Function fp_Downloads(ByVal pPage As Web.UI.Page, ByVal pMethod As String) As Boolean
+        GetType(Web.UI.Page).GetField("_context", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(pPage, Web.HttpContext.Current)
+        GetType(Web.UI.Page).GetField("_response", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(pPage, Web.HttpContext.Current.Response)
+        Web.HttpContext.Current.Response.ContentType = "text/html"
+        pPage.GetType.GetMethod(pMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pPage, Nothing)
+        Return Web.HttpContext.Current.Response.ContentType = "application/octet-stream"
+    End Function
+
     ' ProjectAjax.ashx?LaungFunction=CheckDocIsAvailable answers for a file in the project's folder, and not for a
     ' file outside the company's document folders.
     <Fact>
@@ -329,6 +338,28 @@ Public Class DocumentTests
         Assert.Equal("true", lf_Ask(ls_File))
         Assert.Equal("false", lf_Ask(ls_Other))
         IO.File.Delete(ls_Other)
+    End Sub
+
+    ' Documents tab, post-back "OpenDoc": a file in the project's folder is sent, a file of another project's folder is not.
+    <Fact>
+    Public Sub OpenDocSendsOnlyTheProjectsFiles()
+        Dim lo_Other As Guid = fp_Project("D-10", "Derby")
+        Dim ls_Other As String = Document.DocumentPath(lo_Other, 0) & "fee.txt"
+        Document.gf_Create_Directory(Document.DocumentPath(lo_Other, 0))
+        IO.File.WriteAllText(fp_Local(ls_Other), "fee")
+        Dim lo_Project As Guid = fp_Project("D-11", "Dublin")
+        Dim ls_File As String = Document.DocumentPath(lo_Project, 0) & "plan.txt"
+        Document.gf_Create_Directory(Document.DocumentPath(lo_Project, 0))
+        IO.File.WriteAllText(fp_Local(ls_File), "plan")
+        Dim lo_Page As New Project_Documents
+        Dim lo_Path As New Web.UI.WebControls.HiddenField
+        GetType(Project_Documents).GetProperty("hdnStoreDocPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, lo_Path)
+        GetType(Project_Documents).GetMethod("fp_GetDocumentIds", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, Nothing)
+
+        lo_Path.Value = ls_File
+        Assert.True(fp_Downloads(lo_Page, "downLoadFile"))
+        lo_Path.Value = ls_Other
+        Assert.False(fp_Downloads(lo_Page, "downLoadFile"))
     End Sub
 
 End Class
