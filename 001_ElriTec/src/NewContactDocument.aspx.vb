@@ -633,6 +633,10 @@ Public Class NewContactDocument
             If Not filename = "" Then
                 filename = filename.Replace("/", "\")
                 filename = filename.Replace("\\", "\")
+                ' The attached file stays inside its _Temp folder
+                If Not Path.GetFullPath(TimeLockRegLic.ff_LocalPath(filename)).StartsWith(Path.GetFullPath(TimeLockRegLic.ff_LocalPath(CType(Me.ViewState("TempDoc"), String))), StringComparison.OrdinalIgnoreCase) Then
+                    Exit Sub
+                End If
                 Document.gf_DownloadFile(Me, filename, "")
             End If
         Catch ex As Exception

@@ -362,4 +362,23 @@ Public Class DocumentTests
         Assert.False(fp_Downloads(lo_Page, "downLoadFile"))
     End Sub
 
+    ' New document, Attach a file: Open sends the attached file from the folder's _Temp, and not a file beside _Temp.
+    <Fact>
+    Public Sub AttachedFileOpenStaysInTheTempFolder()
+        Dim lo_Project As Guid = fp_Project("D-12", "Durham")
+        Dim ls_Temp As String = Document.DocumentPath(lo_Project, 0) & "_Temp\"
+        Document.gf_Create_Directory(ls_Temp)
+        IO.File.WriteAllText(fp_Local(ls_Temp & "memo.txt"), "memo")
+        IO.File.WriteAllText(fp_Local(Document.DocumentPath(lo_Project, 0) & "plan.txt"), "plan")
+        Dim lo_Page As New NewContactDocument
+        Dim lo_Text As New Web.UI.WebControls.TextBox
+        GetType(NewContactDocument).GetProperty("txt_pathdesc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(lo_Page, lo_Text)
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lo_Page), Web.UI.StateBag)("TempDoc") = ls_Temp
+
+        lo_Text.Text = "memo.txt"
+        Assert.True(fp_Downloads(lo_Page, "downLoadFile"))
+        lo_Text.Text = "..\plan.txt"
+        Assert.False(fp_Downloads(lo_Page, "downLoadFile"))
+    End Sub
+
 End Class
