@@ -106,7 +106,9 @@ Public Class SyncOptions
             If Not (Page.Request.QueryString("twoWaysync") Is Nothing) Then
                 twoWaysync = IIf(Page.Request.QueryString("twoWaysync").Trim = "1", True, False)
             End If
-            hdnhdnElriTecConnection.Value = (New SQLNative).ConnectionString
+            Dim oConnection As New SqlClient.SqlConnectionStringBuilder((New SQLNative).ConnectionString)
+            oConnection.Remove("Password")
+            hdnhdnElriTecConnection.Value = oConnection.ConnectionString
             hdnUserId.Value = Session("gs_user_id").ToString.Trim
             hdnaction.Value = Action
             hdnactionID.Value = ActionID

@@ -158,6 +158,21 @@ Public Class PreferenceTests
         End Try
     End Sub
 
+    ' The sync launcher on a Mac (fp_SetOptionsMAC) hands the page the company file it syncs, without the database password.
+    <Fact>
+    Public Sub SyncOptions_OnAMac_ShowsTheCompanyFileWithoutItsPassword()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        fp_Request("Main/SyncOptions.aspx", "Action=Sync", Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+        Dim lo_Connection As New Web.UI.WebControls.HiddenField With {.ID = "hdnhdnElriTecConnection"}
+        Dim lo_Page = fp_Page(Of SyncOptions)(lo_Connection, New Web.UI.WebControls.HiddenField With {.ID = "hdnUserId"}, New Web.UI.WebControls.HiddenField With {.ID = "hdnaction"}, _
+            New Web.UI.WebControls.HiddenField With {.ID = "hdnactionID"}, New Web.UI.WebControls.HiddenField With {.ID = "hdncontext"}, New Web.UI.WebControls.HiddenField With {.ID = "hdnistwoway"})
+        lo_Page.Page = lo_Page
+        GetType(SyncOptions).GetMethod("fp_SetOptionsMAC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, Nothing)
+
+        Assert.Contains("Initial Catalog=" & f_Db.Name, lo_Connection.Value)
+        Assert.DoesNotContain("Password", lo_Connection.Value)
+    End Sub
+
     <Fact>
     Public Sub Maintenance_RemovesOrphans_AndGivesAProjectItsBillingOptions()
         f_Db.NewSession(CompanyDatabase.AdminID)
