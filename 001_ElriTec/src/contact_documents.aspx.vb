@@ -98,6 +98,11 @@ Partial Public Class contact_documents
             Doc = New Document
             docProj = New document_project
             DocContact = New document_contact
+            ' ReadOnly User cannot delete documents, as the Delete icon tells them
+            If Session("SecContact")(5).ToString <> "1" Then
+                ClientScript.RegisterStartupScript(Me.GetType(), "Security", "ShowSecurityMessage('Delete','Documents');", True)
+                Exit Sub
+            End If
             lsDocId = hdnDocumentId.Value.Split("^")(0)
             MainDocPath = Document.getdocFileUNCPath(lsDocId, False, "")
             If DocType.ToUpper = "LINK" Then 'Updated Image

@@ -169,6 +169,30 @@ Public Class ContactTests
         Assert.Equal({"CP-1"}, CType(lo_Grid.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r("project_number").ToString).ToArray())
     End Sub
 
+    ' The contact's Documents tab, Remove with its file (contact_documents' "Both" post-back): a user without the Documents
+    ' delete right keeps the document, one with it deletes it.
+    <Fact>
+    Public Sub DocumentsTab_Remove_WithoutTheDeleteRight_KeepsTheDocument()
+        Dim lo_Session = f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Contact As String = fp_AddContact("Kai", "Roth", "Boise", "").contact_id.ToString, ls_Doc As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, created_by_id, ol_client_id) VALUES ('" & ls_Doc & "', 'Survey', '" & CompanyDatabase.AdminID & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), '" & ls_Doc & "', '" & ls_Contact & "', 1);")
+        lo_Session("ContactId") = ls_Contact
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New contact_documents
+        For Each lo_Field In GetType(contact_documents).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType)) ' the grid's row events are left out
+        Next
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("orderby") = "description ASC" ' as the page's load sets it
+
+        For Each ls_Right In {"0", "1"}
+            lo_Session("SecContact") = Enumerable.Repeat(ls_Right, 50).ToArray()
+            CType(GetType(contact_documents).GetProperty("hdnDocumentId", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = ls_Doc & "^"
+            GetType(contact_documents).GetMethod("fp_DeleteDocumentFromGrid", lo_Flags).Invoke(lo_Page, {"Both"})
+            Assert.Equal(If(ls_Right = "0", "1", "0"), gf_ExecuteQueryScalar("SELECT COUNT(*) FROM document WHERE document_id = '" & ls_Doc & "';", f_Db.Connection))
+        Next
+    End Sub
+
     <Fact>
     Public Sub ContactCheckBox_InsertThenUpdate_KeepsTheSelection()
         f_Db.NewSession(CompanyDatabase.AdminID)
