@@ -81,6 +81,12 @@ Public Class CalendarDetailView
     End Sub
 
     Protected Sub cmdPnlDeleteCurrentEvent_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdPnlDeleteCurrentEvent.Click
+        'Security User Profiles: the creator of the event decides which delete right it needs
+        hdnuserid.Value = gf_ExecuteQueryScalar("select created_by_id from event WHERE event_id = " & fp_SqlId(hdnEventId.Value) & ";", clsEvents.Connection())
+        If (Session("CalenderSec")(1) = "0" And hdnuserid.Value = Session("gs_user_id").ToString()) Or (Session("CalenderSec")(2) = "0" And hdnuserid.Value <> Session("gs_user_id").ToString()) Then
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "Security", "ShowSecurityMessage('Delete Calendar Event', 'Calendar');", True)
+            Exit Sub
+        End If
         mdlPreference.gpAddIn_sync_deleted_items(hdnEventId.Value, False, "", False, False)
         If Session("EventListIDs").ToString().Contains(hdnEventId.Value & "|.") Then
             Session("EventListIDs") = Session("EventListIDs").ToString().Replace(hdnEventId.Value & "|.", "#")
@@ -152,6 +158,14 @@ Public Class CalendarDetailView
 
     Protected Sub cmdPnlDeletewholeSeries_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdPnlDeletewholeSeries.Click
         Dim Eid As String
+        'Security User Profiles: the creator of the series decides which delete right it needs
+        Dim lo_SqlNative As New SQLNative
+        lo_SqlNative.AddParameter("@event_recurrence_id", SqlDbType.NVarChar, hdnRepeating.Value)
+        hdnuserid.Value = lo_SqlNative.ExecuteScalar("SELECT created_by_id FROM event WHERE event_recurrence_id = @event_recurrence_id") & ""
+        If (Session("CalenderSec")(1) = "0" And hdnuserid.Value = Session("gs_user_id").ToString()) Or (Session("CalenderSec")(2) = "0" And hdnuserid.Value <> Session("gs_user_id").ToString()) Then
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "Security", "ShowSecurityMessage('Delete Calendar Event', 'Calendar');", True)
+            Exit Sub
+        End If
         mdlPreference.gpAddIn_sync_deleted_items(hdnRepeating.Value, True, "", False, False)
         Dim strSQL As String = "DECLARE @AOVar2 VARCHAR(8000) SELECT @AOVar2 = COALESCE(COALESCE(@AOVar2 + '|.', '') + convert(varchar, event_id), @AOVar2) FROM event WHERE event_recurrence_id='" & Replace(hdnRepeating.Value, "'", "''") & "' SELECT @AOVar2;"
         strSQL = gf_ExecuteQueryScalar(strSQL, clsEvents.Connection())

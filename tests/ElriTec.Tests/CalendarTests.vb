@@ -208,6 +208,33 @@ Public Class CalendarTests
         Assert.Equal(180.0, CDbl(lo_Slip("clc_time_total")))
     End Sub
 
+    ' Calendar > Delete (CalendarDetailView's dialog) by a user who may delete only their own events: a colleague's event
+    ' and series stay, their own go (the page then moves on to the next event).
+    <Fact>
+    Public Sub DeleteEventOrSeries_OfAColleague_WithoutTheRightToDeleteOthers_KeepsThem()
+        Dim lo_Session = fp_Session()
+        lo_Session("CalenderSec") = {"1", "1", "0", "1", "1", "1", "1", "1", "1", "1"}
+        Dim li_Id = fp_Add("Walkthrough", "12-04-2027 09:00:00 AM", "12-04-2027 10:00:00 AM")
+        Dim ls_Series As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE event SET event_recurrence_id = '" & ls_Series & "' WHERE event_id = " & fp_Add("Weekly walk", "13-04-2027 09:00:00 AM", "13-04-2027 10:00:00 AM") & ";")
+        Dim lo_Page As CalendarDetailView = fp_Page(Of CalendarDetailView)()
+        Dim ls_Where As String = " WHERE event_id = " & li_Id & " OR event_recurrence_id = '" & ls_Series & "';"
+
+        For Each ls_Creator In {"fff00001-0000-0000-0000-000000000000", CompanyDatabase.AdminID}
+            gf_ExecuteQuery(f_Db.Connection, "UPDATE event SET created_by_id = '" & ls_Creator & "'" & ls_Where)
+            For Each ls_Button In {"cmdPnlDeleteCurrentEvent_Click", "cmdPnlDeletewholeSeries_Click"}
+                lo_Session("EventListIDs") = li_Id.ToString
+                CType(fp_Control(lo_Page, "hdnEventId"), Web.UI.WebControls.HiddenField).Value = li_Id.ToString
+                CType(fp_Control(lo_Page, "hdnRepeating"), Web.UI.WebControls.HiddenField).Value = ls_Series
+                Try
+                    GetType(CalendarDetailView).GetMethod(ls_Button, fc_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+                Catch ex As Reflection.TargetInvocationException When ex.InnerException.StackTrace.Contains("Page.get_Response") ' the redirect to the next event
+                End Try
+            Next
+            Assert.Equal(If(ls_Creator = CompanyDatabase.AdminID, "0", "2"), gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event" & ls_Where, f_Db.Connection))
+        Next
+    End Sub
+
     ' The recurrence window's "The <First..Last> <day>" choices of a month, as its combos give them (First = 0 .. Last = 4).
     ' March 2027 begins on a Monday: its Tuesdays are the 2nd, 9th, 16th, 23rd and 30th; February's third Monday is the 15th.
     <Fact>
