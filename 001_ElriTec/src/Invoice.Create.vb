@@ -305,7 +305,7 @@ Partial Public Class Invoice
 
         objInv.projectBalance = objInv.balance
 
-        If completeNewInvoiceRecord(ls_projectID, objInv, objInv.user_id) = False Then Return False
+        If completeNewInvoiceRecord(ls_projectID, objInv, objInv.user_id) = False Then Return -1
 
         createInvoiceLineItems(objInv)
 

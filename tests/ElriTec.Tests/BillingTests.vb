@@ -288,6 +288,17 @@ Public Class BillingTests
         Assert.Equal("100|115", fp_Scalar("SELECT CAST(total AS varchar) + '|' + CAST(total_with_tax AS varchar) FROM time_expense WHERE time_expense_id = '0000a143-0000-0000-0000-000000000000';"))
     End Sub
 
+    ' The options page's "Create draft" (gf_CreateInvoice) with an invoice whose record can't be saved (no invoice
+    ' date, so no due date either): the page is told it failed, not the success code 0.
+    <Fact>
+    Public Sub Draft_WhoseRecordIsNotSaved_IsNotReportedAsMade()
+        Dim lo_Invoice As New Invoice With {.project_id = New Guid(fc_Annex), .ol_client_id = 1, .invoice_method = "Hourly Rate", _
+                                            .cutOffStart = New Date(2000, 1, 1), .cutOffEnd = New Date(2026, 12, 14), .user_id = New Guid(CompanyDatabase.AdminID)}
+        Dim li_Result As Integer = Invoice.gf_CreateInvoice(True, lo_Invoice, False, False, "0", "", False, False)
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM invoice WHERE project_id = '" & fc_Annex & "';"))
+        Assert.NotEqual(0, li_Result)
+    End Sub
+
     ' Billing options' phase grid (lf_fillprojectPhase) on three phase levels, parents sorted before their children:
     ' a top phase's actual fee adds up its grandchildren's slips through its child phase.
     <Fact>
