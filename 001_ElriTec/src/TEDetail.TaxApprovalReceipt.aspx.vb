@@ -336,9 +336,8 @@ Partial Public Class TEDetail
       Response.AppendHeader("Content-Disposition", _fileName)
       Dim _File As System.IO.FileInfo
       _File = New System.IO.FileInfo(filename)
-      Response.TransmitFile(filename)
-
       Response.WriteFile(_File.FullName)
+      Response.End()
     Catch ex As Exception
 
     End Try
