@@ -457,6 +457,8 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                                 ViewState("Charge") = ViewState("Charge").ToString().Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
                                 ViewState("NoCharge") = ViewState("NoCharge").ToString().Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
                                 ViewState("UnionQuery") = ViewState("UnionQuery").ToString().Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
+                                ViewState("Reimbursable") = ViewState("Reimbursable").ToString().Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
+                                ViewState("NonReimbursable") = ViewState("NonReimbursable").ToString().Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
                             End If
                         End If
                         'Executive Dashboard (Employee Filter not working)
@@ -476,6 +478,8 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                             ViewState("Charge") = ViewState("Charge").ToString.Replace("WHERE", "WHERE TE.User_ID  IN(" & sPrincipalsSelected & " ) AND ")
                             ViewState("NoCharge") = ViewState("NoCharge").ToString.Replace("WHERE", "WHERE TE.User_ID  IN(" & sPrincipalsSelected & " ) AND ")
                             ViewState("UnionQuery") = ViewState("UnionQuery").ToString.Replace("WHERE", "WHERE TE.User_ID  IN(" & sPrincipalsSelected & " ) AND ")
+                            ViewState("Reimbursable") = ViewState("Reimbursable").ToString.Replace("WHERE", "WHERE TE.User_ID  IN(" & sPrincipalsSelected & " ) AND ")
+                            ViewState("NonReimbursable") = ViewState("NonReimbursable").ToString.Replace("WHERE", "WHERE TE.User_ID  IN(" & sPrincipalsSelected & " ) AND ")
                         End If
 
                         seriesChargeTimeExp.Points.Clear()

@@ -154,4 +154,39 @@ Public Class DashboardTests
         Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM project;"))
     End Sub
 
+    ' The project's Time & Expense chart (Main/ChartDetail.aspx) with a saved range of December 2026: an expense of
+    ' October lies outside it, so only December's expense is charted.
+    <Fact>
+    Public Sub ChartDetail_TimeAndExpenseWithASavedRange_ChartsTheExpensesInTheRangeOnly()
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, slip_date, hours, total, slip_type_id, flag_reimbursable, user_id, ol_client_id) VALUES " & _
+                        "('0000a300-0000-0000-0000-000000000001', '" & fc_ProjectID & "', '2026-12-02', 4, 400, 1, 0, '" & CompanyDatabase.AdminID & "', 1), " & _
+                        "('0000a300-0000-0000-0000-000000000002', '" & fc_ProjectID & "', '2026-10-05', 0, 120, 2, 1, '" & CompanyDatabase.AdminID & "', 1), " & _
+                        "('0000a300-0000-0000-0000-000000000003', '" & fc_ProjectID & "', '2026-12-03', 0, 80, 2, 1, '" & CompanyDatabase.AdminID & "', 1);")
+        Web.HttpContext.Current.Session("pid") = fc_ProjectID
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ChartDetail
+        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current.Request)
+        Dim lo_Control = Function(pOwner As Object, pName As String)
+                             Dim lo_Prop = pOwner.GetType().GetProperty(pName, lo_Flags)
+                             If lo_Prop.GetValue(pOwner) Is Nothing Then lo_Prop.SetValue(pOwner, Activator.CreateInstance(lo_Prop.PropertyType))
+                             Return lo_Prop.GetValue(pOwner)
+                         End Function
+        lo_Control(lo_Page, "ddCategory").Items.Add("Time & Expense")
+        lo_Control(lo_Page, "chkPrincipal")
+        lo_Control(lo_Page, "preview_chart")
+        For Each ls_List As String In {"rdlCharge", "rdlReimbursable"}
+            lo_Control(lo_Page, ls_List).Items.Add("All")
+            lo_Control(lo_Page, ls_List).SelectedIndex = 0
+        Next
+        lo_Control(lo_Control(lo_Page, "dateRange"), "txtfromdate").Text = "12/01/2026"
+        lo_Control(lo_Control(lo_Page, "dateRange"), "txttodate").Text = "12/31/2026"
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("fb_HasSavedFilters") = True
+
+        GetType(ChartDetail).GetMethod("fp_CreateCharts", lo_Flags).Invoke(lo_Page, New Object() {"T"c, "281CD783-2A42-4F31-ADAB-7F29CC6C61CA"})
+
+        Dim lo_Reimbursable = lo_Control(lo_Page, "preview_chart").Series(2)
+        Assert.Equal(1, lo_Reimbursable.Points.Count)
+        Assert.Equal(80.0, lo_Reimbursable.Points(0).YValues(0))
+    End Sub
+
 End Class
