@@ -28,13 +28,13 @@
             <asp:RadioButtonList ID="rdlCharge" runat="server" RepeatDirection="Horizontal">
                 <asp:ListItem Value="0" Text="All" Selected="True" />
                 <asp:ListItem Value="1" Text="Charge" />
-                <asp:ListItem Value="2" Text="No Charge" />
+                <asp:ListItem Value="2" Text="No-Charge" />
             </asp:RadioButtonList>
             Reimbursable:
             <asp:RadioButtonList ID="rdlReimbursable" runat="server" RepeatDirection="Horizontal">
                 <asp:ListItem Value="0" Text="All" Selected="True" />
-                <asp:ListItem Value="1" Text="Reimbursable" />
-                <asp:ListItem Value="2" Text="Non-Reimbursable" />
+                <asp:ListItem Value="1" Text="Reimb expenses" />
+                <asp:ListItem Value="2" Text="Non-reimb expenses" />
             </asp:RadioButtonList>
             <asp:Button ID="btnSaveFilters" runat="server" Text="Save filters" UseSubmitBehavior="false" OnClientClick="fp_ChartDetailFilters();" />
         </div>
