@@ -313,4 +313,21 @@ Public Class ReportTests
         Assert.Equal("", report.PrintReport("Contact List", 0, Nothing, Nothing, Nothing, Nothing, False, "", "Company, CONLAST, CONFIRST, TABNO"))
     End Sub
 
+    ' A standard report of the general date range (Employee Performance) selected in the tree: no custom report's row
+    ' is read, and the date range is shown.
+    <Fact>
+    Public Sub SelectReport_StandardEmployeePerformance_ShowsTheDateRange()
+        Dim lo_Session = fp_Session(CompanyDatabase.AdminID)
+        lo_Session("Reports_report_id") = "00000028-0000-0000-0000-000000000000"
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New Reports
+        GetType(Reports).GetProperty("lblDateRange", lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.Label)
+        GetType(Reports).GetProperty("drsstart_date_ft", lo_Flags).SetValue(lo_Page, New DateTimeRangeSelector With {.Visible = False})
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("CustomReportSelected") = False
+
+        GetType(Reports).GetMethod("fp_SelectGeneralDateRange", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.True(CType(GetType(Reports).GetProperty("drsstart_date_ft", lo_Flags).GetValue(lo_Page), DateTimeRangeSelector).Visible)
+    End Sub
+
 End Class
