@@ -581,7 +581,7 @@ Public Class ChartDetail : Inherits System.Web.UI.Page
                     seriesProfit.ChartType = DataVisualization.Charting.SeriesChartType.Line
                     ViewState("Gross") = (dtChartSeries.Select("series_label='Gross'")(0).ItemArray(2).ToString()).Replace("WHERE", "WHERE P.project_id = '" & Session("pid").ToString() & "' AND ")
                     ViewState("Cost") = (dtChartSeries.Select("series_label='Cost'")(0).ItemArray(2).ToString()).Replace("WHERE", "WHERE P.project_id = '" & Session("pid").ToString() & "' AND ")
-                    ViewState("UnionQuery") = (dtChartSeries.Select("series_label='UnionQuery'")(0).ItemArray(2).ToString()).Replace("WHERE", "WHERE P.project_id = '" & Session("pid").ToString() & "' AND  ")
+                    ViewState("UnionQuery") = (dtChartSeries.Select("series_label='UnionQuery'")(0).ItemArray(2).ToString()).Replace("WHERE  I.ol_client_id = 1", "WHERE  I.ol_client_id = 1 AND P.project_id = '" & Session("pid").ToString() & "' ").Replace("WHERE TE.ol_client_id = 1", "WHERE TE.ol_client_id = 1 AND P.project_id = '" & Session("pid").ToString() & "' ")
                     If (Not Request.Item(postEventSourceID) Is Nothing AndAlso Request.Item(postEventSourceID).Equals("btnSaveFilters")) OrElse CBool(ViewState("fb_HasSavedFilters")) Then
                         If dateRange.FromDate.HasValue AndAlso dateRange.ToDate.HasValue Then
                             If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString() <> "" Then

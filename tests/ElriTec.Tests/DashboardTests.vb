@@ -154,14 +154,8 @@ Public Class DashboardTests
         Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM project;"))
     End Sub
 
-    ' The project's Time & Expense chart (Main/ChartDetail.aspx) with a saved range of December 2026: an expense of
-    ' October lies outside it, so only December's expense is charted.
-    <Fact>
-    Public Sub ChartDetail_TimeAndExpenseWithASavedRange_ChartsTheExpensesInTheRangeOnly()
-        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, slip_date, hours, total, slip_type_id, flag_reimbursable, user_id, ol_client_id) VALUES " & _
-                        "('0000a300-0000-0000-0000-000000000001', '" & fc_ProjectID & "', '2026-12-02', 4, 400, 1, 0, '" & CompanyDatabase.AdminID & "', 1), " & _
-                        "('0000a300-0000-0000-0000-000000000002', '" & fc_ProjectID & "', '2026-10-05', 0, 120, 2, 1, '" & CompanyDatabase.AdminID & "', 1), " & _
-                        "('0000a300-0000-0000-0000-000000000003', '" & fc_ProjectID & "', '2026-12-03', 0, 80, 2, 1, '" & CompanyDatabase.AdminID & "', 1);")
+    ' The project's chart of that flag and id as Main/ChartDetail.aspx draws it with a saved range of December 2026.
+    Private Function fp_ChartDetail(ByVal pFlag As Char, ByVal pChartID As String) As Object
         Web.HttpContext.Current.Session("pid") = fc_ProjectID
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Dim lo_Page As New ChartDetail
@@ -171,8 +165,9 @@ Public Class DashboardTests
                              If lo_Prop.GetValue(pOwner) Is Nothing Then lo_Prop.SetValue(pOwner, Activator.CreateInstance(lo_Prop.PropertyType))
                              Return lo_Prop.GetValue(pOwner)
                          End Function
-        lo_Control(lo_Page, "ddCategory").Items.Add("Time & Expense")
+        lo_Control(lo_Page, "ddCategory").Items.Add("Chart")
         lo_Control(lo_Page, "chkPrincipal")
+        lo_Control(lo_Page, "chkExcludeThisMonth")
         lo_Control(lo_Page, "preview_chart")
         For Each ls_List As String In {"rdlCharge", "rdlReimbursable"}
             lo_Control(lo_Page, ls_List).Items.Add("All")
@@ -181,12 +176,36 @@ Public Class DashboardTests
         lo_Control(lo_Control(lo_Page, "dateRange"), "txtfromdate").Text = "12/01/2026"
         lo_Control(lo_Control(lo_Page, "dateRange"), "txttodate").Text = "12/31/2026"
         CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("fb_HasSavedFilters") = True
+        GetType(ChartDetail).GetMethod("fp_CreateCharts", lo_Flags).Invoke(lo_Page, New Object() {pFlag, pChartID})
+        Return lo_Control(lo_Page, "preview_chart")
+    End Function
 
-        GetType(ChartDetail).GetMethod("fp_CreateCharts", lo_Flags).Invoke(lo_Page, New Object() {"T"c, "281CD783-2A42-4F31-ADAB-7F29CC6C61CA"})
+    ' Time & Expense: an expense of October lies outside the range, so only December's expense is charted.
+    <Fact>
+    Public Sub ChartDetail_TimeAndExpenseWithASavedRange_ChartsTheExpensesInTheRangeOnly()
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, slip_date, hours, total, slip_type_id, flag_reimbursable, user_id, ol_client_id) VALUES " & _
+                        "('0000a300-0000-0000-0000-000000000001', '" & fc_ProjectID & "', '2026-12-02', 4, 400, 1, 0, '" & CompanyDatabase.AdminID & "', 1), " & _
+                        "('0000a300-0000-0000-0000-000000000002', '" & fc_ProjectID & "', '2026-10-05', 0, 120, 2, 1, '" & CompanyDatabase.AdminID & "', 1), " & _
+                        "('0000a300-0000-0000-0000-000000000003', '" & fc_ProjectID & "', '2026-12-03', 0, 80, 2, 1, '" & CompanyDatabase.AdminID & "', 1);")
 
-        Dim lo_Reimbursable = lo_Control(lo_Page, "preview_chart").Series(2)
+        Dim lo_Reimbursable = fp_ChartDetail("T"c, "281CD783-2A42-4F31-ADAB-7F29CC6C61CA").Series(2)
+
         Assert.Equal(1, lo_Reimbursable.Points.Count)
         Assert.Equal(80.0, lo_Reimbursable.Points(0).YValues(0))
+    End Sub
+
+    ' Profitability: October's time lies outside the range, so only December is charted.
+    <Fact>
+    Public Sub ChartDetail_ProfitabilityWithASavedRange_ChartsTheMonthsInTheRangeOnly()
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, slip_date, hours, cost_rate, slip_type_id, ol_client_id) VALUES " & _
+                        "('0000a300-0000-0000-0000-000000000004', '" & fc_ProjectID & "', '2026-10-06', 5, 50, 1, 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO invoice (invoice_id, project_id, invoice_date, invoice_amount, flag_finalized, ol_client_id) VALUES " & _
+                        "('0000a400-0000-0000-0000-000000000001', '" & fc_ProjectID & "', '2026-12-10', 900, 1, 1);")
+
+        Dim lo_Gross = fp_ChartDetail("P"c, "969EA518-5D3C-4FC1-AAF7-629D435A1206").Series(0)
+
+        Assert.Equal(1, lo_Gross.Points.Count)
+        Assert.Equal(900.0, lo_Gross.Points(0).YValues(0))
     End Sub
 
 End Class
