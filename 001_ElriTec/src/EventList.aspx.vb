@@ -192,6 +192,14 @@ Public Class EventList
     End Sub
 
     Protected Sub cmdPnlDeleteCurrentEvent_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdPnlDeleteCurrentEvent.Click
+        'Security User Profiles: the creator of the event decides which delete right it needs, as in the grid
+        Dim lo_SqlNative As New SQLNative
+        lo_SqlNative.AddParameter("@event_id", SqlDbType.NVarChar, hiddenEventID.Value)
+        Dim ls_CreatedById As String = lo_SqlNative.ExecuteScalar("SELECT created_by_id FROM event WHERE event_id = @event_id") & ""
+        If (Session("CalenderSec")(1) = "0" And ls_CreatedById = Session("gs_user_id").ToString) Or (Session("CalenderSec")(2) = "0" And Not ls_CreatedById = Session("gs_user_id").ToString) Then
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "Security", "ShowSecurityMessage('Delete Calendar Event','Calendar');", True)
+            Exit Sub
+        End If
         Call gpAddIn_sync_deleted_items(hiddenEventID.Value, False, "", False, False)
         Dim eventId As Integer
         Integer.TryParse(hiddenEventID.Value, eventId)
@@ -209,6 +217,14 @@ Public Class EventList
 
     Protected Sub cmdPnlDeletewholeSeries_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdPnlDeletewholeSeries.Click
 
+        'Security User Profiles: the creator of the series decides which delete right it needs, as in the grid
+        Dim lo_SqlNative As New SQLNative
+        lo_SqlNative.AddParameter("@event_recurrence_id", SqlDbType.NVarChar, hiddenEventRecurrenceID.Value)
+        Dim ls_CreatedById As String = lo_SqlNative.ExecuteScalar("SELECT created_by_id FROM event WHERE event_recurrence_id = @event_recurrence_id") & ""
+        If (Session("CalenderSec")(1) = "0" And ls_CreatedById = Session("gs_user_id").ToString) Or (Session("CalenderSec")(2) = "0" And Not ls_CreatedById = Session("gs_user_id").ToString) Then
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "Security", "ShowSecurityMessage('Delete Calendar Event','Calendar');", True)
+            Exit Sub
+        End If
         Call gpAddIn_sync_deleted_items(hiddenEventRecurrenceID.Value, True, "", False, False)
         Dim recurrenceId As String = hiddenEventRecurrenceID.Value.Replace("'", "''")
         gf_ExecuteQuery(clsEvents.Connection, "DELETE FROM user_sync_event where event_id in (select event_id from event where event_recurrence_id='" & recurrenceId & "')")

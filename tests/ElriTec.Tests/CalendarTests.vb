@@ -235,6 +235,32 @@ Public Class CalendarTests
         Next
     End Sub
 
+    ' Calendar > Event list > Delete (the list's dialog: this event or the whole series) by a user who may delete only their
+    ' own events: a colleague's event and series stay, their own go.
+    <Fact>
+    Public Sub EventList_DeleteEventOrSeries_OfAColleague_WithoutTheRightToDeleteOthers_KeepsThem()
+        Dim lo_Session = fp_Session()
+        lo_Session("CalenderSec") = {"1", "1", "0", "1", "1", "1", "1", "1", "1", "1"}
+        Dim li_Id = fp_Add("Handover", "14-04-2027 09:00:00 AM", "14-04-2027 10:00:00 AM")
+        Dim ls_Series As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "UPDATE event SET event_recurrence_id = '" & ls_Series & "' WHERE event_id = " & fp_Add("Weekly handover", "15-04-2027 09:00:00 AM", "15-04-2027 10:00:00 AM") & ";")
+        Dim lo_Page As EventList = fp_Page(Of EventList)()
+        Dim ls_Where As String = " WHERE event_id = " & li_Id & " OR event_recurrence_id = '" & ls_Series & "';"
+
+        For Each ls_Creator In {"fff00001-0000-0000-0000-000000000000", CompanyDatabase.AdminID}
+            gf_ExecuteQuery(f_Db.Connection, "UPDATE event SET created_by_id = '" & ls_Creator & "'" & ls_Where)
+            CType(fp_Control(lo_Page, "hiddenEventID"), Web.UI.WebControls.HiddenField).Value = li_Id.ToString
+            CType(fp_Control(lo_Page, "hiddenEventRecurrenceID"), Web.UI.WebControls.HiddenField).Value = ls_Series
+            For Each ls_Button In {"cmdPnlDeleteCurrentEvent_Click", "cmdPnlDeletewholeSeries_Click"}
+                Try
+                    GetType(EventList).GetMethod(ls_Button, fc_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+                Catch ex As Reflection.TargetInvocationException When ex.InnerException.StackTrace.Contains("Page.get_Request") ' the list's refill after the delete
+                End Try
+            Next
+            Assert.Equal(If(ls_Creator = CompanyDatabase.AdminID, "0", "2"), gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event" & ls_Where, f_Db.Connection))
+        Next
+    End Sub
+
     ' The recurrence window's "The <First..Last> <day>" choices of a month, as its combos give them (First = 0 .. Last = 4).
     ' March 2027 begins on a Monday: its Tuesdays are the 2nd, 9th, 16th, 23rd and 30th; February's third Monday is the 15th.
     <Fact>
