@@ -732,9 +732,6 @@ Public Class ProjectCheckListsFilters
 
             If DR_RootCollection.Length > 0 Then
                 For Each DR As DataRow In DR_RootCollection
-                    DT_Task.Select("project_task_id = '" & DR("project_task_id").ToString & "'")(0)("budget_hours") = DT_Task.Compute("SUM(budget_hours)", "budget_hours IS NOT NULL AND parent_id = '" & DR("project_task_id").ToString & "'")
-                    DT_Task.Select("project_task_id = '" & DR("project_task_id").ToString & "'")(0)("budget_amount") = DT_Task.Compute("SUM(budget_amount)", "budget_amount IS NOT NULL AND parent_id = '" & DR("project_task_id").ToString & "'")
-
                     Dim _DRc_SubTask As DataRow()
                     _DRc_SubTask = DT_Task.Select("parent_id = '" & DR("project_task_id").ToString & "'")
                     If _DRc_SubTask.Length > 0 Then
@@ -743,6 +740,9 @@ Public Class ProjectCheckListsFilters
 
                         Next
                     End If
+
+                    DT_Task.Select("project_task_id = '" & DR("project_task_id").ToString & "'")(0)("budget_hours") = DT_Task.Compute("SUM(budget_hours)", "budget_hours IS NOT NULL AND parent_id = '" & DR("project_task_id").ToString & "'")
+                    DT_Task.Select("project_task_id = '" & DR("project_task_id").ToString & "'")(0)("budget_amount") = DT_Task.Compute("SUM(budget_amount)", "budget_amount IS NOT NULL AND parent_id = '" & DR("project_task_id").ToString & "'")
                 Next
             Else
                 Exit Sub
@@ -783,19 +783,11 @@ Public Class ProjectCheckListsFilters
             _DRc_SubTask = _dtTask.Select("parent_id = '" & pPTId & "'")
             If _DRc_SubTask.Length > 0 Then
                 For Each DRc As DataRow In _DRc_SubTask
-                    _dtTask.Select("project_task_id = '" & DRc("project_task_id").ToString & "'")(0)("budget_hours") = _dtTask.Compute("SUM(budget_hours)", "budget_hours IS NOT NULL AND parent_id = '" & DRc("project_task_id").ToString & "'")
-                    _dtTask.Select("project_task_id = '" & DRc("project_task_id").ToString & "'")(0)("budget_amount") = _dtTask.Compute("SUM(budget_amount)", "budget_amount IS NOT NULL AND parent_id = '" & DRc("project_task_id").ToString & "'")
-
                     'Recursive
-                    Dim _DR_SubTask As DataRow()
-                    _DR_SubTask = _dtTask.Select("parent_id = '" & DRc("project_task_id").ToString & "'")
-                    If _DR_SubTask.Length > 0 Then
-                        For Each dr As DataRow In _DR_SubTask
-                            fp_SetChildSum(dr("project_task_id").ToString, _dtTask)
-
-                        Next
-                    End If
+                    fp_SetChildSum(DRc("project_task_id").ToString, _dtTask)
                 Next
+                _dtTask.Select("project_task_id = '" & pPTId & "'")(0)("budget_hours") = _dtTask.Compute("SUM(budget_hours)", "budget_hours IS NOT NULL AND parent_id = '" & pPTId & "'")
+                _dtTask.Select("project_task_id = '" & pPTId & "'")(0)("budget_amount") = _dtTask.Compute("SUM(budget_amount)", "budget_amount IS NOT NULL AND parent_id = '" & pPTId & "'")
             End If
 
         Catch ex As Exception

@@ -343,4 +343,23 @@ Public Class ProjectTests
         Assert.Equal(#5/4/2020#, CDate(fp_Scalar("SELECT create_date FROM project_award WHERE project_award_id = '" & lo_Award.project_award_id.ToString & "';")))
     End Sub
 
+    ' Project > Checklists: a Save (or a new task) totals each parent task from its children, from the
+    ' bottom up: a root over a parent of two tasks (5 and 7 hours) and a task of 3 hours gets 15, its child 12.
+    <Fact>
+    Public Sub Checklist_NestedTasks_ParentsTotalTheirChildrenFromTheBottomUp()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-520", "Granary")
+        Dim ls_Phase As String = Guid.NewGuid.ToString
+        Dim la_Ids = Enumerable.Range(0, 5).Select(Function(i) Guid.NewGuid.ToString).ToArray
+        For Each lo_Task In {(la_Ids(0), "NULL", "NULL", 1), (la_Ids(1), "'" & la_Ids(0) & "'", "NULL", 1), (la_Ids(2), "'" & la_Ids(1) & "'", "5", 0), (la_Ids(3), "'" & la_Ids(1) & "'", "7", 0), (la_Ids(4), "'" & la_Ids(0) & "'", "3", 0)}
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, phase_id, parent_id, budget_hours, node_has_children, node_expanded, ol_client_id) VALUES ('" & lo_Task.Item1 & "', '" & lo_Project.project_id.ToString & "', '" & ls_Phase & "', " & lo_Task.Item2 & ", " & lo_Task.Item3 & ", " & lo_Task.Item4 & ", 1, 1);")
+        Next
+        Dim lo_Page As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectCheckListsFilters))
+
+        GetType(ProjectCheckListsFilters).GetMethod("fp_UpdateParentTaskBudgetHoursAndAmounts", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, New Object() {New Guid(ls_Phase), True})
+
+        Assert.Equal(12.0, CDbl(fp_Scalar("SELECT budget_hours FROM project_task WHERE project_task_id = '" & la_Ids(1) & "';")))
+        Assert.Equal(15.0, CDbl(fp_Scalar("SELECT budget_hours FROM project_task WHERE project_task_id = '" & la_Ids(0) & "';")))
+    End Sub
+
 End Class
