@@ -139,8 +139,8 @@ Partial Public Class ProjectSlipsFilters
 
             ' Write the left SQL for both grids
             Dim sQuery As String = ""
-            ' Only the time query joins project_job_code as pjc, and the flag_cap filters below
-            ' rely on that alias.
+            ' Both queries join project_job_code as pjc, and the flag_cap filters below rely on
+            ' that alias.
             If slipType = 1 Then
                 sQuery = "SELECT T.time_expense_id, T.slip_date, T.hours, T.total, T.user_id, U.clc_user_name, T.clc_display_phasename, T.clc_display_jobcodename, "
                 ' The task name is shown when present; a NULL or empty task name falls back to the
@@ -154,6 +154,8 @@ Partial Public Class ProjectSlipsFilters
                 sQuery = "SELECT T.time_expense_id,A.name, T.slip_date as slip_date,T.hours,T.total,T.user_id,T.account_code_id,T.clc_slip_code,T.clc_display_phasename,T.clc_display_jobcodename,T.description,T.clc_display_taskname,T.Completion_Image FROM time_expense T"
                 sQuery += " LEFT OUTER JOIN account_code A "
                 sQuery += " on T.account_code_id=A.account_code_id"
+                sQuery += " LEFT OUTER JOIN project_job_code pjc"
+                sQuery += " ON T.job_code_id = pjc.project_job_code_id"
             End If
             sQuery += " where T.project_id= "
             ' Every value from the request or session is wrapped in single quotes, with embedded

@@ -362,4 +362,34 @@ Public Class ProjectTests
         Assert.Equal(15.0, CDbl(fp_Scalar("SELECT budget_hours FROM project_task WHERE project_task_id = '" & la_Ids(0) & "';")))
     End Sub
 
+    ' Project > Slips, expense slips with Basic chosen: the expenses on the project's basic (capped) job codes.
+    <Fact>
+    Public Sub SlipsTab_ExpensesWithBasicChosen_ListTheBasicJobCodesExpenses()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Id As String = fp_NewProject("P-530", "Boathouse").project_id.ToString
+        For Each lo_Code In {("Basic", 1, "Prints"), ("Extra", 0, "Travel")}
+            Dim ls_Code As String = Guid.NewGuid.ToString
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, flag_cap, ol_client_id) VALUES ('" & ls_Code & "', '" & ls_Id & "', '" & lo_Code.Item1 & "', " & lo_Code.Item2 & ", 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, job_code_id, slip_type_id, description, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Id & "', '" & ls_Code & "', 2, '" & lo_Code.Item3 & "', 1);")
+        Next
+        Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("ProjectSlipsFilters.aspx", "http://127.0.0.1/Project/ProjectSlipsFilters.aspx", "stype=E"), New Web.HttpResponse(New IO.StringWriter()))
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+        Web.HttpContext.Current = lo_Context
+        lo_Context.Session("pid") = ls_Id
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectSlipsFilters
+        For Each lo_Field In GetType(ProjectSlipsFilters).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
+        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
+        CType(GetType(ProjectSlipsFilters).GetProperty("ddlrowsno", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DropDownList).Items.Add("20")
+        CType(GetType(ProjectSlipsFilters).GetProperty("radBasic", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.RadioButton).Checked = True
+
+        GetType(ProjectSlipsFilters).GetMethod("bindBottomGrid", lo_Flags).Invoke(lo_Page, New Object() {""})
+
+        Dim lo_Expenses = CType(CType(GetType(ProjectSlipsFilters).GetProperty("gridExpense", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DataGrid).DataSource, DataTable)
+        Assert.Equal({"Prints"}, lo_Expenses.AsEnumerable.Select(Function(r) r("description").ToString).ToArray)
+    End Sub
+
 End Class
