@@ -237,7 +237,7 @@ Public Partial Class ProjectPhasesJobCodes
         lsSQL = gf_ExecuteQueryScalar(lsSQL, HttpContext.Current.Session("cnGlobal"))
 
 
-        If CInt(lsSQL) = 1 Then
+        If CInt(lsSQL) > 0 Then
             Return True
         Else
             Return False
@@ -393,7 +393,7 @@ Public Partial Class ProjectPhasesJobCodes
             lObjsJobCode.pref_phase_job_code_id = Guid.NewGuid
             lObjsJobCode.pref_phase_id = Guid.Parse(lsPhaseVal)
             lObjsJobCode.pref_job_code_id = Guid.Parse(pValue)
-            lObjsJobCode.Insert_pref_phases_job_codes()
+            If Not fp_GetCheckState(pValue) Then lObjsJobCode.Insert_pref_phases_job_codes()
 
         End If
 
@@ -422,7 +422,7 @@ Public Partial Class ProjectPhasesJobCodes
                 lObjsJobCode.pref_phase_job_code_id = Guid.NewGuid
                 lObjsJobCode.pref_phase_id = Guid.Parse(lsPhaseVal)
                 lObjsJobCode.pref_job_code_id = Guid.Parse(pValue)
-                lObjsJobCode.Insert_pref_phases_job_codes()
+                If Not fp_GetCheckState(pValue) Then lObjsJobCode.Insert_pref_phases_job_codes()
 
             Else
                 'delete the record

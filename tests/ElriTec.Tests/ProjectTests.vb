@@ -392,4 +392,31 @@ Public Class ProjectTests
         Assert.Equal({"Prints"}, lo_Expenses.AsEnumerable.Select(Function(r) r("description").ToString).ToArray)
     End Sub
 
+    ' Preferences > Phases and job codes: checking a job code under one the phase has already leaves that one
+    ' assigned once (a second row would show it unchecked).
+    <Fact>
+    Public Sub PhaseJobCodes_CheckingAChildOfAnAssignedCode_AssignsTheParentOnce()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Phase As String = Guid.NewGuid.ToString, ls_Parent As String = Guid.NewGuid.ToString, ls_Child As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_job_codes (pref_job_code_id, description, parent_id, ol_client_id) VALUES ('" & ls_Parent & "', 'Principal', NULL, 1), ('" & ls_Child & "', 'Principal Review', '" & ls_Parent & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases_job_codes (pref_phase_job_code_id, pref_phase_id, pref_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Phase & "', '" & ls_Parent & "', 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectPhasesJobCodes
+        For Each lo_Field In GetType(ProjectPhasesJobCodes).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        Dim lo_Phases = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
+        lo_Phases.Nodes.Add(New Web.UI.WebControls.TreeNode("Design", ls_Phase))
+        lo_Phases.Nodes(0).Selected = True
+        Dim lo_Codes = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewJobCodes", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
+        lo_Codes.Nodes.Add(New Web.UI.WebControls.TreeNode("Principal", ls_Parent) With {.Checked = True})
+        Dim lo_Child As New Web.UI.WebControls.TreeNode("Principal Review", ls_Child)
+        lo_Codes.Nodes(0).ChildNodes.Add(lo_Child)
+        lo_Child.Checked = True
+
+        GetType(ProjectPhasesJobCodes).GetMethod("treeviewJobCodes_TreeNodeCheckChanged", lo_Flags).Invoke(lo_Page, {lo_Codes, New Web.UI.WebControls.TreeNodeEventArgs(lo_Child)})
+
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM pref_phases_job_codes WHERE pref_phase_id = '" & ls_Phase & "' AND pref_job_code_id = '" & ls_Parent & "';"))
+    End Sub
+
 End Class
