@@ -471,16 +471,17 @@ Partial Public Class ProjectGeneral
             dt = New DataTable
             dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), sSqlPrefMileStone)
 
-            ' With no project contacts, only the current user is attached as a Team attendee. Only
-            ' row 0 of the result is used here, with user_id set to the current user.
+            ' With no project contacts, only the current user is attached as a Team attendee. Each
+            ' project contact is attached as a contact attendee.
             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
-                objEventsAttendee = New clsEvent_Attendees
-                objEventsAttendee.Event_id_Attendee = eventId
-                objEventsAttendee.ol_client_id_Attendee = 1
-                objEventsAttendee.clc_user_name_Attendee = dt.Rows(0)("contact_name").ToString
-                objEventsAttendee.contact_id_Attendee = dt.Rows(0)("contact_id").ToString
-                objEventsAttendee.user_id_Attendee = Session("gs_user_id")
-                objEventsAttendee.Insert_AssignProjectContactstoAsAttendee("")
+                For Each dr As DataRow In dt.Rows
+                    objEventsAttendee = New clsEvent_Attendees
+                    objEventsAttendee.Event_id_Attendee = eventId
+                    objEventsAttendee.ol_client_id_Attendee = 1
+                    objEventsAttendee.clc_user_name_Attendee = dr("contact_name").ToString
+                    objEventsAttendee.contact_id_Attendee = dr("contact_id").ToString
+                    objEventsAttendee.Insert_AssignProjectContactstoAsAttendee("")
+                Next
             End If
 
             fb_bindGridMilestone()

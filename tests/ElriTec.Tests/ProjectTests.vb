@@ -419,4 +419,28 @@ Public Class ProjectTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM pref_phases_job_codes WHERE pref_phase_id = '" & ls_Phase & "' AND pref_job_code_id = '" & ls_Parent & "';"))
     End Sub
 
+    ' Project > General, Add milestone: each of the project's contacts is attached to it as a contact.
+    <Fact>
+    Public Sub AddMilestone_AttachesEachProjectContactAsAContact()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Project = fp_NewProject("P-540", "Lighthouse")
+        Dim ls_Second As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES ('" & ls_Second & "', 'Lighthouse Engineer', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_contact (project_contact_id, contact_id, project_id, is_active, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Second & "', '" & lo_Project.project_id.ToString & "', 1, 1);")
+        Web.HttpContext.Current.Session("pid") = lo_Project.project_id.ToString
+        Web.HttpContext.Current.Session("pnum") = "P-540"
+        Web.HttpContext.Current.Session("pname") = "Lighthouse"
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectGeneral
+        For Each lo_Field In GetType(ProjectGeneral).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        CType(GetType(ProjectGeneral).GetProperty("hdntxtMilestoneName", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = "Lighthouse permit"
+
+        GetType(ProjectGeneral).GetMethod("btnAddMilestones_Click", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+
+        Assert.Equal({lo_Project.contact_id.ToString, ls_Second}.OrderBy(Function(c) c), _
+            gf_GetDataTable2(f_Db.Connection, "SELECT a.contact_id FROM event_attendee a INNER JOIN event e ON e.event_id = a.event_id WHERE e.name = 'Lighthouse permit' AND a.user_id IS NULL;").AsEnumerable.Select(Function(r) r("contact_id").ToString).OrderBy(Function(c) c))
+    End Sub
+
 End Class
