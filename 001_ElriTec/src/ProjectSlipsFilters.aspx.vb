@@ -263,7 +263,7 @@ Partial Public Class ProjectSlipsFilters
                     ' opens only when the requiresApproval query value is "checked".
                     Case "UnApproved"
                         'Complete
-                        If Request.QueryString("requiresApproval").ToString() = "checked" And Not ddInvStatus.Text = "" Then
+                        If Request.QueryString("requiresApproval") & "" = "checked" And Not ddInvStatus.Text = "" Then
                             sQuery += "AND ( T.completion_image LIKE '%slip_complete.png'"
                         Else
                             sQuery += "AND T.completion_image LIKE '%slip_complete.png'"

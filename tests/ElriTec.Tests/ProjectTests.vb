@@ -84,6 +84,27 @@ Public Class ProjectTests
         lo_Member.Insert_project_member()
     End Sub
 
+    ' The Slips tab's grid page (ProjectSlipsFilters) on a request with pQuery, for the project pProjectId, its controls made.
+    Private Function fp_SlipsPage(ByVal pProjectId As String, ByVal pQuery As String) As ProjectSlipsFilters
+        Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("ProjectSlipsFilters.aspx", "http://127.0.0.1/Project/ProjectSlipsFilters.aspx", pQuery), New Web.HttpResponse(New IO.StringWriter()))
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+        Web.HttpContext.Current = lo_Context
+        lo_Context.Session("pid") = pProjectId
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectSlipsFilters
+        For Each lo_Field In GetType(ProjectSlipsFilters).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
+        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
+        fp_SlipsControl(Of Web.UI.WebControls.DropDownList)(lo_Page, "ddlrowsno").Items.Add("20")
+        Return lo_Page
+    End Function
+
+    Private Shared Function fp_SlipsControl(Of T)(ByVal pPage As ProjectSlipsFilters, ByVal pID As String) As T
+        Return CType(GetType(ProjectSlipsFilters).GetProperty(pID, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(pPage), T)
+    End Function
+
     <Fact>
     Public Sub NewProject_FromClient_HasClientAddressAndBillingDefaults()
         f_Db.NewSession(CompanyDatabase.AdminID)
@@ -372,24 +393,30 @@ Public Class ProjectTests
             gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, flag_cap, ol_client_id) VALUES ('" & ls_Code & "', '" & ls_Id & "', '" & lo_Code.Item1 & "', " & lo_Code.Item2 & ", 1);")
             gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, job_code_id, slip_type_id, description, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Id & "', '" & ls_Code & "', 2, '" & lo_Code.Item3 & "', 1);")
         Next
-        Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("ProjectSlipsFilters.aspx", "http://127.0.0.1/Project/ProjectSlipsFilters.aspx", "stype=E"), New Web.HttpResponse(New IO.StringWriter()))
-        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
-        Web.HttpContext.Current = lo_Context
-        lo_Context.Session("pid") = ls_Id
-        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectSlipsFilters
-        For Each lo_Field In GetType(ProjectSlipsFilters).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
-        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
-        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
-        CType(GetType(ProjectSlipsFilters).GetProperty("ddlrowsno", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DropDownList).Items.Add("20")
-        CType(GetType(ProjectSlipsFilters).GetProperty("radBasic", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.RadioButton).Checked = True
+        Dim lo_Page = fp_SlipsPage(ls_Id, "stype=E")
+        fp_SlipsControl(Of Web.UI.WebControls.RadioButton)(lo_Page, "radBasic").Checked = True
 
-        GetType(ProjectSlipsFilters).GetMethod("bindBottomGrid", lo_Flags).Invoke(lo_Page, New Object() {""})
+        GetType(ProjectSlipsFilters).GetMethod("bindBottomGrid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, New Object() {""})
 
-        Dim lo_Expenses = CType(CType(GetType(ProjectSlipsFilters).GetProperty("gridExpense", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DataGrid).DataSource, DataTable)
+        Dim lo_Expenses = CType(fp_SlipsControl(Of Web.UI.WebControls.DataGrid)(lo_Page, "gridExpense").DataSource, DataTable)
         Assert.Equal({"Prints"}, lo_Expenses.AsEnumerable.Select(Function(r) r("description").ToString).ToArray)
+    End Sub
+
+    ' Project > Slips, time slips with the status UnApproved chosen: the complete slips.
+    <Fact>
+    Public Sub SlipsTab_TimeWithUnApprovedChosen_ListTheCompleteSlips()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Id As String = fp_NewProject("P-535", "Ferry Hall").project_id.ToString
+        For Each lo_Slip In {("Drawings", "../AO_Images/slip_complete.png"), ("Survey", "../AO_Images/slip_incomplete.png")}
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, slip_type_id, description, completion_image, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Id & "', 1, '" & lo_Slip.Item1 & "', '" & lo_Slip.Item2 & "', 1);")
+        Next
+        Dim lo_Page = fp_SlipsPage(ls_Id, "stype=T")
+        fp_SlipsControl(Of Web.UI.WebControls.DropDownList)(lo_Page, "ddlStatus").Items.Add("UnApproved")
+
+        GetType(ProjectSlipsFilters).GetMethod("bindBottomGrid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, New Object() {""})
+
+        Dim lo_Slips = CType(fp_SlipsControl(Of Web.UI.WebControls.DataGrid)(lo_Page, "gridDetails").DataSource, DataTable)
+        Assert.Equal({"Drawings"}, lo_Slips.AsEnumerable.Select(Function(r) r("description").ToString).ToArray)
     End Sub
 
     ' Preferences > Phases and job codes: checking a job code under one the phase has already leaves that one
