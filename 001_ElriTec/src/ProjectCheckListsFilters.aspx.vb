@@ -769,6 +769,7 @@ Public Class ProjectCheckListsFilters
                 oProjTask.Update_project_task(dr("project_task_id"))
 
             Next
+            project_phase.gf_SetPhaseTaskBudHours(id)
 
         Catch ex As Exception
 

@@ -365,12 +365,14 @@ Public Class ProjectTests
     End Sub
 
     ' Project > Checklists: a Save (or a new task) totals each parent task from its children, from the
-    ' bottom up: a root over a parent of two tasks (5 and 7 hours) and a task of 3 hours gets 15, its child 12.
+    ' bottom up: a root over a parent of two tasks (5 and 7 hours) and a task of 3 hours gets 15, its child 12,
+    ' and the phase the total of its root tasks.
     <Fact>
     Public Sub Checklist_NestedTasks_ParentsTotalTheirChildrenFromTheBottomUp()
         f_Db.NewSession(CompanyDatabase.AdminID)
         Dim lo_Project = fp_NewProject("P-520", "Granary")
         Dim ls_Phase As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id) VALUES ('" & ls_Phase & "', '" & lo_Project.project_id.ToString & "', 'Design', 1);")
         Dim la_Ids = Enumerable.Range(0, 5).Select(Function(i) Guid.NewGuid.ToString).ToArray
         For Each lo_Task In {(la_Ids(0), "NULL", "NULL", 1), (la_Ids(1), "'" & la_Ids(0) & "'", "NULL", 1), (la_Ids(2), "'" & la_Ids(1) & "'", "5", 0), (la_Ids(3), "'" & la_Ids(1) & "'", "7", 0), (la_Ids(4), "'" & la_Ids(0) & "'", "3", 0)}
             gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, phase_id, parent_id, budget_hours, node_has_children, node_expanded, ol_client_id) VALUES ('" & lo_Task.Item1 & "', '" & lo_Project.project_id.ToString & "', '" & ls_Phase & "', " & lo_Task.Item2 & ", " & lo_Task.Item3 & ", " & lo_Task.Item4 & ", 1, 1);")
@@ -381,6 +383,7 @@ Public Class ProjectTests
 
         Assert.Equal(12.0, CDbl(fp_Scalar("SELECT budget_hours FROM project_task WHERE project_task_id = '" & la_Ids(1) & "';")))
         Assert.Equal(15.0, CDbl(fp_Scalar("SELECT budget_hours FROM project_task WHERE project_task_id = '" & la_Ids(0) & "';")))
+        Assert.Equal(15.0, CDbl(fp_Scalar("SELECT clc_tasks_budget_hours FROM project_phase WHERE project_phase_id = '" & ls_Phase & "';")))
     End Sub
 
     ' Project > Slips, expense slips with Basic chosen: the expenses on the project's basic (capped) job codes.
