@@ -85,7 +85,7 @@ Partial Public Class ProjectAddress
             End If
             Dim lsSQL As String = "SELECT COUNT(project_phase_job_code_id) FROM project_phase_job_code WHERE project_job_code_id='" & fp_SqlText(pValue) & "' AND project_phase_id='" & fp_SqlText(Me.treeviewPhases.SelectedNode.Value) & "'"
             lsSQL = gf_ExecuteQueryScalar(lsSQL, HttpContext.Current.Session("cnGlobal"))
-            If CInt(lsSQL) = 1 Then
+            If CInt(lsSQL) > 0 Then
                 Return True
             Else
                 Return False
@@ -234,7 +234,7 @@ Partial Public Class ProjectAddress
                     project_phase_job_code.project_phase_job_code_id = Guid.NewGuid
                     project_phase_job_code.project_phase_id = Guid.Parse(lsPhaseId)
                     project_phase_job_code.project_job_code_id = Guid.Parse(pValue)
-                    project_phase_job_code.Insert_project_phase_job_code()
+                    If Not fp_GetCheckState(pValue) Then project_phase_job_code.Insert_project_phase_job_code()
                 Else
                     project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(lsPhaseId), Guid.Parse(pValue), True)
                 End If

@@ -422,6 +422,30 @@ Public Class ProjectTests
         Assert.Equal({"Drawings"}, lo_Slips.AsEnumerable.Select(Function(r) r("description").ToString).ToArray)
     End Sub
 
+    ' Project > Details job-code tree: checking a job code over one the phase has already leaves that one assigned
+    ' once (a second row would show it unchecked).
+    <Fact>
+    Public Sub DetailsJobCodes_CheckingAParentOfAnAssignedCode_AssignsTheChildOnce()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Id As String = fp_NewProject("P-540", "Lighthouse").project_id.ToString
+        Dim ls_Phase As String = Guid.NewGuid.ToString, ls_Parent As String = Guid.NewGuid.ToString, ls_Child As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, parent_id, ol_client_id) VALUES ('" & ls_Parent & "', '" & ls_Id & "', 'Design', NULL, 1), ('" & ls_Child & "', '" & ls_Id & "', 'Design Review', '" & ls_Parent & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase_job_code (project_phase_job_code_id, project_phase_id, project_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Phase & "', '" & ls_Child & "', 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As ProjectAddress = fp_DetailsPage()
+        Dim lo_Phases = CType(GetType(ProjectAddress).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
+        lo_Phases.Nodes.Add(New Web.UI.WebControls.TreeNode("Design", ls_Phase))
+        lo_Phases.Nodes(0).Selected = True
+        Dim lo_Codes = CType(GetType(ProjectAddress).GetProperty("treeviewJobCodes", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
+        lo_Codes.Nodes.Add(New Web.UI.WebControls.TreeNode("Design", ls_Parent))
+        lo_Codes.Nodes(0).ChildNodes.Add(New Web.UI.WebControls.TreeNode("Design Review", ls_Child) With {.Checked = True})
+        lo_Codes.Nodes(0).Checked = True
+
+        GetType(ProjectAddress).GetMethod("CheckUncheckNodes", lo_Flags).Invoke(lo_Page, New Object() {True, ls_Parent, lo_Codes.Nodes(0)})
+
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM project_phase_job_code WHERE project_phase_id = '" & ls_Phase & "' AND project_job_code_id = '" & ls_Child & "';"))
+    End Sub
+
     ' Preferences > Phases and job codes: checking a job code under one the phase has already leaves that one
     ' assigned once (a second row would show it unchecked).
     <Fact>
