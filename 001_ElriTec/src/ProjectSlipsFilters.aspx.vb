@@ -259,11 +259,10 @@ Partial Public Class ProjectSlipsFilters
                         Else
                             sQuery += "AND T.charge_status_id = -1"
                         End If
-                    ' UnApproved matches the same completion image as Complete. The parenthesis
-                    ' opens only when the requiresApproval query value is "checked".
+                    ' UnApproved matches the same completion image as Complete.
                     Case "UnApproved"
                         'Complete
-                        If Request.QueryString("requiresApproval") & "" = "checked" And Not ddInvStatus.Text = "" Then
+                        If Not ddInvStatus.Text = "" Then
                             sQuery += "AND ( T.completion_image LIKE '%slip_complete.png'"
                         Else
                             sQuery += "AND T.completion_image LIKE '%slip_complete.png'"

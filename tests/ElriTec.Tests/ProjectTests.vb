@@ -422,6 +422,25 @@ Public Class ProjectTests
         Assert.Equal({"Drawings"}, lo_Slips.AsEnumerable.Select(Function(r) r("description").ToString).ToArray)
     End Sub
 
+    ' Project > Slips, time slips with the status UnApproved and the invoice status Billed chosen: the complete slips
+    ' and the billed ones.
+    <Fact>
+    Public Sub SlipsTab_TimeWithUnApprovedAndBilledChosen_ListTheCompleteAndBilledSlips()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Id As String = fp_NewProject("P-536", "Ferry Pier").project_id.ToString
+        For Each lo_Slip In {("Drawings", "../AO_Images/slip_complete.png"), ("Survey", "../AO_Images/slip_incomplete.png"), ("Model", "../AO_Images/slip_billed.png")}
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, slip_type_id, description, completion_image, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Id & "', 1, '" & lo_Slip.Item1 & "', '" & lo_Slip.Item2 & "', 1);")
+        Next
+        Dim lo_Page = fp_SlipsPage(ls_Id, "stype=T")
+        fp_SlipsControl(Of Web.UI.WebControls.DropDownList)(lo_Page, "ddlStatus").Items.Add("UnApproved")
+        fp_SlipsControl(Of Web.UI.WebControls.DropDownList)(lo_Page, "ddInvStatus").Items.Add("Billed")
+
+        GetType(ProjectSlipsFilters).GetMethod("bindBottomGrid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, New Object() {""})
+
+        Dim lo_Slips = CType(fp_SlipsControl(Of Web.UI.WebControls.DataGrid)(lo_Page, "gridDetails").DataSource, DataTable)
+        Assert.Equal({"Drawings", "Model"}, lo_Slips.AsEnumerable.Select(Function(r) r("description").ToString).OrderBy(Function(d) d).ToArray)
+    End Sub
+
     ' Project > Details job-code tree: checking a job code over one the phase has already leaves that one assigned
     ' once (a second row would show it unchecked).
     <Fact>
