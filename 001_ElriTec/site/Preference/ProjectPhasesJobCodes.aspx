@@ -73,7 +73,7 @@
                 <asp:BoundColumn DataField="description" HeaderText="Description" />
             </Columns>
         </asp:DataGrid>
-        <host:TreeView ID="treeviewJobCodes" runat="server"></host:TreeView>
+        <host:TreeView ID="treeviewJobCodes" runat="server" ShowCheckBoxes="All"></host:TreeView>
         <div id="divJobcodes" runat="server"></div>
         <asp:Panel ID="pnlJobCodesTop" runat="server"></asp:Panel>
         <asp:Label ID="lbljobtemp" runat="server" />
