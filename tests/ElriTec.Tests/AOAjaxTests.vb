@@ -269,4 +269,21 @@ Public Class AOAjaxTests
         Assert.Equal(0, fp_Items(fp_Ajax(ls_Query)))
     End Sub
 
+    ' A MER text read back gives its header once, then each record.
+    <Fact>
+    Public Sub ReadMERFile_GivesTheHeaderOnceThenTheRecords()
+        Dim lo_Read = GetType(AOAjax).GetMethod("fp_ReadMERFile", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim lo_Rows = CType(lo_Read.Invoke(New AOAjax(), {"ID,Subject|^|""7"",""Site visit"""}), Collections.ArrayList)
+        Assert.Equal(New Object() {"ID,Subject", """7"",""Site visit"""}, lo_Rows.ToArray())
+    End Sub
+
+    ' An event that the Mac sync sends with an attachment gets the attachment as its document, under the file name sent.
+    <Fact>
+    Public Sub EventSync_AttachmentIsKeptAsTheEventsDocument()
+        Dim ls_Row As String = String.Join("|<|", {"0", "MAC-E-7", "", "", "", "", "plan.pdf", "plan.pdf", "", "Site visit", "03/16/2026 9:00:00 AM", "03/16/2026 11:00:00 AM", "", "", "0", ""})
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Events&SyncApp=Apple&MERFileString=" & Web.HttpUtility.UrlEncode("h|^|" & ls_Row))
+        Assert.Equal("plan.pdf", fp_Scalar("SELECT D.file_name FROM document D INNER JOIN event_document ED ON ED.document_id = D.document_id " & _
+            "INNER JOIN user_sync_event U ON U.event_id = ED.event_id WHERE U.sync_id_apple = 'MAC-E-7';"))
+    End Sub
+
 End Class
