@@ -646,7 +646,7 @@ Public Class project_doc_mergefield
                         & "(SELECT TOP 1 u.clc_user_name " _
                             & "FROM project_member pm, [user_table] u " _
                             & "WHERE pm.user_id = u.user_id AND project.project_id = pm.project_id " _
-                            & "AND pm.member_role = 'ProjectManager' OR pm.member_role = 'Project Manager' " _
+                            & "AND (pm.member_role = 'ProjectManager' OR pm.member_role = 'Project Manager') " _
                             & ") AS ProjectManager, " _
                          & "(SELECT TOP 1 c.contact_name " _
                             & "FROM project_contact pc, contact c " _
@@ -678,19 +678,19 @@ Public Class project_doc_mergefield
                             & "FROM [event] e " _
                             & "WHERE e.project_id = project.project_id " _
                             & "AND e.event_type_id = '00000001-0000-0000-0000-000000000000' " _
-                            & "AND e.name = 'PerCostSectionsDue' OR e.name = 'Per Cost Sections Due' " _
+                            & "AND (e.name = 'PerCostSectionsDue' OR e.name = 'Per Cost Sections Due') " _
                             & ") AS PerCostSectionsDue, " _
                         & "(SELECT TOP 1 CONVERT(VARCHAR(8), e.event_date, 1) " _
                             & "FROM [event] e " _
                             & "WHERE e.project_id = project.project_id " _
                             & "AND e.event_type_id = '00000001-0000-0000-0000-000000000000' " _
-                            & "AND e.name = 'DraftReportDue' OR e.name = 'Draft Report Due' " _
+                            & "AND (e.name = 'DraftReportDue' OR e.name = 'Draft Report Due') " _
                             & ") AS DraftReportDue, " _
                         & "(SELECT TOP 1 CONVERT(VARCHAR(8), e.event_date, 1) " _
                             & "FROM [event] e " _
                             & "WHERE e.project_id = project.project_id " _
                             & "AND e.event_type_id = '00000001-0000-0000-0000-000000000000' " _
-                            & "AND e.name = 'ReportDue' OR e.name = 'Report Due' " _
+                            & "AND (e.name = 'ReportDue' OR e.name = 'Report Due') " _
                             & ") AS ReportDue " _
                         & "FROM address, contact, " _
                             & "project " _
