@@ -65,6 +65,7 @@ Partial Public Class Reports
                 fp_FillAddressToUseGrid(strAddressTypes, arayIsDefaultType, False)
 
         End Select
+        If rd IsNot Nothing Then rd.Close()
 
     End Function
     Private Function fp_ChangeCheckBoxlbl(Optional pShowOutstanding As String = "00000000-0000-0000-0000-000000000000")
@@ -287,6 +288,7 @@ Partial Public Class Reports
                 lblProjectStatus.Visible = False
 
         End Select
+        If rd IsNot Nothing Then rd.Close()
 
     End Sub
     Private Sub fp_SelectGeneralDateRange()
@@ -325,6 +327,7 @@ Partial Public Class Reports
                 drsstart_date_ft.Visible = False
 
         End Select
+        If rd IsNot Nothing Then rd.Close()
 
     End Sub
 
