@@ -154,6 +154,23 @@ Public Class DocumentTests
         Assert.DoesNotContain("<<", ls_Text)
     End Sub
 
+    ' Another project's manager and report due date, under the spaced role and event names, stay out of a project's
+    ' merge fields: a project with neither merges them empty.
+    <Fact>
+    Public Sub MergeFieldsTakeNoManagerOrDueDateOfAnotherProject()
+        Dim lo_Other As Guid = fp_Project("D-4", "Dock")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_member (project_member_id, project_id, user_id, member_role, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & lo_Other.ToString & "', '" & CompanyDatabase.AdminID & "', 'Project Manager', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO [event] (project_id, event_type_id, name, event_date, ol_client_id) VALUES ('" & lo_Other.ToString & "', '00000001-0000-0000-0000-000000000000', 'Report Due', '2026-03-05', 1);")
+        Dim lo_Project As Guid = fp_Project("D-5", "Dyke")
+        Dim ls_File As String = Document.DocumentPath(lo_Project, 0) & "Memo.rtf"
+        Document.gf_Create_Directory(Document.DocumentPath(lo_Project, 0))
+        IO.File.WriteAllText(fp_Local(ls_File), "{\rtf1 <<ProjectName>> manager [<<ProjectManager>>] due [<<ReportDue>>]\par}")
+        Dim lo_Merge As New project_doc_mergefield With {.pProjID = lo_Project.ToString, .pUserID = CompanyDatabase.AdminID}
+
+        Assert.Equal(0S, lo_Merge.gf_ReplaceMergeFields(ls_File))
+        Assert.Contains("Dyke manager [] due []", IO.File.ReadAllText(fp_Local(ls_File)))
+    End Sub
+
     ' An e-mail recorded for a contact and a project with two attachments: its document is linked to both, the
     ' attachments to the e-mail, and an empty subject takes the project's number and name.
     <Fact>
