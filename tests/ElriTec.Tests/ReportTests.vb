@@ -313,6 +313,37 @@ Public Class ReportTests
         Assert.Equal("", report.PrintReport("Contact List", 0, Nothing, Nothing, Nothing, Nothing, False, "", "Company, CONLAST, CONFIRST, TABNO"))
     End Sub
 
+    ' A custom report of Employee Performance selected again and again: the address, project status and date range
+    ' options read its row and give the reader's connection back, so a pool of two connections is never used up.
+    <Fact>
+    Public Sub SelectReport_CustomReportAgainAndAgain_GivesItsConnectionsBack()
+        Dim lo_Session = fp_Session(CompanyDatabase.AdminID)
+        lo_Session("gs_ConnectString") = CompanyDatabase.ConnectionString(f_Db.Name) & "Max Pool Size=2;Connect Timeout=3;"
+        lo_Session("Reports_report_id") = Guid.NewGuid.ToString
+        lo_Session("Reports_Parent_report_id") = "00000028-0000-0000-0000-000000000000"
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO report (report_id, parent_id, name, IsCustom, flag_system, ol_client_id) VALUES ('" & lo_Session("Reports_report_id") & "', '00000028-0000-0000-0000-000000000000', 'My Performance', 1, 0, 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New Reports
+        For Each ls_Name As String In {"lblAddressToUse", "lblProjectStatus", "lblDateRange"}
+            GetType(Reports).GetProperty(ls_Name, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.Label)
+        Next
+        GetType(Reports).GetProperty("chkAddressToUse", lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.CheckBox)
+        GetType(Reports).GetProperty("gridAddressToUse", lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.GridView)
+        GetType(Reports).GetProperty("ddProjectStatus", lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.DropDownList)
+        GetType(Reports).GetProperty("drsstart_date_ft", lo_Flags).SetValue(lo_Page, New DateTimeRangeSelector With {.Visible = False})
+        Dim lo_ViewState = CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)
+        lo_ViewState("CustomReportSelected") = True
+        lo_ViewState("dtSortOptionsTable") = New DataTable
+
+        For li_Time As Integer = 1 To 3
+            For Each ls_Method As String In {"fp_SelectAddressToUse", "fp_ProjectStatus", "fp_SelectGeneralDateRange"}
+                GetType(Reports).GetMethod(ls_Method, lo_Flags).Invoke(lo_Page, Nothing)
+            Next
+        Next
+
+        Assert.True(CType(GetType(Reports).GetProperty("drsstart_date_ft", lo_Flags).GetValue(lo_Page), DateTimeRangeSelector).Visible)
+    End Sub
+
     ' A standard report of the general date range (Employee Performance) selected in the tree: no custom report's row
     ' is read, and the date range is shown.
     <Fact>
