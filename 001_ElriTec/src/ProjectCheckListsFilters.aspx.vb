@@ -592,7 +592,7 @@ Public Class ProjectCheckListsFilters
         If hdnParentId.Value <> "" AndAlso hdnParentId.Value <> "undefined" Then
             sSQL = sSQL & " AND parent_id = '" & ff_SqlText(hdnParentId.Value) & "'"
         Else
-            sSQL = sSQL & " AND project_id = '" & ff_SqlText(Session("pid")) & "'"
+            sSQL = sSQL & " AND parent_id IS NULL"
         End If
 
         sSQL = sSQL & " AND project_task_type_id = (SELECT project_task_type_id FROM project_task WHERE project_task_id = '" & ff_SqlText(hdnSelectedTaskId.Value) & "')"
