@@ -916,7 +916,7 @@ Public Partial Class ProjectPhasesJobCodes
 
         txtJobCodeDetails.Text = ""
         txtBillRate.Text = ""
-        chkActive.Checked = False
+        chkJovcodeActive.Checked = False
         radAdditional.Checked = False
         radBasic.Checked = True
 
