@@ -403,7 +403,7 @@ Partial Public Class ProjectAddress
     Public Sub fp_JobCodeClearControls()
         Me.txtJobCodeDetails.Text = ""
         Me.txtBillRate.Text = ""
-        Me.chkActive.Checked = False
+        Me.chkJovcodeActive.Checked = False
         Me.radAdditional.Checked = False
         Me.radBasic.Checked = True
         treeviewJobCodes.Nodes.Clear()
