@@ -386,6 +386,30 @@ Public Class ProjectTests
         Assert.Equal(15.0, CDbl(fp_Scalar("SELECT clc_tasks_budget_hours FROM project_phase WHERE project_phase_id = '" & ls_Phase & "';")))
     End Sub
 
+    ' Project > Checklists, Move down on a root task: it changes places with the next root task, not with a subtask.
+    <Fact>
+    Public Sub Checklist_MovingARootTaskDown_SwapsItWithTheNextRootTask()
+        Dim ls_Project As String = Guid.NewGuid.ToString, ls_Phase As String = Guid.NewGuid.ToString, ls_Type As String = Guid.NewGuid.ToString
+        f_Db.NewSession(CompanyDatabase.AdminID)("pid") = ls_Project
+        Dim la_Ids = Enumerable.Range(0, 3).Select(Function(i) Guid.NewGuid.ToString).ToArray
+        For Each lo_Task In {(la_Ids(0), "NULL", 1), (la_Ids(1), "'" & la_Ids(0) & "'", 2), (la_Ids(2), "NULL", 3)}
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, phase_id, project_task_type_id, parent_id, sort_order, ol_client_id) VALUES ('" & lo_Task.Item1 & "', '" & ls_Project & "', '" & ls_Phase & "', '" & ls_Type & "', " & lo_Task.Item2 & ", " & lo_Task.Item3 & ", 1);")
+        Next
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectCheckListsFilters
+        For Each lo_Field In GetType(ProjectCheckListsFilters).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        For Each lo_Value In {("hdnSelectedTaskId", la_Ids(0)), ("hdnSortOrder", "1"), ("hdnPhaseId", ls_Phase)}
+            CType(GetType(ProjectCheckListsFilters).GetProperty(lo_Value.Item1, lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = lo_Value.Item2
+        Next
+
+        GetType(ProjectCheckListsFilters).GetMethod("lnkMoveDown_Click", lo_Flags).Invoke(lo_Page, New Object() {Nothing, EventArgs.Empty})
+
+        Assert.Equal("3", fp_Scalar("SELECT sort_order FROM project_task WHERE project_task_id = '" & la_Ids(0) & "';"))
+        Assert.Equal("1", fp_Scalar("SELECT sort_order FROM project_task WHERE project_task_id = '" & la_Ids(2) & "';"))
+    End Sub
+
     ' Project > Slips, expense slips with Basic chosen: the expenses on the project's basic (capped) job codes.
     <Fact>
     Public Sub SlipsTab_ExpensesWithBasicChosen_ListTheBasicJobCodesExpenses()
