@@ -516,6 +516,33 @@ Public Class ProjectTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM pref_phases_job_codes WHERE pref_phase_id = '" & ls_Phase & "' AND pref_job_code_id = '" & ls_Parent & "';"))
     End Sub
 
+    ' Preferences > Phases and job codes, deleting a job code: the job code's Active box is cleared, the phase's stays
+    ' as it was (a phase save writes it).
+    <Fact>
+    Public Sub PhaseJobCodes_DeletingAJobCode_LeavesThePhasesActiveBox()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Code As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_job_codes (pref_job_code_id, description, active_flag, ol_client_id) VALUES ('" & ls_Code & "', 'Drafting', 1, 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectPhasesJobCodes
+        For Each lo_Field In GetType(ProjectPhasesJobCodes).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        Dim lo_Codes = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewJobCodes", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
+        lo_Codes.Nodes.Add(New Web.UI.WebControls.TreeNode("Drafting", ls_Code))
+        lo_Codes.Nodes(0).Selected = True
+        Dim lo_PhaseActive = CType(GetType(ProjectPhasesJobCodes).GetProperty("chkActive", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.CheckBox)
+        Dim lo_CodeActive = CType(GetType(ProjectPhasesJobCodes).GetProperty("chkJovcodeActive", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.CheckBox)
+        lo_PhaseActive.Checked = True
+        lo_CodeActive.Checked = True
+
+        GetType(ProjectPhasesJobCodes).GetMethod("delete_JobCodes", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_job_codes WHERE pref_job_code_id = '" & ls_Code & "';"))
+        Assert.True(lo_PhaseActive.Checked)
+        Assert.False(lo_CodeActive.Checked)
+    End Sub
+
     ' Project > General, Add milestone: each of the project's contacts is attached to it as a contact.
     <Fact>
     Public Sub AddMilestone_AttachesEachProjectContactAsAContact()
