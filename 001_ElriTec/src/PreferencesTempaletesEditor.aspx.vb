@@ -560,7 +560,7 @@ Partial Public Class DocumentsTemplate
 
                 If pnlInvoices.Style("display") = "block" Then
                     strSQL = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE pref_document_template_id = '" & _
-                        Replace(tvTemplate.SelectedNode.Value, "'", "''") & "';"
+                        Replace(hdnPrefDocID.Value, "'", "''") & "';"
                     invoice_report_file_join_id = gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 End If
 
@@ -822,15 +822,16 @@ Partial Public Class DocumentsTemplate
     ''' <remarks></remarks>
     Private Sub imgAddInvoice_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles imgAddInvoice.Click
         Try
+            Dim lsTemplateID As String = hdnPrefDocID.Value
             Dim lsFilePath = fp_SelectFile()
             lsFilePath = lsFilePath.Replace("/", "\")
-            Dim lsFileName = lsFilePath.Substring(lsFilePath.LastIndexOf("/") + 1, lsFilePath.Length - lsFilePath.LastIndexOf("/") - 1)
+            Dim lsFileName = lsFilePath.Substring(lsFilePath.LastIndexOf("\") + 1, lsFilePath.Length - lsFilePath.LastIndexOf("\") - 1)
 
             Dim invoice_report_file_join_id As String = ""
 
             'get invoice_report_file_join_id from pref_document_template
             Dim strSQL = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE pref_document_template_id = '" & _
-                Replace(tvTemplate.SelectedNode.Value, "'", "''") & "';"
+                Replace(lsTemplateID, "'", "''") & "';"
 
             invoice_report_file_join_id = gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
