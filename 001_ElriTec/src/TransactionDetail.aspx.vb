@@ -60,8 +60,8 @@ Partial Public Class TransactionDetail
     Protected WithEvents hdnTransactionAmount As System.Web.UI.WebControls.HiddenField
     Protected WithEvents hdnRequestFrom As System.Web.UI.WebControls.HiddenField
 #End Region
-    Public Shared _projectId As Guid?
-    Public Shared _clientid As Guid?
+    Private _projectId As Guid?
+    Private _clientid As Guid?
     Dim _transaction As Transaction
     Dim _transactiontype As TransactionType
 

@@ -40,8 +40,8 @@ Partial Public Class TransactionDetailInvoiceList
 
             ' These values are reloaded on every request, so a project picked in projectsGrd lasts
             ' only for that request.
-            _projectId = TransactionDetail._projectId
-            _clientid = TransactionDetail._clientid
+            _projectId = CType(Session("transObj"), Transaction).project_id
+            _clientid = CType(Session("transObj"), Transaction).contact_id
             _transaction = Session("transObj")
             ' Both grids are rebound on every postback so their footers and selection events
             ' reflect the transaction held in session.
