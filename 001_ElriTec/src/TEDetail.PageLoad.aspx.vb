@@ -242,6 +242,7 @@ Partial Public Class TEDetail
             End If
             Exit Sub
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Fill Error Message", "<script language=Javascript> alert('The slip form could not be filled.'); </script>")
         End Try
     End Sub
 #End Region
