@@ -133,6 +133,37 @@ Public Class TransactionTests
         Assert.Equal(0D, CDec(fp_Scalar("SELECT ISNULL(clc_project_retainer_balance, 0) FROM project WHERE project_id = '" & f_Project.ToString & "';")))
     End Sub
 
+    ' Two users open a new payment in TransactionDetail at once, each for a project of their own; the apply frame
+    ' (TransactionDetailInvoiceList) of the first still works on the first user's project.
+    <Fact>
+    Public Sub TwoUsersOpeningPayments_EachApplyFrameKeepsItsOwnProject()
+        fp_AddClient()
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lf_Open = Function(pPage As Web.UI.Page, pQuery As String) As Web.UI.Page
+                          Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("TransactionDetail.aspx", "http://127.0.0.1/Billing/TransactionDetail.aspx?" & pQuery, pQuery), New Web.HttpResponse(New IO.StringWriter()))
+                          Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+                          Web.HttpContext.Current = lo_Context
+                          For Each lo_Field In pPage.GetType().GetFields(lo_Flags)
+                              If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(pPage, Activator.CreateInstance(lo_Field.FieldType))
+                          Next
+                          GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(pPage, lo_Context)
+                          GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(pPage, lo_Context.Request)
+                          Dim lo_Form As New Web.UI.HtmlControls.HtmlForm
+                          pPage.Controls.Add(lo_Form)
+                          GetType(Web.UI.Page).GetField("_form", lo_Flags).SetValue(pPage, lo_Form)
+                          pPage.GetType().GetMethod("Page_Load", lo_Flags Or Reflection.BindingFlags.Public).Invoke(pPage, {Nothing, EventArgs.Empty})
+                          Return pPage
+                      End Function
+        lf_Open(New TransactionDetail, "TransID=New&ProjectID=" & f_Project.ToString)
+        Dim lo_FirstSession = Web.HttpContext.Current
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        lf_Open(New TransactionDetail, "TransID=New&ProjectID=" & f_Project2.ToString)
+
+        Web.HttpContext.Current = lo_FirstSession
+        Dim lo_Apply = lf_Open(New TransactionDetailInvoiceList, "")
+        Assert.Equal(f_Project, CType(GetType(TransactionDetailInvoiceList).GetField("_projectId", lo_Flags).GetValue(lo_Apply), Guid?))
+    End Sub
+
     ' A retainer transfer (flag 3) to two items of the other project: the source is stored negated once, and each
     ' target gets a number of its own.
     <Fact>
