@@ -140,13 +140,12 @@ Public Class EmailInfo
 
     Protected Sub grd_Contacts_RowDeleting(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewDeleteEventArgs) Handles grd_Contacts.RowDeleting
         Try
-            Dim linktb As ImageButton = CType(sender, ImageButton)
-            Dim doccont_id As Guid = Guid.Parse(linktb.CommandArgument)
+            Dim doccont_id As String = grd_Contacts.DataKeys(e.RowIndex).Value.ToString()
 
-            If Not String.IsNullOrEmpty(linktb.CommandArgument) Then
+            If Not String.IsNullOrEmpty(doccont_id) Then
 
                 Dim document_contact As New document_contact
-                document_contact.Delete_document_contact(Guid.Parse(linktb.CommandArgument), "")
+                document_contact.Delete_document_contact(Guid.Parse(doccont_id), "")
                 fp_Fillcontacts()
             End If
 
