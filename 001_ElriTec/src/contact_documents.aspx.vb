@@ -36,7 +36,7 @@ Partial Public Class contact_documents
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
         'Set default sort field and order
-        ViewState("orderby") = "description ASC"
+        If Not Page.IsPostBack Then ViewState("orderby") = "description ASC"
 
         If Not Page.IsPostBack Then
             ViewState("ShowDocColorScheme") = Document.Show_document_colorScheme(Session("gs_user_id").ToString())
