@@ -217,6 +217,29 @@ Public Class DocumentTests
         Assert.StartsWith("Gate code 4711.", fp_Scalar("SELECT email_text_body FROM email WHERE email_id = '" & lo_Mail.email_id.ToString & "'"))
     End Sub
 
+    ' EmailInfo's contacts grid, a row's delete (grd_Contacts' RowDeleting): that contact's link to the
+    ' e-mail is removed, the other contact's stays.
+    <Fact>
+    Public Sub EmailInfoContactsGrid_DeleteRow_RemovesThatContactsLink()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Doc As String = Guid.NewGuid.ToString
+        For Each ls_Name In {"Ada Hill", "Ben Vos"}
+            Dim ls_Contact As String = Guid.NewGuid.ToString
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES ('" & ls_Contact & "', '" & ls_Name & "', 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), '" & ls_Doc & "', '" & ls_Contact & "', 1);")
+        Next
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New EmailInfo
+        Dim lo_Grid As New Web.UI.WebControls.GridView With {.ID = "grd_Contacts", .AutoGenerateColumns = False, .DataKeyNames = {"contact_id"}}
+        GetType(EmailInfo).GetField("_grd_Contacts", lo_Flags).SetValue(lo_Page, lo_Grid)
+        GetType(EmailInfo).GetField("emaiid", lo_Flags).SetValue(lo_Page, New Guid(ls_Doc))
+        GetType(EmailInfo).GetMethod("fp_Fillcontacts", lo_Flags).Invoke(lo_Page, Nothing)
+
+        GetType(EmailInfo).GetMethod("grd_Contacts_RowDeleting", lo_Flags).Invoke(lo_Page, {lo_Grid, New Web.UI.WebControls.GridViewDeleteEventArgs(1)})
+        Assert.Equal("Ada Hill", fp_Scalar("SELECT C.contact_name FROM document_contact DC INNER JOIN contact C ON DC.contact_id = C.contact_id WHERE DC.document_id = '" & ls_Doc & "'"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document_contact WHERE document_id = '" & ls_Doc & "'"))
+    End Sub
+
     ' Deleting a folder's documents by its path removes its rows and project links, and no other document's.
     <Fact>
     Public Sub DeleteByPathRemovesOnlyThatDocument()
