@@ -193,6 +193,35 @@ Public Class ContactTests
         Next
     End Sub
 
+    ' The contact's Documents tab sorted by Title, then a page change (a post-back): the grid keeps the Title order.
+    <Fact>
+    Public Sub DocumentsTab_SortedByTitle_PageChangeKeepsTheOrder()
+        Dim lo_Session = f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Contact As String = fp_AddContact("Lea", "Berg", "Boise", "").contact_id.ToString
+        For li_Doc As Integer = 1 To 3
+            Dim ls_Doc As String = Guid.NewGuid.ToString
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, description, created_by_id, ol_client_id) VALUES ('" & ls_Doc & "', 'T" & li_Doc & "', 'D" & (4 - li_Doc) & "', '" & CompanyDatabase.AdminID & "', 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), '" & ls_Doc & "', '" & ls_Contact & "', 1);")
+        Next
+        lo_Session("ContactId") = ls_Contact
+        lo_Session("SecContact") = Enumerable.Repeat("1", 50).ToArray()
+        lo_Session("ID") = lo_Session.SessionID
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New contact_documents
+        For Each lo_Field In GetType(contact_documents).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType)) ' the grid's row events are left out
+        Next
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
+        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current.Request)
+        GetType(Web.UI.Page).GetField("isPostBack", lo_Flags).SetValue(lo_Page, True)
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("orderby") = "title ASC" ' as the Title header's sort left it
+
+        GetType(contact_documents).GetMethod("Page_Load", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+        GetType(contact_documents).GetMethod("gridDocument_PageIndexChanged", lo_Flags).Invoke(lo_Page, {Nothing, New Web.UI.WebControls.DataGridPageChangedEventArgs(Nothing, 0)})
+        Dim lo_Grid = CType(GetType(contact_documents).GetProperty("gridDocument", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DataGrid)
+        Assert.Equal({"T1", "T2", "T3"}, CType(lo_Grid.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r("title").ToString).ToArray())
+    End Sub
+
     <Fact>
     Public Sub ContactCheckBox_InsertThenUpdate_KeepsTheSelection()
         f_Db.NewSession(CompanyDatabase.AdminID)
