@@ -305,6 +305,7 @@ Partial Public Class ProjectGeneral
 			'__________________________________
 
 		Catch ex As Exception
+			ScriptManager.RegisterStartupScript(Me, Me.GetType(), "saveError", "alert('The project data could not be saved.');", True)
 		End Try
 	End Sub
 
