@@ -317,6 +317,26 @@ Public Class ProjectTests
         Assert.Equal("-100%", CType(GetType(ProjectGeneral).GetProperty("txtProfitability", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text)
     End Sub
 
+    ' Project > General, Save Data with words in the site area box: nothing can be stored, and the user is told so.
+    <Fact>
+    Public Sub GeneralTab_SaveWithWordsForTheSiteArea_TellsTheUserItWasNotSaved()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Web.HttpContext.Current.Session("pid") = fp_NewProject("P-605", "Kennel").project_id.ToString
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New ProjectGeneral
+        For Each lo_Field In GetType(ProjectGeneral).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        CType(GetType(ProjectGeneral).GetProperty("txtSiteArea", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "about 500"
+        Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
+        lo_Page.Controls.Add(lo_Manager)
+        lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
+
+        GetType(ProjectGeneral).GetMethod("imgbtnSaveData_Click", lo_Flags).Invoke(lo_Page, {Nothing, Nothing})
+
+        Assert.True(lo_Page.ClientScript.IsStartupScriptRegistered(GetType(ProjectGeneral), "saveError"))
+    End Sub
+
     ' The project summary's phase grid rolls child phases up into their parent: the parent's hours are its
     ' children's, and its rate is their fees over those hours (two children at 100 an hour give 100).
     <Fact>
