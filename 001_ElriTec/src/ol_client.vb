@@ -263,13 +263,13 @@ Public Class ol_client
 
     End Property
 
-    Private _home_logo As System.Web.UI.WebControls.Image
+    Private _home_logo As Byte()
 
-    Public Property home_logo() As System.Web.UI.WebControls.Image
+    Public Property home_logo() As Byte()
         Get
             Return _home_logo
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _home_logo = Value
 
         End Set
@@ -302,52 +302,52 @@ Public Class ol_client
 
     End Property
 
-    Private _report_header As System.Web.UI.WebControls.Image
+    Private _report_header As Byte()
 
-    Public Property report_header() As System.Web.UI.WebControls.Image
+    Public Property report_header() As Byte()
         Get
             Return _report_header
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _report_header = Value
 
         End Set
 
     End Property
 
-    Private _report_footer As System.Web.UI.WebControls.Image
+    Private _report_footer As Byte()
 
-    Public Property report_footer() As System.Web.UI.WebControls.Image
+    Public Property report_footer() As Byte()
         Get
             Return _report_footer
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _report_footer = Value
 
         End Set
 
     End Property
 
-    Private _invoice_header As System.Web.UI.WebControls.Image
+    Private _invoice_header As Byte()
 
-    Public Property invoice_header() As System.Web.UI.WebControls.Image
+    Public Property invoice_header() As Byte()
         Get
             Return _invoice_header
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _invoice_header = Value
 
         End Set
 
     End Property
 
-    Private _invoice_footer As System.Web.UI.WebControls.Image
+    Private _invoice_footer As Byte()
 
-    Public Property invoice_footer() As System.Web.UI.WebControls.Image
+    Public Property invoice_footer() As Byte()
         Get
             Return _invoice_footer
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _invoice_footer = Value
 
         End Set
