@@ -156,7 +156,7 @@ Public Class pref_document_template_filter
         ' Unset columns stay DBNull in the new row. A Guid.Empty filter id, user id or document
         ' type id is never written.
         If _pref_doc_template_filter_id <> Nothing Then
-            r("pref_doc_template_filter_id") = _pref_doc_template_filter_id
+            r("pref_document_template_filter_id") = _pref_doc_template_filter_id
         End If
         If _user_id <> Nothing Then
             r("user_id") = _user_id
@@ -212,7 +212,7 @@ Public Class pref_document_template_filter
         r.BeginEdit()
 
         If _pref_doc_template_filter_id <> Nothing Then
-            r("pref_doc_template_filter_id") = _pref_doc_template_filter_id
+            r("pref_document_template_filter_id") = _pref_doc_template_filter_id
         End If
         If _user_id <> Nothing Then
             r("user_id") = _user_id
