@@ -240,6 +240,25 @@ Public Class PreferenceTests
         lo_File.Directory.Delete(True)
     End Sub
 
+    ' A template filter saved with its id, changed and deleted by that id (pref_document_template_filter).
+    <Fact>
+    Public Sub TemplateFilter_SavedWithItsId_IsChangedAndDeletedByIt()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Filter As New pref_document_template_filter
+        lo_Filter.pref_doc_template_filter_id = Guid.NewGuid
+        lo_Filter.user_id = Guid.Parse(CompanyDatabase.AdminID)
+        lo_Filter.ol_client_id = 1
+        lo_Filter.name_contains = "Letter"
+        Assert.True(lo_Filter.Insert_pref_document_template_filter())
+
+        Dim lo_Edit As New pref_document_template_filter With {.name_contains = "Memo"}
+        Assert.True(lo_Edit.Update_pref_document_template_filter(lo_Filter.pref_doc_template_filter_id))
+        Assert.Equal("Memo", fp_Scalar("SELECT name_contains FROM pref_document_template_filter WHERE pref_document_template_filter_id = '" & lo_Filter.pref_doc_template_filter_id.ToString & "';"))
+
+        Assert.True(lo_Edit.Delete_pref_document_template_filter(lo_Filter.pref_doc_template_filter_id))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_document_template_filter WHERE pref_document_template_filter_id = '" & lo_Filter.pref_doc_template_filter_id.ToString & "';"))
+    End Sub
+
     ' Projects > Teams, "Assign to project" and OK (ProjectTeams.btnAPOK_Click): the team's members join the
     ' project with the flags of their team rows, an empty flag as 0.
     <Fact>
