@@ -259,6 +259,25 @@ Public Class PreferenceTests
         Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_document_template_filter WHERE pref_document_template_filter_id = '" & lo_Filter.pref_doc_template_filter_id.ToString & "';"))
     End Sub
 
+    ' A company row saved with a logo (ol_client.Insert_ol_Client) keeps the logo's bytes in its image column;
+    ' the logo comes as a row's Object value does.
+    <Fact>
+    Public Sub CompanyRow_SavedWithALogo_KeepsTheLogo()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Logo As Object = New Byte() {&H89, &H50, &H4E, &H47, 13, 10}
+        Dim lo_Client As New ol_client
+        lo_Client.id = Guid.NewGuid
+        lo_Client.company_name = "Logo Works"
+        lo_Client.home_logo = lo_Logo
+        Assert.True(lo_Client.Insert_ol_Client())
+        Try
+            Dim lo_Row As DataRow = gf_GetDataTable2(f_Db.Connection, "SELECT home_logo FROM ol_client WHERE id = '" & lo_Client.id.ToString & "';").Rows(0)
+            Assert.Equal(CType(lo_Logo, Byte()), CType(lo_Row("home_logo"), Byte()))
+        Finally
+            lo_Client.Delete_ol_Client(lo_Client.id)
+        End Try
+    End Sub
+
     ' Projects > Teams, "Assign to project" and OK (ProjectTeams.btnAPOK_Click): the team's members join the
     ' project with the flags of their team rows, an empty flag as 0.
     <Fact>
