@@ -1538,10 +1538,10 @@ Partial Public Class AOAjax
                         End If
                     Next
 
-                    'Remove all users deleted items from list
+                    'Remove the user's deleted items from list
                     strSQLStmnt = "DELETE doc FROM document doc "
                     strSQLStmnt = strSQLStmnt & "INNER JOIN email ON doc.document_Id=email.document_id LEFT JOIN user_sync_email ON email.email_id=user_sync_email.email_id  "
-                    strCriterion = "WHERE user_sync_email.user_id IS NULL OR user_sync_email.user_id='" & Guid.Parse(HttpContext.Current.Session("gs_user_id")).ToString() & "' AND (user_sync_email.sync_id_apple IS NULL AND user_sync_email.sync_id_entourage IS NULL AND sync_id_outlook IS NULL) ;"
+                    strCriterion = "WHERE user_sync_email.user_id='" & Guid.Parse(HttpContext.Current.Session("gs_user_id")).ToString() & "' AND (user_sync_email.sync_id_apple IS NULL AND user_sync_email.sync_id_entourage IS NULL AND sync_id_outlook IS NULL) ;"
 
                     intReturned = gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQLStmnt & strCriterion)
                     If intReturned > 0 Then
