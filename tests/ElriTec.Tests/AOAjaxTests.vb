@@ -218,6 +218,17 @@ Public Class AOAjaxTests
         IO.Directory.Delete(ls_Root, True)
     End Sub
 
+    ' An e-mail written in the program has no sync row: a Mac's e-mail sync run leaves it and its document in place.
+    <Fact>
+    Public Sub EmailSync_KeepsTheEmailsWrittenInTheProgram()
+        Dim ls_Id As String = fp_Ajax("CustomCall=EmailCreation&contactid=&Projectid=&MailType=NEW&oldMailID=&mailTo=bob@example.com", True).Trim(""""c)
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Emails&SyncApp=Apple&MERFileString=" & fp_Mer(19, New Dictionary(Of Integer, String) From _
+                {{0, "0"}, {1, "MAC-M-21"}, {2, "03/20/2026"}, {3, "10:00:00 AM"}, {11, "Agenda"}, {14, "office@example.com"}, {15, "03/20/2026 10:00:00 AM"}, {16, "Weekly agenda"}, {17, "bob@example.com"}}), True)
+
+        Assert.NotEqual("", fp_Scalar("SELECT email_id FROM user_sync_email WHERE sync_id_apple = 'MAC-M-21';"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM email E INNER JOIN document D ON D.document_id = E.document_id WHERE E.email_id = '" & ls_Id & "';"))
+    End Sub
+
     ' A Mac contact with a first name only, under the company's "{lastname}, {firstname}" format: the
     ' comma left in front goes with its space. The contact leaves the sync list after, as the other sync tests count it.
     <Fact>
