@@ -88,10 +88,10 @@ Public Class CalendarDetailView
             Exit Sub
         End If
         mdlPreference.gpAddIn_sync_deleted_items(hdnEventId.Value, False, "", False, False)
-        If Session("EventListIDs").ToString().Contains(hdnEventId.Value & "|.") Then
-            Session("EventListIDs") = Session("EventListIDs").ToString().Replace(hdnEventId.Value & "|.", "#")
+        If ("|." & Session("EventListIDs").ToString()).Contains("|." & hdnEventId.Value & "|.") Then
+            Session("EventListIDs") = ("|." & Session("EventListIDs").ToString()).Replace("|." & hdnEventId.Value & "|.", "|.#").Substring(2)
         ElseIf Session("EventListIDs").ToString().EndsWith("|." & hdnEventId.Value) Then
-            Session("EventListIDs") = Session("EventListIDs").ToString().Replace("|." & hdnEventId.Value, "#")
+            Session("EventListIDs") = Session("EventListIDs").ToString().Substring(0, Session("EventListIDs").ToString().Length - hdnEventId.Value.Length - 2) & "#"
         End If
 
         If Session("EventListIDs").ToString().EndsWith("|.") Then
@@ -170,10 +170,10 @@ Public Class CalendarDetailView
         Dim strSQL As String = "DECLARE @AOVar2 VARCHAR(8000) SELECT @AOVar2 = COALESCE(COALESCE(@AOVar2 + '|.', '') + convert(varchar, event_id), @AOVar2) FROM event WHERE event_recurrence_id='" & Replace(hdnRepeating.Value, "'", "''") & "' SELECT @AOVar2;"
         strSQL = gf_ExecuteQueryScalar(strSQL, clsEvents.Connection())
         If strSQL <> "" Then
-            If Session("EventListIDs").ToString().Contains(strSQL & "|.") Then
-                Session("EventListIDs") = Session("EventListIDs").ToString().Replace(strSQL & "|.", "#")
+            If ("|." & Session("EventListIDs").ToString()).Contains("|." & strSQL & "|.") Then
+                Session("EventListIDs") = ("|." & Session("EventListIDs").ToString()).Replace("|." & strSQL & "|.", "|.#").Substring(2)
             ElseIf Session("EventListIDs").ToString().EndsWith("|." & strSQL) Then
-                Session("EventListIDs") = Session("EventListIDs").ToString().Replace("|." & strSQL, "#")
+                Session("EventListIDs") = Session("EventListIDs").ToString().Substring(0, Session("EventListIDs").ToString().Length - strSQL.Length - 2) & "#"
             End If
             If Session("EventListIDs").ToString().EndsWith("|.") Then
                 Session("EventListIDs") = Session("EventListIDs").ToString().Substring(0, Session("EventListIDs").ToString().Length - 2)
