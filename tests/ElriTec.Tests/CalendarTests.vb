@@ -235,6 +235,23 @@ Public Class CalendarTests
         Next
     End Sub
 
+    ' Calendar > Delete of an event whose id ends another id of the event list before it: that other id stays whole,
+    ' and only the deleted one leaves the list.
+    <Fact>
+    Public Sub DeleteEvent_WhoseIdEndsAnotherIdOfTheList_KeepsThatIdWhole()
+        Dim lo_Session = fp_Session()
+        Dim li_Id = fp_Add("Site meeting", "16-04-2027 09:00:00 AM", "16-04-2027 10:00:00 AM")
+        Dim lo_Page As CalendarDetailView = fp_Page(Of CalendarDetailView)()
+        lo_Session("EventListIDs") = "1" & li_Id & "|." & li_Id & "|.99"
+        CType(fp_Control(lo_Page, "hdnEventId"), Web.UI.WebControls.HiddenField).Value = li_Id.ToString
+        Try
+            GetType(CalendarDetailView).GetMethod("cmdPnlDeleteCurrentEvent_Click", fc_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+        Catch ex As Reflection.TargetInvocationException When ex.InnerException.StackTrace.Contains("Page.get_Response") ' the redirect to the next event
+        End Try
+        Assert.Equal("1" & li_Id & "|.99", lo_Session("EventListIDs"))
+        Assert.Equal("0", gf_ExecuteQueryScalar("SELECT COUNT(*) FROM event WHERE event_id = " & li_Id & ";", f_Db.Connection))
+    End Sub
+
     ' Calendar > Event list > Delete (the list's dialog: this event or the whole series) by a user who may delete only their
     ' own events: a colleague's event and series stay, their own go.
     <Fact>
