@@ -565,7 +565,7 @@ Public Class ProjectCheckListsFilters
 
         sUpParent = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
 
-        sSQL = "UPDATE project_task SET sort_order = (SELECT sort_order FROM project_task WHERE project_task_id = '" & ff_SqlText(sUpParent) & "') WHERE project_task_id = '" & ff_SqlText(hdnSelectedTaskId.Value) & "'"
+        sSQL = "UPDATE project_task SET sort_order = ISNULL((SELECT sort_order FROM project_task WHERE project_task_id = '" & ff_SqlText(sUpParent) & "'), sort_order) WHERE project_task_id = '" & ff_SqlText(hdnSelectedTaskId.Value) & "'"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
 
         sSQL = "UPDATE project_task SET modify_date = '" & gf_GetMeDate(Now) & "', sort_order = " & Val(hdnSortOrder.Value) & " WHERE project_task_id = '" & ff_SqlText(sUpParent) & "'"
@@ -600,7 +600,7 @@ Public Class ProjectCheckListsFilters
 
         sDownParent = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
 
-        sSQL = "UPDATE project_task SET modify_date = '" & gf_GetMeDate(Now) & "', sort_order = (SELECT sort_order FROM project_task WHERE project_task_id = '" & ff_SqlText(sDownParent) & "') WHERE project_task_id = '" & ff_SqlText(hdnSelectedTaskId.Value) & "'"
+        sSQL = "UPDATE project_task SET modify_date = '" & gf_GetMeDate(Now) & "', sort_order = ISNULL((SELECT sort_order FROM project_task WHERE project_task_id = '" & ff_SqlText(sDownParent) & "'), sort_order) WHERE project_task_id = '" & ff_SqlText(hdnSelectedTaskId.Value) & "'"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
 
         sSQL = "UPDATE project_task SET sort_order = " & Val(hdnSortOrder.Value) & " WHERE project_task_id = '" & ff_SqlText(sDownParent) & "'"
