@@ -406,7 +406,8 @@ Public Class ProjectTests
         Assert.Equal(15.0, CDbl(fp_Scalar("SELECT clc_tasks_budget_hours FROM project_phase WHERE project_phase_id = '" & ls_Phase & "';")))
     End Sub
 
-    ' Project > Checklists, Move down on a root task: it changes places with the next root task, not with a subtask.
+    ' Project > Checklists, Move down on a root task: it changes places with the next root task, not with a subtask;
+    ' on the last root task it keeps its place.
     <Fact>
     Public Sub Checklist_MovingARootTaskDown_SwapsItWithTheNextRootTask()
         Dim ls_Project As String = Guid.NewGuid.ToString, ls_Phase As String = Guid.NewGuid.ToString, ls_Type As String = Guid.NewGuid.ToString
@@ -428,6 +429,11 @@ Public Class ProjectTests
 
         Assert.Equal("3", fp_Scalar("SELECT sort_order FROM project_task WHERE project_task_id = '" & la_Ids(0) & "';"))
         Assert.Equal("1", fp_Scalar("SELECT sort_order FROM project_task WHERE project_task_id = '" & la_Ids(2) & "';"))
+
+        ' Now the last root task: moving it down again keeps its place.
+        CType(GetType(ProjectCheckListsFilters).GetProperty("hdnSortOrder", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = "3"
+        GetType(ProjectCheckListsFilters).GetMethod("lnkMoveDown_Click", lo_Flags).Invoke(lo_Page, New Object() {Nothing, EventArgs.Empty})
+        Assert.Equal("3", fp_Scalar("SELECT sort_order FROM project_task WHERE project_task_id = '" & la_Ids(0) & "';"))
     End Sub
 
     ' Project > Slips, expense slips with Basic chosen: the expenses on the project's basic (capped) job codes.
