@@ -678,7 +678,7 @@ Public Class TEFilter
                 Exit Sub
             End If
             Dim UpdateValue As New Time_Expense.UpdateParamValue
-            Dim sNotIn As String = " (upper(completion_image) not like '%BILLED%' or upper(completion_image) not like '%DRAFT%' ) "
+            Dim sNotIn As String = " (upper(completion_image) not like '%BILLED%' and upper(completion_image) not like '%DRAFT%' ) "
             If choseOption = "0" Then
                 UpdateValue.NewPhaseName = txtPhase.Text
                 UpdateValue.NewJobCodeName = txtjobCode.Text
