@@ -62,10 +62,10 @@ Public Class ProjectTests
         Return lo_Project
     End Function
 
-    ' The Project > Details page with each of its controls made, as its markup would.
-    Private Function fp_DetailsPage() As ProjectAddress
-        Dim lo_Page As New ProjectAddress
-        For Each lo_Field In GetType(ProjectAddress).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+    ' A page (Project > Details is ProjectAddress) with each of its controls made, as its markup would.
+    Private Function fp_Page(Of T As {Web.UI.Page, New})() As T
+        Dim lo_Page As New T
+        For Each lo_Field In GetType(T).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
         Next
         Return lo_Page
@@ -91,10 +91,7 @@ Public Class ProjectTests
         Web.HttpContext.Current = lo_Context
         lo_Context.Session("pid") = pProjectId
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectSlipsFilters
-        For Each lo_Field In GetType(ProjectSlipsFilters).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As ProjectSlipsFilters = fp_Page(Of ProjectSlipsFilters)()
         GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
         GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
         fp_SlipsControl(Of Web.UI.WebControls.DropDownList)(lo_Page, "ddlrowsno").Items.Add("20")
@@ -185,7 +182,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "UPDATE project SET clc_project_type_name = 'RFP' WHERE project_id = '" & lo_Project.project_id.ToString & "';")
         Web.HttpContext.Current.Session("pid") = lo_Project.project_id.ToString
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectAddress = fp_DetailsPage()
+        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
         GetType(ProjectAddress).GetMethod("fp_fillDropDown", lo_Flags).Invoke(lo_Page, Nothing)
         GetType(ProjectAddress).GetMethod("BindData", lo_Flags).Invoke(lo_Page, Nothing)
 
@@ -205,7 +202,7 @@ Public Class ProjectTests
             "('00000901-0000-0000-0000-000000000000', '" & lc_Type & "', 'Surveyor', 80, 0, 1, 1, 1), ('00000902-0000-0000-0000-000000000000', '" & lc_Type & "', 'Drafter', NULL, 0, 1, 2, 1);")
         Web.HttpContext.Current.Session("pid") = lo_Project.project_id.ToString
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectAddress = fp_DetailsPage()
+        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
         CType(GetType(ProjectAddress).GetProperty("hdnProjectTypeId", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = lc_Type
         CType(GetType(ProjectAddress).GetProperty("hdn_jobcode", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = Guid.Empty.ToString
 
@@ -323,10 +320,7 @@ Public Class ProjectTests
         f_Db.NewSession(CompanyDatabase.AdminID)
         Web.HttpContext.Current.Session("pid") = fp_NewProject("P-605", "Kennel").project_id.ToString
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectGeneral
-        For Each lo_Field In GetType(ProjectGeneral).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As ProjectGeneral = fp_Page(Of ProjectGeneral)()
         CType(GetType(ProjectGeneral).GetProperty("txtSiteArea", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "about 500"
         Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
         lo_Page.Controls.Add(lo_Manager)
@@ -417,10 +411,7 @@ Public Class ProjectTests
             gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, phase_id, project_task_type_id, parent_id, sort_order, ol_client_id) VALUES ('" & lo_Task.Item1 & "', '" & ls_Project & "', '" & ls_Phase & "', '" & ls_Type & "', " & lo_Task.Item2 & ", " & lo_Task.Item3 & ", 1);")
         Next
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectCheckListsFilters
-        For Each lo_Field In GetType(ProjectCheckListsFilters).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As ProjectCheckListsFilters = fp_Page(Of ProjectCheckListsFilters)()
         For Each lo_Value In {("hdnSelectedTaskId", la_Ids(0)), ("hdnSortOrder", "1"), ("hdnPhaseId", ls_Phase)}
             CType(GetType(ProjectCheckListsFilters).GetProperty(lo_Value.Item1, lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = lo_Value.Item2
         Next
@@ -501,7 +492,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, parent_id, ol_client_id) VALUES ('" & ls_Parent & "', '" & ls_Id & "', 'Design', NULL, 1), ('" & ls_Child & "', '" & ls_Id & "', 'Design Review', '" & ls_Parent & "', 1);")
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase_job_code (project_phase_job_code_id, project_phase_id, project_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Phase & "', '" & ls_Child & "', 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectAddress = fp_DetailsPage()
+        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
         Dim lo_Phases = CType(GetType(ProjectAddress).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
         lo_Phases.Nodes.Add(New Web.UI.WebControls.TreeNode("Design", ls_Phase))
         lo_Phases.Nodes(0).Selected = True
@@ -524,10 +515,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_job_codes (pref_job_code_id, description, parent_id, ol_client_id) VALUES ('" & ls_Parent & "', 'Principal', NULL, 1), ('" & ls_Child & "', 'Principal Review', '" & ls_Parent & "', 1);")
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases_job_codes (pref_phase_job_code_id, pref_phase_id, pref_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Phase & "', '" & ls_Parent & "', 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectPhasesJobCodes
-        For Each lo_Field In GetType(ProjectPhasesJobCodes).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
         Dim lo_Phases = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
         lo_Phases.Nodes.Add(New Web.UI.WebControls.TreeNode("Design", ls_Phase))
         lo_Phases.Nodes(0).Selected = True
@@ -550,10 +538,7 @@ Public Class ProjectTests
         Dim ls_Code As String = Guid.NewGuid.ToString
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_job_codes (pref_job_code_id, description, active_flag, ol_client_id) VALUES ('" & ls_Code & "', 'Drafting', 1, 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectPhasesJobCodes
-        For Each lo_Field In GetType(ProjectPhasesJobCodes).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
         Dim lo_Codes = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewJobCodes", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
         lo_Codes.Nodes.Add(New Web.UI.WebControls.TreeNode("Drafting", ls_Code))
         lo_Codes.Nodes(0).Selected = True
@@ -581,10 +566,7 @@ Public Class ProjectTests
         Web.HttpContext.Current.Session("pnum") = "P-540"
         Web.HttpContext.Current.Session("pname") = "Lighthouse"
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectGeneral
-        For Each lo_Field In GetType(ProjectGeneral).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As ProjectGeneral = fp_Page(Of ProjectGeneral)()
         CType(GetType(ProjectGeneral).GetProperty("hdntxtMilestoneName", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = "Lighthouse permit"
 
         GetType(ProjectGeneral).GetMethod("btnAddMilestones_Click", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
