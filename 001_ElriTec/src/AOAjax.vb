@@ -424,9 +424,9 @@ Partial Public Class AOAjax
                                     End If
                                 ElseIf i1 = 2 Then
                                     If Not dtComm Is Nothing AndAlso dtComm.Rows.Count >= 3 Then
-                                        intReccount = ff_Update_Commuication(objCommunicationGUID, strIDs(30), 1, AddressDT, Guid.Parse(strIDs(0)), intReccount, dtComm.Rows(2)("communication_id"), "")
+                                        intReccount = ff_Update_Commuication(objCommunicationGUID, strIDs(30), 4, AddressDT, Guid.Parse(strIDs(0)), intReccount, dtComm.Rows(2)("communication_id"), "")
                                     Else
-                                        intReccount = ff_Save_Commuication(objCommunicationGUID, strIDs(30), 1, AddressDT, Guid.Parse(strIDs(0)), intReccount, "")
+                                        intReccount = ff_Save_Commuication(objCommunicationGUID, strIDs(30), 4, AddressDT, Guid.Parse(strIDs(0)), intReccount, "")
                                     End If
                                 End If
                             Next
