@@ -526,10 +526,9 @@ Partial Public Class AOAjax
                     Next
 
                 Case "EVENTS"
-                    strProjectID = ""
-                    ProjContact = ""
-
                     For I = 1 To arrMerFile.Count - 1
+                        strProjectID = ""
+                        ProjContact = ""
                         objNewEvents = New clsEvents
                         objNewEventAttendee = New clsEvent_Attendees
 
