@@ -258,6 +258,10 @@ Public Class AOAjaxTests
         Assert.Equal("True", fp_Ajax("CustomCall=UpdateLastSyncDate&Type=Contacts"))
         Threading.Thread.Sleep(1100)
         Assert.Equal(0, fp_Items(fp_Ajax("CustomCall=FindItemsToSync&Type=Contacts&SyncApp=Apple&AttachmentsPath=&LastSyncDate=" & Date.Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "&TimeDiffInSeconds=0")))
+
+        ' The Mac sends a contact back with three e-mails: the third is kept as an e-mail too.
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Contacts&SyncApp=Apple&MERFileString=" & fp_Mer(35, New Dictionary(Of Integer, String) From {{0, "0"}, {1, "MAC-1"}, {28, "alan@example.com"}, {29, "alan2@example.com"}, {30, "alan3@example.com"}}))
+        Assert.Equal("4", fp_Scalar("SELECT system_type_id FROM communications WHERE description = 'alan3@example.com';"))
     End Sub
 
     <Fact>
@@ -295,6 +299,13 @@ Public Class AOAjaxTests
         fp_Ajax("CustomCall=FinalizeAOSync&Type=Events&SyncApp=Apple&MERFileString=" & Web.HttpUtility.UrlEncode("h|^|" & ls_Row))
         Assert.Equal("plan.pdf", fp_Scalar("SELECT D.file_name FROM document D INNER JOIN event_document ED ON ED.document_id = D.document_id " & _
             "INNER JOIN user_sync_event U ON U.event_id = ED.event_id WHERE U.sync_id_apple = 'MAC-E-7';"))
+
+        ' Two events in one sync: only the first names project T-100, so only its attachment goes with the project.
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Events&SyncApp=Apple&MERFileString=" & fp_Mer(16, _
+                New Dictionary(Of Integer, String) From {{0, "0"}, {1, "MAC-E-8"}, {6, "survey.pdf"}, {7, "survey.pdf"}, {9, "[T-100]:Survey"}, {10, "03/17/2026 9:00:00 AM"}, {11, "03/17/2026 10:00:00 AM"}, {14, "0"}}, _
+                New Dictionary(Of Integer, String) From {{0, "0"}, {1, "MAC-E-9"}, {6, "menu.pdf"}, {7, "menu.pdf"}, {9, "Lunch"}, {10, "03/17/2026 12:00:00 PM"}, {11, "03/17/2026 1:00:00 PM"}, {14, "0"}}))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document_project DP INNER JOIN event_document ED ON ED.document_id = DP.document_id " & _
+            "INNER JOIN user_sync_event U ON U.event_id = ED.event_id WHERE U.sync_id_apple IN ('MAC-E-8', 'MAC-E-9');"))
     End Sub
 
 End Class
