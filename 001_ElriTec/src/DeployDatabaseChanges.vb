@@ -660,10 +660,11 @@ Public Class DeployDatabaseChanges
 
             'Batch Updating
             Try
-                ' Errors from the batch insert are ignored. Rows that fail, such as ones whose
-                ' keys already exist, are simply not copied, and the caller is not told.
+                ' A failed batch insert, such as one on a key that already exists, is raised, so
+                ' the patch that called it is not stamped as done and runs again next time.
                 da.Update(ds, sTableName)
             Catch ex As Exception
+                Throw ex
             End Try
 
         Catch ex As Exception
