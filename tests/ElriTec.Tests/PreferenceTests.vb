@@ -210,6 +210,26 @@ Public Class PreferenceTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document WHERE document_id = '" & ls_Attachment & "';"))
     End Sub
 
+    ' The same removal: the function and profile codes of a project that is gone go too, and so does a task's user row
+    ' whose task and user are both gone while other tasks stay.
+    <Fact>
+    Public Sub Maintenance_RemovesTheFunctionAndProfileCodesOfAProjectThatIsGone()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Gone As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_function_codes (project_function_code_id, function_code_id, project_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & Guid.NewGuid.ToString & "', '" & ls_Gone & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_profile_code (project_profile_code_id, profile_code_id, project_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & Guid.NewGuid.ToString & "', '" & ls_Gone & "', 1);")
+        Dim ls_Project As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, ol_client_id) VALUES ('" & ls_Project & "', 'M-2', 'Depot', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Project & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task_user (project_task_user_id, task_id, user_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Gone & "', '" & ls_Gone & "', 1);")
+
+        Assert.True(DataRepaireUtility.gf_RemoveOrphanedRecords(False))
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_function_codes WHERE project_id = '" & ls_Gone & "';"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_profile_code WHERE project_id = '" & ls_Gone & "';"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_task_user WHERE task_id = '" & ls_Gone & "';"))
+    End Sub
+
     ' Templates editor: a template registered from the path its tree node holds (this machine's full name of the
     ' file) is stored with "\", is found by that stored form, and the stored form still reaches the file on disk.
     <Fact>
