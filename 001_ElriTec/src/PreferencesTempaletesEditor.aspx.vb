@@ -434,7 +434,7 @@ Partial Public Class DocumentsTemplate
 
                 ElseIf pnlInvoices.Style("display") = "block" Then
                     odoc_template.file_title = txtTitle3.Text
-                    odoc_template.file_description = txtDescription.Text
+                    odoc_template.file_description = txtInvDescription.Text
                     odoc_template.is_invoice = 1
                     odoc_template.is_system_folder = 0
 
@@ -757,7 +757,7 @@ Partial Public Class DocumentsTemplate
                     odoc_template.is_system_folder = 0
                 ElseIf pnlInvoices.Style("display") = "block" Then
                     odoc_template.file_title = txtTitle3.Text
-                    odoc_template.file_description = txtDescription.Text
+                    odoc_template.file_description = txtInvDescription.Text
                     odoc_template.is_invoice = 1
                     odoc_template.is_system_folder = 0
 
@@ -986,12 +986,12 @@ Partial Public Class DocumentsTemplate
 
                 If pnlTopControls.Style("display") = "block" Or (pnlInvoices.Style("display") = "block" And pnlInvoicesLower.Style("display") = "none") Then
 
-                    ldParentID = tvTemplate.SelectedNode.Value
+                    ldParentID = pref_document_template.gf_GetIdFromPath(tvTemplate.SelectedNode.Value.Split("^")(2).Replace("/", "\"))
                     ldSelectedValue = tvTemplate.SelectedNode.ValuePath
 
                 ElseIf divDetails.Style("display") = "block" Or pnlInvoicesLower.Style("display") = "block" Then
 
-                    ldParentID = tvTemplate.SelectedNode.Parent.Value
+                    ldParentID = pref_document_template.gf_GetIdFromPath(tvTemplate.SelectedNode.Parent.Value.Split("^")(2).Replace("/", "\"))
                     ldSelectedValue = tvTemplate.SelectedNode.Parent.ValuePath
 
                 End If
@@ -1006,7 +1006,7 @@ Partial Public Class DocumentsTemplate
                 End While
 
 
-                doc_template.root_level_id = Guid.Parse(selNode.Value)
+                Guid.TryParse(pref_document_template.gf_GetIdFromPath(selNode.Value.Split("^")(2).Replace("/", "\")), doc_template.root_level_id)
             End If
 
             doc_template.pref_document_template_id = Guid.NewGuid()
@@ -1358,7 +1358,7 @@ Partial Public Class DocumentsTemplate
             If lsPath = Nothing Then Exit Sub
 
             lsPath = lsPath.Replace("/", "\")
-            lsFileName = lsPath.Substring(lsPath.LastIndexOf("/") + 1, lsPath.Length - lsPath.LastIndexOf("/") - 1)
+            lsFileName = lsPath.Substring(lsPath.LastIndexOf("\") + 1, lsPath.Length - lsPath.LastIndexOf("\") - 1)
             lsExtension = lsFileName.Substring(lsFileName.LastIndexOf(".") + 1, lsFileName.Length - lsFileName.LastIndexOf(".") - 1)
             lsDocTypeID = pref_document_type.gf_GetDocType(lsExtension, False)
         Catch ex As Exception
@@ -1375,7 +1375,7 @@ Partial Public Class DocumentsTemplate
                 Exit Sub
             End If
 
-            Dim lsFileName = lsPath.Substring(lsPath.LastIndexOf("/") + 1, lsPath.Length - lsPath.LastIndexOf("/") - 1)
+            Dim lsFileName = lsPath.Substring(lsPath.LastIndexOf("\") + 1, lsPath.Length - lsPath.LastIndexOf("\") - 1)
             Dim lsExtension = lsFileName.Substring(lsFileName.LastIndexOf(".") + 1, lsFileName.Length - lsFileName.LastIndexOf(".") - 1)
             Dim lsDocTypeID = pref_document_type.gf_GetDocType(lsExtension, True)
 
@@ -1427,7 +1427,7 @@ Partial Public Class DocumentsTemplate
                 Exit Sub
             End If
 
-            Dim lsFileName = lsPath.Substring(lsPath.LastIndexOf("/") + 1, lsPath.Length - lsPath.LastIndexOf("/") - 1)
+            Dim lsFileName = lsPath.Substring(lsPath.LastIndexOf("\") + 1, lsPath.Length - lsPath.LastIndexOf("\") - 1)
 
             Dim lsExtension = lsFileName.Substring(lsFileName.LastIndexOf(".") + 1, lsFileName.Length - lsFileName.LastIndexOf(".") - 1)
 
