@@ -350,6 +350,27 @@ Public Class DocumentTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM pref_document_template WHERE file_name = 'Cover.rtf';"))
     End Sub
 
+    ' Templates: a folder added under the selected template folder (post-back fp_AddNewRootFolder) gets its row under that folder's row.
+    <Fact>
+    Public Sub FolderAddedUnderSelectedTemplateFolderGetsItsRow()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim ls_Folder As String = IO.Path.Combine(f_Root, "Templates", "Forms")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_document_template (pref_document_template_id, file_title, file_unc_path, ol_client_id) VALUES ('0000d201-0000-0000-0000-000000000000', 'Forms', '" & ls_Folder.Replace("/", "\") & "', 1);")
+        Dim lo_Page As New DocumentsTemplate
+        For Each lo_Prop In GetType(DocumentsTemplate).GetProperties(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Prop.PropertyType) AndAlso lo_Prop.CanWrite AndAlso Not lo_Prop.PropertyType.IsAbstract Then lo_Prop.SetValue(lo_Page, Activator.CreateInstance(lo_Prop.PropertyType))
+        Next
+        Dim lo_Tree As Web.UI.WebControls.TreeView = GetType(DocumentsTemplate).GetProperty("tvTemplate", lo_Flags).GetValue(lo_Page)
+        lo_Tree.Nodes.Add(New Web.UI.WebControls.TreeNode("Templates", "folder^^" & IO.Path.Combine(f_Root, "Templates") & "^Templates^" & Now & "^"))
+        lo_Tree.Nodes(0).ChildNodes.Add(New Web.UI.WebControls.TreeNode("Forms", "folder^^" & ls_Folder & "^Forms^" & Now & "^0"))
+        lo_Tree.Nodes(0).ChildNodes(0).Selected = True
+        CType(GetType(DocumentsTemplate).GetProperty("pnlTopControls", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.Panel).Style.Add("display", "block")
+
+        lo_Page.fp_AddNewRootFolder("Archive")
+        Assert.Equal("0000d201-0000-0000-0000-000000000000", fp_Scalar("SELECT parent_id FROM pref_document_template WHERE file_title = 'Archive';").ToLower)
+    End Sub
+
     ' A page that sends a file (Document.gf_DownloadFile) in the current request; True when it started the download.
     Private Function fp_Downloads(ByVal pPage As Web.UI.Page, ByVal pMethod As String) As Boolean
         GetType(Web.UI.Page).GetField("_context", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(pPage, Web.HttpContext.Current)
