@@ -1588,17 +1588,20 @@ Public Partial Class ProjectPhasesJobCodes
         End If
 
         If _node.Parent Is Nothing Then
-            lsParentCode = " AND parent_id IS NULL"
+            lsParentCode = " AND parent_id IS NULL AND pref_project_types_id = '" & ViewState("ID").ToString & "'"
         Else
             lsParentCode = " AND parent_id = '" & _node.Parent.Value & "'"
         End If
 
         If sortType = "MoveUp" Then
-            lsNextNodeSortOrder = CInt(lsSortOrder) - 1
+            lsNextNodeSortOrder = gf_ExecuteQueryScalar("SELECT MAX(sort_order) FROM " & pTable & " WHERE sort_order < " & CInt(lsSortOrder) & lsParentCode & ";", HttpContext.Current.Session("cnGlobal"))
         Else
-            lsNextNodeSortOrder = CInt(lsSortOrder) + 1
+            lsNextNodeSortOrder = gf_ExecuteQueryScalar("SELECT MIN(sort_order) FROM " & pTable & " WHERE sort_order > " & CInt(lsSortOrder) & lsParentCode & ";", HttpContext.Current.Session("cnGlobal"))
         End If
 
+        If lsNextNodeSortOrder = "" Then
+            Exit Sub
+        End If
 
         lsID = gf_ExecuteQueryScalar("SELECT " & lsField & " FROM " & pTable & " WHERE sort_order='" & lsNextNodeSortOrder & "'" & lsParentCode & ";", HttpContext.Current.Session("cnGlobal"))
         If lsID = "" Then
@@ -1662,7 +1665,7 @@ Public Partial Class ProjectPhasesJobCodes
             Dim lsSortOrderNum As Integer = CInt(lsSortOrder)
             If _node.Parent Is Nothing Then
 
-                Dim lsMaxSortOrder = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1  AND parent_id IS NULL;", HttpContext.Current.Session("cnGlobal"))
+                Dim lsMaxSortOrder = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1  AND parent_id IS NULL AND pref_project_types_id = '" & ViewState("ID").ToString & "';", HttpContext.Current.Session("cnGlobal"))
                 'generating the sort order here
                 fp_ManageSortOrder(lsSortOrderNum, "")
 
@@ -1674,13 +1677,13 @@ Public Partial Class ProjectPhasesJobCodes
 
                     End If
 
-                    lsSortOrder = gf_ExecuteQueryScalar(" SELECT MAX(sort_order) FROM pref_job_codes WHERE sort_order <" & CInt(lsSortOrder) & " AND parent_id IS NULL;", HttpContext.Current.Session("cnGlobal"))
+                    lsSortOrder = gf_ExecuteQueryScalar(" SELECT MAX(sort_order) FROM pref_job_codes WHERE sort_order <" & CInt(lsSortOrder) & " AND parent_id IS NULL AND pref_project_types_id = '" & ViewState("ID").ToString & "';", HttpContext.Current.Session("cnGlobal"))
                     If lsSortOrder = "" Then
                         fp_ManageSortOrder(lsSortOrderNum)
 
                     End If
 
-                    lsID = gf_ExecuteQueryScalar("SELECT pref_job_code_id FROM pref_job_codes WHERE sort_order=" & CInt(lsSortOrder) & " AND parent_id IS NULL;", HttpContext.Current.Session("cnGlobal"))
+                    lsID = gf_ExecuteQueryScalar("SELECT pref_job_code_id FROM pref_job_codes WHERE sort_order=" & CInt(lsSortOrder) & " AND parent_id IS NULL AND pref_project_types_id = '" & ViewState("ID").ToString & "';", HttpContext.Current.Session("cnGlobal"))
 
                     If lsID = "" Then
                         Exit Sub
@@ -1695,12 +1698,12 @@ Public Partial Class ProjectPhasesJobCodes
                         Exit Sub
                     End If
 
-                    lsSortOrder = gf_ExecuteQueryScalar(" SELECT MIN(sort_order) FROM pref_job_codes WHERE sort_order >" & CInt(lsSortOrder) & " AND parent_id IS NULL;", HttpContext.Current.Session("cnGlobal"))
+                    lsSortOrder = gf_ExecuteQueryScalar(" SELECT MIN(sort_order) FROM pref_job_codes WHERE sort_order >" & CInt(lsSortOrder) & " AND parent_id IS NULL AND pref_project_types_id = '" & ViewState("ID").ToString & "';", HttpContext.Current.Session("cnGlobal"))
                     If lsSortOrder = "" Then
                         fp_ManageSortOrder(lsSortOrderNum)
                     End If
 
-                    lsID = gf_ExecuteQueryScalar("SELECT pref_job_code_id FROM pref_job_codes WHERE sort_order=" & CInt(lsSortOrder) & " AND parent_id IS NULL;", HttpContext.Current.Session("cnGlobal"))
+                    lsID = gf_ExecuteQueryScalar("SELECT pref_job_code_id FROM pref_job_codes WHERE sort_order=" & CInt(lsSortOrder) & " AND parent_id IS NULL AND pref_project_types_id = '" & ViewState("ID").ToString & "';", HttpContext.Current.Session("cnGlobal"))
                     If lsID = "" Then
                         Exit Sub
                     End If
