@@ -144,6 +144,7 @@ Public Class ProjectSlips
                     row("clc_budget_fees_total") = PhaseTable.Compute("SUM(clc_budget_fees_total)", "parent_id='" + row("project_phase_id").ToString() + "'")
                     row("clc_expenses") = PhaseTable.Compute("SUM(clc_expenses)", "parent_id='" + row("project_phase_id").ToString() + "'")
                     row("clc_actual_hours") = PhaseTable.Compute("SUM(clc_actual_hours)", "parent_id='" + row("project_phase_id").ToString() + "'")
+                    row("clc_variance_hours") = PhaseTable.Compute("SUM(clc_variance_hours)", "parent_id='" + row("project_phase_id").ToString() + "'")
                     row("clc_actual_fees_total") = PhaseTable.Compute("SUM(clc_actual_fees_total)", "parent_id='" + row("project_phase_id").ToString() + "'")
                     row("clc_variance_fees_total") = PhaseTable.Compute("SUM(clc_variance_fees_total)", "parent_id='" + row("project_phase_id").ToString() + "'")
                 End If
