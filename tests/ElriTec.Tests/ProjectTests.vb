@@ -482,6 +482,24 @@ Public Class ProjectTests
         Assert.Equal({"Drawings", "Model"}, lo_Slips.AsEnumerable.Select(Function(r) r("description").ToString).OrderBy(Function(d) d).ToArray)
     End Sub
 
+    ' Project > Slips, hours by phase: a parent phase shows its children's budget, actual and remaining hours
+    ' (10 budget hours, 4 spent: 6 remaining).
+    <Fact>
+    Public Sub SlipsTab_ParentPhase_RemainingHoursAreItsChildrensBudgetLessActual()
+        Dim ls_Project As String = Guid.NewGuid.ToString, ls_Parent As String = Guid.NewGuid.ToString, ls_Child As String = Guid.NewGuid.ToString, ls_Code As String = Guid.NewGuid.ToString
+        f_Db.NewSession(CompanyDatabase.AdminID)("pid") = ls_Project
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, parent_id, node_has_children, budget_hours, ol_client_id) VALUES ('" & ls_Parent & "', '" & ls_Project & "', 'Design', NULL, 1, 0, 1), ('" & ls_Child & "', '" & ls_Project & "', 'Sketches', '" & ls_Parent & "', 0, 10, 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, flag_cap, ol_client_id) VALUES ('" & ls_Code & "', '" & ls_Project & "', 'Principal', 1, 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, phase_id, job_code_id, slip_type_id, hours, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Project & "', '" & ls_Child & "', '" & ls_Code & "', 1, 4, 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As ProjectSlips = fp_Page(Of ProjectSlips)()
+
+        GetType(ProjectSlips).GetMethod("bindGridHours", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Dim lo_Row = CType(CType(GetType(ProjectSlips).GetProperty("gridHours", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.GridView).DataSource, DataTable).Rows(0)
+        Assert.Equal({10.0, 4.0, 6.0}, {CDbl(lo_Row("clc_budget_hours")), CDbl(lo_Row("clc_actual_hours")), CDbl(lo_Row("clc_variance_hours"))})
+    End Sub
+
     ' Project > Details job-code tree: checking a job code over one the phase has already leaves that one assigned
     ' once (a second row would show it unchecked).
     <Fact>
@@ -528,6 +546,26 @@ Public Class ProjectTests
         GetType(ProjectPhasesJobCodes).GetMethod("treeviewJobCodes_TreeNodeCheckChanged", lo_Flags).Invoke(lo_Page, {lo_Codes, New Web.UI.WebControls.TreeNodeEventArgs(lo_Child)})
 
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM pref_phases_job_codes WHERE pref_phase_id = '" & ls_Phase & "' AND pref_job_code_id = '" & ls_Parent & "';"))
+    End Sub
+
+    ' Preferences > Phases and job codes, Move up on a phase: it changes places with the phase above it of the same
+    ' project type, whatever the gap between their sort orders.
+    <Fact>
+    Public Sub PhaseJobCodes_MovingAPhaseUp_SwapsItWithThePhaseAboveOfItsType()
+        Dim ls_Type As String = Guid.NewGuid.ToString
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim la_Ids = Enumerable.Range(0, 3).Select(Function(i) Guid.NewGuid.ToString).ToArray
+        For Each lo_Phase In {(la_Ids(0), ls_Type, 901), (la_Ids(1), Guid.NewGuid.ToString, 902), (la_Ids(2), ls_Type, 903)}
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases (pref_phase_id, pref_project_types_id, description, sort_order, ol_client_id) VALUES ('" & lo_Phase.Item1 & "', '" & lo_Phase.Item2 & "', 'Design', " & lo_Phase.Item3 & ", 1);")
+        Next
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("ID") = ls_Type
+
+        GetType(ProjectPhasesJobCodes).GetMethod("SetPhaseSortOrder", lo_Flags).Invoke(lo_Page, {la_Ids(2), New Web.UI.WebControls.TreeNode("Design", la_Ids(2)), "MoveUp", "pref_phases"})
+
+        Assert.Equal("901", fp_Scalar("SELECT sort_order FROM pref_phases WHERE pref_phase_id = '" & la_Ids(2) & "';"))
+        Assert.Equal("903", fp_Scalar("SELECT sort_order FROM pref_phases WHERE pref_phase_id = '" & la_Ids(0) & "';"))
     End Sub
 
     ' Preferences > Phases and job codes, deleting a job code: the job code's Active box is cleared, the phase's stays
