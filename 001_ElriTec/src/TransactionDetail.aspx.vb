@@ -180,7 +180,7 @@ Partial Public Class TransactionDetail
                 AOCulture.gf_RemoveFormat(AOCulture.Format.Currency, amountTxt)
             End If
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "loadError", "alert('The transaction could not be loaded or deleted.');", True)
         Finally
             '# Add format to controls according to region setting
             AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
