@@ -164,6 +164,33 @@ Public Class TransactionTests
         Assert.Equal(f_Project, CType(GetType(TransactionDetailInvoiceList).GetField("_projectId", lo_Flags).GetValue(lo_Apply), Guid?))
     End Sub
 
+    ' The transaction popup opened with the id of no transaction tells the user it could not be loaded.
+    <Fact>
+    Public Sub TransactionDetail_OpenedWithAnUnknownId_TellsTheUser()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim ls_Query As String = "TransID=" & Guid.NewGuid.ToString & "&RQF=LIST"
+        Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("TransactionDetail.aspx", "http://127.0.0.1/Billing/TransactionDetail.aspx?" & ls_Query, ls_Query), New Web.HttpResponse(New IO.StringWriter()))
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+        Web.HttpContext.Current = lo_Context
+        Dim lo_Page As New TransactionDetail
+        For Each lo_Field In GetType(TransactionDetail).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
+        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
+        Dim lo_Form As New Web.UI.HtmlControls.HtmlForm
+        lo_Page.Controls.Add(lo_Form)
+        GetType(Web.UI.Page).GetField("_form", lo_Flags).SetValue(lo_Page, lo_Form)
+        Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
+        lo_Page.Controls.Add(lo_Manager)
+        lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
+
+        GetType(TransactionDetail).GetMethod("Page_Load", lo_Flags Or Reflection.BindingFlags.Public).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+
+        Assert.True(lo_Page.ClientScript.IsStartupScriptRegistered(GetType(TransactionDetail), "loadError"))
+    End Sub
+
     ' A retainer transfer (flag 3) to two items of the other project: the source is stored negated once, and each
     ' target gets a number of its own.
     <Fact>
