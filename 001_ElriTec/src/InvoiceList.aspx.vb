@@ -132,7 +132,7 @@ Public Class InvoiceList
 
             End If
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "BindErr", "alert('The invoice list could not be loaded.');", True)
         End Try
 
     End Sub
@@ -302,9 +302,10 @@ Public Class InvoiceList
 
             InvoiceIDs = String.Join(",", (From row In dtGridData Select "'" + Convert.ToString(row.Field(Of Guid)("invoice_id")) + "'").ToArray())
             Session("invoiceIDs") = InvoiceIDs
+            txtSumTotalInvoice.Text = AOCulture.gf_ApplyCurrencyFormat(dtGridData.Compute("Sum(AMT)", ""), 2)
             fp_setGridtotalRecords(dtGridData.Rows.Count)
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "BindErr", "alert('The invoice list could not be loaded.');", True)
         End Try
     End Sub
 #End Region
