@@ -7,13 +7,13 @@ Imports System.Web.Mail
 Partial Public Class Invoice
 
     ''' <summary>
-    ''' Shared, so one copy serves every Invoice instance and, in a web application, every request
-    ''' in the same application domain. A value stored here while one invoice is handled is the
-    ''' value the next reader sees, whichever invoice that reader is working on.
+    ''' One copy per thread, so requests handled at the same time (invoices for two projects) do
+    ''' not overwrite each other's values. A value stored here while one invoice is handled is the
+    ''' value the next reader on the same thread sees.
     ''' </summary>
-    Private Shared dtBillDefaults As DataTable
-    Private Shared strSQL As String
-    Private Shared iTotal As Double
+    <ThreadStatic()> Private Shared dtBillDefaults As DataTable
+    <ThreadStatic()> Private Shared strSQL As String
+    <ThreadStatic()> Private Shared iTotal As Double
 
 #Region "Properties"
 
