@@ -151,7 +151,7 @@ Partial Public Class Invoice
     End Sub
 
     ''' <summary>
-    ''' Fills the shared dtBillDefaults, which holds one table for all callers, so the last call
+    ''' Fills dtBillDefaults, which holds one table per thread, so the last call on the thread
     ''' wins. getFixedFees reads Rows(0) of it, so this must run first for the same project.
     ''' </summary>
     Public Shared Sub fp_SetBillDefaults(ByVal ls_ProjectID As String, ByVal ol_client_id As String)
