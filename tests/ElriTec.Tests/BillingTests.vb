@@ -140,6 +140,29 @@ Public Class BillingTests
         End Try
     End Sub
 
+    ' Billing > Invoice list from an invoice's List link (requestFromSearch) in a session with no search kept: the
+    ' list can't be bound, and the user is told so instead of seeing no invoices and no total.
+    <Fact>
+    Public Sub InvoiceListFromASearch_WithNoSearchKept_TellsTheUserItWasNotLoaded()
+        Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("InvoiceList.aspx", "http://127.0.0.1/ListForms/InvoiceList.aspx", "Page=Billing&requestFromSearch=true"), New Web.HttpResponse(New IO.StringWriter()))
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+        Web.HttpContext.Current = lo_Context
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New InvoiceList
+        For Each lo_Field In GetType(InvoiceList).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
+        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
+        Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
+        lo_Page.Controls.Add(lo_Manager)
+        lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
+
+        GetType(InvoiceList).GetMethod("lf_BindGrid", lo_Flags).Invoke(lo_Page, {False, False, False})
+
+        Assert.True(lo_Page.ClientScript.IsStartupScriptRegistered(GetType(InvoiceList), "BindErr"))
+    End Sub
+
     ' Two overpayments on account, or two credits (100 and 200), both pay the finalized invoice.
     <Theory>
     <InlineData("Overpayment", 0)>
@@ -187,6 +210,30 @@ Public Class BillingTests
         Finally
             Invoice.deleteAnyInvoice(ls_Invoice, fc_Annex, "1", True)
             fp_Execute("UPDATE project_bill SET invoice_method = 'Hourly Rate' WHERE project_id = '" & fc_Annex & "';")
+        End Try
+    End Sub
+
+    ' Two requests making invoices at once: the fixed fees' tax is the invoice's own project's, though another
+    ' request has read another project's billing defaults in between (fp_SetBillDefaults, then getFixedFees).
+    <Fact>
+    Public Sub FixedFeeTax_WhileAnotherRequestReadsAnotherProject_IsTheProjectsOwn()
+        fp_Execute("UPDATE project_bill SET tax_method = 'flat_rate', tax_rate1 = 0.05 WHERE project_id = '" & fc_Annex & "';")
+        Try
+            Invoice.fp_SetBillDefaults(fc_Annex, "1")
+            Dim lo_Context As Web.HttpContext = Web.HttpContext.Current
+            Dim lo_Other As New Threading.Thread(Sub()
+                                                     Web.HttpContext.Current = lo_Context
+                                                     Invoice.fp_SetBillDefaults(fc_Lakeside, "1")
+                                                 End Sub)
+            lo_Other.Start()
+            lo_Other.Join()
+            Dim lo_Invoice As New Invoice
+
+            Invoice.getFixedFees(lo_Invoice, fc_Annex, "1")
+
+            Assert.Equal("flat_rate", lo_Invoice.projectTaxModel)
+        Finally
+            fp_Execute("UPDATE project_bill SET tax_method = 'no_tax', tax_rate1 = NULL WHERE project_id = '" & fc_Annex & "';")
         End Try
     End Sub
 
