@@ -52,9 +52,8 @@ Public Class ContactAddressdetails
   ''' Loads the address whose address_id equals id.
   ''' </summary>
   Public Sub New(ByVal id As System.Guid)
-    ' Any exception, including the one thrown below when no row matches, is caught and discarded.
-    ' The caller then gets an object whose strings are empty and whose numbers and Guids are zero.
-    ' SetDefaultValues is not called on this path.
+    ' Any exception, including the one thrown below when no row matches, reaches the caller, so no
+    ' empty object is handed on to be written back. SetDefaultValues is not called on this path.
     Try
       Dim reader As SqlDataReader
       Dim sql As New SQLNative
@@ -70,7 +69,7 @@ Public Class ContactAddressdetails
         Throw New System.ApplicationException("Address Details do not exist.")
       End If
     Catch ex As Exception
-
+      Throw
     End Try
   End Sub
 
