@@ -74,7 +74,7 @@ Public Class EmailBLL
     Public Function gf_save() As Integer
         Try
             ' The Basic product flavour saves nothing. The function returns 0 on every path, and
-            ' errors are swallowed.
+            ' errors reach the caller.
             If TimeLockRegLic.gs_ProdFlavorFullName.ToUpper = "BASIC" Then
 
                 Return 0
@@ -217,9 +217,9 @@ Public Class EmailBLL
             End Using
 
         Catch ex As SqlException
-
+            Throw
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return 0
