@@ -263,7 +263,7 @@ Partial Public Class contact_documents
             ls_SQL = ls_SQL & " select  a.clc_project_number + ': ' + a.clc_project_name as display_column,a.clc_project_id from document a "
             ls_SQL = ls_SQL & " inner join document_project b on a.document_id = b.document_id "
             ls_SQL = ls_SQL & " inner join project c on b.project_id = c.project_id "
-            ls_SQL = ls_SQL & " inner join document_contact d on d.contact_id ='" & Session("ContactId").ToString & "' where a.clc_file_type != 'Folder' and a.ol_client_id = " & Session("gs_ol_client").ToString & " order by display_column "
+            ls_SQL = ls_SQL & " inner join document_contact d on d.document_id = a.document_id and d.contact_id ='" & Session("ContactId").ToString & "' where a.clc_file_type != 'Folder' and a.ol_client_id = " & Session("gs_ol_client").ToString & " order by display_column "
 
             dtFlat = sqlnative.ExecuteSqlDatatable(ls_SQL)
 
