@@ -976,7 +976,7 @@ Partial Public Class Project_Documents
             newUncnode.Value = docType & "^^" & fileUncPath & "^" & docName & "^" & docDate & "^0"
 
             lblUnsavedNode.Visible = False
-            If CheckNodeIsSaved(newUncnode, parentPath, dtDocumentIds) Then
+            If CheckNodeIsSaved(newUncnode, fileUncPath, dtDocumentIds) Then
                 Exit Sub
             End If
 
