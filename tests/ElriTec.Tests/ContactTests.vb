@@ -222,6 +222,41 @@ Public Class ContactTests
         Assert.Equal({"T1", "T2", "T3"}, CType(lo_Grid.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r("title").ToString).ToArray())
     End Sub
 
+    ' The contact's Documents tab, project filter, for a contact linked to a document of a project of another client:
+    ' it lists that project, and not a project whose documents are not the contact's.
+    <Fact>
+    Public Sub DocumentsTab_ProjectFilter_ListsOnlyTheProjectsOfTheContactsDocuments()
+        Dim lo_Session = f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Contact As String = fp_AddContact("Max", "Frey", "Boise", "").contact_id.ToString
+        For Each ls_Number In {"F-1", "F-2"}
+            Dim ls_Doc As String = Guid.NewGuid.ToString, ls_Project As String = Guid.NewGuid.ToString
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project (project_id, project_number, project_name, contact_id, ol_client_id) VALUES ('" & ls_Project & "', '" & ls_Number & "', 'Farm', '" & Guid.NewGuid.ToString & "', 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, clc_file_type, clc_project_id, clc_project_number, clc_project_name, created_by_id, ol_client_id) VALUES ('" & ls_Doc & "', 'Plan', 'Drawing', '" & ls_Project & "', '" & ls_Number & "', 'Farm', '" & CompanyDatabase.AdminID & "', 1);")
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document_project (document_project_id, document_id, project_id, ol_client_id) VALUES (NEWID(), '" & ls_Doc & "', '" & ls_Project & "', 1);")
+            If ls_Number = "F-1" Then gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), '" & ls_Doc & "', '" & ls_Contact & "', 1);")
+        Next
+        lo_Session("ContactId") = ls_Contact
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New contact_documents
+        For Each lo_Field In GetType(contact_documents).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+
+        GetType(contact_documents).GetMethod("fp_populatefilterdropdowns", lo_Flags).Invoke(lo_Page, Nothing)
+        Dim lo_List = CType(GetType(contact_documents).GetProperty("DDproj", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DropDownList)
+        Assert.Equal({"", "F-1: Farm"}, lo_List.Items.Cast(Of Web.UI.WebControls.ListItem).Select(Function(i) i.Text).ToArray())
+    End Sub
+
+    ' Saving an address tab that another user has deleted meanwhile: its load fails, rather than giving an empty address.
+    <Fact>
+    Public Sub AddressEdit_OfADeletedTab_FailsToLoad()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Phone = fp_AddContact("Ida", "Voss", "Reno", "")
+        gf_ExecuteQuery(f_Db.Connection, "DELETE FROM address WHERE address_id = '" & lo_Phone.address_id.ToString & "';")
+
+        Assert.Throws(Of ApplicationException)(Function() New ContactAddressdetails(lo_Phone.address_id))
+    End Sub
+
     <Fact>
     Public Sub ContactCheckBox_InsertThenUpdate_KeepsTheSelection()
         f_Db.NewSession(CompanyDatabase.AdminID)

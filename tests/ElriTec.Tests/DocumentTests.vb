@@ -423,6 +423,44 @@ Public Class DocumentTests
         Assert.False(fp_Downloads(lo_Page, "downLoadFile"))
     End Sub
 
+    ' Documents tab of a project with a folder linked under its Drawings folder, opened twice: the linked folder's
+    ' sub-folder and the file in it are saved once each.
+    <Fact>
+    Public Sub DocumentsTreeSavesALinkedFoldersItemsOnce()
+        Dim lo_Project As Guid = fp_Project("D-13", "Dundee")
+        Dim ls_Folder As String = Document.DocumentPath(lo_Project, 0) & "Drawings"
+        Document.gf_Create_Directory(ls_Folder)
+        Dim lo_FolderId As Guid = Document.gf_SaveDocument(fp_Page(), "Drawings", ls_Folder, Document.DocumentPath(lo_Project, 0), "Folder")
+        Dim ls_Link As String = f_Root.Replace("/", "\") & "\Survey"
+        Document.gf_Create_Directory(ls_Link & "\North")
+        IO.File.WriteAllText(fp_Local(ls_Link & "\North\n.txt"), "north")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, file_unc_path, is_link, is_folder, clc_project_id, parent_id, ol_client_id) VALUES (NEWID(), 'Survey', '" & ls_Link & "', 1, 1, '" & lo_Project.ToString & "', '" & lo_FolderId.ToString & "', 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For li_Load As Integer = 1 To 2
+            Dim lo_Page As New Project_Documents
+            For Each lo_Field In GetType(Project_Documents).GetFields(lo_Flags)
+                If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+            Next
+            GetType(Project_Documents).GetMethod("fp_GetDocumentIds", lo_Flags).Invoke(lo_Page, Nothing)
+            GetType(Project_Documents).GetMethod("fp_PopulateRootLevel", lo_Flags).Invoke(lo_Page, Nothing)
+        Next
+
+        Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path IN ('" & ls_Link & "\North', '" & ls_Link & "\North\n.txt')"))
+    End Sub
+
+    ' An e-mail whose row can't be written (its id is on file already, as on a second save of the same e-mail) is not
+    ' taken as saved: the save fails.
+    <Fact>
+    Public Sub RecordedEmailThatCannotBeWrittenFails()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Mail As New EmailBLL
+        lo_Mail.Email_From_id = New Guid(CompanyDatabase.AdminID)
+        lo_Mail.email_subject = "Access"
+        lo_Mail.gf_save()
+
+        Assert.Throws(Of SqlClient.SqlException)(Function() lo_Mail.gf_save())
+    End Sub
+
     ' New document, Attach a file: Open sends the attached file from the folder's _Temp, and not a file beside _Temp.
     <Fact>
     Public Sub AttachedFileOpenStaysInTheTempFolder()
