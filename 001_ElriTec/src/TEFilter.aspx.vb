@@ -78,9 +78,9 @@ Public Class TEFilter
                 fp_getGridSortOrder()
                 fp_FillEmployeeDD()
                 fp_FillProjectDD()
-                fp_FillGrid(0)
                 fp_FillProjectStatus()
                 fp_FillType()
+                fp_FillGrid(0)
                 Session("IMAGE_PATH") = "../AO_Images/"
             End If
 
@@ -938,7 +938,7 @@ Public Class TEFilter
 
             'Construct the loop for the Page Number List
             If recordCount < (gPageCount * CType(ddlrowsno.SelectedValue, Double)) Then
-                pageCount = Math.Floor(recordCount / gPageCount) - 1
+                pageCount = Math.Ceiling(recordCount / CType(ddlrowsno.SelectedValue, Double)) - 1
             End If
 
             For pageIndex = startIndex To pageCount + startIndex Step 1
