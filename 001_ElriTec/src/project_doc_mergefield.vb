@@ -149,11 +149,11 @@ Public Class project_doc_mergefield
                     Dim strphases As String = String.Join("\line ", tbl.AsEnumerable().Select(Function(myRow) New String(vbTab, myRow.Item("node_level")) + myRow.Field(Of String)("phase_name")).ToArray)
                     Dim strfees As String = String.Join("\line ", tbl.AsEnumerable().Select(Function(myRow) AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("fees"), 2)).ToArray)
 
-                    ' The non-hourly lists keep only rows whose flag_hourly_fee is 0, with the
+                    ' The non-hourly lists keep only rows whose flag_hourly_fee is 0 or NULL, with the
                     ' same filter on all three so they stay aligned.
-                    Dim strNonHourlyPhases As String = String.Join("\line ", tbl.AsEnumerable().Where(Function(myRow) myRow.Field(Of Integer)("flag_hourly_fee") = "0").Select(Function(myRow) New String(vbTab, myRow.Item("node_level")) + myRow.Field(Of String)("phase_name")).ToArray)
-                    Dim strNonHourlyBudget As String = String.Join("\line ", tbl.AsEnumerable().Where(Function(myRow) myRow.Field(Of Integer)("flag_hourly_fee") = "0").Select(Function(myRow) AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("PhaseBudget"), 2)).ToArray)
-                    Dim strNonHourlyFees As String = String.Join("\line ", tbl.AsEnumerable().Where(Function(myRow) myRow.Field(Of Integer)("flag_hourly_fee") = "0").Select(Function(myRow) AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("fees"), 2)).ToArray)
+                    Dim strNonHourlyPhases As String = String.Join("\line ", tbl.AsEnumerable().Where(Function(myRow) If(myRow.Field(Of Short?)("flag_hourly_fee"), 0S) = "0").Select(Function(myRow) New String(vbTab, myRow.Item("node_level")) + myRow.Field(Of String)("phase_name")).ToArray)
+                    Dim strNonHourlyBudget As String = String.Join("\line ", tbl.AsEnumerable().Where(Function(myRow) If(myRow.Field(Of Short?)("flag_hourly_fee"), 0S) = "0").Select(Function(myRow) AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("PhaseBudget"), 2)).ToArray)
+                    Dim strNonHourlyFees As String = String.Join("\line ", tbl.AsEnumerable().Where(Function(myRow) If(myRow.Field(Of Short?)("flag_hourly_fee"), 0S) = "0").Select(Function(myRow) AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("fees"), 2)).ToArray)
 
                     For Each Criteria As String In arrPlaceholders
                         ' Entries look like "raw|.stripped". Split treats '|' and '.' as separate
@@ -201,7 +201,7 @@ Public Class project_doc_mergefield
                                     ' DocDate is reformatted only when it parses as a date;
                                     ' otherwise pCount stays empty and the field is blanked.
                                     If strColName = "DocDate" Then
-                                        Dim givenDate As String = dsCurrentAddress.Tables(i).Rows(0).Item(strColName)
+                                        Dim givenDate As String = dsCurrentAddress.Tables(i).Rows(0).Item(strColName).ToString
                                         Dim myDate As Date = Nothing
                                         If Date.TryParse(givenDate, myDate) Then
                                             pCount = AOCulture.gf_ApplyDateFormat(AOCulture.gf_ConvertToSystemDate(Date.Parse(dsCurrentAddress.Tables(i).Rows(0).Item(strColName)).ToShortDateString()))
