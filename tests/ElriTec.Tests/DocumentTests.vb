@@ -171,6 +171,36 @@ Public Class DocumentTests
         Assert.Contains("Dyke manager [] due []", IO.File.ReadAllText(fp_Local(ls_File)))
     End Sub
 
+    ' A phase whose hourly flag was never set is listed with the non-hourly phases, as a phase with the flag 0.
+    <Fact>
+    Public Sub MergeFieldsListAPhaseWithoutHourlyFlagAsNonHourly()
+        Dim lo_Project As Guid = fp_Project("D-6", "Dune")
+        Dim ls_Survey As String = Guid.NewGuid.ToString, ls_Visits As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, flag_hourly_fee, invoice_sort_order, ol_client_id) VALUES " & _
+            "('" & ls_Survey & "', '" & lo_Project.ToString & "', 'Survey', NULL, 1, 1), ('" & ls_Visits & "', '" & lo_Project.ToString & "', 'Site visits', 1, 2, 1); " & _
+            "INSERT INTO invoice_lineitems (invoice_lineitem_id, project_phase_id, amount) VALUES (NEWID(), '" & ls_Survey & "', 100), (NEWID(), '" & ls_Visits & "', 200);")
+        Dim ls_File As String = Document.DocumentPath(lo_Project, 0) & "Phases.rtf"
+        Document.gf_Create_Directory(Document.DocumentPath(lo_Project, 0))
+        IO.File.WriteAllText(fp_Local(ls_File), "{\rtf1 non-hourly [<<ProjectPhasesNonHourly>>]\par}")
+
+        Assert.Equal(0S, New project_doc_mergefield With {.pProjID = lo_Project.ToString}.gf_ReplaceMergeFields(ls_File))
+        Assert.Contains("non-hourly [Survey]", IO.File.ReadAllText(fp_Local(ls_File)))
+    End Sub
+
+    ' A document without a document date merges DocDate empty.
+    <Fact>
+    Public Sub MergeFieldDocDateOfADocumentWithoutDateIsEmpty()
+        Dim lo_Project As Guid = fp_Project("D-7", "Delta")
+        Dim lo_Doc As Guid = Guid.NewGuid
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, ol_client_id) VALUES ('" & lo_Doc.ToString & "', 'Memo', 1);")
+        Dim ls_File As String = Document.DocumentPath(lo_Project, 0) & "Memo.rtf"
+        Document.gf_Create_Directory(Document.DocumentPath(lo_Project, 0))
+        IO.File.WriteAllText(fp_Local(ls_File), "{\rtf1 <<DocTitle>> dated [<<DocDate>>]\par}")
+
+        Assert.Equal(0S, New project_doc_mergefield With {.pProjID = lo_Project.ToString, .pDocID = lo_Doc.ToString}.gf_ReplaceMergeFields(ls_File))
+        Assert.Contains("Memo dated []", IO.File.ReadAllText(fp_Local(ls_File)))
+    End Sub
+
     ' An e-mail recorded for a contact and a project with two attachments: its document is linked to both, the
     ' attachments to the e-mail, and an empty subject takes the project's number and name.
     <Fact>

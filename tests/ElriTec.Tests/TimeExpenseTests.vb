@@ -241,6 +241,54 @@ Public Class TimeExpenseTests
         Assert.Equal(42.5, CDbl(lo_Row("total")))
     End Sub
 
+    ' The Filter tab's page (TEFilter) with each of its controls made, as its markup would, and 25 slips a page.
+    Private Shared Function fp_FilterPage() As TEFilter
+        Dim lo_Page As New TEFilter
+        For Each lo_Field In GetType(TEFilter).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        fp_FilterControl(lo_Page, "ddlrowsno").Items.Add("25")
+        Return lo_Page
+    End Function
+
+    Private Shared Function fp_FilterControl(ByVal pPage As TEFilter, ByVal pID As String) As Object
+        Return GetType(TEFilter).GetProperty(pID, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(pPage)
+    End Function
+
+    ' The Filter tab opened again with the status Billed kept from the last visit: its first display lists billed slips only.
+    <Fact>
+    Public Sub FilterPage_SavedStatus_FiltersTheFirstDisplay()
+        For Each ls_Status In {"slip_billed", "slip_complete"}
+            Dim lo_Slip = fp_TimeSlip(TimeExpenseDatabase.EmployeeA, TimeExpenseDatabase.JobCodeWithRate, 1)
+            lo_Slip.completion_image = "../AO_Images/" & ls_Status & ".png"
+            Assert.Equal(1S, lo_Slip.CreateUpdateTimeExpense(False))
+        Next
+        Dim lo_Session = Web.HttpContext.Current.Session
+        lo_Session("ID") = lo_Session.SessionID
+        lo_Session("TEFilter_ddlStatus") = "slip_billed"
+        Dim lo_Page = fp_FilterPage(), lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
+
+        GetType(TEFilter).GetMethod("Page_Load", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+
+        Dim lo_Rows = CType(fp_FilterControl(lo_Page, "gridTimeExpense").DataSource, DataTable).AsEnumerable()
+        Assert.NotEmpty(lo_Rows)
+        Assert.All(lo_Rows, Sub(r) Assert.Contains("billed", r("completion_image").ToString))
+    End Sub
+
+    ' The Filter tab's pager for 50 slips at 25 a page links pages 1 and 2 only.
+    <Fact>
+    Public Sub FilterPager_50SlipsAt25APage_LinksTwoPages()
+        Dim lo_Page = fp_FilterPage()
+        Dim lo_Pager = fp_FilterControl(lo_Page, "rptPager")
+        lo_Pager.ItemTemplate = New Web.UI.CompiledTemplateBuilder(Sub(c) c.Controls.Add(New Web.UI.WebControls.LinkButton With {.ID = "LnkPage", .CommandArgument = "0:0"}))
+
+        GetType(TEFilter).GetMethod("PopulatePager", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, {50, 0})
+
+        Dim lo_Links = CType(lo_Pager.DataSource, List(Of Web.UI.WebControls.ListItem)).Select(Function(i) i.Text)
+        Assert.Equal({"1", "2"}, lo_Links.Where(Function(t) IsNumeric(t)).ToArray())
+    End Sub
+
     <Fact>
     Public Sub ExpenseReceipt_FoundInTheProjectFolder_AsTheAdminPagesStoreIt()
         ' The admin pages keep the document root with "\"; the receipt lies in <root>\Storage\Project Docs\<folder>\Expense_Receipts.
