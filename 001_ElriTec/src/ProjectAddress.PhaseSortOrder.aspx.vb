@@ -33,6 +33,7 @@ Partial Public Class ProjectAddress
             Dim strCurValue As String
             Dim strReqValueID As String
             Dim strPhase As String
+            Dim strNextValue As String
             '---- for regular sort ---------
             strsql = "SELECT sort_order FROM project_phase WHERE project_phase_id = '" + selNodeVal + "';"
             strCurValue = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
@@ -41,21 +42,25 @@ Partial Public Class ProjectAddress
                 strMaxSort = gf_ExecuteQueryScalar(strMaxSort, HttpContext.Current.Session("cnGlobal"))
                 If sortType = "MoveUp" Then
                     If strCurValue = "" Or strCurValue = "1" Then Exit Sub
-                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & CInt(strCurValue) - 1 & "' AND parent_id IS NULL;"
+                    strNextValue = gf_ExecuteQueryScalar("SELECT MAX(sort_order) FROM project_phase WHERE project_id='" & prjId & "' AND sort_order < " & CInt(strCurValue) & " AND parent_id IS NULL;", HttpContext.Current.Session("cnGlobal"))
+                    If strNextValue = "" Then Exit Sub
+                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & strNextValue & "' AND parent_id IS NULL;"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
                     If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
-                    strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) - 1 & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
+                    strPhase = "UPDATE project_phase SET sort_order='" & strNextValue & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                 Else
                     If strCurValue = "" Or strCurValue = strMaxSort Then Exit Sub
-                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & CInt(strCurValue) + 1 & "' AND parent_id IS NULL;"
+                    strNextValue = gf_ExecuteQueryScalar("SELECT MIN(sort_order) FROM project_phase WHERE project_id='" & prjId & "' AND sort_order > " & CInt(strCurValue) & " AND parent_id IS NULL;", HttpContext.Current.Session("cnGlobal"))
+                    If strNextValue = "" Then Exit Sub
+                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & strNextValue & "' AND parent_id IS NULL;"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
                     If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
-                    strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) + 1 & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
+                    strPhase = "UPDATE project_phase SET sort_order='" & strNextValue & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                 End If
             Else
@@ -70,22 +75,26 @@ Partial Public Class ProjectAddress
                 If sortType = "MoveUp" Then
                     If strCurValue = "" Or strCurValue = "1" Then Exit Sub
 
-                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & CInt(strCurValue) - 1 & "' AND parent_id='" & parentVal & "';"
+                    strNextValue = gf_ExecuteQueryScalar("SELECT MAX(sort_order) FROM project_phase WHERE project_id='" & prjId & "' AND sort_order < " & CInt(strCurValue) & " AND parent_id='" & parentVal & "';", HttpContext.Current.Session("cnGlobal"))
+                    If strNextValue = "" Then Exit Sub
+                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & strNextValue & "' AND parent_id='" & parentVal & "';"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
                     If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
-                    strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) - 1 & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
+                    strPhase = "UPDATE project_phase SET sort_order='" & strNextValue & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                 Else
                     If strCurValue = "" Or strCurValue = strMaxSort Then Exit Sub
 
-                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & CInt(strCurValue) + 1 & "' AND parent_id='" & parentVal & "';"
+                    strNextValue = gf_ExecuteQueryScalar("SELECT MIN(sort_order) FROM project_phase WHERE project_id='" & prjId & "' AND sort_order > " & CInt(strCurValue) & " AND parent_id='" & parentVal & "';", HttpContext.Current.Session("cnGlobal"))
+                    If strNextValue = "" Then Exit Sub
+                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & strNextValue & "' AND parent_id='" & parentVal & "';"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
                     If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
-                    strPhase = "UPDATE project_phase SET sort_order='" & CInt(strCurValue) + 1 & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
+                    strPhase = "UPDATE project_phase SET sort_order='" & strNextValue & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                 End If
             End If
@@ -99,21 +108,25 @@ Partial Public Class ProjectAddress
 
                 If sortType = "MoveUp" Then
                     If strCurValue = "" Or strCurValue = "1" Then Exit Sub
-                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order = '" & CInt(strCurValue) - 1 & "' AND parent_id IS NULL;"
+                    strNextValue = gf_ExecuteQueryScalar("SELECT MAX(invoice_sort_order) FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order < " & CInt(strCurValue) & " AND parent_id IS NULL;", HttpContext.Current.Session("cnGlobal"))
+                    If strNextValue = "" Then Exit Sub
+                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order = '" & strNextValue & "' AND parent_id IS NULL;"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
                     If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
-                    strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) - 1 & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
+                    strPhase = "UPDATE project_phase SET invoice_sort_order = '" & strNextValue & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & selNodeVal & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                 Else
                     If strCurValue = "" Or strCurValue = strMaxSort Then Exit Sub
-                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id = '" & prjId & "' AND invoice_sort_order = '" & CInt(strCurValue) + 1 & "' AND parent_id IS NULL;"
+                    strNextValue = gf_ExecuteQueryScalar("SELECT MIN(invoice_sort_order) FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order > " & CInt(strCurValue) & " AND parent_id IS NULL;", HttpContext.Current.Session("cnGlobal"))
+                    If strNextValue = "" Then Exit Sub
+                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id = '" & prjId & "' AND invoice_sort_order = '" & strNextValue & "' AND parent_id IS NULL;"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
                     If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
-                    strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) + 1 & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
+                    strPhase = "UPDATE project_phase SET invoice_sort_order = '" & strNextValue & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                 End If
             Else
@@ -127,21 +140,25 @@ Partial Public Class ProjectAddress
 
                 If sortType = "MoveUp" Then
                     If strCurValue = "" Or strCurValue = "1" Then Exit Sub
-                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order = '" & CInt(strCurValue) - 1 & "' AND parent_id = '" & parentVal & "';"
+                    strNextValue = gf_ExecuteQueryScalar("SELECT MAX(invoice_sort_order) FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order < " & CInt(strCurValue) & " AND parent_id = '" & parentVal & "';", HttpContext.Current.Session("cnGlobal"))
+                    If strNextValue = "" Then Exit Sub
+                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order = '" & strNextValue & "' AND parent_id = '" & parentVal & "';"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
                     If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
-                    strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) - 1 & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
+                    strPhase = "UPDATE project_phase SET invoice_sort_order = '" & strNextValue & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                 Else
                     If strCurValue = "" Or strCurValue = strMaxSort Then Exit Sub
-                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id = '" & prjId & "' AND invoice_sort_order = '" & CInt(strCurValue) + 1 & "' AND parent_id = '" & parentVal & "';"
+                    strNextValue = gf_ExecuteQueryScalar("SELECT MIN(invoice_sort_order) FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order > " & CInt(strCurValue) & " AND parent_id = '" & parentVal & "';", HttpContext.Current.Session("cnGlobal"))
+                    If strNextValue = "" Then Exit Sub
+                    strsql = "SELECT project_phase_id FROM project_phase WHERE project_id = '" & prjId & "' AND invoice_sort_order = '" & strNextValue & "' AND parent_id = '" & parentVal & "';"
                     strReqValueID = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
                     If strReqValueID = "" Then Exit Sub
                     strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & strReqValueID & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
-                    strPhase = "UPDATE project_phase SET invoice_sort_order = '" & CInt(strCurValue) + 1 & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
+                    strPhase = "UPDATE project_phase SET invoice_sort_order = '" & strNextValue & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strPhase)
                 End If
             End If
