@@ -568,6 +568,22 @@ Public Class ProjectTests
         Assert.Equal("903", fp_Scalar("SELECT sort_order FROM pref_phases WHERE pref_phase_id = '" & la_Ids(0) & "';"))
     End Sub
 
+    ' Project > Details, Move up on a phase: it changes places with the phase above it, in the tree and on the invoice,
+    ' whatever the gap between their orders (a project's phases keep the sort orders of the preference phases).
+    <Fact>
+    Public Sub DetailsPhases_MovingAPhaseUp_SwapsItWithThePhaseAbove()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Project As String = Guid.NewGuid.ToString, la_Ids = {Guid.NewGuid.ToString, Guid.NewGuid.ToString}
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, sort_order, invoice_sort_order, ol_client_id) VALUES ('" & la_Ids(0) & "', '" & ls_Project & "', 'Design', 1, 1, 1), ('" & la_Ids(1) & "', '" & ls_Project & "', 'Bidding', 3, 3, 1);")
+        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
+
+        GetType(ProjectAddress).GetMethod("SetPhaseSortOrder", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, {la_Ids(1), New Web.UI.WebControls.TreeNode("Bidding", la_Ids(1)), "MoveUp", ls_Project})
+
+        Assert.Equal("1", fp_Scalar("SELECT sort_order FROM project_phase WHERE project_phase_id = '" & la_Ids(1) & "';"))
+        Assert.Equal("1", fp_Scalar("SELECT invoice_sort_order FROM project_phase WHERE project_phase_id = '" & la_Ids(1) & "';"))
+        Assert.Equal("3", fp_Scalar("SELECT sort_order FROM project_phase WHERE project_phase_id = '" & la_Ids(0) & "';"))
+    End Sub
+
     ' Preferences > Phases and job codes, deleting a job code: the job code's Active box is cleared, the phase's stays
     ' as it was (a phase save writes it).
     <Fact>
