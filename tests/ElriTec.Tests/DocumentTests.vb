@@ -353,6 +353,15 @@ Public Class DocumentTests
         Assert.Equal("1", ls_Count("Survey"))
     End Sub
 
+    ' Preferences > Documents > Templates (DocumentsTemplate) with each of its controls made, as its markup would.
+    Private Function fp_TemplatesPage() As DocumentsTemplate
+        Dim lo_Page As New DocumentsTemplate
+        For Each lo_Prop In GetType(DocumentsTemplate).GetProperties(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Prop.PropertyType) AndAlso lo_Prop.CanWrite AndAlso Not lo_Prop.PropertyType.IsAbstract Then lo_Prop.SetValue(lo_Page, Activator.CreateInstance(lo_Prop.PropertyType))
+        Next
+        Return lo_Page
+    End Function
+
     ' Preferences > Documents > Templates: a file uploaded into a template folder (btnUploadDoc_Click) is saved
     ' there and gets one template row.
     <Fact>
@@ -360,10 +369,7 @@ Public Class DocumentTests
         f_Db.NewSession(CompanyDatabase.AdminID)
         Dim ls_Folder As String = IO.Path.Combine(f_Root, "Templates", "Letters")
         IO.Directory.CreateDirectory(fp_Local(ls_Folder))
-        Dim lo_Page As New DocumentsTemplate
-        For Each lo_Prop In GetType(DocumentsTemplate).GetProperties(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Prop.PropertyType) AndAlso lo_Prop.CanWrite AndAlso Not lo_Prop.PropertyType.IsAbstract Then lo_Prop.SetValue(lo_Page, Activator.CreateInstance(lo_Prop.PropertyType))
-        Next
+        Dim lo_Page As DocumentsTemplate = fp_TemplatesPage()
         Dim lo_Tree As Web.UI.WebControls.TreeView = GetType(DocumentsTemplate).GetProperty("tvTemplate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lo_Page)
         lo_Tree.Nodes.Add(New Web.UI.WebControls.TreeNode("Letters", "folder^^" & ls_Folder & "^Letters^" & Now & "^0"))
         lo_Tree.Nodes(0).Selected = True
@@ -387,10 +393,7 @@ Public Class DocumentTests
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Dim ls_Folder As String = IO.Path.Combine(f_Root, "Templates", "Forms")
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_document_template (pref_document_template_id, file_title, file_unc_path, ol_client_id) VALUES ('0000d201-0000-0000-0000-000000000000', 'Forms', '" & ls_Folder.Replace("/", "\") & "', 1);")
-        Dim lo_Page As New DocumentsTemplate
-        For Each lo_Prop In GetType(DocumentsTemplate).GetProperties(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Prop.PropertyType) AndAlso lo_Prop.CanWrite AndAlso Not lo_Prop.PropertyType.IsAbstract Then lo_Prop.SetValue(lo_Page, Activator.CreateInstance(lo_Prop.PropertyType))
-        Next
+        Dim lo_Page As DocumentsTemplate = fp_TemplatesPage()
         Dim lo_Tree As Web.UI.WebControls.TreeView = GetType(DocumentsTemplate).GetProperty("tvTemplate", lo_Flags).GetValue(lo_Page)
         lo_Tree.Nodes.Add(New Web.UI.WebControls.TreeNode("Templates", "folder^^" & IO.Path.Combine(f_Root, "Templates") & "^Templates^" & Now & "^"))
         lo_Tree.Nodes(0).ChildNodes.Add(New Web.UI.WebControls.TreeNode("Forms", "folder^^" & ls_Folder & "^Forms^" & Now & "^0"))

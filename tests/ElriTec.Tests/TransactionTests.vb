@@ -52,6 +52,30 @@ Public Class TransactionTests
         Return CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(TransactionDetailInvoiceList)), TransactionDetailInvoiceList)
     End Function
 
+    ' The page as a request with pQuery gets it, in a context of its own on the current session: its controls, its form
+    ' and, for TransactionDetail, the markup's ScriptManager1 at the page's Init; then its Page_Load.
+    Private Function fp_Open(ByVal pPage As Web.UI.Page, ByVal pQuery As String) As Web.UI.Page
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("TransactionDetail.aspx", "http://127.0.0.1/Billing/TransactionDetail.aspx?" & pQuery, pQuery), New Web.HttpResponse(New IO.StringWriter()))
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
+        Web.HttpContext.Current = lo_Context
+        For Each lo_Field In pPage.GetType().GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(pPage, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(pPage, lo_Context)
+        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(pPage, lo_Context.Request)
+        Dim lo_Form As New Web.UI.HtmlControls.HtmlForm
+        pPage.Controls.Add(lo_Form)
+        GetType(Web.UI.Page).GetField("_form", lo_Flags).SetValue(pPage, lo_Form)
+        If TypeOf pPage Is TransactionDetail Then
+            Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
+            pPage.Controls.Add(lo_Manager)
+            lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty})
+        End If
+        pPage.GetType().GetMethod("Page_Load", lo_Flags Or Reflection.BindingFlags.Public).Invoke(pPage, {Nothing, EventArgs.Empty})
+        Return pPage
+    End Function
+
     Private Function fp_Invoice(ByVal pId As Guid) As String
         Dim lo_Row = gf_GetDataTable2(f_Db.Connection, "SELECT invoice_paid, invoice_remaining, flag_fully_paid FROM invoice WHERE invoice_id = '" & pId.ToString & "';").Rows(0)
         Return CDec(lo_Row("invoice_paid")) & "|" & CDec(lo_Row("invoice_remaining")) & "|" & CInt(lo_Row("flag_fully_paid"))
@@ -139,28 +163,13 @@ Public Class TransactionTests
     Public Sub TwoUsersOpeningPayments_EachApplyFrameKeepsItsOwnProject()
         fp_AddClient()
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lf_Open = Function(pPage As Web.UI.Page, pQuery As String) As Web.UI.Page
-                          Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("TransactionDetail.aspx", "http://127.0.0.1/Billing/TransactionDetail.aspx?" & pQuery, pQuery), New Web.HttpResponse(New IO.StringWriter()))
-                          Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
-                          Web.HttpContext.Current = lo_Context
-                          For Each lo_Field In pPage.GetType().GetFields(lo_Flags)
-                              If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(pPage, Activator.CreateInstance(lo_Field.FieldType))
-                          Next
-                          GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(pPage, lo_Context)
-                          GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(pPage, lo_Context.Request)
-                          Dim lo_Form As New Web.UI.HtmlControls.HtmlForm
-                          pPage.Controls.Add(lo_Form)
-                          GetType(Web.UI.Page).GetField("_form", lo_Flags).SetValue(pPage, lo_Form)
-                          pPage.GetType().GetMethod("Page_Load", lo_Flags Or Reflection.BindingFlags.Public).Invoke(pPage, {Nothing, EventArgs.Empty})
-                          Return pPage
-                      End Function
-        lf_Open(New TransactionDetail, "TransID=New&ProjectID=" & f_Project.ToString)
+        fp_Open(New TransactionDetail, "TransID=New&ProjectID=" & f_Project.ToString)
         Dim lo_FirstSession = Web.HttpContext.Current
         f_Db.NewSession(CompanyDatabase.AdminID)
-        lf_Open(New TransactionDetail, "TransID=New&ProjectID=" & f_Project2.ToString)
+        fp_Open(New TransactionDetail, "TransID=New&ProjectID=" & f_Project2.ToString)
 
         Web.HttpContext.Current = lo_FirstSession
-        Dim lo_Apply = lf_Open(New TransactionDetailInvoiceList, "")
+        Dim lo_Apply = fp_Open(New TransactionDetailInvoiceList, "")
         Assert.Equal(f_Project, CType(GetType(TransactionDetailInvoiceList).GetField("_projectId", lo_Flags).GetValue(lo_Apply), Guid?))
     End Sub
 
@@ -168,25 +177,8 @@ Public Class TransactionTests
     <Fact>
     Public Sub TransactionDetail_OpenedWithAnUnknownId_TellsTheUser()
         f_Db.NewSession(CompanyDatabase.AdminID)
-        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim ls_Query As String = "TransID=" & Guid.NewGuid.ToString & "&RQF=LIST"
-        Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("TransactionDetail.aspx", "http://127.0.0.1/Billing/TransactionDetail.aspx?" & ls_Query, ls_Query), New Web.HttpResponse(New IO.StringWriter()))
-        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
-        Web.HttpContext.Current = lo_Context
-        Dim lo_Page As New TransactionDetail
-        For Each lo_Field In GetType(TransactionDetail).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
-        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
-        GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
-        Dim lo_Form As New Web.UI.HtmlControls.HtmlForm
-        lo_Page.Controls.Add(lo_Form)
-        GetType(Web.UI.Page).GetField("_form", lo_Flags).SetValue(lo_Page, lo_Form)
-        Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
-        lo_Page.Controls.Add(lo_Manager)
-        lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
 
-        GetType(TransactionDetail).GetMethod("Page_Load", lo_Flags Or Reflection.BindingFlags.Public).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+        Dim lo_Page = fp_Open(New TransactionDetail, "TransID=" & Guid.NewGuid.ToString & "&RQF=LIST")
 
         Assert.True(lo_Page.ClientScript.IsStartupScriptRegistered(GetType(TransactionDetail), "loadError"))
     End Sub
