@@ -313,11 +313,15 @@ Partial Public Class Invoice
 
             oRs = rsSQL.ExecuteSqlReader(strSQL)
             If oRs.HasRows Then
-                oRs.Read()
-                objInv.expenseTax1 = CDbl(oRs("Tax1"))
-                objInv.expenseTax2 = CDbl(oRs("Tax2"))
+                objInv.expenseTax1 = 0
+                objInv.expenseTax2 = 0
+                objInv.expenseTotal = 0
+                While oRs.Read()
+                    objInv.expenseTax1 += CDbl(oRs("Tax1"))
+                    objInv.expenseTax2 += CDbl(oRs("Tax2"))
+                    objInv.expenseTotal += CDbl(oRs("Amt"))
+                End While
                 objInv.expense_tax_percent = objInv.expenseTax1 + objInv.expenseTax2
-                objInv.expenseTotal = CDbl(oRs("Amt"))
                 If objInv.expense_amount > 0 Then
                     objInv.expenseTotal = objInv.expenseTotal + objInv.expense_amount
                 End If
@@ -328,6 +332,7 @@ Partial Public Class Invoice
             If oRs IsNot Nothing AndAlso Not oRs.IsClosed Then
                 oRs.Close()
             End If
+            Throw
         End Try
     End Sub
 
