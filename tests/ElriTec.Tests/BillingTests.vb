@@ -370,4 +370,21 @@ Public Class BillingTests
         Assert.Equal(300.0, CDbl(CType(lo_State("PhaseTable"), DataTable).Select("phase_name = 'Design'")(0)("FeeExp")))
     End Sub
 
+    ' Tax loading (fp_ApplyTax) on a project whose draft expenses are one taxed slip (80 at 5 %) and one untaxed (20):
+    ' the expense totals count both, not only the first group of tax flags.
+    <Fact>
+    Public Sub ApplyTax_TaxedAndUntaxedExpenses_CountsBoth()
+        Const lc_Project As String = "0000b106-0000-0000-0000-000000000000"
+        fp_Execute("INSERT INTO time_expense (time_expense_id, project_id, slip_type_id, invoiced_amount, flag_tax1, tax1, flag_tax2, tax2, completion_image, ol_client_id) VALUES " & _
+                   "('0000a161-0000-0000-0000-000000000000', '" & lc_Project & "', 2, 80, 1, 0.05, 0, 0, '../AO_Images/slip_draft.png', 1), " & _
+                   "('0000a162-0000-0000-0000-000000000000', '" & lc_Project & "', 2, 20, 0, 0, 0, 0, '../AO_Images/slip_draft.png', 1);")
+        Web.HttpContext.Current.Session("IMAGE_PATH") = "../AO_Images/"
+        Dim lo_Invoice As New Invoice
+
+        Invoice.fp_ApplyTax(lc_Project, lo_Invoice)
+
+        Assert.Equal(100.0, lo_Invoice.expenseTotal)
+        Assert.Equal(4.0, lo_Invoice.expenseTax1)
+    End Sub
+
 End Class
