@@ -387,4 +387,13 @@ Public Class BillingTests
         Assert.Equal(4.0, lo_Invoice.expenseTax1)
     End Sub
 
+    ' Tax loading (fp_ApplyTax) on a company file that can't be opened any more: the error reaches the caller instead
+    ' of an invoice going on without its taxes and expense totals.
+    <Fact>
+    Public Sub ApplyTax_OnACompanyFileThatCannotBeOpened_Fails()
+        Web.HttpContext.Current.Session("gs_ConnectString") = CompanyDatabase.ConnectionString(f_Db.Name & "_Gone")
+
+        Assert.Throws(Of SqlClient.SqlException)(Sub() Invoice.fp_ApplyTax(fc_Lakeside, New Invoice))
+    End Sub
+
 End Class
