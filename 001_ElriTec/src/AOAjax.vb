@@ -1214,6 +1214,9 @@ Partial Public Class AOAjax
                                                            " WHERE email_id='" & strWUPSearchItemID.Replace("'", "''") & "'" & _
                                                            " AND ol_client_ID=" & CInt(HttpContext.Current.Session("gs_ol_client")), _
                                                      HttpContext.Current.Session("cnGlobal")) & ""
+                                If strWupEmailFolderPath = "" Then
+                                    Continue For
+                                End If
 
                                 'Delete all email related information
                                 objContact = New Contact
@@ -1341,11 +1344,15 @@ Partial Public Class AOAjax
                                 If strMerArray(4).ToUpper.Contains("PROJECT EMAILS") Then
                                     Dim strEmailProjectPath As String = strMerArray(4).Substring(strMerArray(4).LastIndexOf("\") + 1)
                                     Dim strEmailProjectID As String = ""
+                                    If strEmailProjectPath.LastIndexOf(":") < 0 Then
+                                        Continue For
+                                    End If
                                     Dim strEmailProjectNumber As String = strEmailProjectPath.Substring(0, strEmailProjectPath.LastIndexOf(":"))
 
                                     strEmailProjectID = gf_ExecuteQueryScalar("SELECT Project_id " & _
                                                             "FROM Project " & _
-                                                            "WHERE Project_Number='" & strEmailProjectNumber.Replace("'", "''") & "'", _
+                                                            "WHERE Project_Number='" & strEmailProjectNumber.Replace("'", "''") & "'" & _
+                                                            " AND ol_Client_ID=" & CInt(HttpContext.Current.Session("gs_ol_client")), _
                                                       HttpContext.Current.Session("cnGlobal"))
 
                                     If strEmailProjectID = "" Then
@@ -1451,7 +1458,7 @@ Partial Public Class AOAjax
 
                                             Continue For
                                         End If
-                                        strEmailFilePath = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM Preferences", _
+                                        strEmailFilePath = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM Preferences WHERE ol_client_ID=" & CInt(HttpContext.Current.Session("gs_ol_client")), _
                                                        HttpContext.Current.Session("cnGlobal")) & "\Storage\Contact Docs\C" & objNewEmail.EmailContacts.Rows(0).Item(0).ToString & "\EmailAttachments\EmailID_" & strWUPSearchItemID
                                         strEmailPathText = "\EmailAttachments\EmailID_" & strWUPSearchItemID
                                     End If
