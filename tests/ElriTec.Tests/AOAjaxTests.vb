@@ -229,6 +229,20 @@ Public Class AOAjaxTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM email E INNER JOIN document D ON D.document_id = E.document_id WHERE E.email_id = '" & ls_Id & "';"))
     End Sub
 
+    ' A Mac's e-mail sync run with an item it can't use, then an e-mail: a delete of an e-mail the company file doesn't
+    ' hold, or an e-mail filed in the Project eMails folder itself, under no "<number>: <name>" folder. The e-mail after it is saved.
+    <Fact>
+    Public Sub EmailSync_AnItemItCannotUseIsSkippedAndTheNextIsSaved()
+        Dim lo_Next = Function(ps_SyncID As String) New Dictionary(Of Integer, String) From _
+                {{0, "0"}, {1, ps_SyncID}, {2, "03/21/2026"}, {3, "11:00:00 AM"}, {11, "Minutes"}, {14, "office@example.com"}, {15, "03/21/2026 11:00:00 AM"}, {16, "Minutes"}, {17, "cal@example.com"}}
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Emails&SyncApp=Apple&MERFileString=" & fp_Mer(19, New Dictionary(Of Integer, String) From {{0, Guid.NewGuid.ToString}, {1, "4711"}}, lo_Next("MAC-M-22")), True)
+        Assert.NotEqual("", fp_Scalar("SELECT email_id FROM user_sync_email WHERE sync_id_apple = 'MAC-M-22';"))
+
+        fp_Ajax("CustomCall=FinalizeAOSync&Type=Emails&SyncApp=Apple&MERFileString=" & fp_Mer(19, New Dictionary(Of Integer, String) From _
+                {{0, "0"}, {1, "MAC-M-23"}, {2, "03/21/2026"}, {4, "ElriTec\Project eMails"}, {16, "Loose"}}, lo_Next("MAC-M-24")), True)
+        Assert.NotEqual("", fp_Scalar("SELECT email_id FROM user_sync_email WHERE sync_id_apple = 'MAC-M-24';"))
+    End Sub
+
     ' A Mac contact with a first name only, under the company's "{lastname}, {firstname}" format: the
     ' comma left in front goes with its space. The contact leaves the sync list after, as the other sync tests count it.
     <Fact>
