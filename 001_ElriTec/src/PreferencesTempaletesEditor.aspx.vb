@@ -455,6 +455,7 @@ Partial Public Class DocumentsTemplate
             ScriptManager.RegisterStartupScript(Me.Page, GetType(ContactEdit), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('Information saved successfully.','MID');", True)
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "saveError", "alert('The template could not be saved.');", True)
         End Try
     End Sub
 
@@ -811,6 +812,7 @@ Partial Public Class DocumentsTemplate
 
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Function
@@ -1559,7 +1561,7 @@ Partial Public Class DocumentsTemplate
             End If
 
             doc_template.add_to_projects = 1 ' It's a requirement
-            doc_template.ol_client_id = 1
+            doc_template.ol_client_id = CInt(Session.Item("gs_ol_client"))
             doc_template.created_by_id = Guid.Parse(Session.Item("gs_user_id"))
             doc_template.modified_by_id = Guid.Parse(Session.Item("gs_user_id"))
             doc_template.file_name = docName
