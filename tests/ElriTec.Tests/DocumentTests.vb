@@ -404,6 +404,39 @@ Public Class DocumentTests
         Assert.Equal("0000d201-0000-0000-0000-000000000000", fp_Scalar("SELECT parent_id FROM pref_document_template WHERE file_title = 'Archive';").ToLower)
     End Sub
 
+    ' Templates: saving a template file (cmdSaveAs_Click) with words for its sequence number stores nothing and tells
+    ' the user so, for a file that has no row yet (ff_New) as for one that has (the update).
+    <Fact>
+    Public Sub TemplateSavedWithWordsForItsSequenceNumberTellsTheUserItWasNotSaved()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim ls_Folder As String = IO.Path.Combine(f_Root, "Templates", "Memos")
+        For Each lb_Saved In {False, True}
+            Dim lo_Page As DocumentsTemplate = fp_TemplatesPage()
+            Dim lo_Tree As Web.UI.WebControls.TreeView = GetType(DocumentsTemplate).GetProperty("tvTemplate", lo_Flags).GetValue(lo_Page)
+            lo_Tree.Nodes.Add(New Web.UI.WebControls.TreeNode("Memos", "folder^^" & ls_Folder & "^Memos^" & Now & "^0"))
+            lo_Tree.Nodes(0).ChildNodes.Add(New Web.UI.WebControls.TreeNode("Memo.doc", "file^.doc^" & ls_Folder & "\Memo.doc^Memo.doc^" & Now & "^0"))
+            lo_Tree.Nodes(0).ChildNodes(0).Selected = True
+            If lb_Saved Then
+                gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_document_template (pref_document_template_id, file_title, file_name, file_unc_path, ol_client_id) VALUES ('0000d202-0000-0000-0000-000000000000', 'Memo', 'Memo.doc', '" & (ls_Folder & "\Memo.doc").Replace("/", "\") & "', 1);")
+                CType(GetType(DocumentsTemplate).GetProperty("hdnPrefDocID", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = "0000d202-0000-0000-0000-000000000000"
+            End If
+            CType(GetType(DocumentsTemplate).GetProperty("divDetails", lo_Flags).GetValue(lo_Page), Web.UI.HtmlControls.HtmlGenericControl).Style.Add("display", "block")
+            CType(GetType(DocumentsTemplate).GetProperty("txtDescription", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "Site memo"
+            CType(GetType(DocumentsTemplate).GetProperty("chkUseSequenceNumber", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.CheckBox).Checked = True
+            CType(GetType(DocumentsTemplate).GetProperty("txtSequence", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "twelve"
+            Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
+            lo_Page.Controls.Add(lo_Manager)
+            lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
+
+            GetType(DocumentsTemplate).GetMethod("cmdSaveAs_Click", lo_Flags).Invoke(lo_Page, {Nothing, Nothing})
+
+            Assert.True(lo_Page.ClientScript.IsStartupScriptRegistered(GetType(DocumentsTemplate), "saveError"))
+            Assert.Equal(If(lb_Saved, "1", "0"), fp_Scalar("SELECT COUNT(*) FROM pref_document_template WHERE file_name = 'Memo.doc';"))
+            Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_document_template WHERE file_description = 'Site memo';"))
+        Next
+    End Sub
+
     ' A page that sends a file (Document.gf_DownloadFile) in the current request; True when it started the download.
     Private Function fp_Downloads(ByVal pPage As Web.UI.Page, ByVal pMethod As String) As Boolean
         GetType(Web.UI.Page).GetField("_context", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(pPage, Web.HttpContext.Current)
