@@ -325,7 +325,7 @@ Public Class TransactionDAL
     ''' 42, and an empty table gives 1.
     ''' </summary>
     Public Shared Function gf_GetNewTransactionNumber(ByVal _con As SqlConnection, _
-                                            ByVal _trn As SqlTransaction) As Int16
+                                            ByVal _trn As SqlTransaction) As Integer
 
         _cmd = _con.CreateCommand()
         _cmd.Transaction = _trn
@@ -336,6 +336,6 @@ Public Class TransactionDAL
         _cmd.Transaction = _trn
         _cmd.Parameters.Clear()
 
-        Return Int16.Parse(_cmd.ExecuteScalar())
+        Return Integer.Parse(_cmd.ExecuteScalar())
     End Function
 End Class
