@@ -494,7 +494,7 @@ Public Class AOCulture
 
     End Function
 
-    Public Shared Function gf_ConvertToSystemDate(ByVal value As String) As DateTime
+    Public Shared Function gf_ConvertToSystemDate(ByVal value As String, Optional ByRef pFailed As Boolean = False) As DateTime
         gf_GetAoCulture()
         Try
             If value.Contains("/") Then
@@ -550,7 +550,9 @@ Public Class AOCulture
             ' This last attempt reads month-first, as en-US does.
             Return DateTime.Parse(value, CultureInfo.GetCultureInfo("en-US"))
         Catch
-            ' Any failure returns today's date, so callers cannot tell bad input from today.
+            ' Any failure returns today's date; pFailed tells a caller that asks for it that the
+            ' input was no date.
+            pFailed = True
             Return Now().Date
         End Try
     End Function
@@ -872,8 +874,8 @@ Public Class AOCulture
     ''' <remarks></remarks>
     Public Shared Sub gf_RemoveFormat(ByVal AOformat As Format, ByVal ParamArray _cntr() As Control)
         ' Controls are matched by exact runtime type name, so subclasses of TextBox or Label
-        ' are skipped. RemoveFormat returns a Decimal or DateTime, and assigning it to Text
-        ' turns it back into text in the thread culture.
+        ' are skipped. RemoveFormat returns a Decimal or DateTime (or the text itself when it is
+        ' no date), and assigning it to Text turns it back into text in the thread culture.
         For Each _ctr_ As Control In _cntr
             Select Case _ctr_.GetType.Name
                 Case "TextBox"
@@ -896,16 +898,20 @@ Public Class AOCulture
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function RemoveFormat(ByVal _value As String, ByVal _aoformat As Format) As Object
-        ' AODateLong text and empty values are returned unchanged.
+        ' AODateLong text, empty values and date text that is no date are returned unchanged.
         If Not String.IsNullOrEmpty(_value) Then
             Select Case _aoformat
                 Case Format.AOCurrency
 
                     Return gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(_value)
                 Case Format.AODate
-                    Return gf_ConvertToSystemDate(_value)
+                    Dim _failed As Boolean
+                    Dim _date As DateTime = gf_ConvertToSystemDate(_value, _failed)
+                    If Not _failed Then Return _date
                 Case Format.AODateTime
-                    Return gf_ConvertToSystemDate(_value)
+                    Dim _failed As Boolean
+                    Dim _date As DateTime = gf_ConvertToSystemDate(_value, _failed)
+                    If Not _failed Then Return _date
                 Case Else
             End Select
         End If
