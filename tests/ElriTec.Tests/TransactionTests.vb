@@ -270,4 +270,24 @@ Public Class TransactionTests
         Assert.Equal(la_Found, lf_Notes())
     End Sub
 
+    ' A payment of 2026-11-05 opened again in TransactionDetail and saved with Done with a date that is no date: it keeps
+    ' its date rather than taking today's.
+    <Fact>
+    Public Sub TransactionDetail_SavedWithADateThatIsNoDate_KeepsItsDate()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Payment", 100)
+        lo_Trans.transaction_date = New Date(2026, 11, 5)
+        lo_Trans.gf_save()
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page = fp_Open(New TransactionDetail, "TransID=" & lo_Trans.trans_id.ToString)
+
+        GetType(Web.UI.Page).GetField("isPostBack", lo_Flags).SetValue(lo_Page, True)
+        CType(GetType(TransactionDetail).GetProperty("transDate", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "45/45/2026"
+        CType(GetType(TransactionDetail).GetProperty("notesTxt", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "Checked"
+        GetType(TransactionDetail).GetMethod("Page_Load", lo_Flags Or Reflection.BindingFlags.Public).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+        GetType(TransactionDetail).GetMethod("donBtn_Click", lo_Flags Or Reflection.BindingFlags.Public).Invoke(lo_Page, {Nothing, EventArgs.Empty})
+
+        Assert.Equal("2026-11-05|Checked", fp_Scalar("SELECT CONVERT(varchar(10), transaction_date, 120) + '|' + notes FROM transaction_table WHERE trans_id = '" & lo_Trans.trans_id.ToString & "';"))
+    End Sub
+
 End Class
