@@ -290,4 +290,18 @@ Public Class TransactionTests
         Assert.Equal("2026-11-05|Checked", fp_Scalar("SELECT CONVERT(varchar(10), transaction_date, 120) + '|' + notes FROM transaction_table WHERE trans_id = '" & lo_Trans.trans_id.ToString & "';"))
     End Sub
 
+    ' Once the highest transaction number is 32767, a new transaction takes 32768: trans_no is an int column.
+    <Fact>
+    Public Sub NewTransaction_AfterNumber32767_Takes32768()
+        fp_AddClient()
+        Dim lo_Trans = fp_NewTransaction("Payment", 100)
+        lo_Trans.trans_no = 32767
+        lo_Trans.gf_save()
+        Try
+            Assert.Equal(32768, fp_NewTransaction("Payment", 100).trans_no)
+        Finally
+            gf_ExecuteQuery(f_Db.Connection, "DELETE FROM transaction_table WHERE trans_id = '" & lo_Trans.trans_id.ToString & "';")
+        End Try
+    End Sub
+
 End Class
