@@ -327,6 +327,7 @@ Public Class ProjectRFIDetail
             ScriptManager.RegisterStartupScript(Me, Me.GetType, "keyp3", "parent.window.location='../Project/ProjectRFIDetailView.aspx?Page=" & pageString & "&LogPage=" & pageString & "&RFI_ID=" & rfi.rfi_id.ToString & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=18'", True)
             Session("Recall") = Me.ViewState("RFI_ID")
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -747,6 +748,7 @@ Public Class ProjectRFIDetail
             ScriptManager.RegisterStartupScript(Me, Me.GetType, "Todo", "parent.window.close(); parent.opener.parent.window.location = '../cal/CalendarDetailView.aspx?ViewsName=RFI&pEventID=" + rfi.event_id.ToString + "&SelectedTab=EventDetails&Page=Calendar'", True)
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "DueError", "alert('The RFI to-do could not be saved.');", True)
         End Try
     End Sub
 
