@@ -712,7 +712,7 @@ Public Class ProjectCheckListsFilters
             ClientScript.RegisterStartupScript(Page.GetType(), "closeme", "<script>parent.window.document.location='" & HttpUtility.JavaScriptStringEncode(url) & "';</script>")
 
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Page.GetType(), "saveerror", "<script>alert('The tasks could not be saved.');</script>")
         End Try
 
     End Sub
