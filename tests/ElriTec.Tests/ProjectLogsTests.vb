@@ -376,4 +376,24 @@ Public Class ProjectLogsTests
         Assert.Equal("L-11|River Bridge", fp_Scalar("SELECT clc_project_number + '|' + clc_project_name FROM event WHERE name = 'Topping out' AND project_id = '" & fc_Project & "';"))
     End Sub
 
+    ' A new RFI (ProjectRFIDetail's fp_Create_New_Record) in a company whose calendar has passed event 32767: the RFI
+    ' cannot take its event's id, and the popup reports the failure instead of going on with the RFI the session
+    ' created before (Recall), whose form Done would then overwrite.
+    <Fact>
+    Public Sub NewRfi_ThatCannotBeCreated_IsReported()
+        fp_Session()
+        Dim lo_Session = Web.HttpContext.Current.Session
+        lo_Session("RFISec") = Security.gf_getSecurity(Security.SecModules.RFIs)
+        lo_Session("Recall") = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "SET IDENTITY_INSERT event ON; INSERT INTO event (event_id, name, ol_client_id) VALUES (40000, 'An old calendar entry', 1); SET IDENTITY_INSERT event OFF;")
+        Dim lo_Page = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProjectRFIDetail)), ProjectRFIDetail)
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each ls_Box In {"txtDueDate", "txtCreatedDate", "txtCreateTime", "txtclcprojectnamefull"}
+            GetType(ProjectRFIDetail).GetProperty(ls_Box, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.TextBox With {.Text = If(ls_Box = "txtCreateTime", "09:30 AM", If(ls_Box.EndsWith("Date"), CStr(Today), ""))})
+        Next
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("Project_ID") = fc_Project
+
+        Assert.Throws(Of OverflowException)(Sub() GetType(ProjectRFIDetail).GetMethod("fp_Create_New_Record", lo_Flags).Invoke(lo_Page, Nothing))
+    End Sub
+
 End Class
