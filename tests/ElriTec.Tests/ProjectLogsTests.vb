@@ -396,4 +396,28 @@ Public Class ProjectLogsTests
         Assert.Throws(Of OverflowException)(Sub() GetType(ProjectRFIDetail).GetMethod("fp_Create_New_Record", lo_Flags).Invoke(lo_Page, Nothing))
     End Sub
 
+    ' "Due (to-do)" on an RFI whose due date the user has cleared: the to-do cannot be made, and the popup says so.
+    <Fact>
+    Public Sub RfiDueToDo_WithoutADueDate_TellsTheUser()
+        fp_Session()
+        Dim lo_Rfi As New rfi With {.rfi_id = Guid.NewGuid, .description = "Grout mix?", .created_by_id = New Guid(CompanyDatabase.AdminID), .ol_client_id = 1}
+        lo_Rfi.Insert_rfi()
+        gf_ExecuteQuery(f_Db.Connection, "SET IDENTITY_INSERT event ON; INSERT INTO event (event_id, name, event_type, rfi_id, ol_client_id) VALUES (30000, 'RFI:', 'RFI', '" & lo_Rfi.rfi_id.ToString & "', 1); SET IDENTITY_INSERT event OFF;")
+        Dim lo_Page As New ProjectRFIDetail
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
+        Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
+        lo_Page.Controls.Add(lo_Manager)
+        lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
+        For Each ls_Box In {"txtDueDate", "txtCreatedDate", "txtCreateTime"}
+            GetType(ProjectRFIDetail).GetProperty(ls_Box, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.TextBox With {.Text = If(ls_Box = "txtCreatedDate", CStr(Today), "")})
+        Next
+        Dim lo_State = CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)
+        lo_State("Project_ID") = fc_Project
+        lo_State("RFI_ID") = lo_Rfi.rfi_id.ToString
+        GetType(ProjectRFIDetail).GetMethod("fp_CreateRFIForDueDate", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.True(lo_Page.ClientScript.IsStartupScriptRegistered(GetType(ProjectRFIDetail), "DueError"))
+    End Sub
+
 End Class
