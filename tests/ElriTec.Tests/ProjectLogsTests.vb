@@ -420,4 +420,29 @@ Public Class ProjectLogsTests
         Assert.True(lo_Page.ClientScript.IsStartupScriptRegistered(GetType(ProjectRFIDetail), "DueError"))
     End Sub
 
+    ' The checklist's Save (ProjectCheckListsFilters' fp_UpdateGridVals) with a start date typed with a short year
+    ' (1/5/202), which the database refuses: the user is told the tasks were not saved.
+    <Fact>
+    Public Sub ChecklistSave_WithAStartDateTheDatabaseRefuses_TellsTheUser()
+        fp_Session()
+        Dim lo_Task As New project_task With {.project_task_id = Guid.NewGuid, .project_id = New Guid(fc_Project), .phase_id = New Guid(fc_Phase), .task = "Edit Description", .ol_client_id = 1}
+        lo_Task.Insert_project_task()
+        Dim lo_Grid As New Web.UI.WebControls.GridView With {.ID = "gridCheckListBottom", .AutoGenerateColumns = False}
+        lo_Grid.Columns.Add(New Web.UI.WebControls.TemplateField With {.ItemTemplate = New Web.UI.CompiledTemplateBuilder(Sub(c)
+            c.Controls.Add(New Web.UI.WebControls.TextBox With {.ID = "txtStartDate", .Text = "1/5/202"})
+            c.Controls.Add(New Web.UI.WebControls.TextBox With {.ID = "txtBudHours", .Text = "6"})
+            c.Controls.Add(New Web.UI.WebControls.HiddenField With {.ID = "hdnStatus"})
+            c.Controls.Add(New Web.UI.WebControls.HiddenField With {.ID = "hdnExpanded", .Value = "0"})
+            c.Controls.Add(New Web.UI.WebControls.HiddenField With {.ID = "hdntaskid", .Value = lo_Task.project_task_id.ToString})
+        End Sub)})
+        lo_Grid.DataSource = {lo_Task}
+        lo_Grid.DataBind()
+        Dim lo_Page As New ProjectCheckListsFilters
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(ProjectCheckListsFilters).GetProperty("hdnPhaseId", lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.HiddenField With {.Value = fc_Phase})
+        GetType(ProjectCheckListsFilters).GetMethod("fp_UpdateGridVals", lo_Flags).Invoke(lo_Page, {lo_Grid})
+
+        Assert.True(lo_Page.ClientScript.IsStartupScriptRegistered(GetType(ProjectCheckListsFilters), "saveerror"))
+    End Sub
+
 End Class
