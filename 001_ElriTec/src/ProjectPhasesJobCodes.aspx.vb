@@ -466,7 +466,8 @@ Public Partial Class ProjectPhasesJobCodes
         Dim objNode As TreeNode
         Dim lsSelNode As TreeNode = treeviewPhases.SelectedNode
 
-        If treeviewPhases.SelectedNode.Parent Is Nothing Then  'if cat has no parent, means root level node
+        treeviewPhases.SelectedNode.ExpandAll() 'loads the sub-phases not populated yet, so that the walk below reaches them
+        If treeviewPhases.SelectedNode.ChildNodes.Count > 0 Then  'if the phase has sub-phases, whether it is a root phase or not
             For Each objNode In treeviewPhases.SelectedNode.ChildNodes
                 objNode.Selected = True
                 fp_DeletePhase(objNode.Value)
