@@ -463,9 +463,10 @@ Partial Public Class ProjectAddress
                 Dim objSelectedNode As TreeNode = treeviewPhases.SelectedNode
 
 
+                treeviewPhases.SelectedNode.ExpandAll() ' loads the sub-phases not populated yet
                 If treeviewPhases.SelectedNode.ChildNodes.Count > 0 Then
                     ' Only database rows are deleted inside this loop; the tree nodes stay until
-                    ' the end. Only children present in ChildNodes are reached.
+                    ' the end. ExpandAll above has loaded every descendant into ChildNodes.
                     For Each phaseChildNode In treeviewPhases.SelectedNode.ChildNodes
                         phaseChildNode.Selected = True
                         fp_DeletePhase(phaseChildNode.Value)
@@ -536,6 +537,10 @@ Partial Public Class ProjectAddress
         Try
             Dim project_phase As New project_phase()
             project_phase.Delete_project_phase(System.Guid.Parse(pPhaseId), True)
+            Dim project_task As New project_task()
+            project_task.Delete_project_phase_tasks(System.Guid.Parse(pPhaseId))
+            Dim project_phase_job_code As New project_phase_job_code()
+            project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(System.Guid.Parse(pPhaseId), System.Guid.Empty, False)
 
 
         Catch ex As Exception
