@@ -608,6 +608,30 @@ Public Class ProjectTests
         Assert.False(lo_CodeActive.Checked)
     End Sub
 
+    ' Preferences > Phases and job codes, deleting a phase under a root phase: its sub-phase goes with it, and so do
+    ' the sub-phase's tasks and job-code links.
+    <Fact>
+    Public Sub PhaseJobCodes_DeletingASubPhase_DeletesItsSubPhasesWithTheirTasksAndJobCodes()
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Root As String = Guid.NewGuid.ToString, ls_Phase As String = Guid.NewGuid.ToString, ls_Sub As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases (pref_phase_id, description, parent_id, ol_client_id) VALUES ('" & ls_Root & "', 'Design', NULL, 1), ('" & ls_Phase & "', 'Sketches', '" & ls_Root & "', 1), ('" & ls_Sub & "', 'Site sketches', '" & ls_Phase & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_task_type (pref_task_type_id, description, pref_phase_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', 'Survey', '" & ls_Sub & "', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases_job_codes (pref_phase_job_code_id, pref_phase_id, pref_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Sub & "', '" & Guid.NewGuid.ToString & "', 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
+        Dim lo_Phases = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
+        lo_Phases.Nodes.Add(New Web.UI.WebControls.TreeNode("Design", ls_Root))
+        lo_Phases.Nodes(0).ChildNodes.Add(New Web.UI.WebControls.TreeNode("Sketches", ls_Phase))
+        lo_Phases.Nodes(0).ChildNodes(0).ChildNodes.Add(New Web.UI.WebControls.TreeNode("Site sketches", ls_Sub))
+        lo_Phases.Nodes(0).ChildNodes(0).Selected = True
+
+        GetType(ProjectPhasesJobCodes).GetMethod("delete_Phases", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_phases WHERE pref_phase_id IN ('" & ls_Phase & "', '" & ls_Sub & "');"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_task_type WHERE pref_phase_id = '" & ls_Sub & "';"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_phases_job_codes WHERE pref_phase_id = '" & ls_Sub & "';"))
+    End Sub
+
     ' Project > General, Add milestone: each of the project's contacts is attached to it as a contact.
     <Fact>
     Public Sub AddMilestone_AttachesEachProjectContactAsAContact()
