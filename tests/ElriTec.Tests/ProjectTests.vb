@@ -632,6 +632,27 @@ Public Class ProjectTests
         Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_phases_job_codes WHERE pref_phase_id = '" & ls_Sub & "';"))
     End Sub
 
+    ' Preferences > Phases and job codes, deleting a root phase as the page loads it, its sub-phases not yet loaded
+    ' into the tree: the sub-phase goes with it.
+    <Fact>
+    Public Sub PhaseJobCodes_DeletingARootPhaseBeforeItsSubPhasesAreLoaded_DeletesThem()
+        Dim ls_Type As String = Guid.NewGuid.ToString
+        f_Db.NewSession(CompanyDatabase.AdminID)
+        Dim ls_Root As String = Guid.NewGuid.ToString, ls_Sub As String = Guid.NewGuid.ToString
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases (pref_phase_id, pref_project_types_id, description, parent_id, sort_order, ol_client_id) VALUES ('" & ls_Root & "', '" & ls_Type & "', 'Design', NULL, 1, 1), ('" & ls_Sub & "', NULL, 'Sketches', '" & ls_Root & "', 2, 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
+        Dim lo_Phases = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
+        AddHandler lo_Phases.TreeNodePopulate, CType(GetType(ProjectPhasesJobCodes).GetMethod("TreeView1_TreeNodePopulate", lo_Flags).CreateDelegate(GetType(Web.UI.WebControls.TreeNodeEventHandler), lo_Page), Web.UI.WebControls.TreeNodeEventHandler)
+        CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("ID") = ls_Type
+        GetType(ProjectPhasesJobCodes).GetMethod("fp_PopulateRootLevel", lo_Flags).Invoke(lo_Page, Nothing)
+        lo_Phases.Nodes(0).Selected = True
+
+        GetType(ProjectPhasesJobCodes).GetMethod("delete_Phases", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_phases WHERE pref_phase_id IN ('" & ls_Root & "', '" & ls_Sub & "');"))
+    End Sub
+
     ' Project > General, Add milestone: each of the project's contacts is attached to it as a contact.
     <Fact>
     Public Sub AddMilestone_AttachesEachProjectContactAsAContact()
