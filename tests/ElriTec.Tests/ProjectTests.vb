@@ -653,6 +653,29 @@ Public Class ProjectTests
         Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM pref_phases WHERE pref_phase_id IN ('" & ls_Root & "', '" & ls_Sub & "');"))
     End Sub
 
+    ' Project > Details, deleting a phase as the page loads it, its sub-phase not yet loaded into the tree: the
+    ' sub-phase goes with it, and so do the sub-phase's tasks and job-code links.
+    <Fact>
+    Public Sub DetailsPhases_DeletingAPhase_DeletesItsSubPhasesWithTheirTasksAndJobCodes()
+        Dim ls_Project As String = Guid.NewGuid.ToString, ls_Phase As String = Guid.NewGuid.ToString, ls_Sub As String = Guid.NewGuid.ToString
+        f_Db.NewSession(CompanyDatabase.AdminID)("pid") = ls_Project
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, parent_id, node_has_children, sort_order, ol_client_id) VALUES ('" & ls_Phase & "', '" & ls_Project & "', 'Design', NULL, 1, 1, 1), ('" & ls_Sub & "', '" & ls_Project & "', 'Sketches', '" & ls_Phase & "', 0, 2, 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, phase_id, task, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Project & "', '" & ls_Sub & "', 'Survey', 1);")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase_job_code (project_phase_job_code_id, project_phase_id, project_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Sub & "', '" & Guid.NewGuid.ToString & "', 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
+        Dim lo_Phases = CType(GetType(ProjectAddress).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
+        AddHandler lo_Phases.TreeNodePopulate, CType(GetType(ProjectAddress).GetMethod("TreeView1_TreeNodePopulate", lo_Flags).CreateDelegate(GetType(Web.UI.WebControls.TreeNodeEventHandler), lo_Page), Web.UI.WebControls.TreeNodeEventHandler)
+        GetType(ProjectAddress).GetMethod("fp_PopulateRootLevel", lo_Flags).Invoke(lo_Page, Nothing)
+        lo_Phases.Nodes(0).Selected = True
+
+        GetType(ProjectAddress).GetMethod("delete_Phases", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_phase WHERE project_phase_id IN ('" & ls_Phase & "', '" & ls_Sub & "');"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_task WHERE phase_id = '" & ls_Sub & "';"))
+        Assert.Equal("0", fp_Scalar("SELECT COUNT(*) FROM project_phase_job_code WHERE project_phase_id = '" & ls_Sub & "';"))
+    End Sub
+
     ' Project > General, Add milestone: each of the project's contacts is attached to it as a contact.
     <Fact>
     Public Sub AddMilestone_AttachesEachProjectContactAsAContact()
