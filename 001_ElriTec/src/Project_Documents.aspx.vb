@@ -297,6 +297,7 @@ Partial Public Class Project_Documents
                 uncpath = Document.getdocFileUNCPath(parentId, False, Session("pid").ToString) & "\" & child.Name
                 prefDocId = ff_AddTemplatesDocs(uncpath, lDRow)
                 If prefDocId <> "" Then
+                    Me.hdn_PrefDocId.Value = lDRow("pref_document_template_id").ToString
                     fp_AddChildNodes(dtTemp, prefDocId)
                 End If
             Next
@@ -1267,7 +1268,7 @@ Partial Public Class Project_Documents
                 Dim nodeFile As New TreeNode(fileItem.Name)
                 nodeFile.Text = fileItem.Name
                 nodeFile.Value = fileItem.FullName
-                lsDocId = node.ValuePath.Split("^")(12).Replace("/", "\")
+                lsDocId = node.Value.Split("^")(2).Replace("/", "\")
                 fp_SaveLinkeddocs(fileItem.Name, fileItem.CreationTime, fileItem.FullName.Replace("/", "\"), fileItem.FullName.Replace("\" & fileItem.Name, ""), "File")
             Next
         Catch ex As Exception
