@@ -514,6 +514,28 @@ Public Class DocumentTests
         Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path IN ('" & ls_Link & "\North', '" & ls_Link & "\North\n.txt')"))
     End Sub
 
+    ' Documents tab of a project with a folder linked under its Plans folder: a file directly in the linked folder is saved.
+    <Fact>
+    Public Sub DocumentsTreeSavesAFileDirectlyInALinkedFolder()
+        Dim lo_Project As Guid = fp_Project("D-14", "Dunbar")
+        Dim ls_Folder As String = Document.DocumentPath(lo_Project, 0) & "Plans"
+        Document.gf_Create_Directory(ls_Folder)
+        Dim lo_FolderId As Guid = Document.gf_SaveDocument(fp_Page(), "Plans", ls_Folder, Document.DocumentPath(lo_Project, 0), "Folder")
+        Dim ls_Link As String = f_Root.Replace("/", "\") & "\Site"
+        Document.gf_Create_Directory(ls_Link)
+        IO.File.WriteAllText(fp_Local(ls_Link & "\site.txt"), "site")
+        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, file_unc_path, is_link, is_folder, clc_project_id, parent_id, ol_client_id) VALUES (NEWID(), 'Site', '" & ls_Link & "', 1, 1, '" & lo_Project.ToString & "', '" & lo_FolderId.ToString & "', 1);")
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New Project_Documents
+        For Each lo_Field In GetType(Project_Documents).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Project_Documents).GetMethod("fp_GetDocumentIds", lo_Flags).Invoke(lo_Page, Nothing)
+        GetType(Project_Documents).GetMethod("fp_PopulateRootLevel", lo_Flags).Invoke(lo_Page, Nothing)
+
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path = '" & ls_Link & "\site.txt'"))
+    End Sub
+
     ' An e-mail whose row can't be written (its id is on file already, as on a second save of the same e-mail) is not
     ' taken as saved: the save fails.
     <Fact>
