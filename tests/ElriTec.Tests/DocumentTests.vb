@@ -536,6 +536,33 @@ Public Class DocumentTests
         Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path = '" & ls_Link & "\site.txt'"))
     End Sub
 
+    ' Documents tab, Template folders, Create with "All" (CreateTemplateDirectory): a listed template's sub-folder that
+    ' is not listed itself is made with its own sub-folder. The template rows keep the paths as this machine lists its
+    ' folders, as the sub-folder's row is looked up by them.
+    <Fact>
+    Public Sub CreateAllTemplatesMakesASubFoldersOwnSubFolder()
+        Dim lo_Project As Guid = fp_Project("D-15", "Dumfries")
+        Dim ls_Templates As String = IO.Path.Combine(f_Root, "Templates")
+        IO.Directory.CreateDirectory(IO.Path.Combine(ls_Templates, "Survey", "Levels", "Ground"))
+        For Each la_Row In {({"0000d301-0000-0000-0000-000000000000", "NULL", "Survey", "1"}), ({"0000d302-0000-0000-0000-000000000000", "'0000d301-0000-0000-0000-000000000000'", "Survey/Levels", "0"}),
+                            ({"0000d303-0000-0000-0000-000000000000", "'0000d302-0000-0000-0000-000000000000'", "Survey/Levels/Ground", "0"})}
+            gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_document_template (pref_document_template_id, parent_id, file_title, file_name, file_unc_path, file_path_pc, add_to_projects, clc_file_type_id, pref_document_type_id, is_system_folder, create_date, modify_date, sort_order, ol_client_id) VALUES ('" & _
+                la_Row(0) & "', " & la_Row(1) & ", '" & IO.Path.GetFileName(la_Row(2)) & "', '" & IO.Path.GetFileName(la_Row(2)) & "', '" & IO.Path.Combine(ls_Templates, la_Row(2)) & "', '', " & la_Row(3) & ", '00000016-0000-0000-0000-000000000000', '00000016-0000-0000-0000-000000000000', 0, '2026-01-06', '2026-01-06', 1, 1);")
+        Next
+        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lo_Page As New Project_Documents
+        For Each lo_Field In GetType(Project_Documents).GetFields(lo_Flags)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        GetType(Project_Documents).GetMethod("fp_getDocumentTemplates", lo_Flags).Invoke(lo_Page, Nothing)
+        CType(GetType(Project_Documents).GetProperty("hdn_PrefDocId", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = Guid.Empty.ToString
+        GetType(Project_Documents).GetMethod("CreateTemplateDirectory", lo_Flags).Invoke(lo_Page, New Object() {"All"})
+
+        Dim ls_Ground As String = Document.DocumentPath(lo_Project, 0) & "Survey\Levels\Ground"
+        Assert.True(IO.Directory.Exists(fp_Local(ls_Ground)))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path = '" & ls_Ground & "' AND pref_document_template_id = '0000d303-0000-0000-0000-000000000000'"))
+    End Sub
+
     ' An e-mail whose row can't be written (its id is on file already, as on a second save of the same e-mail) is not
     ' taken as saved: the save fails.
     <Fact>
