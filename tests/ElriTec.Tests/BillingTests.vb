@@ -154,9 +154,7 @@ Public Class BillingTests
         Next
         GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
         GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
-        Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
-        lo_Page.Controls.Add(lo_Manager)
-        lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
+        CompanyDatabase.AddScriptManager(lo_Page)
 
         GetType(InvoiceList).GetMethod("lf_BindGrid", lo_Flags).Invoke(lo_Page, {False, False, False})
 

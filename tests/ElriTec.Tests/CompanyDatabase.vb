@@ -36,6 +36,13 @@ Public Class CompanyDatabase
     End Function
 
     ''' <summary>A request on the company file with a fresh session; pUserID opens it as the login does.</summary>
+    ' The markup's ScriptManager1 on a page, as the page's Init makes it.
+    Public Shared Sub AddScriptManager(ByVal pPage As Web.UI.Page)
+        Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
+        pPage.Controls.Add(lo_Manager)
+        lo_Manager.GetType().GetMethod("OnInit", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Manager, {EventArgs.Empty})
+    End Sub
+
     Public Function NewSession(Optional ByVal pUserID As String = Nothing) As Web.SessionState.HttpSessionState
         Dim lo_Context As New Web.HttpContext(New Web.HttpRequest("Default.aspx", "http://127.0.0.1/Default.aspx", ""), New Web.HttpResponse(New IO.StringWriter()))
         Dim lo_Container As New Web.SessionState.HttpSessionStateContainer(Guid.NewGuid.ToString("N"), New Web.SessionState.SessionStateItemCollection(), _

@@ -434,9 +434,7 @@ Public Class DocumentTests
             CType(GetType(DocumentsTemplate).GetProperty("txtDescription", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "Site memo"
             CType(GetType(DocumentsTemplate).GetProperty("chkUseSequenceNumber", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.CheckBox).Checked = True
             CType(GetType(DocumentsTemplate).GetProperty("txtSequence", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "twelve"
-            Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
-            lo_Page.Controls.Add(lo_Manager)
-            lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
+            CompanyDatabase.AddScriptManager(lo_Page)
 
             GetType(DocumentsTemplate).GetMethod("cmdSaveAs_Click", lo_Flags).Invoke(lo_Page, {Nothing, Nothing})
 
@@ -499,7 +497,7 @@ Public Class DocumentTests
     End Sub
 
     ' Documents tab of a project with a folder linked under its Drawings folder, opened twice: the linked folder's
-    ' sub-folder and the file in it are saved once each.
+    ' sub-folder and the file in it are saved once each, and so is a file directly in the linked folder.
     <Fact>
     Public Sub DocumentsTreeSavesALinkedFoldersItemsOnce()
         Dim lo_Project As Guid = fp_Project("D-13", "Dundee")
@@ -509,6 +507,7 @@ Public Class DocumentTests
         Dim ls_Link As String = f_Root.Replace("/", "\") & "\Survey"
         Document.gf_Create_Directory(ls_Link & "\North")
         IO.File.WriteAllText(fp_Local(ls_Link & "\North\n.txt"), "north")
+        IO.File.WriteAllText(fp_Local(ls_Link & "\survey.txt"), "survey")
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, file_unc_path, is_link, is_folder, clc_project_id, parent_id, ol_client_id) VALUES (NEWID(), 'Survey', '" & ls_Link & "', 1, 1, '" & lo_Project.ToString & "', '" & lo_FolderId.ToString & "', 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         For li_Load As Integer = 1 To 2
@@ -518,25 +517,7 @@ Public Class DocumentTests
         Next
 
         Assert.Equal("2", fp_Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path IN ('" & ls_Link & "\North', '" & ls_Link & "\North\n.txt')"))
-    End Sub
-
-    ' Documents tab of a project with a folder linked under its Plans folder: a file directly in the linked folder is saved.
-    <Fact>
-    Public Sub DocumentsTreeSavesAFileDirectlyInALinkedFolder()
-        Dim lo_Project As Guid = fp_Project("D-14", "Dunbar")
-        Dim ls_Folder As String = Document.DocumentPath(lo_Project, 0) & "Plans"
-        Document.gf_Create_Directory(ls_Folder)
-        Dim lo_FolderId As Guid = Document.gf_SaveDocument(fp_Page(), "Plans", ls_Folder, Document.DocumentPath(lo_Project, 0), "Folder")
-        Dim ls_Link As String = f_Root.Replace("/", "\") & "\Site"
-        Document.gf_Create_Directory(ls_Link)
-        IO.File.WriteAllText(fp_Local(ls_Link & "\site.txt"), "site")
-        gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, file_unc_path, is_link, is_folder, clc_project_id, parent_id, ol_client_id) VALUES (NEWID(), 'Site', '" & ls_Link & "', 1, 1, '" & lo_Project.ToString & "', '" & lo_FolderId.ToString & "', 1);")
-        Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As Project_Documents = fp_DocumentsPage()
-        GetType(Project_Documents).GetMethod("fp_GetDocumentIds", lo_Flags).Invoke(lo_Page, Nothing)
-        GetType(Project_Documents).GetMethod("fp_PopulateRootLevel", lo_Flags).Invoke(lo_Page, Nothing)
-
-        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path = '" & ls_Link & "\site.txt'"))
+        Assert.Equal("1", fp_Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path = '" & ls_Link & "\survey.txt'"))
     End Sub
 
     ' Documents tab, Template folders, Create with "All" (CreateTemplateDirectory): a listed template's sub-folder that

@@ -406,9 +406,7 @@ Public Class ProjectLogsTests
         Dim lo_Page As New ProjectRFIDetail
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
-        Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
-        lo_Page.Controls.Add(lo_Manager)
-        lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
+        CompanyDatabase.AddScriptManager(lo_Page)
         For Each ls_Box In {"txtDueDate", "txtCreatedDate", "txtCreateTime"}
             GetType(ProjectRFIDetail).GetProperty(ls_Box, lo_Flags).SetValue(lo_Page, New Web.UI.WebControls.TextBox With {.Text = If(ls_Box = "txtCreatedDate", CStr(Today), "")})
         Next

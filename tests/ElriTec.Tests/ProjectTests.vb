@@ -322,9 +322,7 @@ Public Class ProjectTests
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Dim lo_Page As ProjectGeneral = fp_Page(Of ProjectGeneral)()
         CType(GetType(ProjectGeneral).GetProperty("txtSiteArea", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "about 500"
-        Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
-        lo_Page.Controls.Add(lo_Manager)
-        lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty}) ' the markup's ScriptManager1, at the page's Init
+        CompanyDatabase.AddScriptManager(lo_Page)
 
         GetType(ProjectGeneral).GetMethod("imgbtnSaveData_Click", lo_Flags).Invoke(lo_Page, {Nothing, Nothing})
 

@@ -68,9 +68,7 @@ Public Class TransactionTests
         pPage.Controls.Add(lo_Form)
         GetType(Web.UI.Page).GetField("_form", lo_Flags).SetValue(pPage, lo_Form)
         If TypeOf pPage Is TransactionDetail Then
-            Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)
-            pPage.Controls.Add(lo_Manager)
-            lo_Manager.GetType().GetMethod("OnInit", lo_Flags).Invoke(lo_Manager, {EventArgs.Empty})
+            CompanyDatabase.AddScriptManager(pPage)
         End If
         pPage.GetType().GetMethod("Page_Load", lo_Flags Or Reflection.BindingFlags.Public).Invoke(pPage, {Nothing, EventArgs.Empty})
         Return pPage
