@@ -148,10 +148,7 @@ Public Class BillingTests
         Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(lo_Context, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(Web.HttpContext.Current))
         Web.HttpContext.Current = lo_Context
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New InvoiceList
-        For Each lo_Field In GetType(InvoiceList).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As InvoiceList = CompanyDatabase.NewPage(Of InvoiceList)()
         GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
         GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
         CompanyDatabase.AddScriptManager(lo_Page)
@@ -260,10 +257,7 @@ Public Class BillingTests
             For Each li_Allowed In {1, 0}
                 fp_Execute("UPDATE user_security_privilege SET is_allowed = " & li_Allowed & " WHERE user_id = '" & CompanyDatabase.AdminID & "' AND security_privilege_id = '0000004A-0000-0000-0000-000000000000';")
                 f_Db.NewSession(CompanyDatabase.AdminID)
-                Dim lo_Page As New Billing_Outstanding
-                For Each lo_Field In GetType(Billing_Outstanding).GetFields(lo_Flags)
-                    If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-                Next
+                Dim lo_Page As Billing_Outstanding = CompanyDatabase.NewPage(Of Billing_Outstanding)()
                 GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
                 Dim lo_Form As New Web.UI.HtmlControls.HtmlForm
                 lo_Page.Controls.Add(lo_Form)
@@ -290,10 +284,7 @@ Public Class BillingTests
     Public Sub TaxOptionsSave_AnEmptySecondRateIsZero()
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         For Each ls_Method In {"two_rates", "slip_specific"}
-            Dim lo_Page As New ProjectOptions
-            For Each lo_Field In GetType(ProjectOptions).GetFields(lo_Flags)
-                If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-            Next
+            Dim lo_Page As ProjectOptions = CompanyDatabase.NewPage(Of ProjectOptions)()
             Dim lo_Type = CType(GetType(ProjectOptions).GetProperty("ddlTaxType", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DropDownList)
             lo_Type.Items.Add(ls_Method)
             lo_Type.SelectedIndex = 0
@@ -322,10 +313,7 @@ Public Class BillingTests
         Next
         Web.HttpContext.Current.Session("pid") = lc_Project
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New ProjectOptions
-        For Each lo_Field In GetType(ProjectOptions).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As ProjectOptions = CompanyDatabase.NewPage(Of ProjectOptions)()
 
         GetType(ProjectOptions).GetMethod("btntaxdone_Click", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})
 

@@ -41,10 +41,7 @@ Public Class CalendarTests
     ' A page as it stands in its post-back: its controls made, the request's context; fp_Control gets one by its ID.
     Private Const fc_Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
     Private Shared Function fp_Page(Of T As {Web.UI.Page, New})() As T
-        Dim lo_Page As New T
-        For Each lo_Field In GetType(T).GetFields(fc_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As T = CompanyDatabase.NewPage(Of T)()
         GetType(Web.UI.Page).GetField("_context", fc_Flags).SetValue(lo_Page, Web.HttpContext.Current)
         Return lo_Page
     End Function

@@ -36,6 +36,15 @@ Public Class CompanyDatabase
     End Function
 
     ''' <summary>A request on the company file with a fresh session; pUserID opens it as the login does.</summary>
+    ' A page with each of its controls made, as its markup would.
+    Public Shared Function NewPage(Of T As {Web.UI.Page, New})() As T
+        Dim lo_Page As New T
+        For Each lo_Field In GetType(T).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
+        Next
+        Return lo_Page
+    End Function
+
     ' The markup's ScriptManager1 on a page, as the page's Init makes it.
     Public Shared Sub AddScriptManager(ByVal pPage As Web.UI.Page)
         Dim lo_Manager = CType(Activator.CreateInstance(Type.GetType("System.Web.UI.ScriptManager, System.Web.Extensions, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")), Web.UI.Control)

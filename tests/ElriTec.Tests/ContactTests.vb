@@ -10,15 +10,6 @@ Public Class ContactTests
         f_Db = pDb
     End Sub
 
-    ' The page with each of its controls made, as its markup would.
-    Private Function fp_Page(Of T As {Web.UI.Page, New})() As T
-        Dim lo_Page As New T
-        For Each lo_Field In GetType(T).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
-        Return lo_Page
-    End Function
-
     ' A contact as ContactEdit's save creates it: the contact, address tab 1 and one phone.
     Private Function fp_AddContact(ByVal pFirst As String, ByVal pLast As String, ByVal pCity As String, ByVal pPhone As String) As ContactCommunicationDetails
         Dim lo_Contact As New Contact
@@ -188,7 +179,7 @@ Public Class ContactTests
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), '" & ls_Doc & "', '" & ls_Contact & "', 1);")
         lo_Session("ContactId") = ls_Contact
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As contact_documents = fp_Page(Of contact_documents)() ' the grid's row events are left out
+        Dim lo_Page As contact_documents = CompanyDatabase.NewPage(Of contact_documents)() ' the grid's row events are left out
         CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("orderby") = "description ASC" ' as the page's load sets it
 
         For Each ls_Right In {"0", "1"}
@@ -213,7 +204,7 @@ Public Class ContactTests
         lo_Session("SecContact") = Enumerable.Repeat("1", 50).ToArray()
         lo_Session("ID") = lo_Session.SessionID
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As contact_documents = fp_Page(Of contact_documents)() ' the grid's row events are left out
+        Dim lo_Page As contact_documents = CompanyDatabase.NewPage(Of contact_documents)() ' the grid's row events are left out
         GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
         GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current.Request)
         GetType(Web.UI.Page).GetField("isPostBack", lo_Flags).SetValue(lo_Page, True)
@@ -240,7 +231,7 @@ Public Class ContactTests
         Next
         lo_Session("ContactId") = ls_Contact
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As contact_documents = fp_Page(Of contact_documents)()
+        Dim lo_Page As contact_documents = CompanyDatabase.NewPage(Of contact_documents)()
 
         GetType(contact_documents).GetMethod("fp_populatefilterdropdowns", lo_Flags).Invoke(lo_Page, Nothing)
         Dim lo_List = CType(GetType(contact_documents).GetProperty("DDproj", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.DropDownList)
@@ -306,7 +297,7 @@ Public Class ContactTests
         gf_ExecuteQuery(f_Db.Connection, "UPDATE contact SET terms = '00000602-0000-0000-0000-000000000000' WHERE contact_id = '" & lo_Contact.ToString & "';")
         Web.HttpContext.Current.Session("ContactId") = lo_Contact.ToString
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As Contact_Miscellaneous = fp_Page(Of Contact_Miscellaneous)()
+        Dim lo_Page As Contact_Miscellaneous = CompanyDatabase.NewPage(Of Contact_Miscellaneous)()
         GetType(Contact_Miscellaneous).GetMethod("fp_GetContactMiscellaneousInfo", lo_Flags).Invoke(lo_Page, Nothing)
         Assert.Equal("30", CType(GetType(Contact_Miscellaneous).GetProperty("txt_Terms", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text)
 

@@ -362,15 +362,6 @@ Public Class DocumentTests
         Return lo_Page
     End Function
 
-    ' A project's Documents tab (Project_Documents) with each of its controls made, as its markup would.
-    Private Function fp_DocumentsPage() As Project_Documents
-        Dim lo_Page As New Project_Documents
-        For Each lo_Field In GetType(Project_Documents).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
-        Return lo_Page
-    End Function
-
     ' Preferences > Documents > Templates: a file uploaded into a template folder (btnUploadDoc_Click) is saved
     ' there and gets one template row.
     <Fact>
@@ -511,7 +502,7 @@ Public Class DocumentTests
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO document (document_id, title, file_unc_path, is_link, is_folder, clc_project_id, parent_id, ol_client_id) VALUES (NEWID(), 'Survey', '" & ls_Link & "', 1, 1, '" & lo_Project.ToString & "', '" & lo_FolderId.ToString & "', 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         For li_Load As Integer = 1 To 2
-            Dim lo_Page As Project_Documents = fp_DocumentsPage()
+            Dim lo_Page As Project_Documents = CompanyDatabase.NewPage(Of Project_Documents)()
             GetType(Project_Documents).GetMethod("fp_GetDocumentIds", lo_Flags).Invoke(lo_Page, Nothing)
             GetType(Project_Documents).GetMethod("fp_PopulateRootLevel", lo_Flags).Invoke(lo_Page, Nothing)
         Next
@@ -534,7 +525,7 @@ Public Class DocumentTests
                 la_Row(0) & "', " & la_Row(1) & ", '" & IO.Path.GetFileName(la_Row(2)) & "', '" & IO.Path.GetFileName(la_Row(2)) & "', '" & IO.Path.Combine(ls_Templates, la_Row(2)) & "', '', " & la_Row(3) & ", '00000016-0000-0000-0000-000000000000', '00000016-0000-0000-0000-000000000000', 0, '2026-01-06', '2026-01-06', 1, 1);")
         Next
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As Project_Documents = fp_DocumentsPage()
+        Dim lo_Page As Project_Documents = CompanyDatabase.NewPage(Of Project_Documents)()
         GetType(Project_Documents).GetMethod("fp_getDocumentTemplates", lo_Flags).Invoke(lo_Page, Nothing)
         CType(GetType(Project_Documents).GetProperty("hdn_PrefDocId", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = Guid.Empty.ToString
         GetType(Project_Documents).GetMethod("CreateTemplateDirectory", lo_Flags).Invoke(lo_Page, New Object() {"All"})

@@ -62,15 +62,6 @@ Public Class ProjectTests
         Return lo_Project
     End Function
 
-    ' A page (Project > Details is ProjectAddress) with each of its controls made, as its markup would.
-    Private Function fp_Page(Of T As {Web.UI.Page, New})() As T
-        Dim lo_Page As New T
-        For Each lo_Field In GetType(T).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
-        Return lo_Page
-    End Function
-
     Private Sub fp_AddMember(ByVal pProjectId As Guid, ByVal pUserId As String, ByVal pRate As Double, ByVal pRole As String)
         Dim lo_Member As New Project_member
         lo_Member.project_member_id = Guid.NewGuid
@@ -91,7 +82,7 @@ Public Class ProjectTests
         Web.HttpContext.Current = lo_Context
         lo_Context.Session("pid") = pProjectId
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectSlipsFilters = fp_Page(Of ProjectSlipsFilters)()
+        Dim lo_Page As ProjectSlipsFilters = CompanyDatabase.NewPage(Of ProjectSlipsFilters)()
         GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, lo_Context)
         GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, lo_Context.Request)
         fp_SlipsControl(Of Web.UI.WebControls.DropDownList)(lo_Page, "ddlrowsno").Items.Add("20")
@@ -182,7 +173,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "UPDATE project SET clc_project_type_name = 'RFP' WHERE project_id = '" & lo_Project.project_id.ToString & "';")
         Web.HttpContext.Current.Session("pid") = lo_Project.project_id.ToString
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
+        Dim lo_Page As ProjectAddress = CompanyDatabase.NewPage(Of ProjectAddress)()
         GetType(ProjectAddress).GetMethod("fp_fillDropDown", lo_Flags).Invoke(lo_Page, Nothing)
         GetType(ProjectAddress).GetMethod("BindData", lo_Flags).Invoke(lo_Page, Nothing)
 
@@ -202,7 +193,7 @@ Public Class ProjectTests
             "('00000901-0000-0000-0000-000000000000', '" & lc_Type & "', 'Surveyor', 80, 0, 1, 1, 1), ('00000902-0000-0000-0000-000000000000', '" & lc_Type & "', 'Drafter', NULL, 0, 1, 2, 1);")
         Web.HttpContext.Current.Session("pid") = lo_Project.project_id.ToString
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
+        Dim lo_Page As ProjectAddress = CompanyDatabase.NewPage(Of ProjectAddress)()
         CType(GetType(ProjectAddress).GetProperty("hdnProjectTypeId", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = lc_Type
         CType(GetType(ProjectAddress).GetProperty("hdn_jobcode", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = Guid.Empty.ToString
 
@@ -320,7 +311,7 @@ Public Class ProjectTests
         f_Db.NewSession(CompanyDatabase.AdminID)
         Web.HttpContext.Current.Session("pid") = fp_NewProject("P-605", "Kennel").project_id.ToString
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectGeneral = fp_Page(Of ProjectGeneral)()
+        Dim lo_Page As ProjectGeneral = CompanyDatabase.NewPage(Of ProjectGeneral)()
         CType(GetType(ProjectGeneral).GetProperty("txtSiteArea", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TextBox).Text = "about 500"
         CompanyDatabase.AddScriptManager(lo_Page)
 
@@ -409,7 +400,7 @@ Public Class ProjectTests
             gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, phase_id, project_task_type_id, parent_id, sort_order, ol_client_id) VALUES ('" & lo_Task.Item1 & "', '" & ls_Project & "', '" & ls_Phase & "', '" & ls_Type & "', " & lo_Task.Item2 & ", " & lo_Task.Item3 & ", 1);")
         Next
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectCheckListsFilters = fp_Page(Of ProjectCheckListsFilters)()
+        Dim lo_Page As ProjectCheckListsFilters = CompanyDatabase.NewPage(Of ProjectCheckListsFilters)()
         For Each lo_Value In {("hdnSelectedTaskId", la_Ids(0)), ("hdnSortOrder", "1"), ("hdnPhaseId", ls_Phase)}
             CType(GetType(ProjectCheckListsFilters).GetProperty(lo_Value.Item1, lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = lo_Value.Item2
         Next
@@ -490,7 +481,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, flag_cap, ol_client_id) VALUES ('" & ls_Code & "', '" & ls_Project & "', 'Principal', 1, 1);")
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO time_expense (time_expense_id, project_id, phase_id, job_code_id, slip_type_id, hours, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Project & "', '" & ls_Child & "', '" & ls_Code & "', 1, 4, 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectSlips = fp_Page(Of ProjectSlips)()
+        Dim lo_Page As ProjectSlips = CompanyDatabase.NewPage(Of ProjectSlips)()
 
         GetType(ProjectSlips).GetMethod("bindGridHours", lo_Flags).Invoke(lo_Page, Nothing)
 
@@ -508,7 +499,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, parent_id, ol_client_id) VALUES ('" & ls_Parent & "', '" & ls_Id & "', 'Design', NULL, 1), ('" & ls_Child & "', '" & ls_Id & "', 'Design Review', '" & ls_Parent & "', 1);")
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase_job_code (project_phase_job_code_id, project_phase_id, project_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Phase & "', '" & ls_Child & "', 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
+        Dim lo_Page As ProjectAddress = CompanyDatabase.NewPage(Of ProjectAddress)()
         Dim lo_Phases = CType(GetType(ProjectAddress).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
         lo_Phases.Nodes.Add(New Web.UI.WebControls.TreeNode("Design", ls_Phase))
         lo_Phases.Nodes(0).Selected = True
@@ -531,7 +522,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_job_codes (pref_job_code_id, description, parent_id, ol_client_id) VALUES ('" & ls_Parent & "', 'Principal', NULL, 1), ('" & ls_Child & "', 'Principal Review', '" & ls_Parent & "', 1);")
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases_job_codes (pref_phase_job_code_id, pref_phase_id, pref_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Phase & "', '" & ls_Parent & "', 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
+        Dim lo_Page As ProjectPhasesJobCodes = CompanyDatabase.NewPage(Of ProjectPhasesJobCodes)()
         Dim lo_Phases = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
         lo_Phases.Nodes.Add(New Web.UI.WebControls.TreeNode("Design", ls_Phase))
         lo_Phases.Nodes(0).Selected = True
@@ -557,7 +548,7 @@ Public Class ProjectTests
             gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases (pref_phase_id, pref_project_types_id, description, sort_order, ol_client_id) VALUES ('" & lo_Phase.Item1 & "', '" & lo_Phase.Item2 & "', 'Design', " & lo_Phase.Item3 & ", 1);")
         Next
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
+        Dim lo_Page As ProjectPhasesJobCodes = CompanyDatabase.NewPage(Of ProjectPhasesJobCodes)()
         CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("ID") = ls_Type
 
         GetType(ProjectPhasesJobCodes).GetMethod("SetPhaseSortOrder", lo_Flags).Invoke(lo_Page, {la_Ids(2), New Web.UI.WebControls.TreeNode("Design", la_Ids(2)), "MoveUp", "pref_phases"})
@@ -573,7 +564,7 @@ Public Class ProjectTests
         f_Db.NewSession(CompanyDatabase.AdminID)
         Dim ls_Project As String = Guid.NewGuid.ToString, la_Ids = {Guid.NewGuid.ToString, Guid.NewGuid.ToString}
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase (project_phase_id, project_id, phase_name, sort_order, invoice_sort_order, ol_client_id) VALUES ('" & la_Ids(0) & "', '" & ls_Project & "', 'Design', 1, 1, 1), ('" & la_Ids(1) & "', '" & ls_Project & "', 'Bidding', 3, 3, 1);")
-        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
+        Dim lo_Page As ProjectAddress = CompanyDatabase.NewPage(Of ProjectAddress)()
 
         GetType(ProjectAddress).GetMethod("SetPhaseSortOrder", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lo_Page, {la_Ids(1), New Web.UI.WebControls.TreeNode("Bidding", la_Ids(1)), "MoveUp", ls_Project})
 
@@ -590,7 +581,7 @@ Public Class ProjectTests
         Dim ls_Code As String = Guid.NewGuid.ToString
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_job_codes (pref_job_code_id, description, active_flag, ol_client_id) VALUES ('" & ls_Code & "', 'Drafting', 1, 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
+        Dim lo_Page As ProjectPhasesJobCodes = CompanyDatabase.NewPage(Of ProjectPhasesJobCodes)()
         Dim lo_Codes = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewJobCodes", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
         lo_Codes.Nodes.Add(New Web.UI.WebControls.TreeNode("Drafting", ls_Code))
         lo_Codes.Nodes(0).Selected = True
@@ -616,7 +607,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_task_type (pref_task_type_id, description, pref_phase_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', 'Survey', '" & ls_Sub & "', 1);")
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases_job_codes (pref_phase_job_code_id, pref_phase_id, pref_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Sub & "', '" & Guid.NewGuid.ToString & "', 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
+        Dim lo_Page As ProjectPhasesJobCodes = CompanyDatabase.NewPage(Of ProjectPhasesJobCodes)()
         Dim lo_Phases = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
         lo_Phases.Nodes.Add(New Web.UI.WebControls.TreeNode("Design", ls_Root))
         lo_Phases.Nodes(0).ChildNodes.Add(New Web.UI.WebControls.TreeNode("Sketches", ls_Phase))
@@ -639,7 +630,7 @@ Public Class ProjectTests
         Dim ls_Root As String = Guid.NewGuid.ToString, ls_Sub As String = Guid.NewGuid.ToString
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO pref_phases (pref_phase_id, pref_project_types_id, description, parent_id, sort_order, ol_client_id) VALUES ('" & ls_Root & "', '" & ls_Type & "', 'Design', NULL, 1, 1), ('" & ls_Sub & "', NULL, 'Sketches', '" & ls_Root & "', 2, 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectPhasesJobCodes = fp_Page(Of ProjectPhasesJobCodes)()
+        Dim lo_Page As ProjectPhasesJobCodes = CompanyDatabase.NewPage(Of ProjectPhasesJobCodes)()
         Dim lo_Phases = CType(GetType(ProjectPhasesJobCodes).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
         AddHandler lo_Phases.TreeNodePopulate, CType(GetType(ProjectPhasesJobCodes).GetMethod("TreeView1_TreeNodePopulate", lo_Flags).CreateDelegate(GetType(Web.UI.WebControls.TreeNodeEventHandler), lo_Page), Web.UI.WebControls.TreeNodeEventHandler)
         CType(GetType(Web.UI.Control).GetProperty("ViewState", lo_Flags).GetValue(lo_Page), Web.UI.StateBag)("ID") = ls_Type
@@ -661,7 +652,7 @@ Public Class ProjectTests
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_task (project_task_id, project_id, phase_id, task, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Project & "', '" & ls_Sub & "', 'Survey', 1);")
         gf_ExecuteQuery(f_Db.Connection, "INSERT INTO project_phase_job_code (project_phase_job_code_id, project_phase_id, project_job_code_id, ol_client_id) VALUES ('" & Guid.NewGuid.ToString & "', '" & ls_Sub & "', '" & Guid.NewGuid.ToString & "', 1);")
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectAddress = fp_Page(Of ProjectAddress)()
+        Dim lo_Page As ProjectAddress = CompanyDatabase.NewPage(Of ProjectAddress)()
         Dim lo_Phases = CType(GetType(ProjectAddress).GetProperty("treeviewPhases", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.TreeView)
         AddHandler lo_Phases.TreeNodePopulate, CType(GetType(ProjectAddress).GetMethod("TreeView1_TreeNodePopulate", lo_Flags).CreateDelegate(GetType(Web.UI.WebControls.TreeNodeEventHandler), lo_Page), Web.UI.WebControls.TreeNodeEventHandler)
         GetType(ProjectAddress).GetMethod("fp_PopulateRootLevel", lo_Flags).Invoke(lo_Page, Nothing)
@@ -686,7 +677,7 @@ Public Class ProjectTests
         Web.HttpContext.Current.Session("pnum") = "P-540"
         Web.HttpContext.Current.Session("pname") = "Lighthouse"
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As ProjectGeneral = fp_Page(Of ProjectGeneral)()
+        Dim lo_Page As ProjectGeneral = CompanyDatabase.NewPage(Of ProjectGeneral)()
         CType(GetType(ProjectGeneral).GetProperty("hdntxtMilestoneName", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.HiddenField).Value = "Lighthouse permit"
 
         GetType(ProjectGeneral).GetMethod("btnAddMilestones_Click", lo_Flags).Invoke(lo_Page, {Nothing, EventArgs.Empty})

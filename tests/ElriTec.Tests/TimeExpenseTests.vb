@@ -243,10 +243,7 @@ Public Class TimeExpenseTests
 
     ' The Filter tab's page (TEFilter) with each of its controls made, as its markup would, and 25 slips a page.
     Private Shared Function fp_FilterPage() As TEFilter
-        Dim lo_Page As New TEFilter
-        For Each lo_Field In GetType(TEFilter).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As TEFilter = CompanyDatabase.NewPage(Of TEFilter)()
         fp_FilterControl(lo_Page, "ddlrowsno").Items.Add("25")
         Return lo_Page
     End Function

@@ -248,10 +248,7 @@ Public Class TransactionTests
             lo_Trans.gf_save()
         Next
         Dim lo_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim lo_Page As New TransactionListf
-        For Each lo_Field In GetType(TransactionListf).GetFields(lo_Flags)
-            If GetType(Web.UI.Control).IsAssignableFrom(lo_Field.FieldType) Then lo_Field.SetValue(lo_Page, Activator.CreateInstance(lo_Field.FieldType))
-        Next
+        Dim lo_Page As TransactionListf = CompanyDatabase.NewPage(Of TransactionListf)()
         GetType(Web.UI.Page).GetField("_context", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current)
         GetType(Web.UI.Page).GetField("_request", lo_Flags).SetValue(lo_Page, Web.HttpContext.Current.Request)
         Dim lo_Grid = CType(GetType(TransactionListf).GetProperty("projecttransactionGrd", lo_Flags).GetValue(lo_Page), Web.UI.WebControls.GridView)
